@@ -1,0 +1,115 @@
+namespace Utility {
+    using ADODB;
+    using System;
+    using System.Text;
+    using System.Windows.Forms;
+    using Microsoft.VisualBasic;
+
+    internal class dbman {
+        public dbman() {
+            _cnDbman = StartDbman();
+        }
+
+        /// <summary>
+        /// DBMAN連結試験用
+        /// </summary>
+        /// <returns></returns>
+        public static ADODB.Connection StartDbman() {
+            ADODB.Connection A = null;
+            try {
+                // The DBMAN provider depends on the process working directory, and changing it
+                // affects the whole process.
+                System.Environment.CurrentDirectory = @"c:\drs\win3\";
+                A = new ADODB.Connection();
+                A.CursorLocation = CursorLocationEnum.adUseServer;
+                A.Open("Provider=OledbprovForDBMAN.OledbprovForDBMAN.1;");
+            } catch (Exception ex) {
+                throw;
+            }
+
+            return A;
+        }
+
+        /// <summary>
+        /// DBMAN連結試験解除用
+        /// </summary>
+        /// <param name="cn"></param>
+        /// <returns></returns>
+        public static bool EndDbman(ADODB.Connection cn) {
+            try {
+                System.Environment.CurrentDirectory = @"c:\drs\win3\";
+            } catch (Exception ex) {
+                throw;
+            } finally {
+                //処理的に後に本処理を実行
+                if (cn != null) {
+                    cn.Close();
+                    // Only the local copy of the reference is cleared; the caller's variable still
+                    // holds the closed connection.
+                    cn = null;
+                }
+            }
+            return true;
+        }
+
+        /// <summary>
+        /// 器材・薬剤の取得
+        /// </summary>
+        /// <param name="name"></param>
+        /// <returns></returns>
+        public static kusuri getKusuri(string name) {
+            // The search text and each name are widened to full-width in the Japanese locale
+            // (1041), so half-width and full-width spellings match.
+            name = Strings.StrConv(name, Microsoft.VisualBasic.VbStrConv.Wide, 1041);
+            dbman.kusuri A = null;
+            StringBuilder strSql = new StringBuilder();
+
+            // Every lookup opens and closes its own connection; the static _cnDbman is not used
+            // here.
+            ADODB.Connection cn = StartDbman();
+
+            try {
+                ADODB.Recordset rs = null;
+
+                rs = new ADODB.Recordset();
+
+                strSql.Length = 0;
+                strSql.Append("select * ");
+                strSql.Append("from kusuri__dbf ");
+                // 0x96 is compared as it stands against KU_ID.
+                strSql.Append("where KU_ID <> 0x96 ");
+                strSql.Append("order by KU_ID, KU_NCODE");
+                rs.Open(strSql.ToString(), cn, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic);
+
+                 while(!rs.EOF) {
+                    string result = rs.Fields["ku_name"].Value.ToString().Trim();
+                    result = Strings.StrConv(result, VbStrConv.Wide, 1041);
+                    // Returns the first name containing the search text, in KU_ID then KU_NCODE
+                    // order; null if none matches. An empty search text matches the first row.
+                    if (result.Contains(name)) {
+                        A =  new kusuri();
+                        // ku_id is read as hex text and converted to decimal.
+                        A.id = comfn.HexToDec(rs.Fields["ku_id"].Value.ToString());
+                        A.ncode = (int)comfn.ToNumber(rs.Fields["ku_ncode"].Value.ToString());
+                        break;
+                    }
+                    rs.MoveNext();
+                }
+                rs.Close();
+                rs = null;
+            } catch (Exception ex) {
+                throw;
+            } finally {
+                EndDbman(cn);
+            }
+            return A;
+        }
+
+        public static ADODB.Connection _cnDbman;
+
+        public class kusuri {
+            public int id = 0;
+            public  int ncode = 0;
+        }
+    }
+}

@@ -1,0 +1,243 @@
+using System;
+using System.Collections.Generic;
+using System.Windows.Forms;
+using System.Xml;
+namespace SBAddCmt
+{
+    /// <summary>
+    /// One comment rule for an output item: its conditions, result values and the set of comment
+    /// items it can add.
+    /// </summary>
+    public class CSBCMC
+    {
+        private List<CSBCOpt> m_SBCoptArray = new List<CSBCOpt>();
+        private System.Text.StringBuilder m_EXP;
+        private CmtExp exp;
+        public byte m_oID3;
+        public int m_oNCODE;
+        private int m_kid;
+        private CmtLogic[] m_SBCCLArray;
+        private CmtValue[] m_SBCRET;
+        private bool m_bAfterLoc;
+        public ResDicYoushiki resDicYoushiki;
+        /// <summary>
+        /// Called once per comment item; items with the same kid gather in one list, and a new kid
+        /// starts it over.
+        /// </summary>
+        public int setProperty(byte oID3, int oNcode, string DC, byte sID3, int sNcode, int kid, System.Text.StringBuilder sbLogicXML, System.Text.StringBuilder sbEXP)
+        {
+            XmlDocument xmlDocument = new XmlDocument();
+            try
+            {
+                // A bad XML string only shows a message; the last good document stays loaded and
+                // is parsed below.
+                xmlDocument.LoadXml(sbLogicXML.ToString());
+            }
+            catch (System.Exception ex)
+            {
+                string text = string.Format("Error for item {0}-{1}, kid={2}, lgcstr=\"{3}\". \r\n{4}", new object[]
+				{
+					oID3,
+					oNcode,
+					kid,
+					sbLogicXML.ToString(),
+					ex.Message
+				});
+                System.Windows.Forms.MessageBox.Show(text, "SBAddCmt.dll");
+            }
+            XmlNode xmlNode = xmlDocument.SelectSingleNode("sbc");
+            if (xmlNode != null)
+            {
+                // -- 条件式
+                XmlNode xmlNode2 = xmlNode.SelectSingleNode("cd");
+                if (xmlNode2 != null)
+                {
+                    XmlNodeList xmlNodeList = xmlNode2.SelectNodes("cl");
+                    this.m_SBCCLArray = new CmtLogic[xmlNodeList.Count];
+                    for (int i = 0; i < xmlNodeList.Count; i++)
+                    {
+                        this.m_SBCCLArray[i] = new CmtLogic(xmlNodeList[i]);
+                    }
+                }
+                // -- 結果
+                XmlNodeList xmlNodeList2 = xmlNode.SelectNodes("rt");
+                this.m_SBCRET = new CmtValue[xmlNodeList2.Count];
+                for (int j = 0; j < xmlNodeList2.Count; j++)
+                {
+                    this.m_SBCRET[j] = new CmtValue(xmlNodeList2[j]);
+                }
+                XmlNode xmlNode3 = xmlNode.SelectSingleNode("dc");
+                if (xmlNode3 != null)
+                {
+                    XmlAttribute xmlAttribute = xmlNode3.Attributes["t"];
+                    if (xmlAttribute != null)
+                    {
+                        string value;
+                        // InnerText is not null here, so only "w" or "s" changes resDicYoushiki;
+                        // otherwise the earlier value stays.
+                        if ((value = xmlNode3.InnerText) != null)
+                        {
+                            if (value == "w")
+                            {
+                                this.resDicYoushiki = ResDicYoushiki.SentakuKekka;
+                            }
+                            else if (value == "s")
+                            {
+                                this.resDicYoushiki = ResDicYoushiki.Chokkin;
+                            }
+                        }
+                    }
+                }
+                this.m_bAfterLoc = false;
+                XmlNode xmlNode4 = xmlNode.Attributes["s"];
+                if (xmlNode4 != null)
+                {
+                    // Attribute s equal to "i" sets the after-loc flag; any other value clears it.
+                    this.m_bAfterLoc = (xmlNode4.Value == "i");
+                }
+            }
+            try
+            {
+                xmlDocument.LoadXml(sbEXP.ToString());
+            }
+            catch (System.Exception ex2)
+            {
+                System.Windows.Forms.MessageBox.Show(sbEXP.ToString() + "\r\n" + ex2.Message);
+            }
+            // Kept even when the XML failed to load.
+            this.m_EXP = sbEXP;
+            xmlNode = xmlDocument.SelectSingleNode("sbc");
+            if (xmlNode != null)
+            {
+                XmlNode xmlNode5 = xmlNode.SelectSingleNode("exp");
+                if (xmlNode5 != null)
+                {
+                    // A missing "exp" node keeps the previous exp, and with none at all the loop
+                    // below throws.
+                    this.exp = new CmtExp(xmlNode5, sID3, sNcode);
+                }
+            }
+            this.m_oID3 = oID3;
+            this.m_oNCODE = oNcode;
+            if (this.m_kid != kid)
+            {
+                this.m_SBCoptArray.Clear();
+                this.m_kid = kid;
+            }
+            this.m_SBCoptArray.Add(new CSBCOpt(sID3, sNcode, DC));
+            // Keeps items ordered by ncode, so exp gets them in that order; the subtraction is
+            // safe only while ncodes stay well inside the int range.
+            this.m_SBCoptArray.Sort((CSBCOpt l, CSBCOpt r) => l.m_sNCODE - r.m_sNCODE);
+            // Adds every gathered item again each call, not just the new one.
+            foreach (CSBCOpt current in this.m_SBCoptArray)
+            {
+                this.exp.AddId3Ncode(current.m_sID3, current.m_sNCODE);
+            }
+            return 0;
+        }
+        public int[] CommentId3s
+        {
+            get
+            {
+                int[] array = new int[this.m_SBCoptArray.Count];
+                for (int i = 0; i < this.m_SBCoptArray.Count; i++)
+                {
+                    array[i] = (int)this.m_SBCoptArray[i].m_sID3;
+                }
+                return array;
+            }
+        }
+        public int[] CommentNcodes
+        {
+            get
+            {
+                int[] array = new int[this.m_SBCoptArray.Count];
+                for (int i = 0; i < this.m_SBCoptArray.Count; i++)
+                {
+                    array[i] = this.m_SBCoptArray[i].m_sNCODE;
+                }
+                return array;
+            }
+        }
+        public CmtExp Exp
+        {
+            get
+            {
+                return this.exp;
+            }
+        }
+        public CSBCOpt[] Opt
+        {
+            get
+            {
+                return this.m_SBCoptArray.ToArray();
+            }
+        }
+        public CmtValue[] Val
+        {
+            get
+            {
+                return this.m_SBCRET;
+            }
+        }
+        public void SetVal(CmtValue[] val)
+        {
+            this.m_SBCRET = val;
+        }
+        public bool bAfterLoc
+        {
+            get
+            {
+                return this.m_bAfterLoc;
+            }
+        }
+        public int KID
+        {
+            get
+            {
+                return this.m_kid;
+            }
+        }
+        /// <summary>
+        /// No conditions means the rule always applies; otherwise any matching condition is enough,
+        /// and text from every match is joined.
+        /// </summary>
+        public bool CheckCmtLogic(int pidnum, int cvisit, SBAddCmt sbAddCmt, int loc, out string AdditionalStr)
+        {
+            AdditionalStr = "";
+            if (this.m_SBCCLArray == null || this.m_SBCCLArray.Length == 0)
+            {
+                return true;
+            }
+            bool flag = false;
+            CmtLogic[] sBCCLArray = this.m_SBCCLArray;
+            for (int i = 0; i < sBCCLArray.Length; i++)
+            {
+                CmtLogic cmtLogic = sBCCLArray[i];
+                string text = "";
+                if (cmtLogic.CheckLogic(pidnum, cvisit, sbAddCmt, loc, ref text))
+                {
+                    AdditionalStr += text;
+                    flag = true;
+                }
+            }
+            return flag;
+        }
+        /// <summary>
+        /// kid is kept, so a following setProperty with the same kid adds to the cleared list.
+        /// </summary>
+        public int clearProperty()
+        {
+            this.m_EXP = null;
+            this.m_SBCoptArray.Clear();
+            this.m_SBCCLArray = null;
+            this.m_SBCRET = null;
+            this.m_bAfterLoc = false;
+            if (this.exp != null)
+            {
+                this.exp.ClearElements();
+            }
+            return 0;
+        }
+    }
+}

@@ -1,0 +1,276 @@
+using System;
+using System.Xml;
+namespace SBAddCmt
+{
+    /// <summary>
+    /// One parsed "cl" condition; the "ky", "rg" and "r" child nodes each fill one part, and a
+    /// missing node leaves that part null.
+    /// </summary>
+    public class CmtLogic
+    {
+        private CmtLogicKy m_LogicKy;
+        private CmtLogicRg m_LogicRg;
+        private CmtLogicRVal m_LogicRVal;
+        /// <summary>
+        /// Reading any of these wrappers throws if its "ky", "rg" or "r" node was absent.
+        /// </summary>
+        private eTable m_targetable
+        {
+            get
+            {
+                return this.m_LogicKy.m_targetable;
+            }
+        }
+        private System.Text.StringBuilder[] m_id3NcodeArray
+        {
+            get
+            {
+                return this.m_LogicKy.m_id3NcodeArray;
+            }
+        }
+        private int[] m_LogicArray
+        {
+            get
+            {
+                return this.m_LogicKy.m_LogicArray;
+            }
+        }
+        private bool m_e1
+        {
+            get
+            {
+                return this.m_LogicRg.m_e1;
+            }
+        }
+        private bool m_e2
+        {
+            get
+            {
+                return this.m_LogicRg.m_e2;
+            }
+        }
+        private eTimeUnit m_rUnit
+        {
+            get
+            {
+                return this.m_LogicRg.m_rUnit;
+            }
+        }
+        private int m_r1
+        {
+            get
+            {
+                return this.m_LogicRg.m_r1;
+            }
+        }
+        private int m_r2
+        {
+            get
+            {
+                return this.m_LogicRg.m_r2;
+            }
+        }
+        private System.Text.StringBuilder m_rVal
+        {
+            get
+            {
+                return this.m_LogicRVal.m_rVal;
+            }
+        }
+        private double m_rValMin
+        {
+            get
+            {
+                return this.m_LogicRVal.m_rValMin;
+            }
+        }
+        private double m_rValMax
+        {
+            get
+            {
+                return this.m_LogicRVal.m_rValMax;
+            }
+        }
+        private double m_rValMinEx
+        {
+            get
+            {
+                return this.m_LogicRVal.m_rValMinEx;
+            }
+        }
+        private double m_rValMaxEX
+        {
+            get
+            {
+                return this.m_LogicRVal.m_rValMaxEX;
+            }
+        }
+        private YakuzaiToSearch yts
+        {
+            get
+            {
+                return this.m_LogicKy.yts;
+            }
+        }
+        public CmtLogic(XmlNode node)
+        {
+            XmlNode xmlNode = node.SelectSingleNode("ky");
+            if (xmlNode != null)
+            {
+                Parser.ParseELogic(xmlNode, out this.m_LogicKy);
+            }
+            XmlNode xmlNode2 = node.SelectSingleNode("rg");
+            if (xmlNode2 != null)
+            {
+                Parser.ParseRG(xmlNode2, out this.m_LogicRg);
+            }
+            XmlNode xmlNode3 = node.SelectSingleNode("r");
+            if (xmlNode3 != null)
+            {
+                Parser.ParseR(xmlNode3, out this.m_LogicRVal);
+            }
+        }
+        /// <summary>
+        /// Picks the check by target table; an unknown table never matches. AdditionalStr is only
+        /// appended to, by the drug check.
+        /// </summary>
+        public bool CheckLogic(int pidnum, int cvisit, SBAddCmt sbAddCmt, int loc, ref string AdditionalStr)
+        {
+            switch (this.m_targetable)
+            {
+                case eTable.deal:
+                case eTable.mkensa:
+                    return this.CheckMkensaDeal(pidnum, cvisit);
+                case eTable.yakuzai:
+                    return this.CheckKouseishinYakuzai(sbAddCmt, loc, ref AdditionalStr);
+                case eTable.logic:
+                    return this.CheckLogic(sbAddCmt, loc);
+                default:
+                    return false;
+            }
+        }
+        /// <summary>
+        /// Matches only when some record's id3/ncode is listed and both value bounds are zero, so a
+        /// condition with a value range never matches here.
+        /// </summary>
+        public bool CheckMkensaDeal(int pidnum, int cvisit)
+        {
+            DealObject dealObject = null;
+            // Any table other than mkensa or deal leaves dealObject null and the next call throws.
+            if (this.m_targetable == eTable.mkensa)
+            {
+                dealObject = Funcs.DealMkensa;
+            }
+            else
+            {
+                if (this.m_targetable == eTable.deal)
+                {
+                    dealObject = Funcs.DealDeal;
+                }
+            }
+            dealObject.OpenDbf();
+            bool flag;
+            // flag is returned by MakeDealKey but not read here.
+            string key = Funcs.MakeDealKey(pidnum, cvisit, this.m_rUnit, this.m_r1, this.m_e1, this.m_r2, this.m_e2, out flag);
+            dealObject.ReadFromDB(key);
+            dealObject.MoveTop();
+            bool result = false;
+            // The body runs once before MoveNext is tested, so the first record is read even if
+            // MoveNext would report none.
+            do
+            {
+                int id = dealObject.GetID();
+                int ncode = dealObject.Getncode();
+                int num = dealObject.Getdvisit();
+                int changeFlag = dealObject.GetChangeFlag();
+                if (this.MatchNcode(id, ncode) && this.m_rValMin == 0.0 && this.m_rValMax == 0.0)
+                {
+                    result = true;
+                    break;
+                }
+            }
+            while (dealObject.MoveNext() == 1);
+            // Not reached if a read throws, which leaves the table open.
+            dealObject.CloseDbf();
+            return result;
+        }
+        /// <summary>
+        /// Each entry is hex text: two digits of id3, then four of ncode, e.g. "0A00FF" gives id3
+        /// 10 and ncode 255. Entries shorter than six characters throw.
+        /// </summary>
+        private bool MatchNcode(int id3, int ncode)
+        {
+            System.Text.StringBuilder[] array = this.m_id3NcodeArray;
+            for (int i = 0; i < array.Length; i++)
+            {
+                System.Text.StringBuilder stringBuilder = array[i];
+                int num = System.Convert.ToInt32(stringBuilder.ToString().Substring(0, 2), 16);
+                int num2 = System.Convert.ToInt32(stringBuilder.ToString().Substring(2, 4), 16);
+                if (num == id3 && num2 == ncode)
+                {
+                    return true;
+                }
+            }
+            return false;
+        }
+        /// <summary>
+        /// Counts distinct antidepressants or antipsychotics at loc and matches when the count
+        /// exceeds shuruiSuu; any other drug kind leaves the count at 0.
+        /// </summary>
+        public bool CheckKouseishinYakuzai(SBAddCmt sbAddCmt, int loc, ref string yakuzai)
+        {
+            int num = 0;
+            if (this.yts.shurui == kYakuzaiShurui.Kouutsuyaku)
+            {
+                string yakuzai2 = "";
+                num = sbAddCmt.CountYakuzaiByActionLogic(16714u, loc, ref yakuzai2);
+                if (num > this.yts.shuruiSuu)
+                {
+                    // The text shows the drug group heading with its count, then the drug list,
+                    // after a blank line.
+                    yakuzai += string.Concat(new string[]
+					{
+						"\r\n\r\n抗うつ薬(",
+						num.ToString(),
+						"種類)\r\n",
+						yakuzai2
+					});
+                }
+            }
+            else
+            {
+                if (this.yts.shurui == kYakuzaiShurui.Kouseishin)
+                {
+                    string yakuzai3 = "";
+                    num = sbAddCmt.CountYakuzaiByActionLogic(16715u, loc, ref yakuzai3);
+                    if (num > this.yts.shuruiSuu)
+                    {
+                        yakuzai += string.Concat(new string[]
+						{
+							"\r\n\r\n抗精神病薬(",
+							num.ToString(),
+							"種類)\r\n",
+							yakuzai3
+						});
+                    }
+                }
+            }
+            // Same test as the two append checks, so text is added exactly when this returns true.
+            return num > this.yts.shuruiSuu;
+        }
+        /// <summary>
+        /// Matches if any linked rule matches; every rule is still asked, as |= does not stop
+        /// early.
+        /// </summary>
+        public bool CheckLogic(SBAddCmt sbAddCmt, int loc)
+        {
+            bool flag = false;
+            for (int i = 0; i < this.m_LogicArray.Length; i++)
+            {
+                int num = this.m_LogicArray[i];
+                flag |= sbAddCmt.ContainLogic(num, loc);
+            }
+            return flag;
+        }
+    }
+}
