@@ -146,7 +146,7 @@ namespace openShirobon
                                     openurl += kubun4after.Substring(0,2);
 								}
 								//when "-26" is included
-								else if(kubun4after[1] == '-' && kubun4after.Length >= 2)
+								else if(kubun4after[1] == '-' && kubun4after.Length >= 3)
 								{
 									openurl += kubun4after.Substring(0,3);
 								}
@@ -203,8 +203,8 @@ namespace openShirobon
 			if (openurl != "" && openurl.StartsWith("https://", StringComparison.OrdinalIgnoreCase))
 			{
                 // On .NET Framework this goes through the shell, so the default browser opens the
-                // address.
-                System.Diagnostics.Process.Start(openurl);
+                // address; Mono 6 no longer hands a URL on to xdg-open itself, so it is named there.
+                System.Diagnostics.Process.Start(Environment.OSVersion.Platform == PlatformID.Unix ? new ProcessStartInfo("xdg-open", openurl) : new ProcessStartInfo(openurl));
             }
 		}
 
