@@ -1,8 +1,8 @@
 #!/usr/bin/env bash
 # The project's one test command: restores and builds Enterprise.sln (every part that compiles and
-# every test project), runs each test assembly under Mono with the xunit console runner under
-# xvfb-run, and ends with the line "N passed, N failed". Exits non-zero when the build fails, a
-# test fails, or no test ran.
+# every test project), runs each test assembly under Mono with the xunit console runner on the
+# stand-in desktop (stubs/desktop/run: Xvfb with a window manager), and ends with the line
+# "N passed, N failed". Exits non-zero when the build fails, a test fails, or no test ran.
 set -uo pipefail
 cd "$(dirname "$0")"
 export MONO_IOMAP=all
@@ -18,7 +18,7 @@ status=0
 for dll in tests/*/bin/Debug/net48/*.Tests.dll; do
   name=$(basename "$dll" .dll)
   echo "== $name"
-  timeout 900 xvfb-run -a mono "$runner" "$dll" -noshadow -parallel none -xml "tests/results-$name.xml" || status=1
+  timeout 900 stubs/desktop/run mono "$runner" "$dll" -noshadow -parallel none -xml "tests/results-$name.xml" || status=1
 done
 python3 - <<'PY' "$status"
 import glob, sys, xml.etree.ElementTree as ET
