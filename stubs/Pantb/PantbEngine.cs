@@ -268,11 +268,13 @@ namespace PantbLib
             return 0;
         }
 
+        /// <summary>Moves to the first record of the buffer: 1 (also when the buffer is empty, leaving no current record).</summary>
         public short MoveTop()
         {
-            if (buf.Count == 0) return 0;
+            if (table == null) return -1;
             pos = 0;
-            Load();
+            if (buf.Count == 0) cur = null;
+            else Load();
             return 1;
         }
 
@@ -547,7 +549,7 @@ namespace PantbLib
             {
                 string line = raw.Trim();
                 if (!line.StartsWith("#define")) continue;
-                string path = line.Substring(7).Trim(' ', '\t', '\u3000');
+                string path = line.Substring(7).Trim(' ', '\t', '\u3000').Replace('/', '\\');
                 if (ext.Length > 0 && path.EndsWith("\\*" + ext, StringComparison.OrdinalIgnoreCase))
                     return path.Substring(0, path.Length - 1 - ext.Length) + name;
                 if (path.EndsWith("\\" + name, StringComparison.OrdinalIgnoreCase) || path.Equals(name, StringComparison.OrdinalIgnoreCase))
