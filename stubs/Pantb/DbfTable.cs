@@ -346,7 +346,7 @@ namespace PantbLib
                 int ns = p;
                 while (p < s.Length && s[p] != ' ' && s[p] != ',') p++;
                 string name = s.Substring(ns, p - ns);
-                if (p < s.Length && s[p] == ' ') p++;
+                while (p < s.Length && s[p] == ' ') p++;
                 string value;
                 bool quoted = p < s.Length && s[p] == '"';
                 if (quoted)
