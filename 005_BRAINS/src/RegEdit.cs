@@ -4,6 +4,7 @@ using System.Reflection;
 using System.Drawing;
 using Microsoft.Win32;
 using System.IO;
+using BRAINSファイル更新CDコピー;
 
 namespace BRAINSファイル更新
 {
@@ -336,7 +337,7 @@ namespace BRAINSファイル更新
                 if (crkey != null)
                 {
                     crkey.DeleteValue(RegKey);
-                    Log.Write(@"[レジストリキー削除] " + crkey.ToString() + "\\" + RegKey, true, subkey);
+                    Log.Write(@"[レジストリキー削除] " + crkey.ToString() + "\\" + RegKey, subkey, true);
                     MessageBox.Show(@"レジストリより削除しました。",
                         this.Text, MessageBoxButtons.OK, MessageBoxIcon.Information);
 
@@ -369,7 +370,7 @@ namespace BRAINSファイル更新
                                 File.SetAttributes(LogFile, attributes & ~FileAttributes.ReadOnly);
                             }
                             File.Delete(@LogFile);
-                            Log.Write(@"[インストーラログファイル削除] " + LogFile, true, subkey);
+                            Log.Write(@"[インストーラログファイル削除] " + LogFile, subkey, true);
                             MessageBox.Show(@"インストーラログファイルを削除しました。",
                                 this.Text, MessageBoxButtons.OK, MessageBoxIcon.Information);
                         }
@@ -426,7 +427,7 @@ namespace BRAINSファイル更新
                 // The value is created, or overwritten with "true" if that version is already
                 // recorded. Duplicates therefore collapse into one entry.
                 crkey.SetValue(RegKey, "true");                 // キーが無くても自動的に追加
-                Log.Write(@"[レジストリキー追加] " + crkey.ToString() + "\\" + RegKey, true, subkey);
+                Log.Write(@"[レジストリキー追加] " + crkey.ToString() + "\\" + RegKey, subkey, true);
 
                 MessageBox.Show(@"追加しました。",
                 this.Text, MessageBoxButtons.OK, MessageBoxIcon.Information);
@@ -532,7 +533,7 @@ namespace BRAINSファイル更新
                     crkey.DeleteSubKeyTree(RegKey);
                     // The log is written for the deleted subkey name, not for the subkey this form
                     // was opened with.
-                    Log.Write(@"[レジストリサブキー削除] " + crkey.ToString() + "\\" + RegKey, true, RegKey);
+                    Log.Write(@"[レジストリサブキー削除] " + crkey.ToString() + "\\" + RegKey, RegKey, true);
                     MessageBox.Show(@"レジストリより削除しました。",
                         this.Text, MessageBoxButtons.OK, MessageBoxIcon.Information);
 
@@ -573,7 +574,7 @@ namespace BRAINSファイル更新
                 RegistryKey crkey = Registry.LocalMachine.CreateSubKey(@"Software\jaltebex\" + AppName);
                 // An existing subkey is opened as it is, without error.
                 crkey.CreateSubKey(RegKey);                     // キーが無くても自動的に追加
-                Log.Write(@"[レジストリサブキー追加] " + crkey.ToString() + "\\" + RegKey, true, RegKey);
+                Log.Write(@"[レジストリサブキー追加] " + crkey.ToString() + "\\" + RegKey, RegKey, true);
 
                 // Settings are always read from the root (empty subkey), so each new institution
                 // starts with the root folder settings.

@@ -9,6 +9,7 @@ namespace BRAINSファイル更新CDコピー
         public String DrsDir;
         public String LogDir;
         public String FileDir;
+        public String LastCompleteOption;
     }
 
     #region 環境設定XMLクラス
@@ -41,6 +42,7 @@ namespace BRAINSファイル更新CDコピー
                 returnObj.DrsDir = (string)regKey.GetValue("DrsDir");
                 returnObj.LogDir = (string)regKey.GetValue("LogDir");
                 returnObj.FileDir = (string)regKey.GetValue("FileDir");
+                returnObj.LastCompleteOption = (string)regKey.GetValue("LastCompleteOption");
             }
 
             return returnObj;

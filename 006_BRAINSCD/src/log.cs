@@ -10,18 +10,19 @@ namespace BRAINSファイル更新CDコピー
         /// <summary>
         /// Appends one line to today's per-PC log, named ProductName_yyyyMMdd_PCname.log under the
         /// home's LogDir, in Shift_JIS. With tm, the line gets an HH:mm:ss prefix. Errors while
-        /// opening or writing the file are ignored.
+        /// finding the folder, opening or writing the file are ignored (a home with no LogDir yet
+        /// logs nothing).
         /// </summary>
         public static void Write(string msg, string subkey, bool tm = true)
             {
-            EnvXml envXml = Env.ReadEnvXml(subkey);
-            if (!Directory.Exists(envXml.LogDir))
-                {
-                Directory.CreateDirectory(envXml.LogDir);
-                }
-            string fn = envXml.LogDir + @"\" + Application.ProductName + @"_" + DateTime.Now.ToString("yyyyMMdd") + @"_" + comfn.getPcName() + ".log";
             try
                 {
+                EnvXml envXml = Env.ReadEnvXml(subkey);
+                if (!Directory.Exists(envXml.LogDir))
+                    {
+                    Directory.CreateDirectory(envXml.LogDir);
+                    }
+                string fn = envXml.LogDir + @"\" + Application.ProductName + @"_" + DateTime.Now.ToString("yyyyMMdd") + @"_" + comfn.getPcName() + ".log";
                 using (System.IO.StreamWriter writer = new System.IO.StreamWriter(fn, true, Encoding.GetEncoding("shift_jis")))
                     {
                     if (tm == true)
