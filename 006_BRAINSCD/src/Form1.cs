@@ -69,8 +69,10 @@ namespace BRAINSファイル更新CDコピー
                 if (envXml == null)
                 {
                     envXml = new EnvXml();
-                    if (Directory.Exists(@"C:\DRS")) envXml.DrsDir = @"C:\DRS";
-                    else if (Directory.Exists(@"D:\DRS")) envXml.DrsDir = @"D:\DRS";
+                    // Full paths, the same on Windows, as on Mono a drive path is relative and is
+                    // not found by every call.
+                    if (Directory.Exists(Path.GetFullPath(@"C:\DRS"))) envXml.DrsDir = Path.GetFullPath(@"C:\DRS");
+                    else if (Directory.Exists(Path.GetFullPath(@"D:\DRS"))) envXml.DrsDir = Path.GetFullPath(@"D:\DRS");
                     string tbl = DrsFileUtility.getFiletblCommonName(envXml.DrsDir);
                     if (tbl != "")
                     {
@@ -110,8 +112,8 @@ namespace BRAINSファイル更新CDコピー
                             {
                                 //Os Xp
                                 pathProgram = pathProgram.Replace(UserName, "All Users");
-                                DirectoryInfo informationWINDIR = new DirectoryInfo(Environment.GetFolderPath(Environment.SpecialFolder.System));
-                                pathProgram = informationWINDIR.Root.FullName + @"Documents and Settings\All Users\スタート メニュー\プログラム";
+                                // The system drive, e.g. C: (Mono has no System folder to take its root from).
+                                pathProgram = Environment.GetEnvironmentVariable("SystemDrive") + @"\Documents and Settings\All Users\スタート メニュー\プログラム";
                             }
                             else
                             {
@@ -241,7 +243,8 @@ namespace BRAINSファイル更新CDコピー
         {
             if ((this.txtSourceDir.Text != null) && (Directory.Exists(this.txtSourceDir.Text.Trim())))
             {
-                Process.Start(this.txtSourceDir.Text.Trim());
+                // Mono 6 no longer hands a folder on to xdg-open itself, so it is named there.
+                Process.Start(Environment.OSVersion.Platform == PlatformID.Unix ? new ProcessStartInfo("xdg-open", "\"" + this.txtSourceDir.Text.Trim() + "\"") : new ProcessStartInfo(this.txtSourceDir.Text.Trim()));
             }
         }
 
@@ -249,7 +252,8 @@ namespace BRAINSファイル更新CDコピー
         {
             if ((this.txtDestDir.Text != null) && (Directory.Exists(this.txtDestDir.Text.Trim())))
             {
-                Process.Start(this.txtDestDir.Text.Trim());
+                // Mono 6 no longer hands a folder on to xdg-open itself, so it is named there.
+                Process.Start(Environment.OSVersion.Platform == PlatformID.Unix ? new ProcessStartInfo("xdg-open", "\"" + this.txtDestDir.Text.Trim() + "\"") : new ProcessStartInfo(this.txtDestDir.Text.Trim()));
             }
         }
 

@@ -204,7 +204,7 @@ namespace openShirobon
 			{
                 // On .NET Framework this goes through the shell, so the default browser opens the
                 // address; Mono 6 no longer hands a URL on to xdg-open itself, so it is named there.
-                System.Diagnostics.Process.Start(Environment.OSVersion.Platform == PlatformID.Unix ? new ProcessStartInfo("xdg-open", openurl) : new ProcessStartInfo(openurl));
+                System.Diagnostics.Process.Start(Environment.OSVersion.Platform == PlatformID.Unix ? new ProcessStartInfo("xdg-open", "\"" + openurl + "\"") : new ProcessStartInfo(openurl));
             }
 		}
 

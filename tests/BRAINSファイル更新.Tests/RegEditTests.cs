@@ -44,11 +44,9 @@ namespace BRAINSファイル更新.Tests
             Open(form);
         }
 
-        // Xvfb has no window manager to activate a shown form, so the test raises Activated as one would.
         static void Open(Form f)
         {
             f.Show();
-            typeof(Form).GetMethod("OnActivated", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(f, new object[] { EventArgs.Empty });
             Pump();
         }
 
