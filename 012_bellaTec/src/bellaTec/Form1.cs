@@ -271,7 +271,8 @@ namespace bellaTec
                         {
                             //スタートメニュー
                             Logger.Info("> スタートメニュー");
-                            dir = @"C:\ProgramData\Microsoft\Windows\Start Menu\Programs\BRAINS202204";
+                            // The full path, the same on Windows; on Mono a drive path is relative.
+                            dir = Path.GetFullPath(@"C:\ProgramData\Microsoft\Windows\Start Menu\Programs\BRAINS202204");
                         }
                         else if (i == 2)
                         {
@@ -339,9 +340,10 @@ namespace bellaTec
                                 {
                                     // Each shortcut object gets its own shell, and both are
                                     // released explicitly; otherwise the COM objects would hold
-                                    // the .lnk files until finalisation.
-                                    System.Runtime.InteropServices.Marshal.FinalReleaseComObject(shortcut);
-                                    System.Runtime.InteropServices.Marshal.FinalReleaseComObject(shell);
+                                    // the .lnk files until finalisation. Only COM objects can be
+                                    // released (a managed stand-in has nothing to release).
+                                    if (System.Runtime.InteropServices.Marshal.IsComObject(shortcut)) System.Runtime.InteropServices.Marshal.FinalReleaseComObject(shortcut);
+                                    if (System.Runtime.InteropServices.Marshal.IsComObject(shell)) System.Runtime.InteropServices.Marshal.FinalReleaseComObject(shell);
                                 }
                             }
 
@@ -368,8 +370,8 @@ namespace bellaTec
                                 }
                                 finally
                                 {
-                                   System.Runtime.InteropServices.Marshal.FinalReleaseComObject(shortcut);
-                                    System.Runtime.InteropServices.Marshal.FinalReleaseComObject(shell);
+                                   if (System.Runtime.InteropServices.Marshal.IsComObject(shortcut)) System.Runtime.InteropServices.Marshal.FinalReleaseComObject(shortcut);
+                                    if (System.Runtime.InteropServices.Marshal.IsComObject(shell)) System.Runtime.InteropServices.Marshal.FinalReleaseComObject(shell);
                                 }
                             }
 
@@ -389,7 +391,7 @@ namespace bellaTec
                                     // The d: check runs before the Q: check on the same copied
                                     // file; once d: has replaced c:, the Q: replacement finds no
                                     // "c:" left to change.
-                                    if (Directory.Exists(@"d:\drs"))
+                                    if (Directory.Exists(Path.GetFullPath(@"d:\drs")))
                                     {
 
                                         Logger.Info("c: → d:", "リンク先変更");
@@ -407,12 +409,12 @@ namespace bellaTec
                                         }
                                         finally
                                         {
-                                            System.Runtime.InteropServices.Marshal.FinalReleaseComObject(shortcut);
-                                            System.Runtime.InteropServices.Marshal.FinalReleaseComObject(shell);
+                                            if (System.Runtime.InteropServices.Marshal.IsComObject(shortcut)) System.Runtime.InteropServices.Marshal.FinalReleaseComObject(shortcut);
+                                            if (System.Runtime.InteropServices.Marshal.IsComObject(shell)) System.Runtime.InteropServices.Marshal.FinalReleaseComObject(shell);
                                         }
                                     }
 
-                                    if (Directory.Exists(@"Q:\drs"))
+                                    if (Directory.Exists(Path.GetFullPath(@"Q:\drs")))
                                     {
                                    Utility.AppEnvironment.Logger.Info("c: → Q:", "リンク先変更");
                                         WshShellClass shell = new WshShellClass();
@@ -429,8 +431,8 @@ namespace bellaTec
                                         }
                                         finally
                                         {
-                                            System.Runtime.InteropServices.Marshal.FinalReleaseComObject(shortcut);
-                                            System.Runtime.InteropServices.Marshal.FinalReleaseComObject(shell);
+                                            if (System.Runtime.InteropServices.Marshal.IsComObject(shortcut)) System.Runtime.InteropServices.Marshal.FinalReleaseComObject(shortcut);
+                                            if (System.Runtime.InteropServices.Marshal.IsComObject(shell)) System.Runtime.InteropServices.Marshal.FinalReleaseComObject(shell);
                                         }
                                     }
                                 }
