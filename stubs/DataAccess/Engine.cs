@@ -233,7 +233,12 @@ namespace DataAccessStandIn
             var rebuild = _dialect.TableRebuild(sql);
             if (rebuild != null) return AddCounterColumn(rebuild);
             using (var cmd = Command(sql, args))
-                return cmd.ExecuteNonQuery();
+            {
+                int n = cmd.ExecuteNonQuery();
+                // As OLE DB: rows affected for INSERT, UPDATE and DELETE, -1 for any other statement.
+                string verb = (sql ?? "").TrimStart().Split(' ', '\t', '\r', '\n')[0].ToUpperInvariant();
+                return verb == "INSERT" || verb == "UPDATE" || verb == "DELETE" ? n : -1;
+            }
         }
 
         DataTable Load(SqliteDataReader r)
@@ -253,6 +258,11 @@ namespace DataAccessStandIn
                 {
                     var types = raw.Select(x => x[i]).Where(v => !(v is DBNull)).Select(v => v.GetType()).Distinct().ToList();
                     type = types.Count == 1 ? types[0] : typeof(object);
+                    // An expression's number comes back as Oracle's NUMBER (decimal), or as Jet's
+                    // Long where it fits.
+                    if (_dialect == SqlDialect.Oracle && (type == typeof(long) || type == typeof(double))) type = typeof(decimal);
+                    else if (_dialect == SqlDialect.Jet && type == typeof(long)
+                        && raw.All(x => x[i] is DBNull || ((long)x[i] >= int.MinValue && (long)x[i] <= int.MaxValue))) type = typeof(int);
                 }
                 string name = r.GetName(i);
                 if (_dialect == SqlDialect.Oracle) name = name.ToUpperInvariant();
@@ -281,6 +291,42 @@ namespace DataAccessStandIn
             return Convert.ChangeType(v, type, CultureInfo.InvariantCulture);
         }
 
+        /// <summary>Changes one row of a table, found by its rowid (ADODB's Recordset.Update).</summary>
+        public void UpdateRow(string table, long rowid, IList<KeyValuePair<string, object>> values)
+        {
+            if (values.Count == 0) return;
+            var args = values.Select(v => v.Value).Concat(new object[] { rowid }).ToArray();
+            string set = string.Join(", ", values.Select((v, i) => Quote(v.Key) + " = @p" + i));
+            using (var cmd = Raw("UPDATE " + Quote(table) + " SET " + set + " WHERE rowid = @p" + values.Count, args))
+                cmd.ExecuteNonQuery();
+        }
+
+        /// <summary>Adds a row to a table and gives its rowid (ADODB's Recordset.AddNew and Update).</summary>
+        public long InsertRow(string table, IList<KeyValuePair<string, object>> values)
+        {
+            string sql = values.Count == 0 ? "INSERT INTO " + Quote(table) + " DEFAULT VALUES"
+                : "INSERT INTO " + Quote(table) + " (" + string.Join(", ", values.Select(v => Quote(v.Key)))
+                  + ") VALUES (" + string.Join(", ", values.Select((v, i) => "@p" + i)) + ")";
+            using (var cmd = Raw(sql, values.Select(v => v.Value).ToArray())) cmd.ExecuteNonQuery();
+            return Convert.ToInt64(RawQuery("SELECT last_insert_rowid()").Rows[0][0]);
+        }
+
+        /// <summary>Removes one row of a table, found by its rowid (ADODB's Recordset.Delete).</summary>
+        public void DeleteRow(string table, long rowid)
+        {
+            using (var cmd = Raw("DELETE FROM " + Quote(table) + " WHERE rowid = @p0", rowid)) cmd.ExecuteNonQuery();
+        }
+
+        /// <summary>A value as the column keeps it: a date given as text is read in the local
+        /// format, as the Access engine reads it, and kept as Mono.Data.Sqlite writes dates.</summary>
+        public static object ForColumn(object v, Type type)
+        {
+            DateTime d;
+            if (type == typeof(DateTime) && v is string && DateTime.TryParse((string)v, out d)) v = d;
+            if (v is DateTime) return ((DateTime)v).ToString("yyyy-MM-dd HH:mm:ss", CultureInfo.InvariantCulture);
+            return v ?? DBNull.Value;
+        }
+
         public override DataTable Tables(object[] restrictions)
         {
             var t = new DataTable("Tables");
@@ -290,7 +336,7 @@ namespace DataAccessStandIn
             t.Columns.Add("DATE_MODIFIED", typeof(DateTime));
             bool oracle = _dialect == SqlDialect.Oracle;
             string schema = oracle ? RawQuery("select USER from DUAL").Rows[0][0].ToString() : null;
-            foreach (DataRow m in RawQuery("select type, name from sqlite_master where type in ('table', 'view') order by name", null).Rows)
+            foreach (DataRow m in RawQuery("select type, name from sqlite_master where type in ('table', 'view') order by upper(name)").Rows)
             {
                 string name = m["name"].ToString();
                 string type = name.StartsWith("sqlite_") ? "SYSTEM TABLE" : m["type"].ToString() == "view" ? "VIEW" : "TABLE";
