@@ -40,8 +40,14 @@ namespace DataAccessStandIn
         ConnectionInfo Info { get { return _info ?? (_info = ConnectionInfo.Parse(_connectionString)); } }
 
         public override string Database { get { return ""; } }
-        public override string DataSource { get { return _connectionString == "" ? "" : Info.DataSource; } }
-        public string Provider { get { return _connectionString == "" ? "" : Info.Provider; } }
+        public override string DataSource { get { return Part(i => i.DataSource); } }
+        public string Provider { get { return Part(i => i.Provider); } }
+
+        string Part(Func<ConnectionInfo, string> part)
+        {
+            try { return _connectionString == "" ? "" : part(Info); }
+            catch (Exception) { return ""; }
+        }
         public override string ServerVersion { get { return Store.ServerVersion; } }
         public override ConnectionState State { get { return _store == null ? ConnectionState.Closed : ConnectionState.Open; } }
 

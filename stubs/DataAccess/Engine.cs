@@ -127,7 +127,6 @@ namespace DataAccessStandIn
         public virtual void Begin() { throw new NotSupportedException("This store does not support transactions."); }
         public virtual void Commit() { }
         public virtual void Rollback() { }
-        public virtual bool InTransaction { get { return false; } }
         public virtual string ServerVersion { get { return ""; } }
         public abstract void Dispose();
 
@@ -136,8 +135,8 @@ namespace DataAccessStandIn
             switch (info.Kind)
             {
                 case StoreKind.Excel: return new WorkbookStore(info);
-                case StoreKind.Oracle: return new SqliteStore(info, OracleFile(info.DataSource), SqlDialect.Oracle, info.UserId);
-                default: return new SqliteStore(info, JetFile(info.DataSource), SqlDialect.Jet, "Admin");
+                case StoreKind.Oracle: return new SqliteStore(OracleFile(info.DataSource), SqlDialect.Oracle, info.UserId);
+                default: return new SqliteStore(JetFile(info.DataSource), SqlDialect.Jet, "Admin");
             }
         }
 
@@ -179,7 +178,7 @@ namespace DataAccessStandIn
         readonly SqlDialect _dialect;
         SqliteTransaction _tx;
 
-        public SqliteStore(ConnectionInfo info, string file, SqlDialect dialect, string user)
+        public SqliteStore(string file, SqlDialect dialect, string user)
         {
             Functions.Register();
             _dialect = dialect;
@@ -188,11 +187,7 @@ namespace DataAccessStandIn
             if (dialect == SqlDialect.Oracle) Run(OracleDictionary(user));
         }
 
-        public string File { get { return _cn.DataSource; } }
-        public SqliteConnection Connection { get { return _cn; } }
-        public SqlDialect Dialect { get { return _dialect; } }
         public override string ServerVersion { get { return _cn.ServerVersion; } }
-        public override bool InTransaction { get { return _tx != null; } }
 
         SqliteCommand Command(string sql, IList<object> args)
         {
