@@ -11,7 +11,7 @@ namespace CyteRio
     [TypeLibType(TypeLibTypeFlags.FCanCreate)]
     [Guid("8B84CA53-B6BA-4A79-8295-E56F980D0396")]
     [ComImport]
-    public class CDrsOleKusExyaPoolClass : IDrsOleKusExyaPool, CDrsOleKusExyaPool
+    public class CDrsOleKusExyaPoolClass : ITorvilioOleKusExyaPool, CDrsOleKusExyaPool
     {
         [DispId(3)]
         public virtual extern short Select();

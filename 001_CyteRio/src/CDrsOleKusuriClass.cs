@@ -12,7 +12,7 @@ namespace CyteRio
     [Guid("AC0458B3-1CEA-101D-B871-EA224B33045E")]
     [TypeLibType(TypeLibTypeFlags.FCanCreate)]
     [ComImport]
-    public class CDrsOleKusuriClass : IDrsOleKusuri, CDrsOleKusuri
+    public class CDrsOleKusuriClass : ITorvilioOleKusuri, CDrsOleKusuri
     {
         /// <summary>
         /// Returns a single BSTR string.

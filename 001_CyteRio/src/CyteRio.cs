@@ -159,7 +159,7 @@ namespace CyteRio
     [Guid("067DEB6A-E129-4F4A-A9CF-6BCAAECA2A03")]
     [TypeLibType(TypeLibTypeFlags.FCanCreate)]
     [ClassInterface(ClassInterfaceType.None)]
-    public class DrsOleMasVerSetmenuClass : IDrsOleMasVerSetmenu, DrsOleMasVerSetmenu
+    public class DrsOleMasVerSetmenuClass : ITorvilioOleMasVerSetmenu, DrsOleMasVerSetmenu
     {
         [MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.InternalCall)]
         [DispId(1)]

@@ -9,7 +9,7 @@ namespace CyteRio {
   /// the declaration order.
   /// </summary>
   [ComImport, Guid("AC0458B1-1CEA-101D-B871-EA224B33045E"), ClassInterface(ClassInterfaceType.None), TypeLibType(TypeLibTypeFlags.FCanCreate)]
-  public class CDrsOleKusuriPoolClass : IDrsOleKusuriPool, CDrsOleKusuriPool {
+  public class CDrsOleKusuriPoolClass : ITorvilioOleKusuriPool, CDrsOleKusuriPool {
     /// <summary>
     /// Every member here is declared with PreserveSig, so native status codes come back as the
     /// return value instead of being turned into exceptions. Callers must check the short or int

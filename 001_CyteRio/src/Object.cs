@@ -13,7 +13,7 @@ namespace CyteRio
     [TypeLibType(TypeLibTypeFlags.FCanCreate)]
     [Guid("F9F5D743-7EEF-4F73-9115-46175EC7DDA5")]
     [ClassInterface(ClassInterfaceType.None)]
-    public class CDrsOleMasVerSBCommentExpClass : IDrsOleMasVerSBCommentExp, CDrsOleMasVerSBCommentExp
+    public class CDrsOleMasVerSBCommentExpClass : ITorvilioOleMasVerSBCommentExp, CDrsOleMasVerSBCommentExp
     {
         [MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.InternalCall)]
         [DispId(1)]
@@ -65,7 +65,7 @@ namespace CyteRio
     [ClassInterface(ClassInterfaceType.None)]
     [TypeLibType(TypeLibTypeFlags.FCanCreate)]
     [Guid("ACC569A1-2C16-4D95-B7E7-0C3AB3945F3E")]
-    public class CDrsOleMasVerSBCommentLgcClass : IDrsOleMasVerSBCommentLgc, CDrsOleMasVerSBCommentLgc
+    public class CDrsOleMasVerSBCommentLgcClass : ITorvilioOleMasVerSBCommentLgc, CDrsOleMasVerSBCommentLgc
     {
         [MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.InternalCall)]
         [DispId(1)]
@@ -109,7 +109,7 @@ namespace CyteRio
     [Guid("F15F5B13-3474-4F5D-A6E1-79D621BF3717")]
     [TypeLibType(TypeLibTypeFlags.FCanCreate)]
     [ClassInterface(ClassInterfaceType.None)]
-    public class CDrsOleRdnMasterPoolClass : IDrsOleRdnMasterPool, CDrsOleRdnMasterPool
+    public class CDrsOleRdnMasterPoolClass : ITorvilioOleRdnMasterPool, CDrsOleRdnMasterPool
     {
         [MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.InternalCall)]
         [DispId(3)]
@@ -163,7 +163,7 @@ namespace CyteRio
     [Guid("047C5415-2041-4024-8963-EA5FDBDFA6D2")]
     [ClassInterface(ClassInterfaceType.None)]
     [TypeLibType(TypeLibTypeFlags.FCanCreate)]
-    public class CDrsOleSBCommentExpPoolClass : IDrsOleSBCommentExpPool, CDrsOleSBCommentExpPool
+    public class CDrsOleSBCommentExpPoolClass : ITorvilioOleSBCommentExpPool, CDrsOleSBCommentExpPool
     {
         [MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.InternalCall)]
         [DispId(3)]

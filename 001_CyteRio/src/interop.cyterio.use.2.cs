@@ -12,7 +12,7 @@ namespace CyteRio
     [TypeLibType(TypeLibTypeFlags.FCanCreate)]
     [Guid("388F11D3-2E7F-464C-BB34-65514AA5507D")]
     [ClassInterface(ClassInterfaceType.None)]
-    public class DrsAtlMasVerSBCommentLgcClass : IDrsAtlMasVerSBCommentLgc, DrsAtlMasVerSBCommentLgc
+    public class DrsAtlMasVerSBCommentLgcClass : ITorvilioAtlMasVerSBCommentLgc, DrsAtlMasVerSBCommentLgc
     {
         [MethodImpl(MethodImplOptions.InternalCall)]
         [DispId(1)]

@@ -12,7 +12,7 @@ namespace CyteRio
     [Guid("43B5BE3D-2D0D-4747-91A4-78B27AFBAC13")]
     [TypeLibType(TypeLibTypeFlags.FCanCreate)]
     [ClassInterface(ClassInterfaceType.None)]
-    public class DrsAtlMasVerSetmenuClass : IDrsAtlMasVerSetmenu, DrsAtlMasVerSetmenu
+    public class DrsAtlMasVerSetmenuClass : ITorvilioAtlMasVerSetmenu, DrsAtlMasVerSetmenu
     {
         [MethodImpl(MethodImplOptions.InternalCall)]
         [DispId(1)]

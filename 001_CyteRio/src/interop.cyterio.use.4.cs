@@ -8,7 +8,7 @@ namespace CyteRio
     [Guid("A85041DA-CB69-4563-9EC3-F1DE8DA5C5F2")]
     [ClassInterface(ClassInterfaceType.None)]
     [TypeLibType(TypeLibTypeFlags.FCanCreate)]
-    public class DrsAtlRdnMasterPoolClass : IDrsAtlRdnMasterPool, DrsAtlRdnMasterPool
+    public class DrsAtlRdnMasterPoolClass : ITorvilioAtlRdnMasterPool, DrsAtlRdnMasterPool
     {
         [MethodImpl(MethodImplOptions.InternalCall)]
         [DispId(1)]

@@ -12,7 +12,7 @@ namespace CyteRio
     [TypeLibType(TypeLibTypeFlags.FCanCreate)]
     [ClassInterface(ClassInterfaceType.None)]
     [Guid("4DFD6A3D-0B4A-4586-B72A-DB66768061A6")]
-    public class DrsAtlSBCommentExpPoolClass : IDrsAtlSBCommentExpPool, DrsAtlSBCommentExpPool
+    public class DrsAtlSBCommentExpPoolClass : ITorvilioAtlSBCommentExpPool, DrsAtlSBCommentExpPool
     {
         [MethodImpl(MethodImplOptions.InternalCall)]
         [DispId(1)]

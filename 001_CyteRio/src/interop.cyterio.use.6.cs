@@ -12,7 +12,7 @@ namespace CyteRio
     [ClassInterface(ClassInterfaceType.None)]
     [Guid("54BE3C3E-AF22-42CA-AB7A-FC121E0AA74A")]
     [TypeLibType(TypeLibTypeFlags.FCanCreate)]
-    public class DrsAtlSBCommentLgcPoolClass : IDrsAtlSBCommentLgcPool, DrsAtlSBCommentLgcPool
+    public class DrsAtlSBCommentLgcPoolClass : ITorvilioAtlSBCommentLgcPool, DrsAtlSBCommentLgcPool
     {
         /// <summary>
         /// Select returns a short here, unlike the comment pool, whose Select returns an array.

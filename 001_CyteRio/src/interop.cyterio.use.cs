@@ -12,7 +12,7 @@ namespace CyteRio
     [ClassInterface(ClassInterfaceType.None)]
     [Guid("24EF44CD-68CB-449D-81EB-6C4163CFFA8C")]
     [TypeLibType(TypeLibTypeFlags.FCanCreate)]
-    public class DrsAtlMasVerSBCommentExpClass : IDrsAtlMasVerSBCommentExp, DrsAtlMasVerSBCommentExp
+    public class DrsAtlMasVerSBCommentExpClass : ITorvilioAtlMasVerSBCommentExp, DrsAtlMasVerSBCommentExp
     {
         [MethodImpl(MethodImplOptions.InternalCall)]
         [DispId(1)]
