@@ -1,0 +1,107 @@
+// Makes the sample master tables of this folder through the DBF engine stand-in (stubs/Pantb), for the OLEMAS32
+// stand-in (stubs/Olemas): masver.dbf (the generations) and the tables and indexes it names. From the root:
+//   dotnet build stubs/Olemas/OLEMAS32.csproj
+//   (cd stubs/drs/dbf && csharp -r:../../Olemas/bin/Debug/net48/Interop.PantbLib.dll masters.csx)
+using PantbLib;
+
+static class Masters
+{
+    static int Cvisit(int y, int m, int d) { return ((y - 1985) * 12 + m - 1) * 256 + d * 8; }
+    static int Kigen(int y, int m, int d) { int c = (y - 1995) * 12 + m - 1; return (c & 255) * 256 + d * 8 + (c & 65280) / 256; }
+    static uint Both(int first, int last) { return ((uint)first << 16) | (uint)last; }
+
+    static void Make(string name, string fields, string[] rows, params string[] indexes)
+    {
+        System.IO.File.Delete(name);
+        DbfTable.Create(name, fields);
+        var t = DbfTable.Open(System.IO.Path.GetFullPath(name));
+        foreach (string row in rows) { byte[] rec = t.Blank(); t.Apply(rec, row); t.Write(0, rec); }
+        foreach (string x in indexes)   // "file.ndx=FIELD FIELD"
+        {
+            string[] p = x.Split('=');
+            System.IO.File.Delete(p[0]);
+            t.BuildIndex(System.IO.Path.GetFullPath(p[0]), p[1].Split(' '));
+        }
+        t.Release();
+    }
+
+    static string Drug(int id3, int ncode, int seq, string yomi, string name, string kcode, string dencd, double ten, int maker, uint kigen, int logic2)
+    {
+        return string.Format(System.Globalization.CultureInfo.InvariantCulture,
+            "KU_ID {0},KU_NCODE {1},KU_SEQ {2},KU_YOMI \"{3}\",KU_NAME \"{4}\",KU_KCODE \"{5}\",KU_DENCD \"{6}\",KU_TANNI 1,KU_TEN {7},KU_MAKER {8},KU_KIGEN {9},KU_LOGIC2 {10},UPDTIME \"20240401000000\"",
+            id3, ncode, seq, yomi, name, kcode, dencd, ten, maker, kigen, logic2);
+    }
+
+    // The seven indexes of a drug table, in the order GetNdxName gives them, each with its key fields.
+    static string[] KuIndexes(string idcod, string idyom, string yomi, string taba, string kcode, string dcode, string mkubu)
+    {
+        return new[] { idcod + ".ndx=KU_ID KU_NCODE KU_SEQ", idyom + ".ndx=KU_ID KU_YOMI KU_NCODE", yomi + ".ndx=KU_YOMI KU_NCODE",
+            taba + ".ndx=KU_LOGIC2", kcode + ".ndx=KU_KCODE KU_NCODE", dcode + ".ndx=KU_DCODE KU_NCODE", mkubu + ".ndx=KU_MKUBUN KU_NCODE" };
+    }
+    static string Names(string[] indexes) { return string.Join(",", System.Array.ConvertAll(indexes, x => x.Split('=')[0])); }
+    static string Gov(string dencd, string type, uint kigen, string line) { return "GM_DENCD \"" + dencd + "\",GM_TYPE \"" + type + "\",GM_KIGEN " + kigen + ",GM_FIELDS \"" + line.Replace("\"", "\"\"") + "\""; }
+    static string Ver(string kind, string table, string ver, int start, int last, string[] idx) { return "KIND \"" + kind + "\",TBLNAME \"" + table + "\",VERCHAR \"" + ver + "\",STARTDATE " + start + ",ENDDATE " + last + ",NDXNAMES \"" + Names(idx) + "\""; }
+
+    public static void Run()
+    {
+        int gen15 = Cvisit(2023, 4, 1), end15 = Cvisit(2024, 3, 31), gen = Cvisit(2024, 4, 1), end = Cvisit(2099, 12, 31);
+        string ku = "KU_ID B 1,KU_NCODE I 2,KU_SEQ B 1,KU_YOMI C 20,KU_NAME C 40,KU_FULLNA2 C 80,KU_KCODE C 12,KU_DCODE C 9,KU_DENCD C 9,"
+            + "KU_MKUBUN C 2,KU_TANNI B 1,KU_TEN N 11.2,KU_MAKER N 3,KU_KIGEN I 4,KU_LOGIC I 4,KU_LOGIC2 I 4,KU_GCODE C 40,UPDTIME C 14";
+        string[] kusuriIdx = KuIndexes("ku_idcod", "ku_idyom", "ku_yomi", "kutaba", "ku_kcode", "ku_dcode", "ku_mkubu");
+        string[] kusuri15Idx = KuIndexes("ku15idcod", "ku15idyom", "ku15yomi", "ku15taba", "ku15kcode", "ku15dcode", "ku15mkubu");
+        string[] kumasIdx = KuIndexes("kumidcod", "kumidyom", "kumyomi", "kumtaba", "kumkcode", "kumdcode", "kummkubu");
+        string[] kumas15Idx = KuIndexes("ku15midcod", "ku15midyom", "ku15myomi", "ku15mtaba", "ku15mkcod", "ku15mdcode", "ku15mmkubu");
+
+        // The drugs: two brands of the kind 0x96 (150, internal use), a second maker's loxoprofen, the generic-name
+        // entries (KU_MAKER 30) of the full master, and in kusuri the registered generic name of loxoprofen (KU_SEQ 0x33).
+        string[] kumas15 = {
+            Drug(150, 101, 0, "ﾛｷｿﾆﾝ", "ロキソニン錠６０ｍｇ", "1149019F1560", "620098801", 10.10, 1, 0, 65537),
+            Drug(150, 102, 0, "ﾑｺｽﾀ", "ムコスタ錠１００ｍｇ", "2329021F1021", "620098901", 10.10, 1, 0, 0),
+            Drug(150, 901, 0, "ﾛｷｿﾌﾟﾛﾌｪﾝ", "【般】ロキソプロフェンＮａ錠６０ｍｇ", "1149019F1ZZZ", "620099001", 9.80, 30, 0, 0),
+            Drug(150, 902, 0, "ﾚﾊﾞﾐﾋﾟﾄﾞ", "【般】レバミピド錠１００ｍｇ", "2329021F1ZZZ", "620099101", 10.10, 30, 0, 0) };
+        string[] kumas = {
+            Drug(150, 101, 0, "ﾛｷｿﾆﾝ", "ロキソニン錠６０ｍｇ", "1149019F1560", "620098801", 9.80, 1, 0, 65537),
+            Drug(150, 102, 0, "ﾑｺｽﾀ", "ムコスタ錠１００ｍｇ", "2329021F1021", "620098901", 10.10, 1, 0, 0),
+            Drug(150, 103, 0, "ﾛｷｿﾌﾟﾛﾌｪﾝ", "ロキソプロフェンＮａ錠６０ｍｇ「サワイ」", "1149019F1609", "620099201", 5.70, 2, 0, 0),
+            Drug(150, 901, 0, "ﾛｷｿﾌﾟﾛﾌｪﾝ", "【般】ロキソプロフェンＮａ錠６０ｍｇ", "1149019F1ZZZ", "620099001", 5.70, 30, 0, 0),
+            Drug(150, 902, 0, "ﾚﾊﾞﾐﾋﾟﾄﾞ", "【般】レバミピド錠１００ｍｇ", "2329021F1ZZZ", "620099101", 10.10, 30, 0, 0) };
+        string[] kusuri15 = { kumas15[0], kumas15[1], Drug(150, 901, 0x33, "ﾛｷｿﾌﾟﾛﾌｪﾝ", "【般】ロキソプロフェンＮａ錠６０ｍｇ", "1149019F1ZZZ", "620099001", 9.80, 30, 0, 0) };
+        string[] kusuri = { kumas[0], kumas[1], Drug(150, 901, 0x33, "ﾛｷｿﾌﾟﾛﾌｪﾝ", "【般】ロキソプロフェンＮａ錠６０ｍｇ", "1149019F1ZZZ", "620099001", 9.80, 30, 0, 0) };
+        Make("ku_mast15.dbf", ku, kumas15, kumas15Idx);
+        Make("ku_maste.dbf", ku, kumas, kumasIdx);
+        Make("kusuri15.dbf", ku, kusuri15, kusuri15Idx);
+        Make("kusuri.dbf", ku, kusuri, kusuriIdx);
+
+        // logic.dbf: the individual logics of each bundle (a bundle of group 1 is 0x10000 + n).
+        string lg = "TABANE N 10,LOGIC N 10";
+        string[] logics = { "TABANE 65537,LOGIC 997", "TABANE 65537,LOGIC 984" };
+        Make("logic15.dbf", lg, logics, "lg15taba.ndx=TABANE", "lg15logic.ndx=LOGIC");
+        Make("logic.dbf", lg, logics, "lgtaba.ndx=TABANE", "lglogic.ndx=LOGIC");
+
+        // govmas.dbf: the government masters, one line of the master file a code (the kind in column 2, the code in 3).
+        string gm = "GM_DENCD C 9,GM_TYPE C 1,GM_KIGEN I 4,GM_FIELDS C 2000";
+        Make("govmas.dbf", gm, new[] {
+            Gov("111000110", "S", 0, "0,\"S\",\"111000110\",3,\"初診料\",3,\"ｼｮｼﾝﾘｮｳ\",0,\"\",0,\"\",1,291"),
+            Gov("620098801", "Y", Both(Kigen(2024, 4, 1), 0), "0,\"Y\",\"620098801\",10,\"ロキソニン錠６０ｍｇ\",5,\"ﾛｷｿﾆﾝ\",\"053\",\"錠\",1,9.80"),
+            Gov("620098801", "Y", Both(Kigen(2023, 4, 1), Kigen(2024, 3, 31)), "0,\"Y\",\"620098801\",10,\"ロキソニン錠６０ｍｇ\",5,\"ﾛｷｿﾆﾝ\",\"053\",\"錠\",1,10.10"),
+            Gov("8842116", "B", 0, "0,\"B\",\"8842116\",\"\",4,\"高血圧症\",4,\"ｺｳｹﾂｱﾂｼｮｳ\"") }, "govdencd.ndx=GM_DENCD");
+
+        // sbcmt.dbf: the selectable-comment rules, for an item (SB_ID3, SB_NCODE) and, when SB_LOGIC is not 0, a logic.
+        string sb = "SB_KID N 8,SB_ID3 N 4,SB_NCODE N 8,SB_LOGIC N 8,SB_LID N 8,SB_BP N 2,SB_BECL N 2,SB_KIGEN I 4,SB_EXP C 1000,SB_LGC C 1000";
+        Make("sbcmt.dbf", sb, new[] {
+            "SB_KID 1,SB_ID3 150,SB_NCODE 101,SB_LOGIC 0,SB_LID 0,SB_BP 2,SB_BECL 0,SB_KIGEN 0,SB_EXP \"長期収載品の選定療養の理由を記載すること。\",SB_LGC \"\"",
+            "SB_KID 2,SB_ID3 0,SB_NCODE 0,SB_LOGIC 997,SB_LID 1,SB_BP 1,SB_BECL 0,SB_KIGEN 0,SB_EXP \"算定日を記載すること。\",SB_LGC \"\"" }, "sbcmt.ndx=SB_ID3 SB_NCODE");
+
+        // masver.dbf: the generations, by master.
+        Make("masver.dbf", "KIND C 10,TBLNAME C 12,VERCHAR C 4,STARTDATE N 8,ENDDATE N 8,NDXNAMES C 160", new[] {
+            Ver("KUSURI", "kusuri15.dbf", "15", gen15, end15, kusuri15Idx),
+            Ver("KUSURI", "kusuri.dbf", "", gen, end, kusuriIdx),
+            Ver("KUMAS", "ku_mast15.dbf", "15", gen15, end15, kumas15Idx),
+            Ver("KUMAS", "ku_maste.dbf", "", gen, end, kumasIdx),
+            Ver("LOGIC", "logic15.dbf", "15", gen15, end15, new[] { "lg15taba.ndx", "lg15logic.ndx" }),
+            Ver("LOGIC", "logic.dbf", "", gen, end, new[] { "lgtaba.ndx", "lglogic.ndx" }),
+            Ver("GOVMASTER", "govmas.dbf", "", gen15, end, new[] { "govdencd.ndx" }),
+            Ver("SBCOMMENT", "sbcmt.dbf", "", gen15, end, new[] { "sbcmt.ndx" }) });
+    }
+}
+Masters.Run();
