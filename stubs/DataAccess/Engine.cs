@@ -9,7 +9,9 @@
 //   - Oracle: the Data Source names a SQLite database <Data Source>.db in the folder that the
 //     environment variable DATAACCESS_ORACLE_DIR names (default: the folder "oracle" beside the
 //     program), standing in for the Oracle server; a missing database fails like an unknown
-//     TNS name. User ID and password are not checked.
+//     TNS name. User ID and password are not checked;
+//   - the maker's DBMAN provider (OledbprovForDBMAN, through ADODB): the DRS DBF tables, read
+//     through the DBF engine stand-in (stubs/Pantb, see Dbman.cs).
 // Only the Jet and Oracle SQL forms that the callers' own statements use are translated (see
 // SqlDialect).
 namespace DataAccessStandIn
@@ -25,7 +27,7 @@ namespace DataAccessStandIn
     using Mono.Data.Sqlite;
 
     /// <summary>The kind of store a connection string leads to.</summary>
-    public enum StoreKind { Jet, Excel, Oracle }
+    public enum StoreKind { Jet, Excel, Oracle, Dbman }
 
     /// <summary>An error raised by the stand-in itself, worded like the provider's.</summary>
     public class StandInException : DbException
@@ -63,6 +65,10 @@ namespace DataAccessStandIn
             else if (p.StartsWith("ORAOLEDB.ORACLE") || p.StartsWith("MSDAORA"))
             {
                 info.Kind = StoreKind.Oracle;
+            }
+            else if (p.StartsWith("OLEDBPROVFORDBMAN"))
+            {
+                info.Kind = StoreKind.Dbman;
             }
             else if (p == "")
             {
@@ -136,6 +142,7 @@ namespace DataAccessStandIn
             {
                 case StoreKind.Excel: return new WorkbookStore(info);
                 case StoreKind.Oracle: return new SqliteStore(OracleFile(info.DataSource), SqlDialect.Oracle, info.UserId);
+                case StoreKind.Dbman: return new DbmanStore();
                 default: return new SqliteStore(JetFile(info.DataSource), SqlDialect.Jet, "Admin");
             }
         }
@@ -246,9 +253,13 @@ namespace DataAccessStandIn
                 r.GetValues(row);
                 raw.Add(row);
             }
+            var hexWidth = new int[r.FieldCount];
             for (int i = 0; i < r.FieldCount; i++)
             {
-                Type type = _dialect.ClrType(r.GetDataTypeName(i));
+                string declared = r.GetDataTypeName(i) ?? "";
+                // A DBF binary field is shown as "0x" and its bytes (see Dbman.cs).
+                if (declared.StartsWith("DBFBINARY(")) hexWidth[i] = int.Parse(declared.Substring(10).TrimEnd(')'));
+                Type type = _dialect.ClrType(declared);
                 if (type == null)
                 {
                     var types = raw.Select(x => x[i]).Where(v => !(v is DBNull)).Select(v => v.GetType()).Distinct().ToList();
@@ -267,7 +278,8 @@ namespace DataAccessStandIn
             foreach (var row in raw)
             {
                 for (int i = 0; i < row.Length; i++)
-                    row[i] = Coerce(row[i], t.Columns[i].DataType);
+                    row[i] = hexWidth[i] > 0 && row[i] is long ? "0x" + ((long)row[i]).ToString("x" + 2 * hexWidth[i])
+                        : Coerce(row[i], t.Columns[i].DataType);
                 t.Rows.Add(row);
             }
             t.AcceptChanges();
@@ -418,7 +430,24 @@ namespace DataAccessStandIn
             using (var cmd = Raw(sql)) cmd.ExecuteNonQuery();
         }
 
-        static string Quote(string name) { return "\"" + name.Replace("\"", "\"\"") + "\""; }
+        internal static string Quote(string name) { return "\"" + name.Replace("\"", "\"\"") + "\""; }
+
+        internal bool HasTable(string name)
+        {
+            return RawQuery("select name from sqlite_master where type = 'table' and name = @p0 collate nocase", name).Rows.Count > 0;
+        }
+
+        /// <summary>Makes a table and fills it, in one transaction.</summary>
+        internal void AddTable(string name, IEnumerable<string> columns, IEnumerable<object[]> rows)
+        {
+            var defs = columns.ToList();
+            Run("CREATE TABLE " + Quote(name) + " (" + string.Join(", ", defs) + ")");
+            string insert = "INSERT INTO " + Quote(name) + " VALUES (" + string.Join(", ", defs.Select((d, i) => "@p" + i)) + ")";
+            Begin();
+            foreach (var row in rows)
+                using (var cmd = Raw(insert, row)) cmd.ExecuteNonQuery();
+            Commit();
+        }
 
         /// <summary>The parts of Oracle's data dictionary the callers read, as views over
         /// SQLite's own catalogue; names are upper case as Oracle keeps unquoted names.</summary>

@@ -4,6 +4,7 @@
 //   Jet:    "text" and #date# literals; left(); ALTER TABLE ... ADD [COLUMN] c COUNTER ... PRIMARY KEY.
 //   Oracle: NVL, TO_NUMBER, SYSDATE; UPDATE t A SET A.c = ...; TRUNCATE TABLE;
 //           ALTER TABLE t ADD CONSTRAINT k PRIMARY KEY (cols).
+//   DBMAN:  as it stands (the DBF tables are loaded as they are named, see Dbman.cs).
 namespace DataAccessStandIn
 {
     using System;
@@ -15,11 +16,12 @@ namespace DataAccessStandIn
 
     public sealed class SqlDialect
     {
-        public static readonly SqlDialect Jet = new SqlDialect(true);
-        public static readonly SqlDialect Oracle = new SqlDialect(false);
+        public static readonly SqlDialect Jet = new SqlDialect('J');
+        public static readonly SqlDialect Oracle = new SqlDialect('O');
+        public static readonly SqlDialect Dbman = new SqlDialect('D');
 
-        readonly bool _jet;
-        SqlDialect(bool jet) { _jet = jet; }
+        readonly bool _jet, _oracle;
+        SqlDialect(char kind) { _jet = kind == 'J'; _oracle = kind == 'O'; }
 
         /// <summary>The statement in SQLite's words, its "?" markers named @p0, @p1, ... in order.
         /// Literals are set aside first, so that no rewrite reaches into them.</summary>
@@ -61,7 +63,7 @@ namespace DataAccessStandIn
                 else masked.Append(c);
             }
             string t = masked.ToString();
-            t = _jet ? JetForms(t) : OracleForms(t);
+            t = _jet ? JetForms(t) : _oracle ? OracleForms(t) : t;
             return Regex.Replace(t, "\u0001(\\d+)\u0002", m => literals[int.Parse(m.Groups[1].Value)]);
         }
 
@@ -155,6 +157,11 @@ namespace DataAccessStandIn
             "DATE TIMESTAMP", typeof(DateTime),
             "RAW BLOB", typeof(byte[]));
 
+        static readonly Dictionary<string, Type> DbmanTypes = Types(
+            "TEXT DBFBINARY", typeof(string),
+            "INTEGER", typeof(long),
+            "REAL", typeof(double));
+
         static Dictionary<string, Type> Types(params object[] pairs)
         {
             var d = new Dictionary<string, Type>(StringComparer.OrdinalIgnoreCase);
@@ -171,7 +178,7 @@ namespace DataAccessStandIn
             string name = declared.Split('(')[0].Trim();
             if (name.Contains(" ")) name = name.Split(' ')[0];
             Type t;
-            return (_jet ? JetTypes : OracleTypes).TryGetValue(name, out t) ? t : null;
+            return (_jet ? JetTypes : _oracle ? OracleTypes : DbmanTypes).TryGetValue(name, out t) ? t : null;
         }
     }
 
