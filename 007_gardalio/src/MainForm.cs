@@ -88,10 +88,11 @@ namespace gardalio
                         Microsoft.Win32.Registry.LocalMachine.CreateSubKey(@"Software\jaltebex\BRAINSファイル更新");
                     if (RegDrs != null)
                     {
-                        txtDrsDir.Text = (RegDrs.GetValue("DrsDir") ?? "").ToString().ToUpper();
+                        txtDrsDir.Text = (RegDrs.GetValue("DrsDir") ?? "").ToString();
                         // Removes the folder name from the stored path, leaving its parent as the
-                        // server DRS folder.
-                        txtServerDrsDir.Text = (RegDrs.GetValue("FileDir") ?? "").ToString().Replace(@"\BRAINSファイル更新", "").ToUpper();
+                        // server DRS folder. (The paths keep their case: on Mono they are
+                        // case-sensitive.)
+                        txtServerDrsDir.Text = (RegDrs.GetValue("FileDir") ?? "").ToString().Replace(@"\BRAINSファイル更新", "");
                     }
 
                     // BRAINS path
@@ -101,14 +102,15 @@ namespace gardalio
                         string DrsDir;
 
                         // C:\DRS is tried first; D:\DRS is used only if C:\DRS does not exist.
-                        DrsDir = @"C:\DRS";
+                        // Full paths, the same on Windows; on Mono a drive path is relative.
+                        DrsDir = Path.GetFullPath(@"C:\DRS");
                         if (Directory.Exists(DrsDir))
                         {
                             blnFind = true;
                         }
                         else
                         {
-                            DrsDir = @"D:\DRS";
+                            DrsDir = Path.GetFullPath(@"D:\DRS");
                             if (Directory.Exists(DrsDir))
                             {
                                 blnFind = true;
