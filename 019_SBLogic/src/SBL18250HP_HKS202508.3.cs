@@ -47,6 +47,20 @@ namespace SBLogic
         }
 
         /// <summary>
+        /// 介護報酬点数取得: the units of the service for the care level (iBangouHanni, 0 when the service has none for
+        /// it) and its service code, the row's master code at the care level's position (iKaigoCodeTen as a number,
+        /// sTCode as text).
+        /// </summary>
+        private void GetKaigoCodeTen(uint logic, int YouKaigoKubun, ref int iKaigoCodeTen, ref int iBangouHanni, ref string sTCode)
+        {
+            iBangouHanni = GetKaigoTen(logic, YouKaigoKubun);
+            int pos = (YouKaigoKubun == HokenDefined.YOUSHIEN_1 || YouKaigoKubun == HokenDefined.YOUSHIEN_2)
+                ? YouKaigoKubun - HokenDefined.YOUSHIEN_1 : YouKaigoKubun - HokenDefined.YOUKAIGO_1;
+            iKaigoCodeTen = GETDENCD_LOC(rec, pos);
+            sTCode = iKaigoCodeTen != 0 ? iKaigoCodeTen.ToString() : "";
+        }
+
+        /// <summary>
         /// サービスコード（KA-22 減算）作成
         /// </summary>
         /// <param name="blockId">サービス種類ブロック番号</param>

@@ -10,7 +10,7 @@ namespace SBLogic
     /// ISBLogicHP interface.
     /// </summary>
     [ClassInterface(ClassInterfaceType.None), AutomationProxy(false)]
-    public class SBL998HP_HKS202406 : SBLBaseHP_HKS202406, ISBLogicHP
+    public partial class SBL998HP_HKS202406 : SBLBaseHP_HKS202406, ISBLogicHP
     {
         //処理対象の保険料計算ロジックを、「ｎｎｎ-ｍｍｍ」の形式で指定してください。
         private string[] MyLogic = { "0-998" };
@@ -57,5 +57,32 @@ namespace SBLogic
         }
 
         #endregion
+
+        /// <summary>
+        /// 全体チェック: the whole-claim checks of the visit, in this order: automatic lifestyle-disease management and
+        /// work-injury electronic bonus, intractable-disease outpatient, pediatric family doctor and pediatric outpatient
+        /// fee, medical-care allowance, dermatology specific disease, drug information, the specific-disease management
+        /// fee (only one of them, when it can be billed), the pediatric counselling bonus and the outpatient base-up.
+        /// </summary>
+        protected override void CalcHP_Core()
+        {
+            int ShounikaGairai_loc = HokenDefined.NOT_EXIST;
+            int sick_flag = 0;
+
+            JidouSanteiSeikatsuShuukan();
+            JidouSanteiRousaiDenshikaKasan();
+            CheckNanbyouTenkanJibika();
+            int locKakaritsuke = JidouSanteiShouniKakaritsuke(rec);
+            CheckShouniGairai(locKakaritsuke, ref ShounikaGairai_loc);
+            CheckRyouyouTantou();
+            CheckHifukaShikkan(ShounikaGairai_loc, sick_flag);
+            CheckYakuzaiJoho(ShounikaGairai_loc);
+            if (CanTokuteiShikkanSantei())
+            {
+                CheckTokuteiShikkan(ShounikaGairai_loc);
+            }
+            CheckShouniCounsel(ShounikaGairai_loc, sick_flag);
+            GairaiBaseUpSantei();
+        }
     }
 }
