@@ -345,7 +345,7 @@ namespace SailBoatLib
         public int MI_GetLogicByLoc(int phAlgo, int loc, int index) { return (int)C(phAlgo).Rows[loc].logics[index]; }
         public int MI_GetLogicCt(int phAlgo, int loc) { return C(phAlgo).Rows[loc].logics.Count; }
 
-        public void MI_KASAN_AND_SETLOC_STR(int phAlgo, ref int rec, uint logic, short hoFlag, int hokenLoc, byte id3, uint ncode, int ten, ref int newLoc, string str)
+        public void MI_KASAN_AND_SETLOC_STR(int phAlgo, ref int rec, uint logic, int hoFlag, int hokenLoc, byte id3, uint ncode, int ten, ref int newLoc, string str)
         {
             if (hoFlag == 0) return;
             SBClaim c = C(phAlgo);

@@ -84,7 +84,7 @@ namespace SailBoatLib
         void InsertOya(int phAlgo, ref int rec, ref int oyaLoc, uint logic, int id3, int ncode, int seq);
         int MI_GetLogicByLoc(int phAlgo, int loc, int index);
         int MI_GetLogicCt(int phAlgo, int loc);
-        void MI_KASAN_AND_SETLOC_STR(int phAlgo, ref int rec, uint logic, short hoFlag, int hokenLoc, byte id3, uint ncode, int ten, ref int newLoc, string str);
+        void MI_KASAN_AND_SETLOC_STR(int phAlgo, ref int rec, uint logic, int hoFlag, int hokenLoc, byte id3, uint ncode, int ten, ref int newLoc, string str);
         void MI_SETRONRIKEKKA(int phAlgo, int rec, short hoFlag, int loc, int logic, int result);
         void ReplaceItem2(int phAlgo, ref int loc, uint logic, short hoFlag, int id3, int ncode, int seq);
         void SetDate(int phAlgo, int loc, int year, int month, int day, int flag);

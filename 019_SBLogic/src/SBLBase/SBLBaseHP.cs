@@ -333,6 +333,9 @@ namespace SBLBase
         }
         #endregion
 
+        /// <summary>A line of the hoken.txt trace (Windows line end).</summary>
+        protected void WriteLine(string s, System.IO.StreamWriter sw) { sw.Write(s + "\r\n"); }
+
         #region points
         /// <summary>Master points of a code at a price position; def when the master has none there.</summary>
         public float GETTEN_CODE(int id3, int ncode, int pos = 0, double def = 0)
