@@ -98,7 +98,7 @@ namespace SailBoatLib
             return h;
         }
 
-        public DateTime Date { get { return new DateTime(year + 1900, month, day); } }
+        public DateTime Date { get { return month == 0 ? DateTime.MinValue : new DateTime(year + 1900, month, day); } }
         public int Ymd { get { return (year + 1900) * 10000 + month * 100 + day; } }
 
         internal SBMasterItem Master { get { return claim.Master(id3, ncode); } }
@@ -107,7 +107,7 @@ namespace SailBoatLib
         public int SHOCHI_NCODE() { return ncode; }
         public byte SHOCHI_SEQ() { return seq; }
         public int OYA_REC() { return oya < 0 ? claim.IndexOf(this) : oya; }
-        private CHoken Oya { get { return oya < 0 ? this : claim.Rows[oya]; } }
+        private CHoken Oya { get { return oya < 0 || oya >= claim.Rows.Count ? this : claim.Rows[oya]; } }
         public int OYA_ID3() { return Oya.id3; }
         public int OYA_NCODE() { return Oya.ncode; }
         public ushort GET_OYA_ID3() { return (ushort)Oya.id3; }
@@ -151,7 +151,9 @@ namespace SailBoatLib
         public CHokenPtr(int phAlgo) : this(SBEngine.Claim(phAlgo)) { }
         internal CHokenPtr(SBClaim claim) { this.claim = claim; }
 
-        public CHoken this[int loc] { get { return claim.Rows[loc]; } }
+        /// <summary>The row at loc; an index outside the claim (NOT_EXIST) reads an empty row, and what is
+        /// written to it is lost, as the logics' conditions evaluate such reads before they test the index.</summary>
+        public CHoken this[int loc] { get { return loc >= 0 && loc < claim.Rows.Count ? claim.Rows[loc] : new CHoken { claim = claim }; } }
         public int Count { get { return claim.Rows.Count; } }
 
         /// <summary>

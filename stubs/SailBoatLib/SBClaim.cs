@@ -271,6 +271,10 @@ namespace SailBoatLib
                             if (kv.ContainsKey("dencd")) h.ku_dencd = uint.Parse(kv["dencd"]);
                             if (kv.ContainsKey("count")) h.id_13 = Int(kv, "count", 1);
                             if (kv.ContainsKey("hoken")) h.hoken = Int(kv, "hoken", 0);
+                            // Priced from the master before the logics run: points at its position times its count.
+                            h.id_14 = h.MASTER_TEN_D();
+                            if (h.id_13 == 0) h.id_13 = 1;
+                            h.id_sum = (float)(h.id_14 * h.id_13);
                             c.Rows.Add(h);
                             if (oya < 0) lastOya = c.Rows.Count - 1;
                         }

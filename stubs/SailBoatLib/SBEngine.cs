@@ -29,9 +29,9 @@ namespace SailBoatLib
         /// <summary>
         /// The host's part: creates each logic by its name (its full class name) from the assembly, hands it this
         /// engine in Init, and calls CalcHP for every row carrying one of the logic's numbers (GetLogicsHP), logics
-        /// in SBPhase order, then the calls they put off (DeferCall). Returns the logics created.
+        /// in SBPhase order, then the calls they put off (DeferCall). Rows a logic made are not run again.
         /// </summary>
-        public List<object> Calculate(int phAlgo, Assembly logics, params string[] names)
+        public void Calculate(int phAlgo, Assembly logics, params string[] names)
         {
             SBClaim claim = Claim(phAlgo);
             CurrentClaim = claim;
@@ -58,7 +58,6 @@ namespace SailBoatLib
                         Call(o, "CalcHP", new object[] { phAlgo, d[0], d[2], 1 });
                 inDefer = 0;
             }
-            return made;
         }
 
         private void RunOver(int phAlgo, object logic, uint[] numbers, object unused)
@@ -68,6 +67,7 @@ namespace SailBoatLib
             for (int i = 0; i < claim.Rows.Count; i++)
             {
                 CHoken h = claim.Rows[i];
+                if (h.status.make_de_tukurareta != 0) continue;
                 foreach (uint l in h.logics.ToArray())
                 {
                     if (!mine.Contains(l & 0xffff) && !mine.Contains(l)) continue;
@@ -86,7 +86,8 @@ namespace SailBoatLib
             }
             catch (TargetInvocationException e)
             {
-                throw e.InnerException;
+                System.Runtime.ExceptionServices.ExceptionDispatchInfo.Capture(e.InnerException).Throw();
+                throw;
             }
         }
 

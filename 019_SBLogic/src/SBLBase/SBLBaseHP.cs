@@ -365,7 +365,12 @@ namespace SBLBase
 
         /// <summary>Drug points of a price in yen: 15 yen or less is 1 point, each further 10 yen (or part) one more.</summary>
         public double TOUCH_TOUYAKU_RYOU(decimal yen) { return (double)TOUCH_TOUYAKU_RYOU_DECIMAL(yen); }
-        public double TOUCH_TOUYAKU_RYOU(double yen) { return TOUCH_TOUYAKU_RYOU((decimal)yen); }
+        public double TOUCH_TOUYAKU_RYOU(double yen)
+        {
+            // Computed in double: an amount divided by a zero sum (a branch not taken) stays infinite or NaN.
+            if (!(yen > 15)) return yen > 0 ? 1 : 0;
+            return Math.Ceiling((yen - 15) / 10) + 1;
+        }
         public decimal TOUCH_TOUYAKU_RYOU_DECIMAL(decimal yen)
         {
             if (yen <= 0) return 0;

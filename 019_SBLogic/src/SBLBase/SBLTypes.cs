@@ -133,10 +133,8 @@ namespace SBLBase
 
 namespace SBLBase.Extension
 {
-    /// <summary>Extensions of the engine types for the logic libraries.</summary>
+    /// <summary>Extensions of the engine types for the logic libraries (018 imports the namespace; none is used).</summary>
     public static class SBLExtension
     {
-        /// <summary>Whether a search result is a row (not NOT_EXIST).</summary>
-        public static bool Exists(this int loc) { return loc >= 0; }
     }
 }
