@@ -121,6 +121,7 @@ namespace SailBoatLib
             h.statusNo = new Dictionary<int, uint>();
             h.logics = new List<uint>();
             SBMasterItem m = Master(id3, ncode);
+            h.ku_dencd = m != null ? (uint)m.Dencd(0) : 0;
             if (m != null) h.logics.AddRange(m.logics);
             return h;
         }

@@ -278,8 +278,8 @@ namespace SBLBase
         }
 
         /// <summary>
-        /// Rows of the logics in the period: count and points, the number of days with one, and the days counted in
-        /// the window of loc's week (visits of the same day count once).
+        /// Rows of the logics in the period: count and points, the days with one in the period, and those days up to
+        /// loc's date, loc's day included (loc is the n-th day of the period; visits of one day count once).
         /// </summary>
         public void SBL_COUNT_SUM_LC_COMEH_DAYS2(int loc, uint[] lcs, int kind, int PtKiteKbn, int HosyuKbn, int Hks, int KouhiKbn, int SinKbn, int Kikan, int x1, int x2, out int count, out float sum, out int days, out int dayCount)
         {
@@ -287,10 +287,14 @@ namespace SBLBase
             double s;
             CountSum(rows, kind, out count, out s);
             sum = (float)s;
-            HashSet<int> d = new HashSet<int>();
-            foreach (int i in rows) d.Add(hoken[i].Ymd);
+            HashSet<int> d = new HashSet<int>(), upTo = new HashSet<int>();
+            foreach (int i in rows)
+            {
+                d.Add(hoken[i].Ymd);
+                if (hoken[i].Ymd <= hoken[loc].Ymd) upTo.Add(hoken[i].Ymd);
+            }
             days = d.Count;
-            dayCount = d.Count;
+            dayCount = upTo.Count;
         }
 
         /// <summary>Counts the rows in the range of rec carrying the logics (kind as SBL_COUNT_SUM_LC, 15: the
