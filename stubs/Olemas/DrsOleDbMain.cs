@@ -164,14 +164,18 @@ namespace OLEMAS32
         }
     }
 
-    /// <summary>A table of the DBF engine, found as the engine finds it; its live records by record number.</summary>
+    /// <summary>A table of the DBF engine, found as the engine finds it, with the indexes given loaded so that what is
+    /// written keeps them up to date; its live records by record number.</summary>
     sealed class Table : IDisposable
     {
+        readonly PantbEngine engine = new PantbEngine();
         internal readonly DbfTable Dbf;
 
-        internal Table(string name)
+        internal Table(string name, params string[] indexes)
         {
-            Dbf = DbfTable.Open(PathOf(name));
+            if (engine.OpenDB(name, "") != 0) throw new FileNotFoundException("no table " + name, PathOf(name));
+            foreach (string x in indexes) engine.AttachIndex(x);
+            Dbf = DbfTable.Open(engine.GetFullPathFilename(name));
         }
 
         internal static string PathOf(string name)
@@ -214,6 +218,7 @@ namespace OLEMAS32
         public void Dispose()
         {
             Dbf.Release();
+            engine.CloseDB();
         }
     }
 }

@@ -53,7 +53,7 @@ namespace OLEMAS32
 
         internal Table Open()
         {
-            return new Table(Version.Table);
+            return new Table(Version.Table, Version.Ndx);
         }
 
         protected bool InForce(int kigen)
