@@ -1130,6 +1130,36 @@ namespace SCSchemaUpdate
 			return BitConverter.ToInt32(bbuf3, 0);
 		}
 		
+		/// <summary>
+		/// 書き込みバッファのレコードをpantbDstで開いているmdeal.dbfに追加する
+		/// </summary>
+		/// <returns>エラーの場合はfalse</returns>
+		private bool WriteDbfFromWriteBuffer(ref byte[][] writeBuffer, string dbfName, ref int writeBufferCursor)
+		{
+			int recordSize = 0;
+			foreach(string fStr in pantbDst.GetFieldInfo().Split(','))
+			{
+				recordSize += Int32.Parse(fStr.Substring(fStr.LastIndexOf(' ') + 1));
+			}
+			for(int i = 0; i < writeBufferCursor; i++)
+			{
+				if(pantbDst.Add() != 0)
+				{
+					LogOut(dbfName + "へのレコード追加に失敗しました。", true);
+					return false;
+				}
+				int ptr = pantbDst.GetM16ReadBuf();
+				System.Runtime.InteropServices.Marshal.Copy(writeBuffer[i], 0, (IntPtr)ptr, recordSize);
+				if(pantbDst.SetM16ReadBuf(ptr) != 0 || pantbDst.StoreToDB(0) != 0)
+				{
+					LogOut(dbfName + "へのレコード書き込みに失敗しました。", true);
+					return false;
+				}
+			}
+			writeBufferCursor = 0;
+			return true;
+		}
+		
 		private bool NextWriteBuffer(ref byte[][] writeBuffer, ref int writeBufferCursor, ref string newDbfName)
 		{
 			// The other fields are written from otherFieldsBuffer before MSEQ is incremented, so

@@ -1295,6 +1295,171 @@ namespace SCSchemaUpdate
         }
         
         /// <summary>
+        /// 書き込みバッファのレコードを変更先dbfに追加する
+        /// </summary>
+        /// <param name="writeBuffer">変更先dbfに書き込むバッファ</param>
+        /// <param name="dbf">変更先dbfファイル名(pantbDstで開いているテーブル)</param>
+        /// <param name="writeBufferCursor">書き込むレコード数。書き込み後は0に戻す</param>
+        /// <returns>書き込み結果 異常終了したときはfalseを返す。</returns>
+        private bool WriteDbfFromWriteBuffer(ref byte[][] writeBuffer, string dbf, ref int writeBufferCursor)
+        {
+            int recordSize = CalcRecordSize(this.pantbDst.GetFieldInfo());
+            for (int i = 0; i < writeBufferCursor; i++)
+            {
+                if (this.pantbDst.Add() != 0)
+                {
+                    LogOut(dbf + "へのレコード追加に失敗しました。", true);
+                    return false;
+                }
+                int ptr = this.pantbDst.GetM16ReadBuf();
+                Marshal.Copy(writeBuffer[i], 0, (IntPtr)ptr, recordSize);
+                if (this.pantbDst.SetM16ReadBuf(ptr) != 0 || this.pantbDst.StoreToDB(0) != 0)
+                {
+                    LogOut(dbf + "へのレコード書き込みに失敗しました。", true);
+                    return false;
+                }
+            }
+            writeBufferCursor = 0;
+            return true;
+        }
+
+        /// <summary>
+        /// comeh.dbf又はperson.dbfにCNTNTUPTフィールドを追加した「t_」付きのテーブルを作成する
+        /// </summary>
+        /// <param name="dbf">変換するテーブル名(comeh.dbf又はperson.dbf)</param>
+        /// <returns>変換処理結果 変換が正常に終了したときtrueを返す。異常終了したときはfalseを返す。</returns>
+        private bool UpdatePerson_Comeh(string dbf)
+        {
+            bool isComeh = dbf == "comeh.dbf";
+            LogOut(dbf + "の変換開始", true);
+            if (isComeh)
+            {
+                this.dtComehStart = DateTime.Now;
+            }
+            else
+            {
+                this.dtPersonStart = DateTime.Now;
+            }
+
+            if (this.pantb.OpenDB(dbf, "") != 0)
+            {
+                LogOut(dbf + "のオープンに失敗しました。", true);
+                return false;
+            }
+
+            string strFldInfs = this.pantb.GetFieldInfo();
+            int recordSize = CalcRecordSize(strFldInfs);
+            string newDbfName = "t_" + dbf;
+
+            // 新しいフィールド情報で新しいテーブルを作る
+            if (this.pantbDst.CreateTable2(newDbfName, strFldInfs + ",CNTNTUPT B 5") != 0)
+            {
+                LogOut(newDbfName + "の作成に失敗しました。", true);
+                this.pantb.CloseDB();
+                return false;
+            }
+            LogOut(newDbfName + "を作成しました。", false);
+
+            if (this.pantbDst.OpenDB(newDbfName, null) != 0)
+            {
+                LogOut(newDbfName + "のオープンに失敗しました。", true);
+                this.pantb.CloseDB();
+                return false;
+            }
+
+            int recordNum = isComeh ? this.recordNumComeh : this.recordNumPerson;
+            int writeRecordNum = 0;
+            int writeBufferCursor = 0;
+            // 追加するCNTNTUPTの5バイトは0のまま
+            byte[][] writeBuffer = new byte[MainForm.writeBufferSize][];
+            for (int j = 0; j < MainForm.writeBufferSize; j++)
+            {
+                writeBuffer[j] = new byte[recordSize + 5];
+            }
+
+            int selectMode = this.pantb.Select(1);
+            while (selectMode > 0)
+            {
+                this.pantb.MoveTop();
+
+                for (int i = 0; i < selectMode; i++)
+                {
+                    // キャンセル処理
+                    if (this.bCancel)
+                    {
+                        LogOut(dbf + "の変換中に中止しました。", true);
+
+                        this.pantb.CloseDB();
+                        this.pantbDst.CloseDB();
+                        return false;
+                    }
+
+                    // メッセージ表示
+                    if (writeRecordNum % 10 == 0)
+                    {
+                        string statusMessage = string.Format("{0}の変換中... ({1}/{2}レコード)", dbf, writeRecordNum, recordNum);
+                        this.UpdateStatus(statusMessage);
+                        if (writeRecordNum % 1000 == 0)
+                        {
+                            this.LogOut(statusMessage, false);
+                        }
+                    }
+
+                    if (this.pantb.GetDeleteMark() == 0)
+                    {
+                        byte[] buf = writeBuffer[writeBufferCursor];
+                        ReadBufferFromPtr(ref buf, this.pantb.GetM16ReadBuf(), recordSize);
+                        writeBufferCursor++;
+
+                        // 書き込み充填したら書き込み
+                        if ((writeBufferCursor == MainForm.writeBufferSize) && (!this.WriteDbfFromWriteBuffer(ref writeBuffer, newDbfName, ref writeBufferCursor)))
+                        {
+                            this.pantb.CloseDB();
+                            this.pantbDst.CloseDB();
+                            return false;
+                        }
+
+                        writeRecordNum++;
+                        if (isComeh)
+                        {
+                            this.currentNumComeh++;
+                        }
+                        else
+                        {
+                            this.currentNumPerson++;
+                        }
+                    }
+
+                    this.pantb.MoveNext();
+                }
+
+                selectMode = this.pantb.Select(2);
+            }
+
+            if (writeBufferCursor > 0 && !this.WriteDbfFromWriteBuffer(ref writeBuffer, newDbfName, ref writeBufferCursor))
+            {
+                this.pantb.CloseDB();
+                this.pantbDst.CloseDB();
+                return false;
+            }
+
+            // 削除済みレコードを飛ばしても進捗が終了するように総数に合わせる
+            if (isComeh)
+            {
+                this.currentNumComeh = recordNum;
+            }
+            else
+            {
+                this.currentNumPerson = recordNum;
+            }
+            this.pantb.CloseDB();
+            this.pantbDst.CloseDB();
+
+            LogOut(dbf + "の変換終了", true);
+            return true;
+        }
+
+        /// <summary>
         /// バッファの指定位置から3バイトを読み取り、Intに変換する
         /// </summary>
         /// <param name="buffer"></param>
