@@ -32,5 +32,38 @@ namespace SCSchemaUpdate.Tests
                 Assert.Contains("処理終了", drs.Log);
             }
         }
+
+        [Fact]
+        public void WithExecExmdcontZero_OnlyAddsTheFieldsAndLeavesMdcontAsItIs()
+        {
+            using (var drs = new Drs("[dbman]\r\nUseODBC=0\r\n[scschemaupdate]\r\nExecExmdcont=0\r\n"))
+            {
+                var before = Drs.Records("mdeal.dbf", "mdeal.ndx");
+                drs.RunAuto();
+
+                Assert.Equal("MDCONT B 128,MDCONT1 B 128,MIDNUM B 3,MVISIT B 3,MSEQ B 2,MDATAFMT B 1,CNTNTUPT B 5", Drs.FieldInfo("mdeal.dbf"));
+                var after = Drs.Records("mdeal.dbf", "mdeal.ndx");
+                Assert.Equal(before.Select(r => string.Join(",", r.Values)), after.Select(r => string.Join(",", r.Values.Take(5))));
+                Assert.All(after, r => Assert.Equal("0x00,0x0000000000", r["MDATAFMT"] + "," + r["CNTNTUPT"]));
+                Assert.Contains("MDCONTのサイズを変更しません。", drs.Log);
+            }
+        }
+
+        [Fact]
+        public void ARenameThatFails_PutsBackTheTablesAlreadyRenamed()
+        {
+            using (var drs = new Drs())
+            {
+                Directory.CreateDirectory(drs.P("person" + Drs.Today + ".dbf"));
+                drs.RunAuto();
+
+                Assert.Equal("MDCONT B 128,MDCONT1 B 128,MIDNUM B 3,MVISIT B 3,MSEQ B 2", Drs.FieldInfo("mdeal.dbf"));
+                Assert.Equal("CIDNUM B 3,CVISIT B 3,CMEMO C 20", Drs.FieldInfo("comeh.dbf"));
+                Assert.Equal(2, Drs.Records("comeh.dbf", "cnum.ndx").Count);
+                Assert.Empty(Directory.GetFiles(drs.Win3, "*" + Drs.Today + ".*"));
+                Assert.Contains("リネームしたファイルを復元", drs.Log);
+                Assert.Contains("リネーム中にエラーが発生しました。変換を中止します。", drs.Log);
+            }
+        }
     }
 }
