@@ -148,7 +148,7 @@ namespace SCSchemaUpdate.Tests
             return (T)f.Controls.Find(name, true).Single();
         }
 
-        public static void Click(this Form f, string button)
+        public static void Press(this Form f, string button)
         {
             f.Ctl<Button>(button).PerformClick();
             Pump();
