@@ -43,9 +43,11 @@ namespace SCSchemaUpdate.Tests
         }
 
         /// <summary>Runs the program as 004 starts it: SCSchemaUpdate.exe /auto in win3.</summary>
-        public void RunAuto()
+        public void RunAuto(string odbcIni = null)
         {
-            var p = Process.Start(new ProcessStartInfo("mono", "\"" + Path.Combine(Here, "SCSchemaUpdate.exe") + "\" /auto") { WorkingDirectory = Win3, UseShellExecute = false });
+            var start = new ProcessStartInfo("mono", "\"" + Path.Combine(Here, "SCSchemaUpdate.exe") + "\" /auto") { WorkingDirectory = Win3, UseShellExecute = false };
+            if (odbcIni != null) start.EnvironmentVariables["ODBCINI"] = odbcIni;   // unixODBC's data sources
+            var p = Process.Start(start);
             Assert.True(p.WaitForExit(120000));
         }
 
