@@ -44,6 +44,7 @@ namespace SCSchemaUpdate.Tests
                 string log = drs.Log;
                 Assert.True(log.IndexOf("【事前チェック】t_SCTest.dbfのインデックス作成完了") < log.IndexOf("【事前チェック】DBリネーム開始"));
                 Assert.Contains("データベースのオープンに失敗しました。\r\nSystem.Data.Odbc.OdbcException", log);
+                Assert.Contains("ERROR [08001]", log);   // psqlODBC's answer: the connection was refused
                 Assert.Contains("事前チェック処理中にエラーが発生しました。処理を中止します。", log);
                 Assert.DoesNotContain("mdeal.dbfの変換開始", log);
                 Assert.Equal("MDCONT B 128,MDCONT1 B 128,MIDNUM B 3,MVISIT B 3,MSEQ B 2", Drs.FieldInfo(drs.P(@"odbc\mdeal.dbf")));
