@@ -246,9 +246,9 @@ namespace SCSchemaUpdate
         /// <summary>
         /// ODBCの接続文字列に使用するDSN、ユーザーID、パスワード
         /// </summary>
-        private System.Text.StringBuilder OdbcDsn = new System.Text.StringBuilder();
-        private System.Text.StringBuilder OdbcUid = new System.Text.StringBuilder();
-        private System.Text.StringBuilder OdbcPwd = new System.Text.StringBuilder();
+        private System.Text.StringBuilder OdbcDsn = new System.Text.StringBuilder(256);
+        private System.Text.StringBuilder OdbcUid = new System.Text.StringBuilder(256);
+        private System.Text.StringBuilder OdbcPwd = new System.Text.StringBuilder(256);
 
         private byte[] bbuf3 = new byte[4]; // Buffer array for Get3ByteVal method
 
