@@ -8,25 +8,11 @@ using System.Data;
 using System.Data.OleDb;
 using System.IO;
 using System.Management;
-using Donyu.CommonClasses;
 
 namespace Brains8sc移行ツール
 {
     public partial class MainForm : Form
     {
-        private Utility.Log _Logger;
-
-        internal System.Windows.Forms.Label lblMsg;
-        private System.Windows.Forms.TabPage tabPageClientUpdate;
-        private System.Windows.Forms.TabPage tabPageStart;
-        private System.Windows.Forms.TabControl TabControl1;
-        private System.Windows.Forms.CheckBox chkMdealCsvImportOnly;
-
-        private static string _AppPath;
-
-        private string _DrsDir;
-        private string _ConnectionString;
-
         /// <summary>
         /// 【Oracle】の移行をします。
         /// </summary>

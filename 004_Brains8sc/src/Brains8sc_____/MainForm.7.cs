@@ -9,7 +9,7 @@ using System.Net.NetworkInformation;
 using System.Text;
 using System.Threading;
 using System.Windows.Forms;
-using Brains8sc移行ツール.Utility;
+using Utility;
 using System.Data.OleDb;
 using Microsoft.Win32;
 
