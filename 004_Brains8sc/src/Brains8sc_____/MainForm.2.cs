@@ -40,7 +40,9 @@ namespace Brains8sc移行ツール
                 // Backups are kept per computer name, so several clients can share one backup
                 // folder.
                 this._BackupDir = this.txtBackupDir.Text.Trim() + @"\" + comfn.getPcName();
-                this._ServerDrsDir = @"\drs";
+                // This PC is the server: its DRS folder without the drive, as file.tbl names it
+                // (\drs for C:\drs); where a path has no drive (Mono), the folder itself.
+                this._ServerDrsDir = this._DrsDir.Substring(Path.GetPathRoot(this._DrsDir).Length - 1);
                 this._Logger = new Log(this.txtLogDir.Text.Trim(), Application.ProductName + "_スキーマアップデート");
                 this._Logger.Info(new string('-', 100), "", "", "");
                 this._Logger.Info("", "", "", "");

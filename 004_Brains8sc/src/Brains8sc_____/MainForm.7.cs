@@ -342,7 +342,8 @@ namespace Brains8sc移行ツール
 	
 									log.Info(shutdownexe + shutdownarg, "", "", "");
 	
-									Process.Start(shutdownexe, shutdownarg);
+									// The name without the space that joins it to the arguments in the log line.
+									Process.Start(shutdownexe.Trim(), shutdownarg);
 								}
 								catch (Exception) {
 									throw;
@@ -603,7 +604,8 @@ namespace Brains8sc移行ツール
 			string FullPath = "";
 			try {
 				//変換元がドライブレター表記ならば変換しない
-				if (UNC.Contains(":\\")) {
+				// (nor any other local path, not a UNC name: on Mono a local path has no drive)
+				if (UNC.Contains(":\\") || !UNC.StartsWith("\\\\")) {
 					return UNC;
 				}
 				
@@ -687,7 +689,8 @@ namespace Brains8sc移行ツール
 					_Logger.Info(_DrsDir + "\\win3\\DBMAN32.exe", "起動", "", "");
 					Environment.CurrentDirectory = _DrsDir + "\\win3\\";
 					// Waits at most 10 seconds and does not kill DBMAN32 if it is still running.
-					Process.Start(_DrsDir + "\\win3\\DBMAN32.EXE").WaitForExit(10000);
+					// The name is spelt as the log line and execDBMAN_M spell it (its case counts on Mono).
+					Process.Start(_DrsDir + "\\win3\\DBMAN32.exe").WaitForExit(10000);
 				}
 			}
 			catch (Exception) {
@@ -707,7 +710,9 @@ namespace Brains8sc移行ツール
 				
 				_Logger.Info(_DrsDir + "\\win3\\M16UTI32.exe /e " + cmdFile, "実行", "", "");
 				Environment.CurrentDirectory = _DrsDir + "\\win3\\";
-				Process proc = Process.Start(_DrsDir + "\\win3\\M16UTI32.exe", " /e " + cmdFile);
+				// The command file as a full path: the same on Windows; on Mono it has slashes, as
+				// Mono parses the argument string like a shell, where a backslash escapes.
+				Process proc = Process.Start(_DrsDir + "\\win3\\M16UTI32.exe", " /e " + Path.GetFullPath(cmdFile));
 				// A waittime of 0 means wait with no limit. Otherwise the process is killed by
 				// name after the timeout, which ends every running M16UTI32.
 				if (waittime == 0) {

@@ -277,9 +277,10 @@ namespace Brains8sc移行ツール
 
                     //・Drsフォルダがある時は取得する。
                     Utility.IniFile drsini2 = new Utility.IniFile(txtDrsDir.Text + @"\win3\drs.ini");
-                    // Here only UseODBC == 1 selects Oracle. The value 0 from above, or the -1
-                    // default, keeps the native database type.
-                    if (Utility.comfn.ToNumber(drsini2.GetValue("dbman", "UseODBC", "-1")) == 1)
+                    // Here only UseODBC == 1 selects Oracle. The value 0, or a missing key, keeps
+                    // the native database type. (The missing key reads as 0: ToNumber drops "-" as
+                    // a date separator, so a default of "-1" would read as 1.)
+                    if (Utility.comfn.ToNumber(drsini2.GetValue("dbman", "UseODBC", "0")) == 1)
                     {
                         optOracle.Checked = true;
                         // Each credential falls back to "brains" when drs.ini lacks the key.
@@ -488,11 +489,12 @@ namespace Brains8sc移行ツール
         }
 
         // OpenDrsボタン
+        // (Here and below: Mono 6 no longer hands a folder on to xdg-open itself, so it is named there.)
         private void btnOpenDrsDir_Click(System.Object sender, System.EventArgs e)
         {
             if (txtDrsDir.Text != null && Directory.Exists(txtDrsDir.Text.Trim()))
             {
-                Process.Start(txtDrsDir.Text.Trim());
+                Process.Start(Environment.OSVersion.Platform == PlatformID.Unix ? new ProcessStartInfo("xdg-open", "\"" + txtDrsDir.Text.Trim() + "\"") : new ProcessStartInfo(txtDrsDir.Text.Trim()));
             }
         }
 
@@ -501,7 +503,7 @@ namespace Brains8sc移行ツール
         {
             if (txtLogDir.Text != null && Directory.Exists(txtLogDir.Text.Trim()))
             {
-                Process.Start(txtLogDir.Text.Trim());
+                Process.Start(Environment.OSVersion.Platform == PlatformID.Unix ? new ProcessStartInfo("xdg-open", "\"" + txtLogDir.Text.Trim() + "\"") : new ProcessStartInfo(txtLogDir.Text.Trim()));
             }
         }
 
@@ -510,7 +512,7 @@ namespace Brains8sc移行ツール
         {
             if (txtBackupDir.Text != null && Directory.Exists(txtBackupDir.Text.Trim()))
             {
-                Process.Start(txtBackupDir.Text.Trim());
+                Process.Start(Environment.OSVersion.Platform == PlatformID.Unix ? new ProcessStartInfo("xdg-open", "\"" + txtBackupDir.Text.Trim() + "\"") : new ProcessStartInfo(txtBackupDir.Text.Trim()));
             }
         }
 
@@ -519,7 +521,7 @@ namespace Brains8sc移行ツール
         {
             if (txt7sbOracle1st_ServerDrsDir.Text != null && Directory.Exists(txt7sbOracle1st_ServerDrsDir.Text.Trim()))
             {
-                Process.Start(txt7sbOracle1st_ServerDrsDir.Text.Trim());
+                Process.Start(Environment.OSVersion.Platform == PlatformID.Unix ? new ProcessStartInfo("xdg-open", "\"" + txt7sbOracle1st_ServerDrsDir.Text.Trim() + "\"") : new ProcessStartInfo(txt7sbOracle1st_ServerDrsDir.Text.Trim()));
             }
         }
 
@@ -527,7 +529,7 @@ namespace Brains8sc移行ツール
         {
             if (txt8sblOracle1st_ServerDrsDir.Text != null && Directory.Exists(txt8sblOracle1st_ServerDrsDir.Text.Trim()))
             {
-                Process.Start(txt8sblOracle1st_ServerDrsDir.Text.Trim());
+                Process.Start(Environment.OSVersion.Platform == PlatformID.Unix ? new ProcessStartInfo("xdg-open", "\"" + txt8sblOracle1st_ServerDrsDir.Text.Trim() + "\"") : new ProcessStartInfo(txt8sblOracle1st_ServerDrsDir.Text.Trim()));
             }
         }
 

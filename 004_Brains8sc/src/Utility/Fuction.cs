@@ -935,7 +935,8 @@ namespace Utility
 
             // Opens the log with the program associated with .log files; does nothing when no log
             // has been written yet.
-            Process.Start(_LogFile);
+            // Mono 6 no longer hands a file on to xdg-open itself, so it is named there.
+            Process.Start(Environment.OSVersion.Platform == PlatformID.Unix ? new ProcessStartInfo("xdg-open", "\"" + _LogFile + "\"") : new ProcessStartInfo(_LogFile));
         }
 
         /// <summary>ログファイルのコピー</summary>

@@ -1,0 +1,2 @@
+#!/bin/sh
+echo "remotetest: ran on $(hostname) in $(pwd)" | tee -a remotetest.log
