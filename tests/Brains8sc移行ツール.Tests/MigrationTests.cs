@@ -60,9 +60,7 @@ namespace Brains8sc移行ツール.Tests
         public void Sb7M16_ReplacesAndWidensMdeal_UpdatesTheSchema_AndTheClientFiles()
         {
             Start(false, true);
-            string desktop = Path.Combine(site.Root, "home", Environment.UserName.ToLowerInvariant(), "desktop");
-            Directory.CreateDirectory(desktop);
-            Environment.SetEnvironmentVariable("XDG_DESKTOP_DIR", desktop);
+            string desktop = site.Desktop();
             var old = (IWshRuntimeLibrary.WshShortcut)new IWshRuntimeLibrary.WshShellClass().CreateShortcut(Path.Combine(desktop, "nb7sb.lnk"));
             old.TargetPath = @"C:\drs\nb7sb.exe";
             old.Save();
@@ -109,6 +107,8 @@ namespace Brains8sc移行ツール.Tests
             int records;
             Assert.Equal(21, Mdconts(Path.Combine(site.Dbf, "MDEAL.DBF"), out records));
             Assert.Equal(3, records);
+            // The table as it was, kept before the widening.
+            Assert.Equal(3, Mdconts(site.BackupDir + @"\8sblM161st\mdeal拡張前\dbf\MDEAL.DBF", out records));
             string log = site.Log("Brains8sc移行ツール_8sblM161st_");
             Assert.Contains("mdcont = 3", log);
             Assert.Contains("変換が終了しました。", log);

@@ -72,6 +72,16 @@ namespace Brains8sc移行ツール.Tests
             }
         }
 
+        /// <summary>This user's desktop (a folder of the site, named after the user as the
+        /// programs that look for every user's desktop expect).</summary>
+        public string Desktop()
+        {
+            string desktop = Path.Combine(Root, "home", Environment.UserName.ToLowerInvariant(), "desktop");
+            Directory.CreateDirectory(desktop);
+            Environment.SetEnvironmentVariable("XDG_DESKTOP_DIR", desktop);
+            return desktop;
+        }
+
         static void Copy(string from, string to)
         {
             Directory.CreateDirectory(to);
@@ -126,14 +136,28 @@ namespace Brains8sc移行ツール.Tests
         public readonly List<string> Said = new List<string>();
         readonly System.Windows.Forms.Timer answering = new System.Windows.Forms.Timer { Interval = 50 };
 
+        /// <summary>The folder a folder dialog is answered with (OK), when set.</summary>
+        public string FolderChoice;
+
         public Wizard()
         {
+            const BindingFlags any = BindingFlags.NonPublic | BindingFlags.Instance;
             answering.Tick += (s, e) =>
             {
-                foreach (Form f in Application.OpenForms.Cast<Form>().Where(f => f.GetType().Name == "MessageBoxForm").ToList())
+                foreach (Form f in Application.OpenForms.Cast<Form>().ToList())
                 {
-                    Said.Add((string)f.GetType().GetField("msgbox_text", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(f));
-                    f.DialogResult = DialogResult.Yes;
+                    if (f.GetType().Name == "MessageBoxForm")
+                    {
+                        Said.Add((string)f.GetType().GetField("msgbox_text", any).GetValue(f));
+                        f.DialogResult = DialogResult.Yes;
+                    }
+                    else if (f.GetType().Name == "DialogForm" && FolderChoice != null)
+                    {
+                        var dialog = (FolderBrowserDialog)f.GetType().GetField("owner", any).GetValue(f);
+                        Said.Add(dialog.Description);
+                        typeof(FolderBrowserDialog).GetField("selectedPath", any).SetValue(dialog, FolderChoice);
+                        f.DialogResult = DialogResult.OK;
+                    }
                 }
             };
             answering.Start();

@@ -27,8 +27,6 @@ namespace Brains8sc移行ツール
             bool network = optModeNetwork.Checked;
             pnlNetworkMode.Enabled = network;
             pnlPCList.Enabled = network;
-            lblGetPCList.Visible = network;
-            btnAbortGetPCList.Visible = network;
             btnAbortGetPCList.Enabled = false;
 
             if (network)
@@ -79,7 +77,11 @@ namespace Brains8sc移行ツール
                 string user = txtUser01.Text.Trim();
                 string password = txtPassword01.Text.Trim();
 
+                // The list is emptied before the scroll bar goes back to the top, so that nothing
+                // of the panels is kept into the new list.
                 _BrainsPcLists = null;
+                vsb.Value = 1;
+                _vsbValue = 1;
                 for (int i = 1; i <= 5; i++)
                 {
                     clearPnlPCList(i);
@@ -154,10 +156,7 @@ namespace Brains8sc移行ツール
                 countPcData();
 
                 // One scroll step moves the list by one PC; the last position shows the last five.
-                vsb.Minimum = 1;
                 vsb.Maximum = Math.Max(1, count - 4);
-                _vsbValue = 1;
-                vsb.Value = 1;
                 DispPcData(1);
             }
             catch (Exception ex)

@@ -678,7 +678,8 @@ namespace Brains8sc移行ツール
 				};
 				foreach (string path in stxttrg)
 				{
-					string from = _DrsDir + @"\dbf\" + path;
+					// Spelt as this step writes the table (MDEAL.DBF); a file name's case counts on Mono.
+					string from = _DrsDir + @"\dbf\" + path.ToUpper();
 					string to = this._BackupDir + @"\mdeal拡張前\dbf\" + path.ToUpper();
 					if (File.Exists(from))
 					{

@@ -935,7 +935,9 @@ namespace Brains8sc移行ツール
 		private void ExecBatFile2(PcList m,string batchFile)
 		{
 			string belsadexRemoteBatExecute = _DrsDir + @"\win3\bellaTec.exe";
-			string chk = belsadexRemoteBatExecute.ToLower().Replace(".exe", ".chk");
+			// bellaTec.chk, which bellaTec.exe writes beside itself (spelt as it is: a file name's
+			// case counts on Mono).
+			string chk = Path.ChangeExtension(belsadexRemoteBatExecute, ".chk");
 			_Logger.Info(new string('-',100), "", "", "");
 			_Logger.Info("> レジストリバッチ実行 " + batchFile, "", "", "");
 			
