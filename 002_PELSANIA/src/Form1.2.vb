@@ -126,7 +126,7 @@ Partial Public Class Form1
         '-----------------
         'DBCS用のエンコーディングオブジェクトを生成
         '-----------------
-        cDbcs = Text.Encoding.GetEncoding("Shift_JIS")
+        cDbcs = System.Text.Encoding.GetEncoding("Shift_JIS")
         '-----------------
         '文字列をバイト型配列に変換
         '-----------------

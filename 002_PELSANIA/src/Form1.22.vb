@@ -347,7 +347,7 @@ err_system:
 
                         For jj = 1 To pantbObj.getrecordnuminbuf
                             sFields = pantbObj.getFields()
-                            sFncode = Trim(GetMasterTagData("getstr", sFields, "BY_NCODE"))
+                            sFncode = Trim(GetMasterTagData("getstr", sFields, "BY_NCODE", 0))
                             sFi = Trim(GetMasterTagData("getstr", sFields, "BY_CODE", 0))
 
                             ' Records with NCODE above 1 and an all-zero code get one built from

@@ -587,6 +587,11 @@ SPACE_CHK:
         If result <> DialogResult.OK Then
             Exit Sub
         End If
+        UpdateMasXMLFileDAComboBox.Text = RemoteXMLPath
+        UpdateKuMasterDAComboBox.Text = RemoteExcelFileDetails.KuExcelFilePath
+        UpdateByMasterDAComboBox.Text = RemoteExcelFileDetails.ByExcelFilePath
+        UpdateKuMasterDADetailTextBox.Text = RemoteExcelFileDetails.KuDetail
+        UpdateByMasterDADetailTextBox.Text = RemoteExcelFileDetails.ByDetail
         progressForm = New DownloadProgressForm()
         ' ShowDialog blocks until the download form closes. Only then are both agent names re-read
         ' and both views reloaded.
@@ -607,6 +612,18 @@ SPACE_CHK:
             PrintDownloadDetailButton.Enabled = False
         End If
     End Sub
+    ''' <summary>
+    ''' The file name at the end of a path or address: "http://h/a/b.xls" gives "b.xls".
+    ''' </summary>
+    Public Function GetFileNameFromPath(ByVal path As String) As String
+        Return path.Substring(path.LastIndexOfAny(New Char() {"/"c, "\"c}) + 1)
+    End Function
+    ''' <summary>
+    ''' The folder part of a path, separator kept: "C:\torvilio\WIN3\a.xml" gives "C:\torvilio\WIN3\".
+    ''' </summary>
+    Public Function GetFilePath(ByVal path As String) As String
+        Return path.Substring(0, path.LastIndexOfAny(New Char() {"/"c, "\"c}) + 1)
+    End Function
     '------------------------------------------------------------------
     Private Sub KuSearchButton_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles KuSearchButton.Click
         Dim frm As New SearchForm()

@@ -29,8 +29,8 @@ Partial Public Class Form1
     ''' to matching records, and 4 writes nothing. Any library call returning -2 ends with -5, and
     ''' any runtime error ends with -1.
     ''' </summary>
-    Private Function Write_Record_Exya(ByVal APP_or_UPD As Integer, ByVal obj, ByVal ID3_NCODE As String, ByVal set_str As String, ByVal Row_num As Integer, ByVal FieldFlag() As Boolean, _
-                ByVal ID3_NCODE_SEQ As String, ByVal M_I As Integer, ByVal ObjZEN, ByVal objSYOU, ByVal KigenFromToStr() As String)
+    Private Function Write_Record_Exya(ByVal APP_or_UPD As Integer, ByVal obj As Object, ByVal ID3_NCODE As String, ByVal set_str As String, ByVal Row_num As Integer, ByVal FieldFlag() As Boolean, _
+                ByVal ID3_NCODE_SEQ As String, ByVal M_I As Integer, ByVal ObjZEN As Object, ByVal objSYOU As Object, ByVal KigenFromToStr() As String)
         ' ***********************************************
         '       関数      :Write_Record_Exya
         '       機能      :EXYAファイルの書込み関数

@@ -26,6 +26,13 @@ Partial Public Class Form1
     Friend WithEvents PrintDownloadDetailButton As System.Windows.Forms.Button
     Friend WithEvents ByPrintContentsLogList As System.Windows.Forms.Button
     Friend WithEvents KuPrintContentsLogList As System.Windows.Forms.Button
+    ' Download addresses and details that DownloadProgressForm reads; filled from the remote list
+    ' before each download (UpdateExcelFileButton_Click).
+    Friend UpdateMasXMLFileDAComboBox As New System.Windows.Forms.ComboBox
+    Friend UpdateKuMasterDAComboBox As New System.Windows.Forms.ComboBox
+    Friend UpdateByMasterDAComboBox As New System.Windows.Forms.ComboBox
+    Friend UpdateKuMasterDADetailTextBox As New System.Windows.Forms.TextBox
+    Friend UpdateByMasterDADetailTextBox As New System.Windows.Forms.TextBox
 
 #Region "lockvst"
     Private execmode As String
@@ -343,6 +350,13 @@ Partial Public Class Form1
     Public Const NotODBC As Integer = 0
 
     Public Const BLOG_FILENAME As String = "BYOUMEI_APPEND_AND_UPDATE_AND_DELETE.LOG"
+    ' Write_Record/BReadWrite_NewUDLog (Form1.22): the table engine's error code, the helpers' timeout code,
+    ' the StoreToDB mode of a rewrite, and m_i of BY_MASTE (1, hits in sh_hit_in_db_bymas) and byoumei (2).
+    Public Const MODULE_ERROR As Integer = PANTB_RET_TIMEOUT
+    Public Const MODULE_SYSTEM_ERROR As Integer = FUNC_RET_TIMEOUT
+    Public Const Pro_ADD_and_UPD As Integer = APPENDON
+    Public Const IMPORT_OPTION_MASTER_PATU_SEARCH As Integer = 1
+    Public Const IMPORT_OPTION_MASTER_PATU_KIGEN As Integer = 2
 
     Private FNum As Integer
 
