@@ -331,8 +331,8 @@ err_handler2:
 		Dim cnt As Integer
 		Dim i As Integer
 		
-		' path is a drive letter, for example "C" gives "C:\drs\win3".
-		dllpath = path & ":\drs\win3"
+		' path is a drive, for example "C:" gives "C:\drs\win3".
+		dllpath = path & "\drs\win3"
 		
 		col = 0
 		tbl_date = ""

@@ -91,8 +91,8 @@ Partial Public Class Form1
         ed.ByExcelFileName = GetMasPatch(doc, "BYMAS").Item("FILE").InnerText
         ed.KuExcelFileName = GetMasPatch(doc, "KUMAS").Item("FILE").InnerText
 
-        ed.ByExcelFilePath = System.IO.Directory.GetCurrentDirectory().Substring(0, 2) & "\drs\WIN3\" & ed.ByExcelFileName
-        ed.KuExcelFilePath = System.IO.Directory.GetCurrentDirectory().Substring(0, 2) & "\drs\WIN3\" & ed.KuExcelFileName
+        ed.ByExcelFilePath = CurrentDrive() & "\drs\WIN3\" & ed.ByExcelFileName
+        ed.KuExcelFilePath = CurrentDrive() & "\drs\WIN3\" & ed.KuExcelFileName
 
         ed.ByContents = GetMasPatch(doc, "BYMAS").Item("CONTENTS").InnerText
         ed.KuContents = GetMasPatch(doc, "KUMAS").Item("CONTENTS").InnerText

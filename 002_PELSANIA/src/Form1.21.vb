@@ -52,12 +52,11 @@ Partial Public Class Form1
         Dim ExeTrue As Boolean
         Dim j, Column1, k, b, z, Column2 As Integer
         HideMessage = bHideMessage
-        ' Without DRSDriveLetter the drive is the first character of the current directory.
+        ' Without DRSDriveLetter the drive is that of the current directory, such as "C:".
         If Len(DRSDriveLetter) = 0 Then
-            curpath = System.IO.Directory.GetCurrentDirectory().ToString
-            curpath = curpath.Substring(0, 1)
+            curpath = PELSANIAMAIN.CurrentDrive()
         Else
-            curpath = DRSDriveLetter
+            curpath = DRSDriveLetter & ":"
         End If
 
         Dim UPD_HDL As DataTable = New DataTable()
@@ -153,7 +152,7 @@ Partial Public Class Form1
             ' "\" stays on the current drive.
             ChDrive(StrConv(curpath, VbStrConv.Narrow))
         End If
-        ChDir("\drs\win3")
+        ChDir(curpath & "\drs\win3")
 
         MakeLogFile(BLOG_FILENAME, "")
         MakeLogFile(BLOG_FILENAME, Now & " 開始")
@@ -655,7 +654,7 @@ locka:
                     ElseIf curODBC = 1 Then
                         Dim HdlFile As Integer
                         HdlFile = 2
-                        FileOpen(HdlFile, curpath + ":\drs\win3\TAIO_MDB_PATH.INI", OpenMode.Input)
+                        FileOpen(HdlFile, curpath + "\drs\win3\TAIO_MDB_PATH.INI", OpenMode.Input)
                         Input(HdlFile, curDir)
                         FileClose(HdlFile)
 
@@ -1524,7 +1523,7 @@ SheetExit:
             If dblcount3(7, 3) > 0 Then logmsg = logmsg + vbCrLf + vbCrLf + "ＩＣＤタイトルマスターに対する削除で、削除しようとした病名のうち、" + CStr(dblcount3(7, 3)) + "件が存在しません。"
 
 
-            logmsg = logmsg + vbCrLf + vbCrLf + vbCrLf + "失敗の情報は" + curpath + ":" + "\drs\win3\BYOUMEI_APPEND_AND_UPDATE_AND_DELETE.LOGに出力しました。" + vbCrLf + _
+            logmsg = logmsg + vbCrLf + vbCrLf + vbCrLf + "失敗の情報は" + curpath + "\drs\win3\BYOUMEI_APPEND_AND_UPDATE_AND_DELETE.LOGに出力しました。" + vbCrLf + _
                         "また、Excelシート上に、色付けしております。" + vbCrLf + _
                         "エラー情報を確認後、サポート担当までご連絡下さい。"
         End If
@@ -1552,10 +1551,10 @@ SheetExit:
         ' MACRORESULT stays empty when every sheet was skipped.
         If NoSheetExecuted = False Then
             If ExeTrue = True Then
-                MACRORESULT = "病名マスタを更新しました(実行時ログ=" & curpath & ":\drs\win3\BYOUMEI_APPEND_AND_UPDATE_AND_DELETE.LOG)"
+                MACRORESULT = "病名マスタを更新しました(実行時ログ=" & curpath & "\drs\win3\BYOUMEI_APPEND_AND_UPDATE_AND_DELETE.LOG)"
 
             Else
-                MACRORESULT = "病名マスタの更新に失敗しました。サポートまでご連絡ください。(実行時ログ=" & curpath & ":\drs\win3\BYOUMEI_APPEND_AND_UPDATE_AND_DELETE.LOG)"
+                MACRORESULT = "病名マスタの更新に失敗しました。サポートまでご連絡ください。(実行時ログ=" & curpath & "\drs\win3\BYOUMEI_APPEND_AND_UPDATE_AND_DELETE.LOG)"
             End If
         Else
             MACRORESULT = ""
@@ -1576,7 +1575,7 @@ Tagerr1:
                             "タグを入れなおしてもう一度実行下さい", , "病名登録と更新、削除")
 
         End If
-        MACRORESULT = "病名マスタの更新に失敗しました。サポートまでご連絡ください。(実行時ログ=" & curpath & ":\drs\win3\BYOUMEI_APPEND_AND_UPDATE_AND_DELETE.LOG)"
+        MACRORESULT = "病名マスタの更新に失敗しました。サポートまでご連絡ください。(実行時ログ=" & curpath & "\drs\win3\BYOUMEI_APPEND_AND_UPDATE_AND_DELETE.LOG)"
         GoTo AfterFinal
 
 ' Reached when a master cannot be opened; the run stops with a failure result and AfterFinal
@@ -1584,7 +1583,7 @@ Tagerr1:
 SheetExitO:
         If ver_No > 8 Then Me.bgWorker.ReportProgress(4)
 
-        MACRORESULT = "病名マスタの更新に失敗しました。サポートまでご連絡ください。(実行時ログ=" & curpath & ":\drs\win3\BYOUMEI_APPEND_AND_UPDATE_AND_DELETE.LOG)"
+        MACRORESULT = "病名マスタの更新に失敗しました。サポートまでご連絡ください。(実行時ログ=" & curpath & "\drs\win3\BYOUMEI_APPEND_AND_UPDATE_AND_DELETE.LOG)"
         GoTo AfterFinal
 
 MACROExit:
@@ -1595,7 +1594,7 @@ MACROExit:
             dummy2 = MsgBox("drs.iniが見つからないため、終了します。", , "病名登録と更新、削除")
 
         End If
-        MACRORESULT = "病名マスタの更新に失敗しました。サポートまでご連絡ください。(実行時ログ=" & curpath & ":\drs\win3\BYOUMEI_APPEND_AND_UPDATE_AND_DELETE.LOG)"
+        MACRORESULT = "病名マスタの更新に失敗しました。サポートまでご連絡ください。(実行時ログ=" & curpath & "\drs\win3\BYOUMEI_APPEND_AND_UPDATE_AND_DELETE.LOG)"
         GoTo AfterFinal
 
 Lockdbf:

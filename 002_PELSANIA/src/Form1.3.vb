@@ -163,10 +163,9 @@ Partial Public Class Form1
         ' Without a configured drive letter, the drive of the current directory is used for the
         ' \drs\win3 paths.
         If Len(DRSDriveLetter) = 0 Then
-            strmasterdir = System.IO.Directory.GetCurrentDirectory.ToString
-            strmasterdir = strmasterdir.Substring(0, 1)
+            strmasterdir = PELSANIAMAIN.CurrentDrive()
         Else
-            strmasterdir = DRSDriveLetter
+            strmasterdir = DRSDriveLetter & ":"
         End If
 
         Dim reqsh As New DataTable
@@ -264,12 +263,12 @@ Partial Public Class Form1
         fieldname(KU_FULLNAM_NUM) = "KU_FULLNAM"
         fieldname(KU_FULLNA2_NUM) = "KU_FULLNA2"
         pos = 0
-        ' When the working directory is a UNC path its first character is "\". ChDrive is then
-        ' skipped, and ChDir works relative to the current location.
+        ' strmasterdir is a drive such as "C:" (PELSANIAMAIN.CurrentDrive). A UNC working directory
+        ' does not get here: its list XML is not found at start.
         If Not strmasterdir = "\" Then
             ChDrive(StrConv(strmasterdir, VbStrConv.Narrow))
         End If
-        ChDir("\drs\win3")
+        ChDir(strmasterdir & "\drs\win3")
 
         ' When the owner marker is not yet in the log, it is written at the end of a completed run
         ' so later runs find it.
@@ -280,9 +279,9 @@ Partial Public Class Form1
         MakeLogFile(LOG_FILENAME, Now & " MEM:" & GET_MEMORY())
         ' FileDateTime raises if any of these three files is missing, and this happens before any
         ' lock is taken.
-        MakeLogFile(LOG_FILENAME, Now & " pantb32.dll=" & FileDateTime(strmasterdir & ":\drs\win3\pantb32.dll"))
-        MakeLogFile(LOG_FILENAME, Now & " olemas32.dll=" & FileDateTime(strmasterdir & ":\drs\win3\olemas32.dll"))
-        MakeLogFile(LOG_FILENAME, Now & " dbman32.exe=" & FileDateTime(strmasterdir & ":\drs\win3\dbman32.exe"))
+        MakeLogFile(LOG_FILENAME, Now & " pantb32.dll=" & FileDateTime(strmasterdir & "\drs\win3\pantb32.dll"))
+        MakeLogFile(LOG_FILENAME, Now & " olemas32.dll=" & FileDateTime(strmasterdir & "\drs\win3\olemas32.dll"))
+        MakeLogFile(LOG_FILENAME, Now & " dbman32.exe=" & FileDateTime(strmasterdir & "\drs\win3\dbman32.exe"))
 
         ReDim Preserve sh(0)
         ReDim Preserve sh_temp(1)
@@ -1096,7 +1095,7 @@ Partial Public Class Form1
                         ' After it returns, both update logs are written in mode 1 and the sheet's
                         ' rows are not read.
                         If j6 = 7 Then
-                            ChDir("\drs\win3")
+                            ChDir(strmasterdir & "\drs\win3")
                             commandlines = "RegOBBENIARecToKusuriDbf.exe /BATCH"
                             shack = CreateObject("WScript.Shell")
                             shack.Run(commandlines, AppWinStyle.NormalFocus, True)
@@ -2964,7 +2963,7 @@ NEXTSHEET:
                 End If
 
                 ResultMsg = ResultMsg & Chr(13) & Chr(10) & _
-                "失敗の情報は" & strmasterdir & ":\drs\win3\YAKUZAI_APPEND_AND_UPDATE.LOGに出力しました。" & Chr(13) & Chr(10) & _
+                "失敗の情報は" & strmasterdir & "\drs\win3\YAKUZAI_APPEND_AND_UPDATE.LOGに出力しました。" & Chr(13) & Chr(10) & _
                 "また、Excelシート上に、色付けしております。" & Chr(13) & Chr(10) & _
                 "エラー情報を確認後、サポートまでご連絡下さい。"
             End If
@@ -2998,9 +2997,9 @@ NEXTSHEET:
 
             If NotFound = False Then
                 If bIsErr Then
-                    MACRORESULT = "薬処置マスタを更新しました(実行時ログ=" & strmasterdir & ":\drs\win3\YAKUZAI_APPEND_AND_UPDATE.LOG)"
+                    MACRORESULT = "薬処置マスタを更新しました(実行時ログ=" & strmasterdir & "\drs\win3\YAKUZAI_APPEND_AND_UPDATE.LOG)"
                 Else
-                    MACRORESULT = "薬処置マスタの更新に失敗しました。サポートまでご連絡ください。(実行時ログ=" & strmasterdir & ":\drs\win3\YAKUZAI_APPEND_AND_UPDATE.LOG)"
+                    MACRORESULT = "薬処置マスタの更新に失敗しました。サポートまでご連絡ください。(実行時ログ=" & strmasterdir & "\drs\win3\YAKUZAI_APPEND_AND_UPDATE.LOG)"
                 End If
             Else
                 MACRORESULT = ""
@@ -3014,7 +3013,7 @@ NEXTSHEET:
 
             ' The repair tool runs synchronously, and only when at least one sheet was applied.
             If NotFound = False Then
-                ChDir("\drs\win3")
+                ChDir(strmasterdir & "\drs\win3")
                 repairCmd = "RegOBBENIARecToKusuriDbf.exe /REPAIR"
                 shackRepair = CreateObject("WScript.Shell")
                 Call sw_reset_start(sw_part)
@@ -3048,7 +3047,7 @@ CONTINUE_PROCESS_1:
             If HideMessage = False Then
                 res = MsgBox("タグが正しく設定されていません。" & Chr(13) & Chr(10) & "タグを入れなおしてもう一度実行下さい", MsgBoxStyle.OkOnly, "薬処置登録と更新")
             End If
-            MACRORESULT = "薬処置マスタの更新に失敗しました。サポートまでご連絡ください。(実行時ログ=" & strmasterdir & ":\drs\win3\YAKUZAI_APPEND_AND_UPDATE.LOG)"
+            MACRORESULT = "薬処置マスタの更新に失敗しました。サポートまでご連絡ください。(実行時ログ=" & strmasterdir & "\drs\win3\YAKUZAI_APPEND_AND_UPDATE.LOG)"
             GoTo MACROEND0
 CONTINUE_PROCESS_2:
             If ver_No > 8 Then
@@ -3057,13 +3056,13 @@ CONTINUE_PROCESS_2:
             If HideMessage = False Then
                 res = MsgBox("データ修正後、マクロを再実行下さい。マクロ終了します。", MsgBoxStyle.OkOnly, "薬処置登録と更新")
             End If
-            MACRORESULT = "薬処置マスタの更新に失敗しました。サポートまでご連絡ください。(実行時ログ=" & strmasterdir & ":\drs\win3\YAKUZAI_APPEND_AND_UPDATE.LOG)"
+            MACRORESULT = "薬処置マスタの更新に失敗しました。サポートまでご連絡ください。(実行時ログ=" & strmasterdir & "\drs\win3\YAKUZAI_APPEND_AND_UPDATE.LOG)"
             GoTo MACROEND0
 CONTINUE_PROCESS_3:
             If ver_No > 8 Then
                 bgWorker.ReportProgress(4)
             End If
-            MACRORESULT = "薬処置マスタの更新に失敗しました。サポートまでご連絡ください。(実行時ログ=" & strmasterdir & ":\drs\win3\YAKUZAI_APPEND_AND_UPDATE.LOG)"
+            MACRORESULT = "薬処置マスタの更新に失敗しました。サポートまでご連絡ください。(実行時ログ=" & strmasterdir & "\drs\win3\YAKUZAI_APPEND_AND_UPDATE.LOG)"
             GoTo MACROEND0
         Else
             If ver_No > 8 Then
@@ -3072,7 +3071,7 @@ CONTINUE_PROCESS_3:
             If Not HideMessage Then
                 res = MsgBox("drs.iniが見つからないため、終了します。", MsgBoxStyle.OkOnly, "薬処置登録と更新")
             End If
-            MACRORESULT = "薬処置マスタの更新に失敗しました。サポートまでご連絡ください。(実行時ログ=" & strmasterdir & ":\drs\win3\YAKUZAI_APPEND_AND_UPDATE.LOG)"
+            MACRORESULT = "薬処置マスタの更新に失敗しました。サポートまでご連絡ください。(実行時ログ=" & strmasterdir & "\drs\win3\YAKUZAI_APPEND_AND_UPDATE.LOG)"
             GoTo MACROEND0
         End If
 CREATE_NDXERR:
@@ -3082,7 +3081,7 @@ CREATE_NDXERR:
         If Not HideMessage Then
             res = MsgBox("インデックスの作成に失敗したため、終了します。", MsgBoxStyle.OkOnly, "薬処置登録と更新")
         End If
-        MACRORESULT = "薬処置マスタの更新に失敗しました。サポートまでご連絡ください。(実行時ログ=" & strmasterdir & ":\drs\win3\YAKUZAI_APPEND_AND_UPDATE.LOG)"
+        MACRORESULT = "薬処置マスタの更新に失敗しました。サポートまでご連絡ください。(実行時ログ=" & strmasterdir & "\drs\win3\YAKUZAI_APPEND_AND_UPDATE.LOG)"
         GoTo MACROEND0
 DBFLOCK_FAILED_LABEL:
         If ver_No > 8 Then

@@ -36,12 +36,29 @@ Module PELSANIAMAIN
             If _localXMLPath = "" Then
                 Dim torvilio As String
                 Dim current As String = Directory.GetCurrentDirectory()
-                torvilio = current.Substring(0, 2)
+                torvilio = CurrentDrive()
                 _localXMLPath = torvilio & "\torvilio\WIN3\" & "RunMaspatchList.xml"
             End If
             Return _localXMLPath
         End Get
     End Property
+
+    ''' <summary>
+    ''' The drive of the current directory: "C:" for "C:\app\bin", "\\" for a UNC directory. Where
+    ''' paths carry no drive (Mono on Linux) the folder that holds drs/win3 stands for the drive:
+    ''' "/srv/x" for "/srv/x/drs/win3", else the root "/".
+    ''' </summary>
+    Function CurrentDrive() As String
+        Dim current As String = Directory.GetCurrentDirectory()
+        If Path.VolumeSeparatorChar = ":"c Then
+            Return current.Substring(0, 2)
+        End If
+        Dim p As Integer = (current & "/").ToLower().LastIndexOf("/drs/win3/")
+        If p > 0 Then
+            Return current.Substring(0, p)
+        End If
+        Return Path.GetPathRoot(current)
+    End Function
 
     ReadOnly Property RemoteXMLPath() As String
         Get
@@ -314,7 +331,7 @@ Module PELSANIAMAIN
         Dim torvilio As String
         Dim current As String = Directory.GetCurrentDirectory()
         ' Same drive rule as LocalXMLPath, so the spreadsheets sit in the list's folder.
-        torvilio = current.Substring(0, 2)
+        torvilio = CurrentDrive()
         ' A missing or malformed list file shows a message, and End stops the whole process at
         ' once.
         Try
