@@ -43,8 +43,9 @@ Module homedat_buf
                 End If
                 start = line.LastIndexOf("\") - 7
                 ' Takes the text from index 7, just after "#define", up to the last backslash,
-                ' then appends "\home.dat" whatever file name the line held.
-                hmpath = line.Substring(7, line.LastIndexOf("\") - 7)
+                ' without the blank that follows "#define", then appends "\home.dat" whatever
+                ' file name the line held.
+                hmpath = line.Substring(7, line.LastIndexOf("\") - 7).Trim()
                 hmpath = hmpath + "\home.dat"
                 Exit While
             End While
