@@ -1,0 +1,103 @@
+Imports System.Reflection
+Imports System.Windows.Forms
+
+''' <summary>
+''' The sample DRS tree copied into a temp folder that stands for the drive: root\drs\win3 (file.tbl,
+''' home.dat, drs.ini, the DBF masters) and root\torvilio\WIN3 (the list XML and the agent
+''' workbooks). The program runs with root\drs\win3 as its current folder.
+''' </summary>
+Public Module Sample
+    Public Function RepoRoot() As String
+        Dim dir As String = AppDomain.CurrentDomain.BaseDirectory
+        While Not File.Exists(Path.Combine(dir, "Enterprise.sln"))
+            dir = Path.GetDirectoryName(dir)
+        End While
+        Return dir
+    End Function
+
+    Public Function MakeTree() As String
+        Dim root As String = Path.Combine(Path.GetTempPath(), "pelsania-" & Guid.NewGuid().ToString("N"))
+        CopyDir(Path.Combine(RepoRoot(), "stubs", "drs"), Path.Combine(root, "drs"))
+        CopyDir(Path.Combine(RepoRoot(), "stubs", "torvilio"), Path.Combine(root, "torvilio"))
+        Return root
+    End Function
+
+    Public Sub CopyDir(ByVal src As String, ByVal dst As String)
+        Directory.CreateDirectory(dst)
+        For Each f As String In Directory.GetFiles(src)
+            File.Copy(f, Path.Combine(dst, Path.GetFileName(f)), True)
+        Next
+        For Each d As String In Directory.GetDirectories(src)
+            CopyDir(d, Path.Combine(dst, Path.GetFileName(d)))
+        Next
+    End Sub
+
+    Public Function Win3(ByVal root As String) As String
+        Return Path.Combine(root, "drs", "win3")
+    End Function
+
+    Public Function Torvilio(ByVal root As String) As String
+        Return Path.Combine(root, "torvilio", "WIN3")
+    End Function
+
+    ''' <summary>A member of an object (field, property or method result), public or not.</summary>
+    Public Function Member(ByVal obj As Object, ByVal name As String, ParamArray args() As Object) As Object
+        Const all As BindingFlags = BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Instance Or BindingFlags.Static
+        Dim t As Type = If(TypeOf obj Is Type, DirectCast(obj, Type), obj.GetType())
+        Dim target As Object = If(TypeOf obj Is Type, Nothing, obj)
+        While t IsNot Nothing
+            Dim p As PropertyInfo = t.GetProperty(name, all)
+            If p IsNot Nothing AndAlso args.Length = 0 Then Return p.GetValue(target, Nothing)
+            Dim f As FieldInfo = t.GetField(name, all)
+            If f IsNot Nothing Then Return f.GetValue(target)
+            Dim m As MethodInfo = t.GetMethods(all).FirstOrDefault(Function(x) x.Name = name AndAlso x.GetParameters().Length = args.Length)
+            If m IsNot Nothing Then Return m.Invoke(target, args)
+            t = t.BaseType
+        End While
+        Throw New MissingMemberException(name)
+    End Function
+
+    ''' <summary>Pumps the message loop until cond holds or ms pass; returns cond.</summary>
+    Public Function Pump(ByVal cond As Func(Of Boolean), Optional ByVal ms As Integer = 30000) As Boolean
+        Dim sw As Stopwatch = Stopwatch.StartNew()
+        While Not cond()
+            If sw.ElapsedMilliseconds > ms Then Return False
+            Application.DoEvents()
+            Threading.Thread.Sleep(10)
+        End While
+        Return True
+    End Function
+End Module
+
+''' <summary>
+''' Answers the program's message boxes while it runs: each box's text is recorded and it is
+''' closed with the answer given (OK/Yes by default).
+''' </summary>
+Public Class Dialogs
+    Implements IDisposable
+    Public ReadOnly Texts As New List(Of String)
+    Public Answer As DialogResult = DialogResult.OK
+    Private ReadOnly timer As New Timer With {.Interval = 100}
+
+    Public Sub New()
+        AddHandler timer.Tick, AddressOf Tick
+        timer.Start()
+    End Sub
+
+    Private Sub Tick(ByVal sender As Object, ByVal e As EventArgs)
+        For Each f As Form In Application.OpenForms.Cast(Of Form)().ToList()
+            If f.GetType().Name = "MessageBoxForm" AndAlso f.Visible Then
+                SyncLock Texts
+                    Texts.Add(CStr(Member(f, "msgbox_text")))
+                End SyncLock
+                Dim buttons = f.Controls.OfType(Of Button)().Select(Function(b) b.DialogResult).ToList()
+                f.DialogResult = If(buttons.Contains(Answer), Answer, If(buttons.Contains(DialogResult.Yes) AndAlso Answer = DialogResult.OK, DialogResult.Yes, buttons.FirstOrDefault()))
+            End If
+        Next
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        timer.Stop()
+        timer.Dispose()
+    End Sub
+End Class
