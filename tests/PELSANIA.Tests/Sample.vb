@@ -77,6 +77,8 @@ Public Class Dialogs
     Implements IDisposable
     Public ReadOnly Texts As New List(Of String)
     Public Answer As DialogResult = DialogResult.OK
+    ''' <summary>The file an open-file dialog picks.</summary>
+    Public FileToOpen As String
     Private ReadOnly timer As New Timer With {.Interval = 100}
 
     Public Sub New()
@@ -86,7 +88,11 @@ Public Class Dialogs
 
     Private Sub Tick(ByVal sender As Object, ByVal e As EventArgs)
         For Each f As Form In Application.OpenForms.Cast(Of Form)().ToList()
-            If f.GetType().Name = "MessageBoxForm" AndAlso f.Visible Then
+            If f.GetType().Name = "DialogForm" AndAlso f.Visible AndAlso TypeOf Member(f, "owner") Is FileDialog Then
+                Dim fd As Object = Member(f, "owner")
+                DirectCast(Member(fd, "fileNameComboBox"), ComboBox).Text = FileToOpen
+                DirectCast(Member(fd, "openSaveButton"), Button).PerformClick()
+            ElseIf f.GetType().Name = "MessageBoxForm" AndAlso f.Visible Then
                 SyncLock Texts
                     Texts.Add(CStr(Member(f, "msgbox_text")))
                 End SyncLock
@@ -101,3 +107,40 @@ Public Class Dialogs
         timer.Dispose()
     End Sub
 End Class
+
+''' <summary>
+''' Starts the program's main form in this process as main does before Application.Run: the current
+''' folder is the sample tree's drs\win3, the switches are those given, the agent workbook names
+''' come from the list XML. The remote list is reached through proxy (by default a closed port
+''' of this machine, so the program finds itself offline).
+''' </summary>
+Public Module Program
+    Public ReadOnly MainModule As Type = GetType(PELSANIA.Form1).Assembly.GetType("PELSANIA.PELSANIAMAIN")
+
+    Public Sub SetMain(ByVal name As String, ByVal value As Object)
+        Const all As BindingFlags = BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Static
+        MainModule.GetField(name, all).SetValue(Nothing, value)
+    End Sub
+
+    Public Function GetMain(ByVal name As String) As Object
+        Return Member(MainModule, name)
+    End Function
+
+    Public Function StartForm(ByVal root As String, Optional ByVal proxy As String = "http://127.0.0.1:1") As PELSANIA.Form1
+        Directory.SetCurrentDirectory(Win3(root))
+        Net.WebRequest.DefaultWebProxy = New Net.WebProxy(proxy)
+        SetMain("_localXMLPath", Nothing)
+        For Each flag As String In {"bCmdExecKu", "bCmdExecBy", "bKuSkipSheet", "bBySkipSheet", "bAutoExec", "bQuestionToExec", "bHideMessage", "ExcelC"}
+            SetMain(flag, False)
+        Next
+        SetMain("noDRSUPD", True)
+        SetMain("KuExcelName", "")
+        SetMain("ByExcelName", "")
+        Member(MainModule, "setExcelNameFromRunmaspatchList", "KUMAS")
+        Dim f As New PELSANIA.Form1()
+        f.Show()
+        Pump(Function() f.Visible)
+        Application.DoEvents()
+        Return f
+    End Function
+End Module

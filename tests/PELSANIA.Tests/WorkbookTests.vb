@@ -1,0 +1,77 @@
+Imports System.Windows.Forms
+
+''' <summary>
+''' The agent workbook on the drug/procedure tab: choosing it, its sheet list, the sheet preview
+''' and the search.
+''' </summary>
+Public Class WorkbookTests
+    Implements IDisposable
+    Private ReadOnly root As String = MakeTree()
+    Private form As PELSANIA.Form1
+
+    Private ReadOnly Property SheetList As ListBox
+        Get
+            Return DirectCast(Member(form, "lbSheetName"), ListBox)
+        End Get
+    End Property
+
+    Private ReadOnly Property Grid As DataGridView
+        Get
+            Return DirectCast(Member(form, "DataGridViewExcel"), DataGridView)
+        End Get
+    End Property
+
+    <Fact>
+    Public Sub ChooseWorkbook_ListsItsSheetsInRunOrder()
+        Dim chosen As String = Path.Combine(root, "UPDAGENT_KUMAS_20250501.xls")
+        File.Copy(Path.Combine(Torvilio(root), "UPDAGENT_KUMAS_20250401.xls"), chosen)
+        form = StartForm(root)
+        Using d As New Dialogs With {.FileToOpen = chosen}
+            DirectCast(Member(form, "btnFileSelect"), Button).PerformClick()
+        End Using
+        Assert.Equal(chosen, CStr(GetMain("KuExcelName")))
+        Assert.Equal(chosen, DirectCast(Member(form, "lblUPDAGENT_KUMAS_FILEPATH"), Label).Text)
+        Assert.Equal({"reqenv", "20250401", "20250401-2"}, SheetList.Items.Cast(Of String)().ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub SelectSheet_PreviewsItInTheGridAndACellClickShowsItsValue()
+        form = StartForm(root)
+        SheetList.SelectedIndex = 1
+        Pump(Function() Grid.Rows.Count > 8)
+        ' HDR=NO: sheet row 8 (the field names) is grid row 7.
+        Assert.Equal("KU_ID", CStr(Grid.Rows(7).Cells(0).Value))
+        Assert.Equal("<TRANSACTION:APPEND>", CStr(Grid.Rows(2).Cells(0).Value))
+        Grid.CurrentCell = Grid.Rows(8).Cells(2)
+        Member(form, "DataGridViewExcel_CellClick", Grid, New DataGridViewCellEventArgs(2, 8))
+        Assert.Equal("テスト錠１０ｍｇ", DirectCast(Member(form, "ToolStripStatusLabel1"), ToolStripStatusLabel).Text)
+    End Sub
+
+    <Fact>
+    Public Sub Search_FindsExactAndPartialHitsAndJumpsToOne()
+        form = StartForm(root)
+        DirectCast(Member(form, "KuSearchButton"), Button).PerformClick()
+        Dim search As Form = Application.OpenForms.OfType(Of PELSANIA.SearchForm)().Single()
+        Dim results As DataGridView = DirectCast(Member(search, "SearchResultView"), DataGridView)
+        DirectCast(Member(search, "SearchInputBox"), TextBox).Text = "テスト錠"
+        DirectCast(Member(search, "ExactMatchSearchButton"), Button).PerformClick()
+        Assert.Equal(0, results.Rows.Count)
+        DirectCast(Member(search, "PertialMatchSearchButton"), Button).PerformClick()
+        Assert.Equal({"20250401", "20250401-2"}, results.Rows.Cast(Of DataGridViewRow)().Select(Function(r) CStr(r.Cells("SheetName").Value)).ToArray())
+        Assert.Equal("UPDATE", CStr(results.Rows(1).Cells("TransactionType2").Value))
+        DirectCast(Member(search, "SearchInputBox"), TextBox).Text = "10.10"
+        DirectCast(Member(search, "ExactMatchSearchButton"), Button).PerformClick()
+        Assert.Equal(1, results.Rows.Count)
+
+        ' A double click on the hit opens its sheet and selects its row.
+        Member(search, "SearchResultView_CellDoubleClick", results, New DataGridViewCellEventArgs(0, 0))
+        Pump(Function() Grid.Rows.Count > 8)
+        Assert.Equal("20250401-2", CStr(SheetList.SelectedItem))
+        Assert.Equal(8, Grid.SelectedRows(0).Index)
+        search.Close()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        If form IsNot Nothing Then form.Dispose()
+    End Sub
+End Class
