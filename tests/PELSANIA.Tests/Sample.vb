@@ -80,6 +80,7 @@ Public Class Dialogs
     ''' <summary>The file an open-file dialog picks.</summary>
     Public FileToOpen As String
     Private ReadOnly timer As New Timer With {.Interval = 100}
+    Private ReadOnly seen As New HashSet(Of Form)
 
     Public Sub New()
         AddHandler timer.Tick, AddressOf Tick
@@ -88,16 +89,30 @@ Public Class Dialogs
 
     Private Sub Tick(ByVal sender As Object, ByVal e As EventArgs)
         For Each f As Form In Application.OpenForms.Cast(Of Form)().ToList()
-            If f.GetType().Name = "DialogForm" AndAlso f.Visible AndAlso TypeOf Member(f, "owner") Is FileDialog Then
+            If Not f.Visible Then Continue For
+            If f.GetType().Name = "DialogForm" AndAlso TypeOf Member(f, "owner") Is FileDialog Then
                 Dim fd As Object = Member(f, "owner")
                 DirectCast(Member(fd, "fileNameComboBox"), ComboBox).Text = FileToOpen
                 DirectCast(Member(fd, "openSaveButton"), Button).PerformClick()
-            ElseIf f.GetType().Name = "MessageBoxForm" AndAlso f.Visible Then
-                SyncLock Texts
-                    Texts.Add(CStr(Member(f, "msgbox_text")))
-                End SyncLock
-                Dim buttons = f.Controls.OfType(Of Button)().Select(Function(b) b.DialogResult).ToList()
-                f.DialogResult = If(buttons.Contains(Answer), Answer, If(buttons.Contains(DialogResult.Yes) AndAlso Answer = DialogResult.OK, DialogResult.Yes, buttons.FirstOrDefault()))
+            ElseIf f.GetType().Name = "MessageBoxForm" Then
+                If seen.Add(f) Then
+                    SyncLock Texts
+                        Texts.Add(CStr(Member(f, "msgbox_text")))
+                    End SyncLock
+                End If
+                Dim positive As Boolean = Answer = DialogResult.OK OrElse Answer = DialogResult.Yes
+                Select Case DirectCast(Member(f, "msgbox_buttons"), MessageBoxButtons)
+                    Case MessageBoxButtons.OK
+                        f.DialogResult = DialogResult.OK
+                    Case MessageBoxButtons.OKCancel
+                        f.DialogResult = If(positive, DialogResult.OK, DialogResult.Cancel)
+                    Case MessageBoxButtons.RetryCancel
+                        f.DialogResult = If(positive, DialogResult.Retry, DialogResult.Cancel)
+                    Case MessageBoxButtons.AbortRetryIgnore
+                        f.DialogResult = If(positive, DialogResult.Ignore, DialogResult.Abort)
+                    Case Else
+                        f.DialogResult = If(positive, DialogResult.Yes, DialogResult.No)
+                End Select
             End If
         Next
     End Sub
@@ -127,6 +142,8 @@ Public Module Program
     End Function
 
     Public Function StartForm(ByVal root As String, Optional ByVal proxy As String = "http://127.0.0.1:1") As PELSANIA.Form1
+        ' As under Application.Run: the worker's and the downloads' events come back to this thread.
+        Threading.SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext())
         Directory.SetCurrentDirectory(Win3(root))
         Net.WebRequest.DefaultWebProxy = New Net.WebProxy(proxy)
         SetMain("_localXMLPath", Nothing)

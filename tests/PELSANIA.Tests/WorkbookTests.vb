@@ -53,7 +53,7 @@ Public Class WorkbookTests
         DirectCast(Member(form, "KuSearchButton"), Button).PerformClick()
         Dim search As Form = Application.OpenForms.OfType(Of PELSANIA.SearchForm)().Single()
         Dim results As DataGridView = DirectCast(Member(search, "SearchResultView"), DataGridView)
-        DirectCast(Member(search, "SearchInputBox"), TextBox).Text = "テスト錠"
+        DirectCast(Member(search, "SearchInputBox"), TextBox).Text = "錠１０ｍｇ"
         DirectCast(Member(search, "ExactMatchSearchButton"), Button).PerformClick()
         Assert.Equal(0, results.Rows.Count)
         DirectCast(Member(search, "PertialMatchSearchButton"), Button).PerformClick()

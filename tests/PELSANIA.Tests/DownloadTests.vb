@@ -1,0 +1,61 @@
+Imports System.Windows.Forms
+
+''' <summary>
+''' The check for newer agent workbooks at start and their download. The master update servers are
+''' played by the stand-in stubs/MasterUpdateServer/serve.py on this machine, reached as the
+''' program's proxy; it serves a list naming newer workbooks.
+''' </summary>
+Public Class DownloadTests
+    Implements IDisposable
+    Private ReadOnly root As String = MakeTree()
+    Private server As Process
+    Private form As PELSANIA.Form1
+
+    Private Function StartServer() As String
+        Dim web As String = Path.Combine(root, "web")
+        Directory.CreateDirectory(Path.Combine(web, "home"))
+        Directory.CreateDirectory(Path.Combine(web, "MasterUpdate", "kusurishochi"))
+        Directory.CreateDirectory(Path.Combine(web, "MasterUpdate", "byoumei"))
+        File.WriteAllText(Path.Combine(web, "home", "RunMaspatchList.xml"),
+            File.ReadAllText(Path.Combine(Torvilio(root), "RunMaspatchList.xml")).Replace("_20250401.xls", "_20250501.xls").Replace("4月", "5月"))
+        File.Copy(Path.Combine(Torvilio(root), "UPDAGENT_KUMAS_20250401.xls"), Path.Combine(web, "MasterUpdate", "kusurishochi", "UPDAGENT_KUMAS_20250501.xls"))
+        File.Copy(Path.Combine(Torvilio(root), "UPDAGENT_BYMAS_20250401.xls"), Path.Combine(web, "MasterUpdate", "byoumei", "UPDAGENT_BYMAS_20250501.xls"))
+        Dim psi As New ProcessStartInfo("python3", """" & Path.Combine(RepoRoot(), "stubs", "MasterUpdateServer", "serve.py") & """ """ & web & """ 0") With {
+            .UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True}
+        server = Process.Start(psi)
+        server.BeginErrorReadLine()
+        Return "http://127.0.0.1:" & server.StandardOutput.ReadLine().Trim()
+    End Function
+
+    <Fact>
+    Public Sub NewerWorkbooks_AreReportedAndDownloadedIntoTheListFolder()
+        form = StartForm(root, StartServer())
+        Assert.Equal("最新の薬処置（病名）マスタ更新エージェントが存在します。", DirectCast(Member(form, "NotifyUpdateLabel"), Label).Text)
+        Assert.True(DirectCast(Member(form, "UpdateExcelFileButton"), Button).Enabled)
+
+        Using d As New Dialogs()
+            DirectCast(Member(form, "PrintDownloadDetailButton"), Button).PerformClick()
+            Assert.Contains("ファイル名：UPDAGENT_KUMAS_20250501.xls", d.Texts.Single())
+            Assert.Contains("以上、2ファイルのダウンロードが可能です。", d.Texts.Single())
+
+            DirectCast(Member(form, "UpdateExcelFileButton"), Button).PerformClick()
+            Assert.Equal("最新のマスタ更新エージェントのダウンロードを開始します。よろしいですか？", d.Texts(1))
+            Assert.Contains("UPDAGENT_BYMAS_20250501.xlsのダウンロードが終了しました。", d.Texts(2))
+        End Using
+        Assert.True(File.Exists(Path.Combine(Torvilio(root), "UPDAGENT_KUMAS_20250501.xls")))
+        Assert.True(File.Exists(Path.Combine(Torvilio(root), "UPDAGENT_BYMAS_20250501.xls")))
+        Assert.Contains("UPDAGENT_KUMAS_20250501.xls", File.ReadAllText(Path.Combine(Torvilio(root), "RunMaspatchList.xml")))
+        Assert.Empty(Directory.GetFiles(Torvilio(root), "*.tmp"))
+        Assert.EndsWith("UPDAGENT_KUMAS_20250501.xls", CStr(GetMain("KuExcelName")))
+        Assert.Equal("マスタ更新エージェントは最新です。", DirectCast(Member(form, "NotifyUpdateLabel"), Label).Text)
+        Assert.False(DirectCast(Member(form, "UpdateExcelFileButton"), Button).Enabled)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        If form IsNot Nothing Then form.Dispose()
+        If server IsNot Nothing Then
+            server.Kill()
+            server.WaitForExit()
+        End If
+    End Sub
+End Class
