@@ -1630,7 +1630,7 @@ AfterFinal:
                 RC = PantbObj(1).hdbfUNlock
                 If RC = -2 Then GoTo AfterSQLError
             End If
-            Marshal.FinalReleaseComObject(PantbObj(1))
+            If Marshal.IsComObject(PantbObj(1)) Then Marshal.FinalReleaseComObject(PantbObj(1))
             PantbObj(1) = Nothing
         End If
         sw_stop_log(BLOG_FILENAME, "APPEND_AND_UPDATE_BYOUMEI FINISHED", sw_ttl)

@@ -2647,9 +2647,9 @@ NEXTSHEET:
 
             ' The small-master pool and its manager are released here; the cleanup later only sets
             ' the remaining references to Nothing.
-            System.Runtime.InteropServices.Marshal.FinalReleaseComObject(KusuriPool)
+            If System.Runtime.InteropServices.Marshal.IsComObject(KusuriPool) Then System.Runtime.InteropServices.Marshal.FinalReleaseComObject(KusuriPool)
             KusuriPool = Nothing
-            System.Runtime.InteropServices.Marshal.FinalReleaseComObject(masverkusuri)
+            If System.Runtime.InteropServices.Marshal.IsComObject(masverkusuri) Then System.Runtime.InteropServices.Marshal.FinalReleaseComObject(masverkusuri)
             masverkusuri = Nothing
 
             '全件コントロールクラスの開放
@@ -3035,9 +3035,9 @@ NEXTSHEET:
                 End If
             End If
 
-            System.Runtime.InteropServices.Marshal.FinalReleaseComObject(obj(1))
+            If System.Runtime.InteropServices.Marshal.IsComObject(obj(1)) Then System.Runtime.InteropServices.Marshal.FinalReleaseComObject(obj(1))
             obj(1) = Nothing
-            System.Runtime.InteropServices.Marshal.FinalReleaseComObject(obj(2))
+            If System.Runtime.InteropServices.Marshal.IsComObject(obj(2)) Then System.Runtime.InteropServices.Marshal.FinalReleaseComObject(obj(2))
             obj(2) = Nothing
             GoTo MACROEND0
 CONTINUE_PROCESS_1:

@@ -28,7 +28,8 @@ static class Masters
     static string Drug(int id3, int ncode, int seq, string yomi, string name, string kcode, string dencd, double ten, int maker, uint kigen, int logic2)
     {
         return string.Format(System.Globalization.CultureInfo.InvariantCulture,
-            "KU_ID {0},KU_NCODE {1},KU_SEQ {2},KU_YOMI \"{3}\",KU_NAME \"{4}\",KU_KCODE \"{5}\",KU_DENCD \"{6}\",KU_TANNI 1,KU_TEN {7},KU_MAKER {8},KU_KIGEN {9},KU_LOGIC2 {10},UPDTIME \"20240401000000\"",
+            "KU_ID {0},KU_NCODE {1},KU_SEQ {2},KU_YOMI \"{3}\",KU_NAME \"{4}\",KU_KCODE \"{5}\",KU_DENCD \"{6}\",KU_TANNI 1,KU_TEN {7},KU_MAKER {8},KU_KIGEN {9},KU_LOGIC2 {10},UPDTIME \"20240401000000\""
+            + ",KU_DAYS 0,KU_VOL 0,KU_TIMES 0,KU_GENKA 0,KU_CDAYS 0,KU_JNVOL 0,KU_JTVOL 0",
             id3, ncode, seq, yomi, name, kcode, dencd, ten, maker, kigen, logic2);
     }
 
@@ -46,7 +47,9 @@ static class Masters
     {
         int gen15 = Cvisit(2023, 4, 1), end15 = Cvisit(2024, 3, 31), gen = Cvisit(2024, 4, 1), end = Cvisit(2099, 12, 31);
         string ku = "KU_ID B 1,KU_NCODE I 2,KU_SEQ B 1,KU_YOMI C 20,KU_NAME C 40,KU_FULLNA2 C 80,KU_KCODE C 12,KU_DCODE C 9,KU_DENCD C 9,"
-            + "KU_MKUBUN C 2,KU_TANNI B 1,KU_TEN N 11.2,KU_MAKER N 3,KU_KIGEN I 4,KU_LOGIC I 4,KU_LOGIC2 I 4,KU_GCODE C 40,UPDTIME C 14";
+            + "KU_MKUBUN C 2,KU_TANNI B 1,KU_TEN N 11.2,KU_MAKER N 3,KU_KIGEN I 4,KU_LOGIC I 4,KU_LOGIC2 I 4,KU_GCODE C 40,UPDTIME C 14"
+            // the rest of a drug record, which 002's updates read and write
+            + ",KU_DAYS N 9.2,KU_VOL N 12.3,KU_CC B 1,KU_TIMES N 5,KU_GENKA N 12.3,KU_FLAG B 1,KU_FLAG2 B 1,KU_CDAYS N 4,KU_JNVOL N 12.3,KU_JTVOL N 5,KU_KMAS B 1,KU_ZORO B 1";
         string[] kusuriIdx = KuIndexes("ku_idcod", "ku_idyom", "ku_yomi", "kutaba", "ku_kcode", "ku_dcode", "ku_mkubu");
         string[] kusuri15Idx = KuIndexes("ku15idcod", "ku15idyom", "ku15yomi", "ku15taba", "ku15kcode", "ku15dcode", "ku15mkubu");
         string[] kumasIdx = KuIndexes("kumidcod", "kumidyom", "kumyomi", "kumtaba", "kumkcode", "kumdcode", "kummkubu");
@@ -91,6 +94,11 @@ static class Masters
         Make("sbcmt.dbf", sb, new[] {
             "SB_KID 1,SB_ID3 150,SB_NCODE 101,SB_LOGIC 0,SB_LID 0,SB_BP 2,SB_BECL 0,SB_KIGEN 0,SB_EXP \"長期収載品の選定療養の理由を記載すること。\",SB_LGC \"\"",
             "SB_KID 2,SB_ID3 0,SB_NCODE 0,SB_LOGIC 997,SB_LID 1,SB_BP 1,SB_BECL 0,SB_KIGEN 0,SB_EXP \"算定日を記載すること。\",SB_LGC \"\"" }, "sbcmt.ndx=SB_ID3 SB_NCODE");
+
+        // kum_exya.dbf, kus_exya.dbf: the extension records of the full and the small drug master (002), empty.
+        string exya = "KU_ID B 1,KU_NCODE I 2,KU_SEQ B 1,KU_KIGEN I 4,KU_NCODEP C 40,KU_NCODEN C 80,KU_SEIBUN C 12,KU_STANNI C 20,KU_GROSS N 5,KU_GTANNI N 12.3,KU_KIKAKUS C 40,KU_KIKAKUC C 40,KU_FULLNAM C 80,KU_FULLNA2 C 80";
+        Make("kum_exya.dbf", exya, new string[0], "kum_exya.ndx=KU_ID KU_NCODE KU_SEQ", "kumex_ncp.ndx=KU_NCODEP", "kumex_ncn.ndx=KU_NCODEN");
+        Make("kus_exya.dbf", exya, new string[0], "kus_exya.ndx=KU_ID KU_NCODE KU_SEQ", "kusex_ncp.ndx=KU_NCODEP", "kusex_ncn.ndx=KU_NCODEN");
 
         // masver.dbf: the generations, by master.
         Make("masver.dbf", "KIND C 10,TBLNAME C 12,VERCHAR C 4,STARTDATE N 8,ENDDATE N 8,NDXNAMES C 160", new[] {
