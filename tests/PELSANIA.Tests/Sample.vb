@@ -161,3 +161,60 @@ Public Module Program
         Return f
     End Function
 End Module
+
+''' <summary>
+''' Runs the program as its own process (mono PELSANIA.exe with switches) in the sample tree's
+''' drs\win3, with the stand-in TaskKill.exe on PATH and drs\win3 searched for the programs it starts
+''' (as Windows searches the current folder), offline. Returns the exit code.
+''' </summary>
+Public Module Runs
+    Public Function RunProgram(ByVal root As String, ByVal args As String, Optional ByVal ms As Integer = 120000) As Integer
+        Dim exe As String = GetType(PELSANIA.Form1).Assembly.Location
+        Dim psi As New ProcessStartInfo("mono", """" & exe & """ " & args) With {.UseShellExecute = False, .WorkingDirectory = Win3(root)}
+        psi.EnvironmentVariables("MONO_IOMAP") = "all"
+        psi.EnvironmentVariables("http_proxy") = "http://127.0.0.1:1"
+        psi.EnvironmentVariables("PATH") = Path.Combine(RepoRoot(), "stubs", "TaskKill") & ":" & Win3(root) & ":" & Environment.GetEnvironmentVariable("PATH")
+        Using p As Diagnostics.Process = Diagnostics.Process.Start(psi)
+            If Not p.WaitForExit(ms) Then
+                p.Kill()
+                Throw New TimeoutException("PELSANIA " & args & " did not end")
+            End If
+            Return p.ExitCode
+        End Using
+    End Function
+
+    ''' <summary>A program in drs\win3 standing for 017's RegOBBENIARecToKusuriDbf.exe: it records its arguments in 017.log.</summary>
+    Public Sub PlaceRepairTool(ByVal root As String)
+        Dim tool As String = Path.Combine(Win3(root), "RegOBBENIARecToKusuriDbf.exe")
+        File.WriteAllText(tool, "#!/bin/sh" & vbLf & "echo ""$*"" >> ""$(dirname ""$0"")/017.log""" & vbLf)
+        Diagnostics.Process.Start("chmod", "+x """ & tool & """").WaitForExit()
+    End Sub
+
+    ''' <summary>One record of a master table read through the table engine: its fields by name.</summary>
+    Public Function Record(ByVal root As String, ByVal table As String, ByVal id As Integer, ByVal ncode As Integer, Optional ByVal prefix As String = "KU") As Dictionary(Of String, String)
+        Dim keep As String = Directory.GetCurrentDirectory()
+        Directory.SetCurrentDirectory(Win3(root))
+        Try
+            Dim e As New PantbLib.PantbEngine()
+            e.OpenDB(table, "")
+            Dim n As Integer = e.Select(1)
+            e.MoveTop()
+            For i As Integer = 1 To n
+                If e.GetFieldNumber(prefix & "_ID") = id AndAlso e.GetFieldNumber(prefix & "_NCODE") = ncode Then
+                    Dim r As New Dictionary(Of String, String)
+                    For Each f As String In e.GetFieldInfo().Split(","c)
+                        Dim name As String = f.Split(" "c)(0)
+                        r(name) = e.GetFieldValue(name)
+                    Next
+                    e.CloseDB()
+                    Return r
+                End If
+                e.MoveNext()
+            Next
+            e.CloseDB()
+            Return Nothing
+        Finally
+            Directory.SetCurrentDirectory(keep)
+        End Try
+    End Function
+End Module

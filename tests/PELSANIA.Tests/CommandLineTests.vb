@@ -1,0 +1,50 @@
+''' <summary>
+''' The program started with switches, as the installer starts it: the agent workbook is taken
+''' from the list XML when none is given, the update runs unattended and the program ends itself.
+''' </summary>
+Public Class CommandLineTests
+    Private ReadOnly root As String = MakeTree()
+
+    Private ReadOnly Property RepairLog As String
+        Get
+            Dim f As String = Path.Combine(Win3(root), "017.log")
+            Return If(File.Exists(f), File.ReadAllText(f).Replace(vbLf, " ").Trim(), "")
+        End Get
+    End Property
+
+    <Fact>
+    Public Sub K_A_H_RunsTheDrugAgentOfTheListUnattendedAndEnds()
+        PlaceRepairTool(root)
+        ' TaskKill /f ends the program once it is done (SIGKILL).
+        Assert.Equal(137, RunProgram(root, "/K /A /H"))
+        Assert.Equal("テスト錠１０ｍｇ", Record(root, "ku_maste.dbf", &H96, 9001)("KU_NAME"))
+        Assert.Equal("8.50", Record(root, "kusuri.dbf", &H96, 101)("KU_TEN"))
+        Assert.Equal("/BATCH /REPAIR /REPAIR202304", RepairLog)
+        Dim log As String = File.ReadAllText(Path.Combine(Win3(root), "PELSANIA.log"), Text.Encoding.GetEncoding(932))
+        Assert.Contains("PELSANIA.EXEを自動終了します。", log)
+    End Sub
+
+    <Fact>
+    Public Sub KS_SkipsTheSheetsTheMastersLogAsExecuted()
+        PlaceRepairTool(root)
+        Assert.Equal(137, RunProgram(root, "/K /A /H"))
+        ' The user changes the price back; the agent run again with /KS leaves the logged sheets alone.
+        Dim keep As String = Directory.GetCurrentDirectory()
+        Directory.SetCurrentDirectory(Win3(root))
+        Dim e As New PantbLib.PantbEngine()
+        e.OpenDB("kusuri.dbf", "ku_idcod.ndx")
+        e.SetKeyValueAndKeyLength("0x960065", 3)
+        e.Select(1)
+        e.MoveTop()
+        e.SetFields("KU_TEN 9.80")
+        e.StoreToDB(1)
+        e.CloseDB()
+        Directory.SetCurrentDirectory(keep)
+        File.Delete(Path.Combine(Win3(root), "017.log"))
+
+        Assert.Equal(137, RunProgram(root, "/KS /A /H"))
+        Assert.Equal("9.80", Record(root, "kusuri.dbf", &H96, 101)("KU_TEN"))
+        Assert.Equal("", RepairLog)
+        Assert.Contains("全件マスターに対し、0件の項目が追加され、0件が更新されました。", File.ReadAllText(Path.Combine(Win3(root), "YAKUZAI_APPEND_AND_UPDATE.LOG")))
+    End Sub
+End Class
