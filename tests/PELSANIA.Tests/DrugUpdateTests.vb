@@ -1,0 +1,61 @@
+Imports System.Windows.Forms
+
+''' <summary>
+''' The drug/procedure tab's own buttons: the update run (実行) and the sheet contents list (ログ一覧表示).
+''' </summary>
+Public Class DrugUpdateTests
+    Implements IDisposable
+    Private ReadOnly root As String = MakeTree()
+    Private ReadOnly keepPath As String = Environment.GetEnvironmentVariable("PATH")
+    Private form As PELSANIA.Form1
+
+    Private Function Button(ByVal name As String) As Button
+        Return DirectCast(Member(form, name), Button)
+    End Function
+
+    <Fact>
+    Public Sub Run_AppliesEachSheetLogsItInTheMastersAndStartsTheRepair()
+        PlaceRepairTool(root)
+        Environment.SetEnvironmentVariable("PATH", Win3(root) & ":" & keepPath)
+        form = StartForm(root)
+        Dim worker As System.ComponentModel.BackgroundWorker = DirectCast(Member(form, "bgWorker"), System.ComponentModel.BackgroundWorker)
+        Using d As New Dialogs()
+            Button("Button1").PerformClick()
+            Assert.True(Pump(Function() Not worker.IsBusy, 60000))
+            Dim result As String = d.Texts.Single(Function(t) t.StartsWith("薬処置マスターの更新は正しく完了しました。"))
+            Assert.Contains("全件マスターに対し、1件の項目が追加され、1件が更新されました。", result)
+            Assert.Contains("小マスターに対し、0件の項目が追加され、1件が更新されました。", result)
+        End Using
+        Assert.Equal("12.30", Record(root, "ku_maste.dbf", &H96, 9001)("KU_TEN"))
+        Assert.Equal("8.50", Record(root, "ku_maste.dbf", &H96, 101)("KU_TEN"))
+        ' The executed sheets, recorded in both masters under the log key 0x00/2.
+        Assert.Equal("20240601\20240601-2\20240601-3", Record(root, "kusuri.dbf", 0, 2)("KU_NAME"))
+        Assert.Equal("20240601\20240601-2\20240601-3", Record(root, "ku_maste.dbf", 0, 2)("KU_NAME"))
+        Assert.Equal("/BATCH /REPAIR /REPAIR202304", File.ReadAllText(Path.Combine(Win3(root), "017.log")).Replace(vbLf, " ").Trim())
+        ' The lock on ku_maste.dbf is given back.
+        Assert.Empty(Directory.GetFiles(Path.Combine(root, "drs", "dbf"), "*.lck"))
+        Assert.True(Button("Button1").Enabled)
+    End Sub
+
+    <Fact>
+    Public Sub LogList_WritesEachSheetsDateAndContentsToACsvAndOpensIt()
+        Dim opened As String = Path.Combine(root, "opened.log")
+        Environment.SetEnvironmentVariable("PATH", Path.Combine(RepoRoot(), "stubs", "excel") & ":" & Path.Combine(RepoRoot(), "stubs", "xdg-open") & ":" & keepPath)
+        Environment.SetEnvironmentVariable("XDG_OPEN_LOG", opened)
+        form = StartForm(root)
+        Button("KuPrintContentsLogList").PerformClick()
+        Dim csv As String = Path.Combine(Win3(root), "KuContentsLogList.csv")
+        Assert.Equal({"""シート名"",""作成日時"",""ログ""",
+                      """20240601"",""2025/03/10"",""テスト錠を追加""",
+                      """20240601-2"",""2025/03/20"",""ロキソニン錠の薬価を改定""",
+                      """20240601-3"",""2025/03/25"",""一般名レコードを小マスタへ一括登録"""},
+                     File.ReadAllLines(csv, Text.Encoding.GetEncoding(932)))
+        Assert.True(Pump(Function() File.Exists(opened), 10000))
+        Assert.Equal(csv, File.ReadAllText(opened).Trim())
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Environment.SetEnvironmentVariable("PATH", keepPath)
+        If form IsNot Nothing Then form.Dispose()
+    End Sub
+End Class
