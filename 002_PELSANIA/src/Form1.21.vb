@@ -1398,7 +1398,7 @@ SheetExit:
                 ' The original is deleted only after compaction succeeded. An exception from any
                 ' step here is dropped, and the files stay as that step left them.
                 Kill(taioName)
-                My.Computer.FileSystem.RenameFile(taioTmpName, "TAIO.MDB ")
+                My.Computer.FileSystem.RenameFile(taioTmpName, "TAIO.MDB")
                 MakeLogFile(BLOG_FILENAME, taioName & "の最適化終了" & Now)
 
             Catch ex As Exception

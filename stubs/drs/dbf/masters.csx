@@ -100,6 +100,16 @@ static class Masters
         Make("kum_exya.dbf", exya, new string[0], "kum_exya.ndx=KU_ID KU_NCODE KU_SEQ", "kumex_ncp.ndx=KU_NCODEP", "kumex_ncn.ndx=KU_NCODEN");
         Make("kus_exya.dbf", exya, new string[0], "kus_exya.ndx=KU_ID KU_NCODE KU_SEQ", "kusex_ncp.ndx=KU_NCODEP", "kusex_ncn.ndx=KU_NCODEN");
 
+        // by_maste.dbf, byoumei.dbf: the full and the small disease-name master (002); Taio.mdb beside them holds
+        // the migrations of old names (made apart, a SQLite file as the DataAccess stand-in reads .mdb files).
+        string by = "BY_ID B 1,BY_NCODE I 2,BY_NAME C 40,BY_YOMI C 40,BY_SHU C 2,BY_CODE B 7,BY_LOGIC I 4,BY_ICD C 5,BY_DENCD C 7,"
+            + "BY_KANRINO C 8,BY_GROUP C 4,BY_FLAG B 3,BY_KUBUN C 1,BY_EDIT B 4,BY_LEVEL N 2,BY_ZTYPE C 1,BY_KIGEN I 4";
+        string[] diseases = {
+            "BY_ID 0x01,BY_NCODE 100,BY_NAME \"高血圧症\",BY_YOMI \"ｺｳｹﾂｱﾂｼｮｳ\",BY_CODE 0x01006400000000,BY_LOGIC 0,BY_ICD \"I10\",BY_DENCD \"8842116\",BY_FLAG 0x000001,BY_KIGEN 0",
+            "BY_ID 0x01,BY_NCODE 101,BY_NAME \"本態性高血圧症\",BY_YOMI \"ﾎﾝﾀｲｾｲｺｳｹﾂｱﾂｼｮｳ\",BY_CODE 0x01006500000000,BY_LOGIC 0,BY_ICD \"I10\",BY_DENCD \"8833421\",BY_FLAG 0x000001,BY_KIGEN 0" };
+        Make("by_maste.dbf", by, diseases, "bymidcod.ndx=BY_ID BY_NCODE", "bymcode.ndx=BY_CODE", "bymyomi.ndx=BY_YOMI", "bymdencd.ndx=BY_DENCD", "bymyomi2.ndx=BY_ID BY_YOMI");
+        Make("byoumei.dbf", by, diseases, "by_idcod.ndx=BY_ID BY_NCODE", "by_yomi.ndx=BY_YOMI", "by_code.ndx=BY_CODE");
+
         // masver.dbf: the generations, by master.
         Make("masver.dbf", "KIND C 10,TBLNAME C 12,VERCHAR C 4,STARTDATE N 8,ENDDATE N 8,NDXNAMES C 160", new[] {
             Ver("KUSURI", "kusuri15.dbf", "15", gen15, end15, kusuri15Idx),
