@@ -31,7 +31,7 @@ Public Class WorkbookTests
         End Using
         Assert.Equal(chosen, CStr(GetMain("KuExcelName")))
         Assert.Equal(chosen, DirectCast(Member(form, "lblUPDAGENT_KUMAS_FILEPATH"), Label).Text)
-        Assert.Equal({"reqenv", "20250401", "20250401-2"}, SheetList.Items.Cast(Of String)().ToArray())
+        Assert.Equal({"reqenv", "20240601", "20240601-2", "20240601-3"}, SheetList.Items.Cast(Of String)().ToArray())
     End Sub
 
     <Fact>
@@ -53,20 +53,21 @@ Public Class WorkbookTests
         DirectCast(Member(form, "KuSearchButton"), Button).PerformClick()
         Dim search As Form = Application.OpenForms.OfType(Of PELSANIA.SearchForm)().Single()
         Dim results As DataGridView = DirectCast(Member(search, "SearchResultView"), DataGridView)
-        DirectCast(Member(search, "SearchInputBox"), TextBox).Text = "錠１０ｍｇ"
+        DirectCast(Member(search, "SearchInputBox"), TextBox).Text = "錠"
         DirectCast(Member(search, "ExactMatchSearchButton"), Button).PerformClick()
         Assert.Equal(0, results.Rows.Count)
+        DirectCast(Member(search, "SearchInputBox"), TextBox).Text = "ｍｇ"
         DirectCast(Member(search, "PertialMatchSearchButton"), Button).PerformClick()
-        Assert.Equal({"20250401", "20250401-2"}, results.Rows.Cast(Of DataGridViewRow)().Select(Function(r) CStr(r.Cells("SheetName").Value)).ToArray())
+        Assert.Equal({"20240601", "20240601-2"}, results.Rows.Cast(Of DataGridViewRow)().Select(Function(r) CStr(r.Cells("SheetName").Value)).ToArray())
         Assert.Equal("UPDATE", CStr(results.Rows(1).Cells("TransactionType2").Value))
-        DirectCast(Member(search, "SearchInputBox"), TextBox).Text = "10.10"
+        DirectCast(Member(search, "SearchInputBox"), TextBox).Text = "8.50"
         DirectCast(Member(search, "ExactMatchSearchButton"), Button).PerformClick()
         Assert.Equal(1, results.Rows.Count)
 
         ' A double click on the hit opens its sheet and selects its row.
         Member(search, "SearchResultView_CellDoubleClick", results, New DataGridViewCellEventArgs(0, 0))
         Pump(Function() Grid.Rows.Count > 8)
-        Assert.Equal("20250401-2", CStr(SheetList.SelectedItem))
+        Assert.Equal("20240601-2", CStr(SheetList.SelectedItem))
         Assert.Equal(8, Grid.SelectedRows(0).Index)
         search.Close()
     End Sub
