@@ -3,7 +3,12 @@
 ''' from the list XML when none is given, the update runs unattended and the program ends itself.
 ''' </summary>
 Public Class CommandLineTests
+    Implements IDisposable
     Private ReadOnly root As String = MakeTree()
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        RemoveTree(root)
+    End Sub
 
     Private ReadOnly Property RepairLog As String
         Get
@@ -22,6 +27,25 @@ Public Class CommandLineTests
         Assert.Equal("/BATCH /REPAIR /REPAIR202304", RepairLog)
         Dim log As String = File.ReadAllText(Path.Combine(Win3(root), "PELSANIA.log"), Text.Encoding.GetEncoding(932))
         Assert.Contains("PELSANIA.EXEを自動終了します。", log)
+    End Sub
+
+    <Fact>
+    Public Sub KN_AppliesOnlyTheSheetsMarkedNoDrsUpd()
+        PlaceRepairTool(root)
+        Assert.Equal(137, RunProgram(root, "/KN /A /H"))
+        Assert.Equal("テスト錠１０ｍｇ", Record(root, "ku_maste.dbf", &H96, 9001)("KU_NAME"))
+        Assert.Equal("9.8", Record(root, "kusuri.dbf", &H96, 101)("KU_TEN"))
+        Assert.Equal("/REPAIR /REPAIR202304", RepairLog)
+    End Sub
+
+    <Fact>
+    Public Sub K_WithAWorkbook_B_FromTheList_RunsBothAgents()
+        PlaceRepairTool(root)
+        Dim given As String = Path.Combine(root, "UPDAGENT_KUMAS_20240601.xls")
+        File.Move(Path.Combine(Torvilio(root), "UPDAGENT_KUMAS_20250401.xls"), given)
+        Assert.Equal(137, RunProgram(root, "/K """ & given & """ /B /A /H"))
+        Assert.Equal("テスト錠１０ｍｇ", Record(root, "ku_maste.dbf", &H96, 9001)("KU_NAME"))
+        Assert.Equal("テスト病", Record(root, "by_maste.dbf", 1, 9001, "BY")("BY_NAME"))
     End Sub
 
     <Fact>

@@ -50,5 +50,6 @@ Public Class DiseaseUpdateTests
 
     Public Sub Dispose() Implements IDisposable.Dispose
         If form IsNot Nothing Then form.Dispose()
+        RemoveTree(root)
     End Sub
 End Class

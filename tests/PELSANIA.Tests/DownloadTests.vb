@@ -57,5 +57,6 @@ Public Class DownloadTests
             server.Kill()
             server.WaitForExit()
         End If
+        RemoveTree(root)
     End Sub
 End Class

@@ -57,5 +57,6 @@ Public Class DrugUpdateTests
     Public Sub Dispose() Implements IDisposable.Dispose
         Environment.SetEnvironmentVariable("PATH", keepPath)
         If form IsNot Nothing Then form.Dispose()
+        RemoveTree(root)
     End Sub
 End Class

@@ -32,6 +32,15 @@ Public Module Sample
         Next
     End Sub
 
+    ''' <summary>Removes a tree made by MakeTree (the current folder is moved out of it first).</summary>
+    Public Sub RemoveTree(ByVal root As String)
+        Directory.SetCurrentDirectory(Path.GetTempPath())
+        Try
+            Directory.Delete(root, True)
+        Catch ex As IOException
+        End Try
+    End Sub
+
     Public Function Win3(ByVal root As String) As String
         Return Path.Combine(root, "drs", "win3")
     End Function

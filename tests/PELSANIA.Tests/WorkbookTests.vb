@@ -26,6 +26,9 @@ Public Class WorkbookTests
         Dim chosen As String = Path.Combine(root, "UPDAGENT_KUMAS_20250501.xls")
         File.Copy(Path.Combine(Torvilio(root), "UPDAGENT_KUMAS_20250401.xls"), chosen)
         form = StartForm(root)
+        ' Mono's file dialog opens in the folder it last showed (kept in ~/.mono/mwf_config), and
+        ' waits for ever when that folder is gone: it opens in the sample tree.
+        GetType(Form).Assembly.GetType("System.Windows.Forms.MWFConfig").GetMethod("SetValue", Reflection.BindingFlags.Public Or Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).Invoke(Nothing, {"FileDialog", "LastFolder", root})
         Using d As New Dialogs With {.FileToOpen = chosen}
             DirectCast(Member(form, "btnFileSelect"), Button).PerformClick()
         End Using
@@ -38,12 +41,12 @@ Public Class WorkbookTests
     Public Sub SelectSheet_PreviewsItInTheGridAndACellClickShowsItsValue()
         form = StartForm(root)
         SheetList.SelectedIndex = 1
-        Pump(Function() Grid.Rows.Count > 8)
-        ' HDR=NO: sheet row 8 (the field names) is grid row 7.
-        Assert.Equal("KU_ID", CStr(Grid.Rows(7).Cells(0).Value))
+        Pump(Function() Grid.Rows.Count > 10)
+        ' HDR=NO: sheet row 10 (the field names) is grid row 9.
+        Assert.Equal("KU_ID", CStr(Grid.Rows(9).Cells(0).Value))
         Assert.Equal("<TRANSACTION:APPEND>", CStr(Grid.Rows(2).Cells(0).Value))
-        Grid.CurrentCell = Grid.Rows(8).Cells(2)
-        Member(form, "DataGridViewExcel_CellClick", Grid, New DataGridViewCellEventArgs(2, 8))
+        Grid.CurrentCell = Grid.Rows(10).Cells(2)
+        Member(form, "DataGridViewExcel_CellClick", Grid, New DataGridViewCellEventArgs(2, 10))
         Assert.Equal("テスト錠１０ｍｇ", DirectCast(Member(form, "ToolStripStatusLabel1"), ToolStripStatusLabel).Text)
     End Sub
 
@@ -66,13 +69,14 @@ Public Class WorkbookTests
 
         ' A double click on the hit opens its sheet and selects its row.
         Member(search, "SearchResultView_CellDoubleClick", results, New DataGridViewCellEventArgs(0, 0))
-        Pump(Function() Grid.Rows.Count > 8)
+        Pump(Function() Grid.Rows.Count > 10)
         Assert.Equal("20240601-2", CStr(SheetList.SelectedItem))
-        Assert.Equal(8, Grid.SelectedRows(0).Index)
+        Assert.Equal(10, Grid.SelectedRows(0).Index)
         search.Close()
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
         If form IsNot Nothing Then form.Dispose()
+        RemoveTree(root)
     End Sub
 End Class
