@@ -10,6 +10,10 @@ namespace Utility {
             _cnDbman = StartDbman();
         }
 
+        // c:\drs\win3\ in full, taken once: the same on Windows, and on Mono (where a drive path
+        // is relative) the folder under the starting folder, which the second change would miss.
+        private static readonly string _drsWin3 = System.IO.Path.GetFullPath(@"c:\drs\win3\");
+
         /// <summary>
         /// DBMAN連結試験用
         /// </summary>
@@ -19,7 +23,7 @@ namespace Utility {
             try {
                 // The DBMAN provider depends on the process working directory, and changing it
                 // affects the whole process.
-                System.Environment.CurrentDirectory = @"c:\drs\win3\";
+                System.Environment.CurrentDirectory = _drsWin3;
                 A = new ADODB.Connection();
                 A.CursorLocation = CursorLocationEnum.adUseServer;
                 A.Open("Provider=OledbprovForDBMAN.OledbprovForDBMAN.1;");
@@ -37,7 +41,7 @@ namespace Utility {
         /// <returns></returns>
         public static bool EndDbman(ADODB.Connection cn) {
             try {
-                System.Environment.CurrentDirectory = @"c:\drs\win3\";
+                System.Environment.CurrentDirectory = _drsWin3;
             } catch (Exception ex) {
                 throw;
             } finally {

@@ -154,7 +154,9 @@ namespace lormeLia
 
                         string path2Old = path2 + "\\" + System.Reflection.Assembly.GetExecutingAssembly().GetName().Name + ".old";
                         string path1exe = path1 + "\\" + System.Reflection.Assembly.GetExecutingAssembly().GetName().Name + ".exe";
-                        string path2exe = path2 + "\\" + System.Reflection.Assembly.GetExecutingAssembly().GetName().Name + ".exe";
+                        // Path.Combine (the same on Windows): Mono takes the folder of a program started by
+                        // a backslash path as the part before the last slash, and misses its assemblies.
+                        string path2exe = Path.Combine(path2, System.Reflection.Assembly.GetExecutingAssembly().GetName().Name + ".exe");
 
 
                         //自身の更新

@@ -6,7 +6,7 @@ using renmeTia;
 
 namespace Utility
 {
-    public class comfn
+    public partial class comfn
     {
         //--------------------------------------
         //=== ユーザ定義関数 ===
