@@ -3,10 +3,10 @@ Partial Public Class MainForm
 
     Private Sub RepairGenRec_IppanmeiOnly(ByVal mode202304 As Boolean)
         Dim path_run = System.IO.Directory.GetCurrentDirectory()
-        Dim path_root = System.IO.Path.GetPathRoot(path_run)
+        Dim path_root = DriveRoot(path_run)
         ' Relative table and index names below resolve against this directory. It is not
         ' restored afterwards.
-        System.IO.Directory.SetCurrentDirectory(path_root & "drs\WIN3")
+        System.IO.Directory.SetCurrentDirectory(AsOnDisk(path_root & "drs\WIN3"))
 
         Dim msg As String
         msg = String.Format(Date.Now.ToString() & "一般名レコード修復開始 ")
@@ -272,19 +272,19 @@ Partial Public Class MainForm
         pantb.CloseDB()
         ' The first set of COM objects is released before fresh ones are created for
         ' registration. The registration pass therefore starts after the direct table edits.
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(KusuriPool)
+        ReleaseDRSComObject(KusuriPool)
         KusuriPool = Nothing
 
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(DrsOleMasVerKusuri)
+        ReleaseDRSComObject(DrsOleMasVerKusuri)
         DrsOleMasVerKusuri = Nothing
         If mode202304 = True Then
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(MasVerKusuriPool)
+            ReleaseDRSComObject(MasVerKusuriPool)
             KusuriPool = Nothing
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(MasVerKusuri)
+            ReleaseDRSComObject(MasVerKusuri)
             DrsOleMasVerKusuri = Nothing
 
         End If
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(dbmain)
+        ReleaseDRSComObject(dbmain)
         dbmain = Nothing
         LogOut("")
         msg = String.Format(Date.Now.ToString() & " 2)kusuri.dbfの一般名レコードを作成し直す ")
@@ -332,27 +332,27 @@ Partial Public Class MainForm
         ' negative id.
         LogOut(Date.Now.ToString() & " " & kuidcods2.Count & "件の一般名レコードを登録しました。")
         If KusuriRec IsNot Nothing Then
-            System.Runtime.InteropServices.Marshal.FinalReleaseComObject(KusuriRec)
+            ReleaseDRSComObject(KusuriRec)
         End If
         LogOut(Date.Now.ToString() & " KusuriPoolを解放中")
-        System.Runtime.InteropServices.Marshal.FinalReleaseComObject(KusuriPool)
+        ReleaseDRSComObject(KusuriPool)
         KusuriPool = Nothing
         LogOut(Date.Now.ToString() & " KusuriPoolを解放しました")
         DoEvents10()
         LogOut(Date.Now.ToString() & " MasVerKusuriを解放中")
-        System.Runtime.InteropServices.Marshal.FinalReleaseComObject(DrsOleMasVerKusuri)
+        ReleaseDRSComObject(DrsOleMasVerKusuri)
         DrsOleMasVerKusuri = Nothing
         LogOut(Date.Now.ToString() & " MasVerKusuriを解放しました")
         DoEvents10()
 
         LogOut(Date.Now.ToString() & " dbmainを解放中")
-        System.Runtime.InteropServices.Marshal.FinalReleaseComObject(dbmain)
+        ReleaseDRSComObject(dbmain)
         dbmain = Nothing
         LogOut(Date.Now.ToString() & " dbmainを解放しました")
         DoEvents10()
 
         LogOut(Date.Now.ToString() & " pantbを解放中")
-        System.Runtime.InteropServices.Marshal.FinalReleaseComObject(pantb)
+        ReleaseDRSComObject(pantb)
         pantb = Nothing
         LogOut(Date.Now.ToString() & " pantbを解放しました")
         DoEvents10()

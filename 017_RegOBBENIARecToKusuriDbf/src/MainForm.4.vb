@@ -370,7 +370,7 @@ Partial Public Class MainForm
 		pantb.CloseDB()
 		LogOut("削除済みの期限切れ一般名を" & addcnt.ToString & "件追加しました。")
 		' Releases the COM object now instead of waiting for garbage collection.
-		System.Runtime.InteropServices.Marshal.FinalReleaseComObject(pantb)
+		ReleaseDRSComObject(pantb)
 		pantb = Nothing
 	End Sub
 

@@ -6,7 +6,8 @@ Partial Public Class MainForm
 
 	Friend WithEvents Button7 As System.Windows.Forms.Button
 
-	Private m_YakkaHenkouDate As String
+	' The month of the drug price revision that Button8 brings into the current master (yyyyMM): April 2024.
+	Private m_YakkaHenkouDate As String = "202404"
 #Region "Import drsutil.dll Functions"
 	Private Declare Sub FromKigen Lib "drsutil.dll" Alias "fromKIGEN" (ByVal kigen As Integer, ByRef year As Integer, ByRef month As Integer, ByRef day As Integer)
 	Private Declare Function MakeKigen Lib "drsutil.dll" Alias "makeKIGEN" (ByVal year As Integer, ByVal month As Integer, ByVal day As Integer) As Integer
@@ -446,8 +447,8 @@ catchPoint:
 		buf = Trim(buf)
 
 		' A path without a drive gets the first two characters of the current directory, for
-		' example "C:".
-		If InStr(buf, ":") < 1 Then
+		' example "C:", where paths have drives.
+		If InStr(buf, ":") < 1 And IO.Path.VolumeSeparatorChar = ":"c Then
 			buf = Microsoft.VisualBasic.Left(Path, 2) & buf
 		End If
 

@@ -32,12 +32,12 @@ Partial Public Class MainForm
 
         ' StartDate is copied into std before the pool is released, because ku_seq is derived from
         ' it later.
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(pool)
+        ReleaseDRSComObject(pool)
         pool = Nothing
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(comm)
+        ReleaseDRSComObject(comm)
         comm = Nothing
 
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(obj)
+        ReleaseDRSComObject(obj)
         obj = Nothing
 
 

@@ -7,12 +7,6 @@ Partial Public Class MainForm
     Inherits Form
 
 
-    ''' <summary>
-    ''' Returns a packed expiry value built from a full year, month and day. The year passed must
-    ''' already include the 1900 offset.
-    ''' </summary>
-    Private Declare Function MakeKigen Lib "drsutil.dll" Alias "makeKIGEN" (ByVal year As Integer, ByVal month As Integer, ByVal day As Integer) As Integer
-
 
     ''' <summary>
     ''' Three steps. Step 1 only checks that kusuri.dbf starts on or after the threshold day. Step 2
@@ -47,13 +41,13 @@ Partial Public Class MainForm
             LogOut("kusuri.dbfの有効期限が2012/04/01以降でないので、一般名レコードを削除できません。")
             Exit Sub
         End If
-        Marshal.ReleaseComObject(KusuriPool)
+        ReleaseDRSComObject(KusuriPool)
         KusuriPool = Nothing
 
-        Marshal.ReleaseComObject(MasVerKusuri)
+        ReleaseDRSComObject(MasVerKusuri)
         MasVerKusuri = Nothing
 
-        Marshal.ReleaseComObject(DBMain)
+        ReleaseDRSComObject(DBMain)
         DBMain = Nothing
 
 
@@ -334,43 +328,43 @@ Partial Public Class MainForm
         LogOut(DateTime.Now.ToString & " " & "KusuriPool(1)を解放中")
         ' Objects are released in reverse order of creation: the pools first, then MasVerKusuri,
         ' which supplied them, then DBMain.
-        Marshal.FinalReleaseComObject(KusuriPool1)
+        ReleaseDRSComObject(KusuriPool1)
         KusuriPool1 = Nothing
         LogOut(DateTime.Now.ToString & " " & "KusuriPool(1)を解放しました")
         DoEvents10()
 
         LogOut(DateTime.Now.ToString & " " & "KusuriPool(2)を解放中")
-        Marshal.FinalReleaseComObject(KusuriPool)
+        ReleaseDRSComObject(KusuriPool)
         KusuriPool = Nothing
         LogOut(DateTime.Now.ToString & " " & "KusuriPool(2)を解放しました")
         DoEvents10()
 
         LogOut(DateTime.Now.ToString & " " & "MasVerKusuriを解放中")
-        Marshal.FinalReleaseComObject(MasVerKusuri)
+        ReleaseDRSComObject(MasVerKusuri)
         MasVerKusuri = Nothing
         LogOut(DateTime.Now.ToString & " " & "MasVerKusuriを解放しました")
         DoEvents10()
 
         LogOut(DateTime.Now.ToString & " " & "dbmainを解放中")
-        Marshal.FinalReleaseComObject(DBMain)
+        ReleaseDRSComObject(DBMain)
         DBMain = Nothing
         LogOut(DateTime.Now.ToString & " " & "dbmainを解放しました")
         DoEvents10()
 
         LogOut(DateTime.Now.ToString & " " & "pantb(1)を解放中")
-        Marshal.FinalReleaseComObject(pu)
+        ReleaseDRSComObject(pu)
         pu = Nothing
         LogOut(DateTime.Now.ToString & " " & "pantb(1)を解放しました")
         DoEvents10()
 
         LogOut(DateTime.Now.ToString & " " & "pantb(2)を解放中")
-        Marshal.FinalReleaseComObject(pu2)
+        ReleaseDRSComObject(pu2)
         pu2 = Nothing
         LogOut(DateTime.Now.ToString & " " & "pantb(2)を解放しました")
         DoEvents10()
 
         LogOut(DateTime.Now.ToString & " " & "pantb(3)を解放中")
-        Marshal.FinalReleaseComObject(pu3)
+        ReleaseDRSComObject(pu3)
         pu3 = Nothing
         LogOut(DateTime.Now.ToString & " " & "pantb(3)を解放しました")
 
