@@ -1,7 +1,9 @@
-// Makes the sample master tables of this folder through the DBF engine stand-in (stubs/Pantb), for the OLEMAS32
-// stand-in (stubs/Olemas): masver.dbf (the generations) and the tables and indexes it names. From the root:
+// Makes the sample master tables in the working folder through the DBF engine stand-in (stubs/Pantb), for the
+// OLEMAS32 stand-in (stubs/Olemas): masver.dbf (the generations) and the tables and indexes it names. The programs
+// find them through win3\file.tbl (".\*.dbf": the win3 folder they run in), so make them there, in a copy of the
+// tree. From the root:
 //   dotnet build stubs/Olemas/OLEMAS32.csproj
-//   (cd stubs/drs/dbf && csharp -r:../../Olemas/bin/Debug/net48/Interop.PantbLib.dll masters.csx)
+//   R=$PWD; mkdir -p /tmp/x && cp -r stubs/drs /tmp/x && (cd /tmp/x/drs/win3 && csharp -r:$R/stubs/Olemas/bin/Debug/net48/Interop.PantbLib.dll ../dbf/masters.csx)
 using PantbLib;
 
 static class Masters
@@ -45,38 +47,55 @@ static class Masters
     public static void Run()
     {
         int gen15 = Cvisit(2023, 4, 1), end15 = Cvisit(2024, 3, 31), gen = Cvisit(2024, 4, 1), end = Cvisit(2099, 12, 31);
+        // The drug master of April 2024 (kusuri16.dbf) until the June 2024 revision (kusuri.dbf); the full master of
+        // March 2024 holds the prices on both sides of the April revision.
+        int gen16 = gen, end16 = Cvisit(2024, 5, 31), gen06 = Cvisit(2024, 6, 1), genKumas = Cvisit(2024, 3, 1);
         string ku = "KU_ID B 1,KU_NCODE I 2,KU_SEQ B 1,KU_YOMI C 20,KU_NAME C 40,KU_FULLNA2 C 80,KU_KCODE C 12,KU_DCODE C 9,KU_DENCD C 9,"
             + "KU_MKUBUN C 2,KU_TANNI B 1,KU_TEN N 11.2,KU_MAKER N 3,KU_KIGEN I 4,KU_LOGIC I 4,KU_LOGIC2 I 4,KU_GCODE C 40,UPDTIME C 14";
         string[] kusuriIdx = KuIndexes("ku_idcod", "ku_idyom", "ku_yomi", "kutaba", "ku_kcode", "ku_dcode", "ku_mkubu");
         string[] kusuri15Idx = KuIndexes("ku15idcod", "ku15idyom", "ku15yomi", "ku15taba", "ku15kcode", "ku15dcode", "ku15mkubu");
+        string[] kusuri16Idx = KuIndexes("ku16idcod", "ku16idyom", "ku16yomi", "ku16taba", "ku16kcode", "ku16dcode", "ku16mkubu");
         string[] kumasIdx = KuIndexes("kumidcod", "kumidyom", "kumyomi", "kumtaba", "kumkcode", "kumdcode", "kummkubu");
         string[] kumas15Idx = KuIndexes("ku15midcod", "ku15midyom", "ku15myomi", "ku15mtaba", "ku15mkcod", "ku15mdcode", "ku15mmkubu");
 
         // The drugs: two brands of the kind 0x96 (150, internal use), a second maker's loxoprofen, the generic-name
         // entries (KU_MAKER 30) of the full master, and in kusuri the registered generic name of loxoprofen (KU_SEQ 0x33).
+        // Loxonin's price went from 10.10 to 9.80 on 2024/04/01: the full master holds both records, kusuri16 (made
+        // before the April prices were brought in) the old one, twice; kusuri keeps a deleted generic name that
+        // expired on 2024/03/31.
         string[] kumas15 = {
             Drug(150, 101, 0, "ﾛｷｿﾆﾝ", "ロキソニン錠６０ｍｇ", "1149019F1560", "620098801", 10.10, 1, 0, 65537),
             Drug(150, 102, 0, "ﾑｺｽﾀ", "ムコスタ錠１００ｍｇ", "2329021F1021", "620098901", 10.10, 1, 0, 0),
             Drug(150, 901, 0, "ﾛｷｿﾌﾟﾛﾌｪﾝ", "【般】ロキソプロフェンＮａ錠６０ｍｇ", "1149019F1ZZZ", "620099001", 9.80, 30, 0, 0),
             Drug(150, 902, 0, "ﾚﾊﾞﾐﾋﾟﾄﾞ", "【般】レバミピド錠１００ｍｇ", "2329021F1ZZZ", "620099101", 10.10, 30, 0, 0) };
+        uint before = Both(Kigen(2023, 4, 1), Kigen(2024, 3, 31)), after = Both(Kigen(2024, 4, 1), 0);
         string[] kumas = {
-            Drug(150, 101, 0, "ﾛｷｿﾆﾝ", "ロキソニン錠６０ｍｇ", "1149019F1560", "620098801", 9.80, 1, 0, 65537),
+            Drug(150, 101, 0, "ﾛｷｿﾆﾝ", "ロキソニン錠６０ｍｇ", "1149019F1560", "620098801", 10.10, 1, before, 65537),
+            Drug(150, 101, 0, "ﾛｷｿﾆﾝ", "ロキソニン錠６０ｍｇ", "1149019F1560", "620098801", 9.80, 1, after, 65537),
             Drug(150, 102, 0, "ﾑｺｽﾀ", "ムコスタ錠１００ｍｇ", "2329021F1021", "620098901", 10.10, 1, 0, 0),
             Drug(150, 103, 0, "ﾛｷｿﾌﾟﾛﾌｪﾝ", "ロキソプロフェンＮａ錠６０ｍｇ「サワイ」", "1149019F1609", "620099201", 5.70, 2, 0, 0),
             Drug(150, 901, 0, "ﾛｷｿﾌﾟﾛﾌｪﾝ", "【般】ロキソプロフェンＮａ錠６０ｍｇ", "1149019F1ZZZ", "620099001", 5.70, 30, 0, 0),
             Drug(150, 902, 0, "ﾚﾊﾞﾐﾋﾟﾄﾞ", "【般】レバミピド錠１００ｍｇ", "2329021F1ZZZ", "620099101", 10.10, 30, 0, 0) };
         string[] kusuri15 = { kumas15[0], kumas15[1], Drug(150, 901, 0x33, "ﾛｷｿﾌﾟﾛﾌｪﾝ", "【般】ロキソプロフェンＮａ錠６０ｍｇ", "1149019F1ZZZ", "620099001", 9.80, 30, 0, 0) };
-        string[] kusuri = { kumas[0], kumas[1], Drug(150, 901, 0x33, "ﾛｷｿﾌﾟﾛﾌｪﾝ", "【般】ロキソプロフェンＮａ錠６０ｍｇ", "1149019F1ZZZ", "620099001", 9.80, 30, 0, 0) };
+        string[] kusuri16 = { kumas15[0], kumas15[1], kumas15[1], kusuri15[2] };
+        string[] kusuri = { Drug(150, 101, 0, "ﾛｷｿﾆﾝ", "ロキソニン錠６０ｍｇ", "1149019F1560", "620098801", 9.80, 1, 0, 65537), kumas[2],
+            Drug(150, 901, 0x33, "ﾛｷｿﾌﾟﾛﾌｪﾝ", "【般】ロキソプロフェンＮａ錠６０ｍｇ", "1149019F1ZZZ", "620099001", 9.80, 30, 0, 0),
+            "*" + Drug(150, 903, 0x33, "ｱﾑﾛｼﾞﾋﾟﾝ", "【般】アムロジピン錠５ｍｇ", "2171022F1ZZZ", "620099301", 10.10, 30, before, 0) };
         Make("ku_mast15.dbf", ku, kumas15, kumas15Idx);
         Make("ku_maste.dbf", ku, kumas, kumasIdx);
         Make("kusuri15.dbf", ku, kusuri15, kusuri15Idx);
+        Make("kusuri16.dbf", ku, kusuri16, kusuri16Idx);
         Make("kusuri.dbf", ku, kusuri, kusuriIdx);
 
         // logic.dbf: the individual logics of each bundle (a bundle of group 1 is 0x10000 + n).
         string lg = "TABANE N 10,LOGIC N 10";
         string[] logics = { "TABANE 65537,LOGIC 997", "TABANE 65537,LOGIC 984" };
-        Make("logic15.dbf", lg, logics, "lg15taba.ndx=TABANE", "lg15logic.ndx=LOGIC");
-        Make("logic.dbf", lg, logics, "lgtaba.ndx=TABANE", "lglogic.ndx=LOGIC");
+        Make("logic15.dbf", lg, logics, "tabane15.ndx=TABANE", "logic15.ndx=LOGIC");
+        Make("logic.dbf", lg, logics, "tabane.ndx=TABANE", "logic.ndx=LOGIC");
+
+        // kum_ex.dbf, kus_ex.dbf: the extension tables of the full and the site's drug master, here without records.
+        Make("kum_ex.dbf", "KU_ID B 1,KU_NCODE I 2,KU_SEQ B 1", new string[0], "kum_ex.ndx=KU_ID KU_NCODE KU_SEQ");
+        Make("kus_ex.dbf", "KU_ID B 1,KU_NCODE I 2,KU_SEQ B 1", new string[0], "kus_ex.ndx=KU_ID KU_NCODE KU_SEQ");
 
         // govmas.dbf: the government masters, one line of the master file a code (the kind in column 2, the code in 3).
         string gm = "GM_DENCD C 9,GM_TYPE C 1,GM_KIGEN I 4,GM_FIELDS C 2000";
@@ -95,11 +114,12 @@ static class Masters
         // masver.dbf: the generations, by master.
         Make("masver.dbf", "KIND C 10,TBLNAME C 12,VERCHAR C 4,STARTDATE N 8,ENDDATE N 8,NDXNAMES C 160", new[] {
             Ver("KUSURI", "kusuri15.dbf", "15", gen15, end15, kusuri15Idx),
-            Ver("KUSURI", "kusuri.dbf", "", gen, end, kusuriIdx),
+            Ver("KUSURI", "kusuri16.dbf", "16", gen16, end16, kusuri16Idx),
+            Ver("KUSURI", "kusuri.dbf", "", gen06, end, kusuriIdx),
             Ver("KUMAS", "ku_mast15.dbf", "15", gen15, end15, kumas15Idx),
-            Ver("KUMAS", "ku_maste.dbf", "", gen, end, kumasIdx),
-            Ver("LOGIC", "logic15.dbf", "15", gen15, end15, new[] { "lg15taba.ndx", "lg15logic.ndx" }),
-            Ver("LOGIC", "logic.dbf", "", gen, end, new[] { "lgtaba.ndx", "lglogic.ndx" }),
+            Ver("KUMAS", "ku_maste.dbf", "", genKumas, end, kumasIdx),
+            Ver("LOGIC", "logic15.dbf", "15", gen15, end15, new[] { "tabane15.ndx", "logic15.ndx" }),
+            Ver("LOGIC", "logic.dbf", "", gen, end, new[] { "tabane.ndx", "logic.ndx" }),
             Ver("GOVMASTER", "govmas.dbf", "", gen15, end, new[] { "govdencd.ndx" }),
             Ver("SBCOMMENT", "sbcmt.dbf", "", gen15, end, new[] { "sbcmt.ndx" }) });
     }
