@@ -407,7 +407,7 @@ catchPoint:
 
 		Path = Directory.GetCurrentDirectory
 
-		tblPath = MergePath2(Trim(Path), "FILE.TBL")
+		tblPath = AsOnDisk(MergePath2(Trim(Path), "FILE.TBL"))
 		Do
 			buf = FindALineA(tblPath, fNAME & fExt)
 

@@ -1,7 +1,8 @@
 Option Strict Off
 
 ' What the form's code calls and no file of the program held: the command-line runs that 002 (PELSANIA) and 003
-' (the installer) start, IsClient and UpdateByKumas for Button8's price update, and the drive and the letter case of the DRS folder.
+' (the installer) start, IsClient and UpdateByKumas for Button8's price update, the drive of the DRS folder and,
+' where names keep their letter case (Linux), drs\WIN3 and FILE.TBL spelt as on disk.
 Partial Public Class MainForm
     Inherits System.Windows.Forms.Form
 
@@ -65,16 +66,16 @@ Partial Public Class MainForm
     End Function
 
     ''' <summary>
-    ''' A folder's path with each name spelt as on disk where only the letter case differs: Windows ignores the
-    ''' case of names, Linux does not.
+    ''' A path with each name spelt as on disk where only the letter case differs: Windows ignores the case of
+    ''' names, Linux does not.
     ''' </summary>
     Private Shared Function AsOnDisk(ByVal path As String) As String
         If IO.Path.VolumeSeparatorChar = ":"c Then Return path
         Dim found As String = "/"
         For Each part As String In path.Replace("\", "/").Split(New Char() {"/"c}, StringSplitOptions.RemoveEmptyEntries)
             Dim name As String = IO.Path.Combine(found, part)
-            If Not IO.Directory.Exists(name) AndAlso IO.Directory.Exists(found) Then
-                For Each d As String In IO.Directory.GetDirectories(found)
+            If Not IO.Directory.Exists(name) AndAlso Not IO.File.Exists(name) AndAlso IO.Directory.Exists(found) Then
+                For Each d As String In IO.Directory.GetFileSystemEntries(found)
                     If String.Equals(IO.Path.GetFileName(d), part, StringComparison.OrdinalIgnoreCase) Then name = d
                 Next
             End If
