@@ -112,7 +112,7 @@ static class Masters
             "SB_KID 2,SB_ID3 0,SB_NCODE 0,SB_LOGIC 997,SB_LID 1,SB_BP 1,SB_BECL 0,SB_KIGEN 0,SB_EXP \"算定日を記載すること。\",SB_LGC \"\"" }, "sbcmt.ndx=SB_ID3 SB_NCODE");
 
         // masver.dbf: the generations, by master.
-        Make("masver.dbf", "KIND C 10,TBLNAME C 12,VERCHAR C 4,STARTDATE N 8,ENDDATE N 8,NDXNAMES C 160", new[] {
+        Make("masver.dbf", "KIND C 10,TBLNAME C 16,VERCHAR C 4,STARTDATE N 8,ENDDATE N 8,NDXNAMES C 160", new[] {
             Ver("KUSURI", "kusuri15.dbf", "15", gen15, end15, kusuri15Idx),
             Ver("KUSURI", "kusuri16.dbf", "16", gen16, end16, kusuri16Idx),
             Ver("KUSURI", "kusuri.dbf", "", gen06, end, kusuriIdx),
