@@ -220,7 +220,8 @@ namespace PantbLib
         /// <summary>
         /// Select(1) finds the records of the key (every record when no key is set) in the order of
         /// the attached index and fills the buffer with the first batch; Select(2) fills it with the
-        /// next batch. Returns the number of records in the buffer (0 when none are left).
+        /// next batch, the first record of the batch being the current one (002 Form1.8 and 017 RepairGenRec
+        /// read it without MoveTop). Returns the number of records in the buffer (0 when none are left).
         /// </summary>
         public short Select(short mode)
         {
@@ -244,6 +245,7 @@ namespace PantbLib
             pos = 0;
             cur = null;
             curRecno = 0;
+            if (buf.Count > 0) Load();
             return (short)buf.Count;
         }
 
