@@ -51,9 +51,12 @@ namespace OLEMAS32
             return ctr >= 0 && ctr < buf.Count ? buf[ctr] : null;
         }
 
+        /// <summary>The generation's table with its indexes, so that the records the pool stores are found through them.</summary>
         internal Table Open()
         {
-            return new Table(Version.Table);
+            var t = new Table(Version.Table);
+            foreach (string n in Version.Ndx) t.Dbf.Index(Table.PathOf(n.Trim()));
+            return t;
         }
 
         protected bool InForce(int kigen)
