@@ -51,12 +51,9 @@ namespace OLEMAS32
             return ctr >= 0 && ctr < buf.Count ? buf[ctr] : null;
         }
 
-        /// <summary>The generation's table with its indexes, so that the records the pool stores are found through them.</summary>
         internal Table Open()
         {
-            var t = new Table(Version.Table);
-            foreach (string n in Version.Ndx) t.Dbf.Index(Table.PathOf(n.Trim()));
-            return t;
+            return new Table(Version.Table, Version.Ndx);
         }
 
         protected bool InForce(int kigen)

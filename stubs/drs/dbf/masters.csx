@@ -1,9 +1,7 @@
-// Makes the sample master tables in the working folder through the DBF engine stand-in (stubs/Pantb), for the
-// OLEMAS32 stand-in (stubs/Olemas): masver.dbf (the generations) and the tables and indexes it names. The programs
-// find them through win3\file.tbl (".\*.dbf": the win3 folder they run in), so make them there, in a copy of the
-// tree. From the root:
+// Makes the sample master tables of this folder through the DBF engine stand-in (stubs/Pantb), for the OLEMAS32
+// stand-in (stubs/Olemas): masver.dbf (the generations) and the tables and indexes it names. From the root:
 //   dotnet build stubs/Olemas/OLEMAS32.csproj
-//   R=$PWD; mkdir -p /tmp/x && cp -r stubs/drs /tmp/x && (cd /tmp/x/drs/win3 && csharp -r:$R/stubs/Olemas/bin/Debug/net48/Interop.PantbLib.dll ../dbf/masters.csx)
+//   (cd stubs/drs/dbf && csharp -r:../../Olemas/bin/Debug/net48/Interop.PantbLib.dll masters.csx)
 using PantbLib;
 
 static class Masters
