@@ -3,10 +3,11 @@ Imports PantbLib
 Imports RegOBBENIARecToKusuriDbf
 
 ' Each button's job on a copy of the sample tree, the form shown in its win3 folder as the program runs there;
-' every question is answered OK. The sample (stubs/drs/dbf/masters.csx): kusuri.dbf, the master from 2024/06/01,
-' holds the brands 101 (loxonin) and 102 (mucosta), the generic name 901/0x33 and the deleted generic name 903
-' that expired on 2024/03/31; kusuri16.dbf (April 2024) holds 101 at the old price and 102 twice; kusuri15.dbf
-' (April 2023) 101, 102 and 901/0x33; the full masters ku_maste.dbf and ku_mast15.dbf the generic names 901, 902.
+' every question is answered OK. The sample masters (stubs/drs/dbf, made by masters.csx): kusuri.dbf, the master
+' from 2024/06/01, holds the brands 101 (loxonin) and 102 (mucosta), the generic name 901/0x33 and the deleted
+' generic name 903 that expired on 2024/03/31; kusuri16.dbf (April 2024) holds 101 at the old price and 102
+' twice; kusuri15.dbf (April 2023) 101, 102 and 901/0x33; the full masters ku_maste.dbf and ku_mast15.dbf the
+' generic names 901, 902.
 ' KIGEN: the first day in the high 16 bits, the last in the low 16 (stubs/native/drsutil.c's packing).
 Public Class MainFormTests
     Implements IClassFixture(Of SampleDrs), IDisposable
@@ -118,8 +119,8 @@ Public Class MainFormTests
     <Fact>
     Public Sub TheRepairsRestoreADeletedExpiredGenericName_ButNotOneThatIsAliveInAnotherRecord()
         ' A deleted, expired copy of the live generic name 901.
-        Dim t As DbfTable = DbfTable.Open(Path.Combine(win3, "kusuri.dbf"))
-        t.Index(Path.Combine(win3, "ku_idcod.ndx"))
+        Dim t As DbfTable = DbfTable.Open(SampleDrs.Master(win3, "kusuri.dbf"))
+        t.Index(SampleDrs.Master(win3, "ku_idcod.ndx"))
         Dim rec As Byte() = t.Blank()
         t.Apply(rec, "*KU_ID 0x96,KU_NCODE 901,KU_SEQ 0x33,KU_MAKER 30,KU_KIGEN 1393123065,UPDTIME ""20240401000000""")
         t.Write(0, rec)
@@ -127,7 +128,7 @@ Public Class MainFormTests
 
         Click("Button5")
 
-        Dim records As List(Of String) = SampleDrs.Records(win3, "kusuri.dbf")
+        Dim records As List(Of String) = SampleDrs.Records(SampleDrs.Master(win3, "kusuri.dbf"))
         Assert.False(records(3).StartsWith("*"), records(3))
         Assert.True(records(4).StartsWith("*"), records(4))
         Assert.Contains("Add Deleted Ippanmei ID3=0x96 NCODE=903 KU_KIGEN=1393123065 total=1", Log())
@@ -162,8 +163,8 @@ Public Class MainFormTests
             Assert.Contains("ku_maste.dbf", saved)
             Assert.Contains("tabane.ndx", saved)
         Next
-        Assert.Equal(4, SampleDrs.Records(Path.Combine(win3, "before_UpdateCurrentKusuri"), "kusuri16.dbf").Count)
-        Assert.Equal(5, SampleDrs.Records(Path.Combine(win3, "after_UpdateCurrentKusuri"), "kusuri16.dbf").Count)
+        Assert.Equal(4, SampleDrs.Records(Path.Combine(win3, "before_UpdateCurrentKusuri", "kusuri16.dbf")).Count)
+        Assert.Equal(5, SampleDrs.Records(Path.Combine(win3, "after_UpdateCurrentKusuri", "kusuri16.dbf")).Count)
     End Sub
 
     <Fact>
