@@ -64,7 +64,7 @@ namespace RecednChecker
         /// コンストラクタ
         /// </summary>
         /// <param name="fields">主フィールドの定義配列</param>
-        public FieldDefCollection(FieldDef[] fields)
+        public FieldDefCollection(params FieldDef[] fields)
         {
             // The array is kept by reference, not copied, so field order in the caller's array is
             // the column order used by the indexer.

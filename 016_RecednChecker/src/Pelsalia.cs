@@ -103,6 +103,13 @@ namespace RecednChecker {
                 Line, Pidnum, Pname, GetShikibetsu(), 0, message, handling);
         }
         /// <summary>
+        /// 対処方法のないエラーを出力する
+        /// </summary>
+        public void ErrorOut(ErrorWriter ew, ErrorID id, string message)
+        {
+            ErrorOut(ew, id, message, "");
+        }
+        /// <summary>
         /// The column number starts at 1 and selects Defs[column - 1], so it must lie within 1 to
         /// Defs.Length or the lookup throws.
         /// </summary>

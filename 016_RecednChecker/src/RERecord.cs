@@ -23,9 +23,9 @@ namespace RecednChecker
                 if (this.IsRousai)
                 {
                     // 労災
-                    if (this.AllReceiptsIka.SeikyuTsuki >= 202004)
+                    if (AllReceiptsIka.SeikyuTsuki >= 202004)
                         return this._defs_rousai_2020;
-                    else if (this.AllReceiptsIka.SeikyuTsuki >= 43005)
+                    else if (AllReceiptsIka.SeikyuTsuki >= 43005)
                         return this._defs_rousai_2018;
                     else
                         return this._defs_rousai;
@@ -33,9 +33,9 @@ namespace RecednChecker
                 else
                 {
                     // 医科
-                    if (this.AllReceiptsIka.SeikyuTsuki >= 202005)
+                    if (AllReceiptsIka.SeikyuTsuki >= 202005)
                         return this._defs_ika_2020;
-                    else if (this.AllReceiptsIka.SeikyuTsuki >= 43005)
+                    else if (AllReceiptsIka.SeikyuTsuki >= 43005)
                         return this._defs_ika_2018;
                     else
                         return this._defs_ika;

@@ -12,6 +12,13 @@ namespace RecednChecker.Master
     public class MasterTokuteiKizai: IMaster
     {
         Dictionary<int, RecordTokuteiKizai> org = new Dictionary<int, RecordTokuteiKizai>();
+        /// <summary>
+        /// 労災分のない特定器材マスタを読み込む
+        /// </summary>
+        public void Init(string path)
+        {
+            Init(path, null);
+        }
         public void Init(string smaster_path, string rmaster_path)
         {
             // Each line is split on plain commas, so a quoted field that contains a comma shifts
