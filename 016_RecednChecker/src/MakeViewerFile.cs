@@ -6,6 +6,8 @@ using System.IO;
 using DRSUTILCOMLib;
 using RecednChecker.Master;
 using System.Windows.Forms;
+using Microsoft.VisualBasic;
+using OleMasVerGovernment = SBAddCmt;
 
 
 namespace RecednChecker
@@ -327,8 +329,7 @@ namespace RecednChecker
 
 
             // めんどくさいけど遅延バインドで作らないといけないですね。
-            Type dbType = Type.GetTypeFromProgID("OLEMAS32.DrsOleDbMain");
-            object obj = Activator.CreateInstance(dbType);
+            object obj = Interaction.CreateObject("OLEMAS32.DrsOleDbMain");
             dbMain = new OleMasVerGovernment.LateBindComObj(obj);
             object obj2 = dbMain.InvokeMethod("CreateObject", ctrlName);
             if (obj2 != null)

@@ -1,4 +1,5 @@
 using DRSUTILCOMLib;
+using SBAddCmt;
 using System;
 using System.Collections.Generic;
 using System.Text;
@@ -624,8 +625,7 @@ namespace RecednChecker
                 recmaster_c = new RecdnMaster();
 
                     string ProgID = "DrsOleMasVerGovMaster";
-                    System.Type type = System.Type.GetTypeFromProgID("OLEMAS32.DrsOleDbMain");
-                    object DbMain = Activator.CreateInstance(type);
+                    object DbMain = Microsoft.VisualBasic.Interaction.CreateObject("OLEMAS32.DrsOleDbMain");
                     this.dbMain = new LateBindComObj(DbMain);
                     //CreateObject
                     object MasVerObj = this.dbMain.InvokeMethod("CreateObject", ProgID);

@@ -3,6 +3,8 @@ using System.Collections.Generic;
 using System.Xml;
 using System.IO;
 using System.Reflection;
+using Microsoft.VisualBasic;
+using OleMasVerGovernment = SBAddCmt;
 
 namespace RecednChecker.Master
 {
@@ -88,8 +90,7 @@ namespace RecednChecker.Master
             if (masVer == null)
             {
                 String ctrlName = "DrsOleMasVerGovMaster";
-                Type dbType = Type.GetTypeFromProgID("OLEMAS32.DrsOleDbMain");
-                object obj = Activator.CreateInstance(dbType);
+                object obj = Interaction.CreateObject("OLEMAS32.DrsOleDbMain");
                 dbMain = new OleMasVerGovernment.LateBindComObj(obj);
                 object obj2 = dbMain.InvokeMethod("CreateObject", ctrlName);
                 if (obj2 != null)
