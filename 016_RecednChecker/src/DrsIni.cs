@@ -162,6 +162,14 @@ namespace RecednChecker
             get { return DRSGetProfileInt("drs.ini", "getu", "SkipRecednMasterInstall", 0); }
         }
 
+        /// <summary>
+        /// RecednMasterURL: マスタをダウンロードするURL
+        /// </summary>
+        public string RecednMasterURL
+        {
+            get { return DRSGetProfileString("drs.ini", "getu", "RecednMasterURL", "http://updates.example/MasterUpdate/RecednChecker/"); }
+        }
+
         int _CheckKihonkoumoku;
         /// <summary>
         /// CheckKihonkoumoku

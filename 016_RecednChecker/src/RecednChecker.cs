@@ -488,10 +488,11 @@ namespace RecednChecker
 			// DateTime ticks are 100 ns each, so dividing by 10,000,000 gives seconds. Example:
 			// 25,000,000 ticks gives 2.5 s.
 			long beforehit = DateTime.Now.Ticks;
-			// UkeFileName is split at its last backslash into a folder and a file pattern, so
-			// wildcards in the name check every matching file. A name with no backslash gives
-			// LastIndexOf -1: the folder becomes "" and the whole name is the pattern.
-			foreach (string file in Directory.GetFiles(UkeFileName.Substring(0, UkeFileName.LastIndexOf(@"\") + 1), UkeFileName.Substring(UkeFileName.LastIndexOf(@"\") + 1)))
+			// UkeFileName is split at its last backslash (or slash) into a folder and a file pattern,
+			// so wildcards in the name check every matching file. A name with neither gives
+			// LastIndexOfAny -1: the folder becomes "" and the whole name is the pattern.
+			int sep = UkeFileName.LastIndexOfAny(new[] { '\\', '/' });
+			foreach (string file in Directory.GetFiles(UkeFileName.Substring(0, sep + 1), UkeFileName.Substring(sep + 1)))
 			{
 				AllReceipts allReceipts = AllReceipts.ReadAllReceipts(file);
 				allReceipts.Check(ew);

@@ -201,7 +201,7 @@ namespace RecednChecker
                 // and kouki flags and birth date at the moment they are added. Later changes to RE
                 // or the flags do not reach them.
                 ITekiyoRecord r = dr as ITekiyoRecord;
-                r.SeikyuTsuki = AllReceipts.SeikyuTsuki;
+                r.SeikyuTsuki = AllReceiptsIka.SeikyuTsuki;
                 r.ShinryoTsuki = RE.ShinryoTsuki;
                 r.NyuinDate = RE.NyuinDate;
                 r.IsRousai = IsRousai;

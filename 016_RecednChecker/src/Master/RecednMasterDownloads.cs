@@ -22,8 +22,8 @@ namespace RecednChecker.Master
         {
             RecednMasterDownloads.makelog("RecednMasterDownloads Start");
  
-            //以下のURLからダウンロードします
-            string UpdateURL = "http://updates.example/MasterUpdate/RecednChecker/";
+            //以下のURLからダウンロードします(drs.ini [getu] RecednMasterURL)
+            string UpdateURL = DrsIni.Settings.RecednMasterURL;
 
             //Recednフォルダのドライブ
             String DekiruProgramDrive = GetProgramDriveName();
@@ -197,10 +197,16 @@ namespace RecednChecker.Master
         /// <returns></returns>
         private static string GetProgramDriveName()
         {
-            // プログラムのパスを取得する
-            string programpath = Assembly.GetEntryAssembly().Location;
+            // プログラムのパスを取得する(COMから呼ばれたときはこのDLLのパス)
+            string programpath = (Assembly.GetEntryAssembly() ?? Assembly.GetExecutingAssembly()).Location;
             // ドライブ名を取得する
             string drive = Path.GetPathRoot(programpath);
+            // Where paths have no drive, drs is looked up in the working folder, as a path with a
+            // drive letter is.
+            if (drive == "/")
+            {
+                drive = "";
+            }
 
             return drive;
         }
