@@ -524,9 +524,10 @@ namespace RecednChecker
 
 			for (int i = 0; i < st.FrameCount; i++)
 			{
-				// ReflectedType can be null for some frames, and Namespace can be null for types
-				// outside any namespace; either would throw here.
-				if (st.GetFrame(i).GetMethod().ReflectedType.Namespace.Equals("AutoFCTest", StringComparison.CurrentCultureIgnoreCase))
+				// ReflectedType is null for some frames, and Namespace for types outside any
+				// namespace (a host's own classes); such a frame is no AutoFCTest frame.
+				Type type = st.GetFrame(i).GetMethod().ReflectedType;
+				if (type != null && string.Equals(type.Namespace, "AutoFCTest", StringComparison.CurrentCultureIgnoreCase))
 				{
 					return true;
 				}
