@@ -1,0 +1,110 @@
+using System;
+using System.IO;
+using System.IO.Compression;
+using System.Linq;
+using System.Text;
+using AutoFCTest;
+using Xunit;
+
+namespace RecednChecker.Tests
+{
+    public class CheckUKETests
+    {
+        // UkeCheckResult.txt: No, 診療年月, レセプト種別, line, カルテ番号, name, record, column, error, message, handling.
+        static string[] Results(Drs drs)
+        {
+            return File.ReadAllLines(Path.Combine(drs.Win3, "UkeCheckResult.txt"))
+                .Select(l => string.Join(",", l.Split(',').Skip(3).Take(7))).ToArray();
+        }
+
+        static readonly string[] IkaErrors =
+        {
+            "8,1002,テスト花子,RE,0,RE_NAME_NO_SPACE,氏名にスペースが入力されていません。",
+            "9,1002,テスト花子,HO,0,HO_GOUKEI_TENSU_DIFFERENT,HOレコードの合計点数が集計結果と不一致です。(合計点数:999 集計結果:180)",
+            "8,1002,テスト花子,RE,0,SY_NOT_EXIST,SYレコードが出力されていません。",
+            "10,1002,テスト花子,SI,0,SHOHO_TEN_TOTAL_DIFFERENT,[112007410:再診料]から始まる1項目の合計点数・金額が誤っています。(誤:80 正:75)",
+            "11,1002,テスト花子,SI,0,SI_NOT_EXIST_HISSU_SENTAKUCOMMENT,[160000310:血液検査]必須出力の選択コメントが入力されていません。",
+        };
+
+        [Fact]
+        public void Check_MedicalClaim_WritesEachErrorOfTheMedicalRulesToUkeCheckResult()
+        {
+            using (var drs = new Drs(yakkyoku: 0))
+            {
+                Assert.Equal(0, drs.Domain<Host>().Check(Path.Combine(drs.Rece, "IKA.UKE")));
+                // The first patient's claim is right; the second has five faults.
+                Assert.Equal(IkaErrors, Results(drs));
+            }
+        }
+
+        [Fact]
+        public void Check_PharmacyRules_WhenDrsIniSaysYakkyoku()
+        {
+            using (var drs = new Drs(yakkyoku: 1))
+            {
+                // The month overload ends up in the same check.
+                drs.Domain<Host>().Check(Path.Combine(drs.Rece, "CHOZAI.UKE"), "0606");
+                Assert.Equal(new[]
+                {
+                    "1,0,,YK,5,FIELD_SIZE_DIFFERENT,薬局コード:サイズが異なります。(正:7 誤:6)",
+                    "7,0,,GO,3,FIELD_TYPE_DIFFERENT,総合計点数:数値フィールドに数値以外が出力されています。",
+                }, Results(drs));
+            }
+        }
+
+        [Fact]
+        public void Check_FromTheReceiptProgram_ShowsTheErrorsInTheResultWindow()
+        {
+            using (var drs = new Drs(yakkyoku: 0))
+            {
+                // A file pattern checks every file it matches.
+                File.Copy(Path.Combine(drs.Rece, "IKA.UKE"), Path.Combine(drs.Rece, "IKA2.UKE"));
+                string[] shown = drs.Domain<WindowHost>().Check(Path.Combine(drs.Rece, "IKA*.UKE"));
+                Assert.StartsWith("レセプト電算チェック結果 エラー10件 (", shown[0]);
+                Assert.Equal(10, shown.Length - 1);
+                Assert.Equal("1,202406,1112,8,1002,テスト花子,RE,0,RE_NAME_NO_SPACE,氏名にスペースが入力されていません。,", shown[1]);
+            }
+        }
+
+        [Fact]
+        public void Check_FirstDownloadsAndUnpacksTheMasters_UnlessDrsIniSaysSkip()
+        {
+            // The server holds a fee master in which 再診料 is 80 points, so the second patient's
+            // 再診料 is then right.
+            using (var drs = new Drs(yakkyoku: 0, skipRecednMasterInstall: 0))
+            {
+                string folder = Path.Combine(drs.Root, "server", "win3");
+                Directory.CreateDirectory(folder);
+                string s = Path.Combine(drs.Win3, "recdnchk_s.csv");
+                Encoding sjis = Encoding.GetEncoding(932);
+                string updated = File.ReadAllText(s, sjis).Replace("\"再診料\",\"0\",\"\",\"0\",\"0\",\"\",\"3\",\"75\"", "\"再診料\",\"0\",\"\",\"0\",\"0\",\"\",\"3\",\"80\"");
+                Assert.Contains("\"3\",\"80\"", updated);
+                using (ZipArchive zip = ZipFile.Open(Path.Combine(folder, "recdnchk_s.zip"), ZipArchiveMode.Create))
+                using (StreamWriter w = new StreamWriter(zip.CreateEntry("recdnchk_s.csv").Open(), sjis))
+                    w.Write(updated);
+
+                drs.Domain<Host>().Check(Path.Combine(drs.Rece, "IKA.UKE"));
+                Assert.Equal(updated, File.ReadAllText(s, sjis));
+                Assert.Equal(IkaErrors.Where(e => !e.Contains("SHOHO_TEN_TOTAL_DIFFERENT")), Results(drs));
+                string log = File.ReadAllText(Path.Combine(drs.Win3, "RecednMasterInstall.log"));
+                Assert.Contains("RecednMasterDownloads Start", log);
+                Assert.Contains("RecednMasterDownloads Finished", log);
+            }
+        }
+
+        [Fact]
+        public void Check_SkipRecednMasterInstall_LeavesTheMastersAlone()
+        {
+            using (var drs = new Drs(yakkyoku: 0, skipRecednMasterInstall: 1))
+            {
+                string folder = Path.Combine(drs.Root, "server", "win3");
+                Directory.CreateDirectory(folder);
+                using (ZipArchive zip = ZipFile.Open(Path.Combine(folder, "recdnchk_s.zip"), ZipArchiveMode.Create))
+                    zip.CreateEntry("recdnchk_s.csv");
+                drs.Domain<Host>().Check(Path.Combine(drs.Rece, "IKA.UKE"));
+                Assert.Equal(IkaErrors, Results(drs));
+                Assert.False(File.Exists(Path.Combine(drs.Win3, "RecednMasterInstall.log")));
+            }
+        }
+    }
+}
