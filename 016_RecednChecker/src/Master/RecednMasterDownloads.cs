@@ -205,7 +205,7 @@ namespace RecednChecker.Master
             // drive letter is.
             if (drive == "/")
             {
-                drive = "";
+                drive = Directory.GetCurrentDirectory() + "/";
             }
 
             return drive;
