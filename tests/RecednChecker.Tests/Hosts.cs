@@ -26,6 +26,13 @@ namespace AutoFCTest
             return lookups.Select(l => c.GetRecednMasterInfo(l[0], l[1], int.Parse(l[2]))).ToArray();
         }
 
+        public string[] GovernmentMasterInfo(int cvisit, string[][] lookups)
+        {
+            CheckUKE c = new CheckUKE();
+            c.InitByComeh(cvisit);
+            return lookups.Select(l => c.GetRecednMasterInfo(l[0], l[1], int.Parse(l[2]))).ToArray();
+        }
+
         public string[] ViewerFile(string uke, string[] masters)
         {
             MakeViewerFile v = new MakeViewerFile();

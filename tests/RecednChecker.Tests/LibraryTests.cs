@@ -3,12 +3,49 @@ using System.Linq;
 using System.Text;
 using System.Xml;
 using AutoFCTest;
+using DRSUTILCOMLib;
+using PantbLib;
 using Xunit;
 
 namespace RecednChecker.Tests
 {
     public class LibraryTests
     {
+        static int Cvisit(int y, int m, int d) { return ((y - 1985) * 12 + m - 1) * 256 + d * 8; }
+
+        /// <summary>
+        /// The government master (OLEMAS32) in the working folder: a generation from April 2024 in
+        /// which 初診料 is 300 points, and a drug whose price changed to 9.80 in April 2024.
+        /// </summary>
+        static void GovernmentMaster()
+        {
+            Encoding sjis = Encoding.GetEncoding(932);
+            string shoshin = File.ReadAllLines(Path.Combine("drs", "win3", "recdnchk_s.csv"), sjis)[0].Replace("\"3\",\"291\"", "\"3\",\"300\"");
+            string drug = File.ReadAllLines(Path.Combine("drs", "win3", "recdnchk_y.csv"), sjis)[0];
+            DrsUtil du = new DrsUtil();
+            uint april2024 = (uint)du.makeKIGEN(2024, 4, 1) << 16;
+            uint fy2023 = (uint)du.makeKIGEN(2023, 4, 1) << 16 | (uint)du.makeKIGEN(2024, 3, 31);
+            Table("masver.dbf", "KIND C 10,TBLNAME C 12,VERCHAR C 4,STARTDATE N 8,ENDDATE N 8,NDXNAMES C 160",
+                "KIND \"GOVMASTER\",TBLNAME \"govmas.dbf\",STARTDATE " + Cvisit(2024, 4, 1) + ",ENDDATE " + Cvisit(2099, 12, 31));
+            Table("govmas.dbf", "GM_DENCD C 9,GM_TYPE C 1,GM_KIGEN I 4,GM_FIELDS C 2000",
+                "GM_DENCD \"111000110\",GM_TYPE \"S\",GM_KIGEN 0,GM_FIELDS \"" + shoshin.Replace("\"", "\"\"") + "\"",
+                "GM_DENCD \"620000001\",GM_TYPE \"Y\",GM_KIGEN " + fy2023 + ",GM_FIELDS \"" + drug.Replace("\"", "\"\"") + "\"",
+                "GM_DENCD \"620000001\",GM_TYPE \"Y\",GM_KIGEN " + april2024 + ",GM_FIELDS \"" + drug.Replace("10.10", "9.80").Replace("\"", "\"\"") + "\"");
+        }
+
+        static void Table(string name, string fields, params string[] rows)
+        {
+            DbfTable.Create(name, fields);
+            DbfTable t = DbfTable.Open(Path.GetFullPath(name));
+            foreach (string row in rows)
+            {
+                byte[] rec = t.Blank();
+                t.Apply(rec, row);
+                t.Write(0, rec);
+            }
+            t.Release();
+        }
+
         [Fact]
         public void Init_LoadsTheMastersOfTheMonth_ForGetRecednMasterInfo()
         {
@@ -29,6 +66,22 @@ namespace RecednChecker.Tests
         }
 
         [Fact]
+        public void InitByComeh_ConnectsTheGovernmentMaster_WhichGetRecednMasterInfoAsksFirst()
+        {
+            using (var drs = new Drs(yakkyoku: 0))
+            {
+                GovernmentMaster();
+                string[] found = drs.Domain<Host>().GovernmentMasterInfo(Cvisit(2024, 6, 1), new[]
+                {
+                    new[] { "111000110", "s", "12" },   // the government's points, not the file master's 291
+                    new[] { "620000001", "y", "12" },   // the price in force in June 2024
+                    new[] { "112007410", "s", "5" },    // in the file masters only
+                });
+                Assert.Equal(new[] { "300", "9.80", "" }, found);
+            }
+        }
+
+        [Fact]
         public void MakeViewerFile_WritesTheClaimWithMasterNamesInPlaceOfTheCodes()
         {
             using (var drs = new Drs(yakkyoku: 0))
@@ -45,6 +98,22 @@ namespace RecednChecker.Tests
                 Assert.StartsWith("SI,11,1,初診料,,291,1,", view[4]);
                 Assert.StartsWith("IY,21,1,テスト錠１０ｍｇ,1,7,14,", view[5]);
                 Assert.Equal(claim[6], view[6]);    // CO keeps its code
+            }
+        }
+
+        [Fact]
+        public void MakeViewerFile_TakesTheNamesFromTheGovernmentMasterWhenItHasOne()
+        {
+            using (var drs = new Drs(yakkyoku: 0))
+            {
+                GovernmentMaster();
+                string uke = Path.Combine(drs.Rece, "IKA.UKE");
+                drs.Domain<Host>().ViewerFile(uke, new string[9]);
+                string[] view = File.ReadAllLines(Path.Combine(drs.Rece, "IKA_For_View.txt"));
+                // The file masters, which also hold the disease, are not read then.
+                Assert.Equal("SY,8830052,20240603,0,,,01,", view[3]);
+                Assert.StartsWith("SI,11,1,初診料,,291,1,", view[4]);
+                Assert.StartsWith("IY,21,1,テスト錠１０ｍｇ,1,7,14,", view[5]);
             }
         }
 
