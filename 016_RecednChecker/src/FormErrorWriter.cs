@@ -15,16 +15,18 @@ namespace RecednChecker.Checkable
         public FormErrorWriter()
         {
             Text = "レセプト電算チェック結果";
-            Size = new Size(1000, 500);
+            Size = new Size(1250, 500);
             grid.Dock = DockStyle.Fill;
             grid.ReadOnly = true;
             grid.AllowUserToAddRows = false;
             grid.RowHeadersVisible = false;
-            foreach (string name in new[] { "No", "診療年月", "ID", "行", "患者番号", "患者氏名", "レコード", "項目", "エラーID", "内容", "対処" })
+            string[] names = { "No", "診療年月", "ID", "行", "患者番号", "患者氏名", "レコード", "項目", "エラーID", "内容", "対処" };
+            int[] widths = { 40, 70, 50, 40, 70, 100, 60, 40, 200, 600, 200 };
+            for (int i = 0; i < names.Length; i++)
             {
-                grid.Columns.Add(name, name);
+                grid.Columns.Add(names[i], names[i]);
+                grid.Columns[i].Width = widths[i];
             }
-            grid.Columns[9].AutoSizeMode = DataGridViewAutoSizeColumnMode.Fill;
             Controls.Add(grid);
         }
 
