@@ -38,6 +38,20 @@ namespace RecednChecker.Tests
         }
 
         [Fact]
+        public void Check_TekiyoRecordsTakeTheLayoutOfTheBillingMonth()
+        {
+            using (var drs = new Drs(yakkyoku: 0))
+            {
+                // From the billing month 42405 (May 2012) on, a procedure line must give its count.
+                string uke = Path.Combine(drs.Rece, "IKA.UKE");
+                Encoding sjis = Encoding.GetEncoding(932);
+                File.WriteAllText(uke, File.ReadAllText(uke, sjis).Replace("SI,12,1,112007410,,80,1,", "SI,12,1,112007410,,80,,"), sjis);
+                drs.Domain<Host>().Check(uke);
+                Assert.Contains("10,1002,テスト花子,SI,7,FIELD_VACANT,回数:必須フィールドです。", Results(drs));
+            }
+        }
+
+        [Fact]
         public void Check_PharmacyRules_WhenDrsIniSaysYakkyoku()
         {
             using (var drs = new Drs(yakkyoku: 1))
