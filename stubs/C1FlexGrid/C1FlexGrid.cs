@@ -7,7 +7,6 @@
 // ExcelDataReader: the sheet's rows from row 0, its columns after the fixed columns, empty cells null.
 using System;
 using System.Collections.Generic;
-using System.ComponentModel;
 using System.Data;
 using System.IO;
 using System.Windows.Forms;
@@ -36,7 +35,7 @@ namespace C1.Win.C1FlexGrid
         bool _allowEditing = true;
         bool _autoResize;
         SelectionModeEnum _selectionMode;
-        AllowResizingEnum _allowResizing = AllowResizingEnum.Columns;
+        AllowResizingEnum _allowResizing;
         Util.BaseControls.BorderStyleEnum _borderStyle;
 
         public C1FlexGrid()
@@ -47,6 +46,7 @@ namespace C1.Win.C1FlexGrid
             Cols = new ColumnCollection(this);
             _cells.Add(new object[0]);
             BorderStyle = Util.BaseControls.BorderStyleEnum.Light3D;
+            AllowResizing = AllowResizingEnum.Columns;
             CellValueChanged += (s, e) =>
             {
                 if (e.RowIndex >= 0 && e.ColumnIndex >= 0)
@@ -238,7 +238,6 @@ namespace C1.Win.C1FlexGrid
         }
 
         /// <summary>The grid's style sheet as the designer saved it; kept, not interpreted.</summary>
-        [DefaultValue("")]
         public string StyleInfo { get; set; }
 
         internal void Reshape(int rows, int cols)
