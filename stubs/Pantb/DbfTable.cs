@@ -2,7 +2,9 @@
 // table (header, field descriptors, records with a deletion mark, 0x1A end) with the DRS field
 // types: C text (Shift_JIS), N/F/D/L as in dBase, B raw binary bytes and I unsigned little-endian
 // integers. One object per file is shared by every engine object of the process, so what one of
-// them stores the others see; the open NDX indexes of the table are kept up to date with it.
+// them stores the others see; the open NDX indexes of the table are kept up to date with it. A
+// table of the database server (OdbcStore) is held in memory the same way, each record stored
+// being sent to the server as well.
 using System;
 using System.Collections.Generic;
 using System.Globalization;
@@ -31,7 +33,8 @@ namespace PantbLib
         public int RecordLength { get; private set; }
         public int RecordCount { get; private set; }
         readonly Dictionary<string, NdxIndex> indexes = new Dictionary<string, NdxIndex>(StringComparer.OrdinalIgnoreCase);
-        FileStream fs;
+        Stream fs;
+        readonly OdbcStore store;   // the server's table, or null for a file
         int users;
 
         static DbfTable()
@@ -42,7 +45,19 @@ namespace PantbLib
         DbfTable(string path)
         {
             Path = path;
-            fs = new FileStream(path, FileMode.Open, FileAccess.ReadWrite, FileShare.ReadWrite);
+            var server = OdbcStore.For(path);
+            if (server == null) fs = new FileStream(path, FileMode.Open, FileAccess.ReadWrite, FileShare.ReadWrite);
+            else
+            {
+                try
+                {
+                    byte[] header = Header(server.Fields());
+                    fs = new MemoryStream();
+                    fs.Write(header, 0, header.Length);
+                    fs.Position = 0;
+                }
+                catch (Exception) { server.Dispose(); throw; }
+            }
             var h = new byte[32];
             if (fs.Read(h, 0, 32) != 32) throw new InvalidDataException(path + ": no dBase header");
             RecordCount = BitConverter.ToInt32(h, 4);
@@ -67,6 +82,10 @@ namespace PantbLib
             if (offset != RecordLength) throw new InvalidDataException(path + ": record length does not match the fields");
             long fit = (fs.Length - HeaderLength) / Math.Max(1, RecordLength);
             if (RecordCount > fit || RecordCount < 0) RecordCount = (int)fit;
+            if (server == null) return;
+            try { foreach (byte[] rec in server.Records(this)) Write(0, rec); }
+            catch (Exception) { server.Dispose(); throw; }
+            store = server;
         }
 
         /// <summary>Opens the table file (shared in the process; pair each call with Release).</summary>
@@ -94,6 +113,7 @@ namespace PantbLib
                 open.Remove(Path);
                 fs.Dispose();
                 fs = null;
+                if (store != null) store.Dispose();
             }
         }
 
@@ -103,23 +123,42 @@ namespace PantbLib
         /// </summary>
         public static bool Create(string path, string fieldInfo)
         {
+            var fields = Parse(fieldInfo);
+            if (fields == null) return false;
+            using (var server = OdbcStore.For(path))
+            {
+                if (server != null) server.Create(fields);
+                else File.WriteAllBytes(path, Header(fields));
+            }
+            return true;
+        }
+
+        static List<DbfField> Parse(string fieldInfo)
+        {
             var fields = new List<DbfField>();
             foreach (string item in (fieldInfo ?? "").Split(','))
             {
                 string[] t = item.Trim().Split(new[] { ' ' }, StringSplitOptions.RemoveEmptyEntries);
                 if (t.Length == 0) continue;
-                if (t.Length < 3 || t[0].Length > 10 || t[1].Length != 1) return false;
+                if (t.Length < 3 || t[0].Length > 10 || t[1].Length != 1) return null;
                 var f = new DbfField { Name = t[0].ToUpperInvariant(), Type = char.ToUpperInvariant(t[1][0]) };
                 string[] ld = t[2].Split('.');
-                if (!int.TryParse(ld[0], out f.Length) || f.Length < 1) return false;
-                if (ld.Length > 1 && !int.TryParse(ld[1], out f.Decimals)) return false;
-                if (f.Length > (f.Type == 'C' ? 65535 : 255)) return false;
+                if (!int.TryParse(ld[0], out f.Length) || f.Length < 1) return null;
+                if (ld.Length > 1 && !int.TryParse(ld[1], out f.Decimals)) return null;
+                if (f.Length > (f.Type == 'C' ? 65535 : 255)) return null;
                 fields.Add(f);
             }
-            if (fields.Count == 0) return false;
+            if (fields.Count == 0) return null;
             int recLen = 1;
             foreach (var f in fields) recLen += f.Length;
-            if (recLen > 65535) return false;
+            return recLen > 65535 ? null : fields;
+        }
+
+        /// <summary>The header of a table of these fields with no records, and the end mark.</summary>
+        static byte[] Header(List<DbfField> fields)
+        {
+            int recLen = 1;
+            foreach (var f in fields) recLen += f.Length;
             int headerLen = 32 + 32 * fields.Count + 1;
             var ms = new MemoryStream();
             var h = new byte[32];
@@ -140,8 +179,7 @@ namespace PantbLib
             }
             ms.WriteByte(0x0D);
             ms.WriteByte(0x1A);
-            File.WriteAllBytes(path, ms.ToArray());
-            return true;
+            return ms.ToArray();
         }
 
         static void StampDate(byte[] h)
@@ -200,6 +238,7 @@ namespace PantbLib
                 bool append = recno <= 0;
                 byte[] before = append ? null : Read(recno);
                 if (append) recno = RecordCount + 1;
+                if (store != null) store.Write(this, recno, rec, append);   // the server first: if it fails, the table stays as it was
                 fs.Position = HeaderLength + (long)(recno - 1) * RecordLength;
                 fs.Write(rec, 0, RecordLength);
                 var h = new byte[8];
@@ -241,6 +280,8 @@ namespace PantbLib
                 if (indexes.TryGetValue(path, out x)) return x;
                 if (!File.Exists(path)) return null;
                 x = NdxIndex.Load(path, this);
+                // For a table of the server the index file holds only the key fields.
+                if (x != null && store != null) x = Fill(NdxIndex.Build(this, path, x.FieldNames));
                 if (x != null) indexes[path] = x;
                 return x;
             }
@@ -253,17 +294,30 @@ namespace PantbLib
             {
                 var x = NdxIndex.Build(this, path, fields);
                 if (x == null) return null;
-                for (int r = 1; r <= RecordCount; r++) x.Insert(x.KeyOf(this, Read(r)), r);
-                x.Save();
+                if (store != null)
+                {
+                    store.CreateIndex(path, this, x.FieldNames);
+                    x.Save();   // its key fields only
+                }
+                Fill(x);
+                if (store == null) x.Save();
                 indexes[path] = x;
                 return x;
             }
         }
 
+        NdxIndex Fill(NdxIndex x)
+        {
+            for (int r = 1; r <= RecordCount; r++) x.Insert(x.KeyOf(this, Read(r)), r);
+            return x;
+        }
+
+        /// <summary>Writes the changed index files of a file table (a server table's index files hold no entries).</summary>
         public void SaveIndexes()
         {
             lock (this)
-                foreach (var x in indexes.Values) if (x.Dirty) x.Save();
+                if (store == null)
+                    foreach (var x in indexes.Values) if (x.Dirty) x.Save();
         }
 
         // ---- the "NAME T LEN VALUE,..." string form ----

@@ -4,7 +4,8 @@
 // through the attached index in batches (Select(1) the first, Select(2) the next), moves over the
 // batch, reads and writes fields in the "NAME T LEN VALUE,..." string form, adds, stores and marks
 // records deleted, builds indexes and tables, hands out the record buffer by address, and keeps a
-// plain file lock per table. Returns follow the callers: 0 is success, -1 a failure (-2, the
+// plain file lock per table. With drs.ini's UseODBC the tables in a folder "odbc" are kept in the
+// database server instead (OdbcStore). Returns follow the callers: 0 is success, -1 a failure (-2, the
 // engine's time-out, never happens here).
 using System;
 using System.Collections.Generic;
@@ -47,7 +48,6 @@ namespace PantbLib
         {
             CloseDB();
             string path = PathMap.Table(Tablename);
-            if (!File.Exists(path)) return -1;
             try { table = DbfTable.Open(path); }
             catch (Exception) { return -1; }
             tableName = (Tablename ?? "").Trim();
