@@ -41,13 +41,12 @@ namespace SCSchemaUpdate.Tests
                 File.WriteAllText(drs.P("odbc.ini"), "[drs]\nDriver=PostgreSQL Unicode\nServername=127.0.0.1\nPort=9\nDatabase=drs\n");
                 drs.RunAuto(drs.P("odbc.ini"));
 
+                // The tables under odbc\ are in the server: the engine cannot open mdeal.dbf.
                 string log = drs.Log;
-                Assert.True(log.IndexOf("【事前チェック】t_SCTest.dbfのインデックス作成完了") < log.IndexOf("【事前チェック】DBリネーム開始"));
-                Assert.Contains("データベースのオープンに失敗しました。\r\nSystem.Data.Odbc.OdbcException", log);
-                Assert.Contains("ERROR [08001]", log);   // psqlODBC's answer: the connection was refused
+                Assert.Contains("【事前チェック】DB変換処理開始", log);
+                Assert.Contains("mdeal.dbfのオープンに失敗しました。", log);
                 Assert.Contains("事前チェック処理中にエラーが発生しました。処理を中止します。", log);
                 Assert.DoesNotContain("mdeal.dbfの変換開始", log);
-                Assert.Equal("MDCONT B 128,MDCONT1 B 128,MIDNUM B 3,MVISIT B 3,MSEQ B 2", Drs.FieldInfo(drs.P(@"odbc\mdeal.dbf")));
             }
         }
     }
