@@ -2,12 +2,13 @@
 // store. When drs.ini in the working folder says [dbman] UseODBC (not 0), a table whose path lies
 // in a folder "odbc" (as file.tbl maps it) is kept in the server named by [dbman] OdbcDrv (the
 // ODBC data source), OdbcUID and OdbcPass, as table "<name>_dbf" (020 renames it there by that
-// name). Its layout is the one 003 reads from the server: a record number RECNO, the deletion mark
-// DELFLG, and one column per field named "<FIELD>0<type><length>" (e.g. MIDNUM0B3, CMEMO0C20), the
-// value in the string form the engine shows (text, B as the hex of the stored bytes, numbers as
-// written). The engine loads the rows into a table in memory and sends each record it stores back
-// to the server. An index "<name>.ndx" is made in the server as "<name>_ndx"; the index file beside
-// the table keeps only its key fields, the engine orders the rows itself.
+// name). Its layout is the one 003's SQL on the server shows (KU_MASTE_DBF with KU_ID0B1 = '00',
+// DRSTBL_INFO with RECNO, DELFLG, DBFNAME0C15): a record number RECNO, the deletion mark DELFLG, and
+// one column per field named "<FIELD>0<type><length>" (e.g. MIDNUM0B3, CMEMO0C20) holding the value
+// in the string form the engine shows (text; B as the hex of the stored bytes; numbers as written).
+// The engine loads the rows into a table in memory and sends each record it stores back to the
+// server. An index "<name>.ndx" is made in the server as "<name>_ndx" (on its key fields and RECNO);
+// the index file beside the table keeps only the key fields, and the engine orders the rows itself.
 using System;
 using System.Collections.Generic;
 using System.Data.Odbc;
