@@ -11,7 +11,7 @@ namespace OnLineSK
 		public string[] strTags;  		//請求請求用のタグ
 		public DateTime dateChange = new DateTime();   //変更日付
 
-		public HokenChangeInfo(int nKind, string strTitle, string strExplanation, DateTime dateChange, string[] strTags)
+		public HokenChangeInfo(int nKind, string strTitle, string strExplanation, DateTime dateChange, params string[] strTags)
 		{
 			this.nKind = nKind;
 			this.strTitle = strTitle;

@@ -34,7 +34,7 @@ namespace OnLineSK
                 for (int i = 0; i < this.oliArr.Count; i++)
                 {
                     OnLineInfo oli = this.oliArr[i];
-                    if (oli.ReferenceCurrent == referenceCurrent)
+                    if (oli.ReferenceUpdate == referenceCurrent)
                     {
                         XmlNode bsi = node.SelectSingleNode("ReferenceNumberRegistrationInfo");
                         // Units without registration info are skipped, leaving the matching entry

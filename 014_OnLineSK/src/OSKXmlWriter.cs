@@ -38,6 +38,14 @@ namespace OnLineSK
         }
 
         /// <summary>
+        /// Bulk requests take the start time of the bulk storage folder after writing; the other
+        /// writers keep theirs.
+        /// </summary>
+        public virtual void SetStartTime(DateTime startTime)
+        {
+        }
+
+        /// <summary>
         /// The document is built, and its file name fixed, before the folders are checked, so a
         /// missing folder leaves the name set but nothing written.
         /// </summary>
@@ -80,7 +88,7 @@ namespace OnLineSK
             // name.
             return head + DateTime.Now.ToString("yyyyMMddHHmmssfff");
         }
-        protected string MakeFileIdentifer_PID(string head, int pidnum)
+        protected string MakeFileIdentifer_PID(string head, long pidnum)
         {
             // The head is not used: pidnum 123 gives "123_20240501093015123".
             return pidnum.ToString() + "_" + DateTime.Now.ToString("yyyyMMddHHmmssfff");

@@ -22,7 +22,7 @@ namespace OnLineSK
                 return startTime;
             }
         }
-        public void SetStartTime(DateTime startTime)
+        public override void SetStartTime(DateTime startTime)
         {
             this.startTime = startTime;
         }

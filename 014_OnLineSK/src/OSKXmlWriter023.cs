@@ -34,7 +34,7 @@ namespace OnLineSK
 			}
 		}
 
-		public void SetStartTime(DateTime startTime)
+		public override void SetStartTime(DateTime startTime)
 		{
 			this.startTime = startTime;
 		}

@@ -14,9 +14,9 @@ namespace OnLineSK
 
 		public ShellObject()
 		{
-			// Returns null when the ProgID is not registered, and then CreateInstance throws.
-			this.tShell = Type.GetTypeFromProgID("Shell.Application");
-			this.shell = Activator.CreateInstance(this.tShell);
+			// Throws when the ProgID is not registered.
+			this.shell = Microsoft.VisualBasic.Interaction.CreateObject("Shell.Application");
+			this.tShell = this.shell.GetType();
 		}
 
 		/// <summary>
@@ -40,7 +40,8 @@ namespace OnLineSK
 
 		public void Dispose()
 		{
-			System.Runtime.InteropServices.Marshal.ReleaseComObject(this.shell);
+			if (System.Runtime.InteropServices.Marshal.IsComObject(this.shell))
+				System.Runtime.InteropServices.Marshal.ReleaseComObject(this.shell);
 		}
 	}
 
@@ -89,7 +90,8 @@ namespace OnLineSK
 
 		public void Dispose()
 		{
-			System.Runtime.InteropServices.Marshal.ReleaseComObject(this.folder);
+			if (System.Runtime.InteropServices.Marshal.IsComObject(this.folder))
+				System.Runtime.InteropServices.Marshal.ReleaseComObject(this.folder);
 		}
 	}
 
@@ -149,7 +151,8 @@ namespace OnLineSK
 
 		public void Dispose()
 		{
-			System.Runtime.InteropServices.Marshal.ReleaseComObject(this.folderItems);
+			if (System.Runtime.InteropServices.Marshal.IsComObject(this.folderItems))
+				System.Runtime.InteropServices.Marshal.ReleaseComObject(this.folderItems);
 		}
 	}
 
@@ -195,7 +198,8 @@ namespace OnLineSK
 
 		public void Dispose()
 		{
-			System.Runtime.InteropServices.Marshal.ReleaseComObject(this.folderItem);
+			if (System.Runtime.InteropServices.Marshal.IsComObject(this.folderItem))
+				System.Runtime.InteropServices.Marshal.ReleaseComObject(this.folderItem);
 		}
 	}
 }
