@@ -670,6 +670,11 @@ namespace OnLineSK
             List<FileInfo> fi2 = new List<FileInfo>();
             for (int i = 0; i < waitingList.Count; i++)
             {
+                // A writer without a PDF has an empty name, which matches nothing (and throws on Mono).
+                if (waitingList[i].PDFName == "")
+                {
+                    continue;
+                }
                 fi2.AddRange(diXML.GetFiles(Path.GetFileName(waitingList[i].PDFName)));
             }
             aFi = fi2.ToArray();
