@@ -55,12 +55,13 @@ namespace OnLineSK
         }
 
         /// <summary>
-        /// When the reply file was written.
+        /// When the reply file was written; once loaded, as it was then (the file may since be gone).
         /// </summary>
         public DateTime Date
         {
-            get { return File.GetLastWriteTime(this.xmlPath); }
+            get { return (this.doc != null && this.loadedDate.Year > 1) ? this.loadedDate : File.GetLastWriteTime(this.xmlPath); }
         }
+        private DateTime loadedDate;
 
         /// <summary>
         /// 照会区分 of the reply header (2 for an inquiry by insurance card number), 0 when the reply
@@ -90,6 +91,7 @@ namespace OnLineSK
             newDoc.Load(path);
             this.doc = newDoc;
             this.xmlPath = path;
+            this.loadedDate = File.GetLastWriteTime(path);
             if (this.fileIdentifer == null)
             {
                 this.fileIdentifer = Util.NodeValueStr(this.doc, "/XmlMsg/MessageHeader/ArbitraryFileIdentifier");

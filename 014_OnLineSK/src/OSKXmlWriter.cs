@@ -428,7 +428,7 @@ namespace OnLineSK
                 // The PDF sits in the result folder under the request name with "req" replaced by
                 // "res" and ".xml" by ".pdf"; it needs MakeXMLCore to have run.
                 string tempStr = fileName_this.Replace("req", "res").Replace(".xml", ".pdf");
-                return resultXmlFolder + "\\" + tempStr;
+                return System.IO.Path.Combine(resultXmlFolder, tempStr);
             }
         }
     }
@@ -547,7 +547,7 @@ namespace OnLineSK
             get
             {
                 string tempStr = fileName_this.Replace("req", "res").Replace(".xml", ".pdf");
-                return resultXmlFolder + "\\" + tempStr;
+                return System.IO.Path.Combine(resultXmlFolder, tempStr);
             }
         }
     }

@@ -1098,7 +1098,8 @@ namespace OnLineSK
                         System.Threading.Thread thread = null;
                         pts = new System.Threading.ParameterizedThreadStart((target) =>
                         {
-                            System.Diagnostics.Process.Start(key);
+                            // Mono 6 no longer hands a file on to xdg-open itself, so it is named there.
+                            System.Diagnostics.Process.Start(Environment.OSVersion.Platform == PlatformID.Unix ? new System.Diagnostics.ProcessStartInfo("xdg-open", "\"" + key + "\"") : new System.Diagnostics.ProcessStartInfo(key));
                         });
                         thread = new System.Threading.Thread(pts);
                         thread.Start(thread);
@@ -1636,13 +1637,15 @@ namespace OnLineSK
         public void fsw_Created(object sender, EventArgs e)
         {
             Logger.LogOut("fsw_Created");
-            ProcessXML(sender, e);
+            // The watcher may raise events on several threads at once: one scan at a time.
+            lock (lockObj) ProcessXML(sender, e);
         }
         //結果XMLファイルに追記されたイベント
         public void fsw_Changed(object sender, EventArgs e)
         {
             Logger.LogOut("fsw_Changed");
-            ProcessXML(sender, e);
+            // The watcher may raise events on several threads at once: one scan at a time.
+            lock (lockObj) ProcessXML(sender, e);
         }
         //結果XML取得待ちタイムアウトイベント
         public void timer_Timeout(object sender, EventArgs e)
@@ -2073,7 +2076,8 @@ namespace OnLineSK
             {
                 return 0;
             }
-            System.Diagnostics.Process.Start(path);
+            // Mono 6 no longer hands a file on to xdg-open itself, so it is named there.
+            System.Diagnostics.Process.Start(Environment.OSVersion.Platform == PlatformID.Unix ? new System.Diagnostics.ProcessStartInfo("xdg-open", "\"" + path + "\"") : new System.Diagnostics.ProcessStartInfo(path));
             return 1;
         }
 
@@ -2090,7 +2094,8 @@ namespace OnLineSK
             {
                 return 0;
             }
-            System.Diagnostics.Process.Start(path);
+            // Mono 6 no longer hands a file on to xdg-open itself, so it is named there.
+            System.Diagnostics.Process.Start(Environment.OSVersion.Platform == PlatformID.Unix ? new System.Diagnostics.ProcessStartInfo("xdg-open", "\"" + path + "\"") : new System.Diagnostics.ProcessStartInfo(path));
             return 1;
         }
 
@@ -2107,7 +2112,8 @@ namespace OnLineSK
             {
                 return 0;
             }
-            System.Diagnostics.Process.Start(path);
+            // Mono 6 no longer hands a file on to xdg-open itself, so it is named there.
+            System.Diagnostics.Process.Start(Environment.OSVersion.Platform == PlatformID.Unix ? new System.Diagnostics.ProcessStartInfo("xdg-open", "\"" + path + "\"") : new System.Diagnostics.ProcessStartInfo(path));
             return 1;
         }
         #endregion

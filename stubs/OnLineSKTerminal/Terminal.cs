@@ -123,7 +123,7 @@ namespace OnLineSKTerminal
             Add(header, "ReferenceClassification", "1");   // マイナンバーカード
             Add(body, "ProcessingResultStatus", "1");
             AddQualification(body, person, DateTime.Today, folder);
-            string name = "OQSsiquc01res_" + DateTime.Now.ToString("yyyyMMddHHmmssfff") + ".xml";
+            string name = "OQSsiquc01res_" + DateTime.Now.ToString("yyyyMMddHHmmssfff") + (++count).ToString("D4") + ".xml";
             Publish(folder, name, Bytes(doc));
             return name;
         }
@@ -311,9 +311,13 @@ namespace OnLineSKTerminal
             {
                 lines.Add(string.Join(" ", n.ChildNodes.Cast<XmlNode>().Select(c => c.InnerText)));
             }
-            if (category == "1" || category == "3")
+            // Both files are written first and then put in place together, so the library finds them
+            // in one scan.
+            Dictionary<string, byte[]> files = new Dictionary<string, byte[]>();
+            // a PDF for category 1, and for the drug information 3 as well
+            if (category == "1" || (yakuzai && category == "3"))
             {
-                Publish(resultFolder, resName.Replace(".xml", ".pdf"), Pdf(lines));
+                files[resName.Replace(".xml", ".pdf")] = Pdf(lines);
             }
             if (category == "2" || category == "3")
             {
@@ -330,8 +334,9 @@ namespace OnLineSKTerminal
                 {
                     body.AppendChild(doc.ImportNode(n, true));
                 }
-                Publish(resultFolder, resName, Bytes(doc));
+                files[resName] = Bytes(doc);
             }
+            Publish(resultFolder, files);
         }
 
         /// <summary>閲覧取消: done when the patient is known.</summary>
@@ -547,16 +552,27 @@ namespace OnLineSKTerminal
             }
         }
 
-        /// <summary>Writes the file under a temporary name and renames it into place.</summary>
         private static void Publish(string folder, string name, byte[] content)
         {
-            string path = Path.Combine(folder, name);
-            File.WriteAllBytes(path + ".part", content);
-            if (File.Exists(path))
+            Publish(folder, new Dictionary<string, byte[]> { { name, content } });
+        }
+
+        /// <summary>Writes the files under temporary names and renames them into place.</summary>
+        private static void Publish(string folder, Dictionary<string, byte[]> files)
+        {
+            foreach (KeyValuePair<string, byte[]> file in files)
             {
-                File.Delete(path);
+                File.WriteAllBytes(Path.Combine(folder, file.Key) + ".part", file.Value);
             }
-            File.Move(path + ".part", path);
+            foreach (string name in files.Keys)
+            {
+                string path = Path.Combine(folder, name);
+                if (File.Exists(path))
+                {
+                    File.Delete(path);
+                }
+                File.Move(path + ".part", path);
+            }
         }
 
         /// <summary>A reply that comes as a ZIP (name .zip) holding the reply XML (name .xml).</summary>
