@@ -163,10 +163,14 @@ namespace OnLineSK
         /// <summary>
         /// The present time as the folder's file system stamps it: replies are told from older files
         /// by their write time, and the result folder is usually a share on the eligibility terminal
-        /// with its own clock. A folder that cannot be written gives the local time.
+        /// with its own clock. No folder, or one that cannot be written, gives the local time.
         /// </summary>
         public static DateTime GetStartDate(string folder)
         {
+            if (string.IsNullOrEmpty(folder))
+            {
+                return DateTime.Now;
+            }
             string tmp = folder + "\\OnLineSK_" + Guid.NewGuid().ToString("N") + ".tmp";
             try
             {
