@@ -91,7 +91,8 @@ namespace OnLineSK
 			//
 			// 最後にファイル名を設定
 			//
-			fileName = MakeFileIdentifer("OQSmutic01req_") + ".xml";
+			// the identifier, by which the download (015) and its unpacking find this request's reply
+			fileName = fileIdentifer + ".xml";
 
 			return doc;
 		}

@@ -62,8 +62,8 @@ namespace OnLineSK
             /* ArbitraryFileIdentifier */
             newHeaderItem = newXml.CreateElement("ArbitraryFileIdentifier");
             newHeader.AppendChild(newHeaderItem);
-            // MakeFileIdentifer is called twice, once here and once for the file name. Whether the
-            // two results match depends on that helper.
+            // The file name is the identifier too: the download (019) and its unpacking find this
+            // request's reply by it.
             fileIdentifer = MakeFileIdentifer("OQSmuhvq01req_");
             newHeaderItem.InnerText = fileIdentifer;
 
@@ -88,7 +88,7 @@ namespace OnLineSK
             newconfirmSearchInfoItem.AppendChild(newconfirmSearchInfo);
             newconfirmSearchInfo.InnerText ="2" ;
 
-            fileName = MakeFileIdentifer("OQSmuhvq01req_") + ".xml";
+            fileName = fileIdentifer + ".xml";
             fileName_this = fileName;
             return newXml;
         }

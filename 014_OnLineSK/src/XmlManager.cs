@@ -1532,6 +1532,8 @@ namespace OnLineSK
             {
                 timer.Stop();
             }
+            // Ended before the client is told, so a next import that the notice starts is not refused.
+            bThreadEnd = true;
 
             if (SChWnd != System.IntPtr.Zero)
             {
@@ -1543,7 +1545,6 @@ namespace OnLineSK
                                     this.OKOrNG(),
                                     null, null, "XML返送あり");
             }
-            bThreadEnd = true;
         }
 
         //ファイル監視スレッドでのデータ返送処理のタイムアウトイベント

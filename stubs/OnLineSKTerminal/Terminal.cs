@@ -4,8 +4,8 @@
 // the eligibility service's data: one Person per insurance record, holding the elements of a reply
 // record, the person's MedicalSubsidies, PrescriptionInfo and SpecificHealthCheckupInfo). Reference
 // numbers that are registered are written back into the register. It also writes the readings of the
-// face-recognition card reader (card). Replies are written under a temporary name and renamed into
-// place, so a folder watcher sees whole files; each request file is removed once answered.
+// face-recognition card reader (card). Replies are written aside and moved into place, so a folder
+// watcher sees whole files; each request file is removed once answered.
 //
 //   mono OnLineSKTerminal.exe REQUESTFOLDER RESULTFOLDER REGISTER.xml   answers requests until stopped
 //   mono OnLineSKTerminal.exe card FOLDER REGISTER.xml INSUREDNUMBER    one card reading into FOLDER
@@ -91,6 +91,11 @@ namespace OnLineSKTerminal
             int answered = 0;
             foreach (FileInfo fi in new DirectoryInfo(requestFolder).GetFiles("*.xml").OrderBy(f => f.LastWriteTime))
             {
+                // A request is taken once it has rested a moment, as the terminal sends it on.
+                if (DateTime.Now - fi.LastWriteTime < TimeSpan.FromMilliseconds(100))
+                {
+                    continue;
+                }
                 XmlDocument request = new XmlDocument();
                 try
                 {
@@ -311,14 +316,9 @@ namespace OnLineSKTerminal
             {
                 lines.Add(string.Join(" ", n.ChildNodes.Cast<XmlNode>().Select(c => c.InnerText)));
             }
-            // Both files are written first and then put in place together, so the library finds them
-            // in one scan.
-            Dictionary<string, byte[]> files = new Dictionary<string, byte[]>();
-            // a PDF for category 1, and for the drug information 3 as well
-            if (category == "1" || (yakuzai && category == "3"))
-            {
-                files[resName.Replace(".xml", ".pdf")] = Pdf(lines);
-            }
+            // Both files are written first and then put in place together, the XML first: the library
+            // looks for the XML before the PDF, so it finds both in one scan.
+            List<KeyValuePair<string, byte[]>> files = new List<KeyValuePair<string, byte[]>>();
             if (category == "2" || category == "3")
             {
                 Add(body, "ProcessingResultStatus", "1");
@@ -334,7 +334,12 @@ namespace OnLineSKTerminal
                 {
                     body.AppendChild(doc.ImportNode(n, true));
                 }
-                files[resName] = Bytes(doc);
+                files.Add(new KeyValuePair<string, byte[]>(resName, Bytes(doc)));
+            }
+            // a PDF for category 1, and for the drug information 3 as well
+            if (category == "1" || (yakuzai && category == "3"))
+            {
+                files.Add(new KeyValuePair<string, byte[]>(resName.Replace(".xml", ".pdf"), Pdf(lines)));
             }
             Publish(resultFolder, files);
         }
@@ -554,24 +559,29 @@ namespace OnLineSKTerminal
 
         private static void Publish(string folder, string name, byte[] content)
         {
-            Publish(folder, new Dictionary<string, byte[]> { { name, content } });
+            Publish(folder, new List<KeyValuePair<string, byte[]>> { new KeyValuePair<string, byte[]>(name, content) });
         }
 
-        /// <summary>Writes the files under temporary names and renames them into place.</summary>
-        private static void Publish(string folder, Dictionary<string, byte[]> files)
+        /// <summary>
+        /// Writes the files in a folder of the terminal's own inside folder (which a watcher of folder
+        /// does not see) and then moves them into place one right after the other.
+        /// </summary>
+        private static void Publish(string folder, List<KeyValuePair<string, byte[]>> files)
         {
+            string staging = Path.Combine(folder, ".terminal");
+            Directory.CreateDirectory(staging);
             foreach (KeyValuePair<string, byte[]> file in files)
             {
-                File.WriteAllBytes(Path.Combine(folder, file.Key) + ".part", file.Value);
+                File.WriteAllBytes(Path.Combine(staging, file.Key), file.Value);
             }
-            foreach (string name in files.Keys)
+            foreach (KeyValuePair<string, byte[]> file in files)
             {
-                string path = Path.Combine(folder, name);
+                string path = Path.Combine(folder, file.Key);
                 if (File.Exists(path))
                 {
                     File.Delete(path);
                 }
-                File.Move(path + ".part", path);
+                File.Move(Path.Combine(staging, file.Key), path);
             }
         }
 
