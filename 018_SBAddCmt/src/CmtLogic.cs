@@ -220,7 +220,7 @@ namespace SBAddCmt
         public bool CheckKouseishinYakuzai(SBAddCmt sbAddCmt, int loc, ref string yakuzai)
         {
             int num = 0;
-            if (this.yts.shurui == kYakuzaiShurui.Kouutsuyaku)
+            if (this.yts.shurui == kYakuzaiShurui.Kouutsu)
             {
                 string yakuzai2 = "";
                 num = sbAddCmt.CountYakuzaiByActionLogic(16714u, loc, ref yakuzai2);

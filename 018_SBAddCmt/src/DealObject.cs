@@ -18,9 +18,9 @@ namespace SBAddCmt
 		public DealObject()
 		{
 			// The component is found by ProgID at run time, so it must be registered on the
-			// machine; if it is not, GetTypeFromProgID returns null and CreateInstance throws.
-			this.tDeal = System.Type.GetTypeFromProgID("DrsDealObjectDll.Document");
-			this.deal = Activator.CreateInstance(this.tDeal);
+			// machine; if it is not, CreateObject throws.
+			this.deal = Microsoft.VisualBasic.Interaction.CreateObject("DrsDealObjectDll.Document");
+			this.tDeal = this.deal.GetType();
 		}
 
 		/// <summary>

@@ -3,7 +3,7 @@ using System.Collections.Generic;
 using System.Runtime.InteropServices;
 using System.Windows.Forms;
 using System.Drawing;
-using Funcs = SBCheck3.Funcs;
+using Funcs = SBAddCmt.Funcs;
 namespace SBAddCmt
 {
     public partial class FormSelectKoumoku : Form

@@ -63,7 +63,7 @@ namespace SBAddCmt
             object result = this.typeCom.InvokeMember(name, BindingFlags.InvokeMethod, null, this.objCom, para);
             return result;
         }
-        public object InvokeMethod(string name, object[] var)
+        public object InvokeMethod(string name, params object[] var)
         {
             object result = this.typeCom.InvokeMember(name, BindingFlags.InvokeMethod, null, this.objCom, var);
             return result;
