@@ -407,7 +407,8 @@ namespace OLEMAS32
     }
 
     /// <summary>A pool of the selectable-comment rules: each for the item SB_ID3/SB_NCODE, and for the logic SB_LOGIC
-    /// when that is not 0; selected by the item (SetCId3Ncode) or by the logic (SetCLogic).</summary>
+    /// when that is not 0, offering the comment SB_SID3/SB_SNCODE (Sid3/Sncode); selected by the item (SetCId3Ncode)
+    /// or by the logic (SetCLogic).</summary>
     public class SBCommentPool : TablePool
     {
         long id3, ncode, logic;
@@ -435,8 +436,10 @@ namespace OLEMAS32
             return new SBCommentRecord
             {
                 kid = (int)t.Number(rec, "SB_KID"),
-                Sid3 = (short)t.Number(rec, "SB_ID3"),
-                Sncode = (int)t.Number(rec, "SB_NCODE"),
+                Id3 = (int)t.Number(rec, "SB_ID3"),
+                Ncode = (int)t.Number(rec, "SB_NCODE"),
+                Sid3 = (short)t.Number(rec, "SB_SID3"),
+                Sncode = (int)t.Number(rec, "SB_SNCODE"),
                 Logic = (int)t.Number(rec, "SB_LOGIC"),
                 Lid = (int)t.Number(rec, "SB_LID"),
                 Bp = (short)t.Number(rec, "SB_BP"),
@@ -450,7 +453,7 @@ namespace OLEMAS32
         internal override bool Meets(object record)
         {
             var r = (SBCommentRecord)record;
-            return (byLogic ? r.Logic != 0 && r.Logic == logic : r.Sid3 == id3 && r.Sncode == ncode) && InForce(r.Kigen);
+            return (byLogic ? r.Logic != 0 && r.Logic == logic : r.Id3 == id3 && r.Ncode == ncode) && InForce(r.Kigen);
         }
     }
 
@@ -464,7 +467,7 @@ namespace OLEMAS32
         public short Becl { get; internal set; }
         public string CombinedExpStr { get; internal set; }
         public string CombinedLogicStr { get; internal set; }
-        internal int Logic, Kigen;
+        internal int Id3, Ncode, Logic, Kigen;
     }
 
     /// <summary>A pool of logic.dbf: the individual logics (LOGIC) of each bundle (TABANE), in record order.</summary>

@@ -57,6 +57,8 @@ namespace SailBoatLib
         /// <summary>Units of care service codes (the engine's kaigosc.dbf).</summary>
         public Dictionary<int, int> ServiceUnits = new Dictionary<int, int>();
         public DateTime Birth = new DateTime(1960, 1, 1);
+        /// <summary>The patient's number (pidnum of the DRS tables), on every row as person_no.</summary>
+        public uint PersonNo;
         public int Sex = 1;
         /// <summary>Care level (HokenDefined.YOUSHIEN_1 ... YOUKAIGO_5 values).</summary>
         public int Youkaigo;
@@ -158,7 +160,7 @@ namespace SailBoatLib
 
         /// <summary>
         /// Builds a claim from lines of words (key=value; # starts a comment):
-        ///   patient birth=1950-04-01 sex=1 kaigo=23
+        ///   patient birth=1950-04-01 sex=1 kaigo=23 id=1
         ///   hoken houbetsu=1 kind=1 logics=10075
         ///   master 2 1060 ten=75,80 name=再診料 logics=1060 dencd=112007410 kcode=... kusuri=... kind=...
         ///   kaigosc 131111 units=816
@@ -196,6 +198,7 @@ namespace SailBoatLib
                         if (kv.ContainsKey("birth")) c.Birth = Date(kv["birth"]);
                         c.Sex = Int(kv, "sex", 1);
                         c.Youkaigo = Int(kv, "kaigo", 0);
+                        c.PersonNo = (uint)Int(kv, "id", 0);
                         break;
                     case "hoken":
                         c.Hokens.Add(new SBHokenInfo { houbetsu = Int(kv, "houbetsu", 1), kind = Int(kv, "kind", 1), logics = UInts(kv, "logics") });
@@ -245,6 +248,7 @@ namespace SailBoatLib
                                 claim = c,
                                 year = d.Year - 1900, month = (byte)d.Month, day = (byte)d.Day,
                                 comeh_no = MakeCvisit(d, visitOfDay),
+                                person_no = c.PersonNo,
                                 nyuin = Int(kv, "nyuin", 0) != 0,
                                 nyuin_date = kv.ContainsKey("admitted") ? Ymd(Date(kv["admitted"])) : 0,
                                 doctor = (byte)Int(kv, "doctor", 1),

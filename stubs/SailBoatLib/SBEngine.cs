@@ -33,16 +33,28 @@ namespace SailBoatLib
         /// </summary>
         public void Calculate(int phAlgo, Assembly logics, params string[] names)
         {
-            SBClaim claim = Claim(phAlgo);
-            CurrentClaim = claim;
             List<object> made = new List<object>();
             foreach (string n in names)
             {
                 object o = logics.CreateInstance(n);
                 if (o == null) throw new ArgumentException("no logic " + n);
-                Call(o, "Init", new object[] { new object[] { this } });
                 made.Add(o);
             }
+            Calculate(phAlgo, made.ToArray());
+        }
+
+        /// <summary>
+        /// The same for logics the host made itself (and handed what they need besides the engine, as 018's
+        /// SBAddCmt gets the master database in InitOlemas). A logic of number 0 ("0-0", SBAddCmt) belongs to no
+        /// row: it is called once for the claim, on its first row.
+        /// </summary>
+        public void Calculate(int phAlgo, params object[] logics)
+        {
+            SBClaim claim = Claim(phAlgo);
+            CurrentClaim = claim;
+            List<object> made = new List<object>(logics);
+            foreach (object o in made)
+                Call(o, "Init", new object[] { new object[] { this } });
             made.Sort((a, b) => ((short)Call(a, "SBPhase")).CompareTo((short)Call(b, "SBPhase")));
             foreach (object o in made)
             {
@@ -64,6 +76,12 @@ namespace SailBoatLib
         {
             SBClaim claim = Claim(phAlgo);
             List<uint> mine = new List<uint>(numbers);
+            if (mine.Contains(0) && claim.Rows.Count > 0)
+            {
+                claim.AlgoRec = 0;
+                Call(logic, "CalcHP", new object[] { phAlgo, 0, 0, 1 });
+                return;
+            }
             for (int i = 0; i < claim.Rows.Count; i++)
             {
                 CHoken h = claim.Rows[i];

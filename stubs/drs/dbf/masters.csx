@@ -1,5 +1,6 @@
 // Makes the sample master tables of this folder through the DBF engine stand-in (stubs/Pantb), for the OLEMAS32
-// stand-in (stubs/Olemas): masver.dbf (the generations) and the tables and indexes it names. From the root:
+// stand-in (stubs/Olemas): masver.dbf (the generations) and the tables and indexes it names; also the test results
+// ../win3/mkensa.dbf that 018 reads. From the root:
 //   dotnet build stubs/Olemas/OLEMAS32.csproj
 //   (cd stubs/drs/dbf && csharp -r:../../Olemas/bin/Debug/net48/Interop.PantbLib.dll masters.csx)
 using PantbLib;
@@ -64,7 +65,13 @@ static class Masters
             Drug(150, 102, 0, "ﾑｺｽﾀ", "ムコスタ錠１００ｍｇ", "2329021F1021", "620098901", 10.10, 1, 0, 0),
             Drug(150, 103, 0, "ﾛｷｿﾌﾟﾛﾌｪﾝ", "ロキソプロフェンＮａ錠６０ｍｇ「サワイ」", "1149019F1609", "620099201", 5.70, 2, 0, 0),
             Drug(150, 901, 0, "ﾛｷｿﾌﾟﾛﾌｪﾝ", "【般】ロキソプロフェンＮａ錠６０ｍｇ", "1149019F1ZZZ", "620099001", 5.70, 30, 0, 0),
-            Drug(150, 902, 0, "ﾚﾊﾞﾐﾋﾟﾄﾞ", "【般】レバミピド錠１００ｍｇ", "2329021F1ZZZ", "620099101", 10.10, 30, 0, 0) };
+            Drug(150, 902, 0, "ﾚﾊﾞﾐﾋﾟﾄﾞ", "【般】レバミピド錠１００ｍｇ", "2329021F1ZZZ", "620099101", 10.10, 30, 0, 0),
+            // For 018's selectable comments: the comment codes (group 194; a tag <> takes a value, the fields
+            // after the first comma name the tags' kinds) and a test (group 96) whose results they quote.
+            Drug(194, 1, 0, "ｲﾘｮｳｼﾞｮｳﾉﾋﾂﾖｳｾｲ", "医療上の必要性があるため", "", "820100001", 0, 0, 0, 0),
+            Drug(194, 2, 0, "ｺｳﾊﾂｻﾞｲｺﾅｼ", "後発医薬品の在庫がないため", "", "820100002", 0, 0, 0, 0),
+            Drug(194, 3, 0, "ｹﾝｻｼﾞｯｼﾋﾞ", "検査実施日", "", "850100003", 0, 0, 0, 0) + ",KU_FULLNA2 \"検査実施日（<>年<>月<>日）,gy,m,d\"",
+            Drug(96, 1, 0, "HBA1C", "ＨｂＡ１ｃ", "", "160010010", 49, 0, 0, 0) };
         string[] kusuri15 = { kumas15[0], kumas15[1], Drug(150, 901, 0x33, "ﾛｷｿﾌﾟﾛﾌｪﾝ", "【般】ロキソプロフェンＮａ錠６０ｍｇ", "1149019F1ZZZ", "620099001", 9.80, 30, 0, 0) };
         string[] kusuri = { kumas[0], kumas[1], Drug(150, 901, 0x33, "ﾛｷｿﾌﾟﾛﾌｪﾝ", "【般】ロキソプロフェンＮａ錠６０ｍｇ", "1149019F1ZZZ", "620099001", 9.80, 30, 0, 0) };
         Make("ku_mast15.dbf", ku, kumas15, kumas15Idx);
@@ -86,11 +93,23 @@ static class Masters
             Gov("620098801", "Y", Both(Kigen(2023, 4, 1), Kigen(2024, 3, 31)), "0,\"Y\",\"620098801\",10,\"ロキソニン錠６０ｍｇ\",5,\"ﾛｷｿﾆﾝ\",\"053\",\"錠\",1,10.10"),
             Gov("8842116", "B", 0, "0,\"B\",\"8842116\",\"\",4,\"高血圧症\",4,\"ｺｳｹﾂｱﾂｼｮｳ\"") }, "govdencd.ndx=GM_DENCD");
 
-        // sbcmt.dbf: the selectable-comment rules, for an item (SB_ID3, SB_NCODE) and, when SB_LOGIC is not 0, a logic.
-        string sb = "SB_KID N 8,SB_ID3 N 4,SB_NCODE N 8,SB_LOGIC N 8,SB_LID N 8,SB_BP N 2,SB_BECL N 2,SB_KIGEN I 4,SB_EXP C 1000,SB_LGC C 1000";
+        // sbcmt.dbf: the selectable-comment rules, for an item (SB_ID3, SB_NCODE) and, when SB_LOGIC is not 0, a logic,
+        // each row offering one comment (SB_SID3, SB_SNCODE) of the rule (SB_KID): its text (SB_EXP) and its
+        // conditions and values (SB_LGC), XML as 018 reads them. SB_BP 2: the window shows by default.
+        string sb = "SB_KID N 8,SB_ID3 N 4,SB_NCODE N 8,SB_LOGIC N 8,SB_SID3 N 4,SB_SNCODE N 8,SB_LID N 8,SB_BP N 2,SB_BECL N 2,SB_KIGEN I 4,SB_EXP C 1000,SB_LGC C 1000";
+        string why = "SB_EXP \"<sbc><exp>長期収載品を処方した理由を選択すること。</exp></sbc>\",SB_LGC \"<sbc/>\"";
+        // Rule 2 holds when the patient had the test 96-1 (hex 60 0001) in the three months up to the visit, and
+        // offers its dates and results.
+        string test = "<ky d='m'>600001</ky><rg u='m' v1='3' v2='0'/>";
         Make("sbcmt.dbf", sb, new[] {
-            "SB_KID 1,SB_ID3 150,SB_NCODE 101,SB_LOGIC 0,SB_LID 0,SB_BP 2,SB_BECL 0,SB_KIGEN 0,SB_EXP \"長期収載品の選定療養の理由を記載すること。\",SB_LGC \"\"",
-            "SB_KID 2,SB_ID3 0,SB_NCODE 0,SB_LOGIC 997,SB_LID 1,SB_BP 1,SB_BECL 0,SB_KIGEN 0,SB_EXP \"算定日を記載すること。\",SB_LGC \"\"" }, "sbcmt.ndx=SB_ID3 SB_NCODE");
+            "SB_KID 1,SB_ID3 150,SB_NCODE 101,SB_LOGIC 0,SB_SID3 194,SB_SNCODE 1,SB_LID 0,SB_BP 2,SB_BECL 0,SB_KIGEN 0," + why,
+            "SB_KID 1,SB_ID3 150,SB_NCODE 101,SB_LOGIC 0,SB_SID3 194,SB_SNCODE 2,SB_LID 0,SB_BP 2,SB_BECL 0,SB_KIGEN 0," + why,
+            "SB_KID 2,SB_ID3 150,SB_NCODE 101,SB_LOGIC 0,SB_SID3 194,SB_SNCODE 3,SB_LID 0,SB_BP 2,SB_BECL 0,SB_KIGEN 0,SB_EXP \"<sbc><exp>直近の検査の実施日を記載すること。</exp></sbc>\","
+                + "SB_LGC \"<sbc><cd><cl>" + test + "<r/></cl></cd><rt t='u'>" + test + "<rv t='d'/><rv t='v'/></rt></sbc>\"" }, "sbcmt.ndx=SB_ID3 SB_NCODE");
+
+        // ../win3/mkensa.dbf: the patients' test results (018's deal document, dbfName 5): patient 1 had the test 96-1 on 2025-03-03.
+        Make("../win3/mkensa.dbf", "DIDNUM B 4,DVISIT B 3,DID3 B 1,DNCODE I 2,DCHANGE B 1,DKDATA C 40", new[] {
+            "DIDNUM 1,DVISIT " + Cvisit(2025, 3, 3) + ",DID3 96,DNCODE 1,DCHANGE 0,DKDATA \"6.8\"" }, "../win3/mkensa.ndx=DIDNUM DVISIT");
 
         // masver.dbf: the generations, by master.
         Make("masver.dbf", "KIND C 10,TBLNAME C 12,VERCHAR C 4,STARTDATE N 8,ENDDATE N 8,NDXNAMES C 160", new[] {
