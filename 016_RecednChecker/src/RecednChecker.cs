@@ -488,10 +488,11 @@ namespace RecednChecker
 			// DateTime ticks are 100 ns each, so dividing by 10,000,000 gives seconds. Example:
 			// 25,000,000 ticks gives 2.5 s.
 			long beforehit = DateTime.Now.Ticks;
-			// UkeFileName is split at its last backslash into a folder and a file pattern, so
-			// wildcards in the name check every matching file. A name with no backslash gives
-			// LastIndexOf -1: the folder becomes "" and the whole name is the pattern.
-			foreach (string file in Directory.GetFiles(UkeFileName.Substring(0, UkeFileName.LastIndexOf(@"\") + 1), UkeFileName.Substring(UkeFileName.LastIndexOf(@"\") + 1)))
+			// UkeFileName is split at its last backslash (or slash) into a folder and a file pattern,
+			// so wildcards in the name check every matching file. A name with neither gives
+			// LastIndexOfAny -1: the folder becomes "" and the whole name is the pattern.
+			int sep = UkeFileName.LastIndexOfAny(new[] { '\\', '/' });
+			foreach (string file in Directory.GetFiles(UkeFileName.Substring(0, sep + 1), UkeFileName.Substring(sep + 1)))
 			{
 				AllReceipts allReceipts = AllReceipts.ReadAllReceipts(file);
 				allReceipts.Check(ew);
@@ -523,9 +524,10 @@ namespace RecednChecker
 
 			for (int i = 0; i < st.FrameCount; i++)
 			{
-				// ReflectedType can be null for some frames, and Namespace can be null for types
-				// outside any namespace; either would throw here.
-				if (st.GetFrame(i).GetMethod().ReflectedType.Namespace.Equals("AutoFCTest", StringComparison.CurrentCultureIgnoreCase))
+				// ReflectedType is null for some frames, and Namespace for types outside any
+				// namespace (a host's own classes); such a frame is no AutoFCTest frame.
+				Type type = st.GetFrame(i).GetMethod().ReflectedType;
+				if (type != null && string.Equals(type.Namespace, "AutoFCTest", StringComparison.CurrentCultureIgnoreCase))
 				{
 					return true;
 				}
