@@ -4,7 +4,8 @@
 // through the attached index in batches (Select(1) the first, Select(2) the next), moves over the
 // batch, reads and writes fields in the "NAME T LEN VALUE,..." string form, adds, stores and marks
 // records deleted, builds indexes and tables, hands out the record buffer by address, and keeps a
-// plain file lock per table. Returns follow the callers: 0 is success, -1 a failure (-2, the
+// plain file lock per table. With drs.ini's UseODBC the tables in a folder "odbc" are kept in the
+// database server instead (OdbcStore). Returns follow the callers: 0 is success, -1 a failure (-2, the
 // engine's time-out, never happens here).
 using System;
 using System.Collections.Generic;
@@ -47,7 +48,6 @@ namespace PantbLib
         {
             CloseDB();
             string path = PathMap.Table(Tablename);
-            if (!File.Exists(path)) return -1;
             try { table = DbfTable.Open(path); }
             catch (Exception) { return -1; }
             tableName = (Tablename ?? "").Trim();
@@ -220,7 +220,8 @@ namespace PantbLib
         /// <summary>
         /// Select(1) finds the records of the key (every record when no key is set) in the order of
         /// the attached index and fills the buffer with the first batch; Select(2) fills it with the
-        /// next batch. Returns the number of records in the buffer (0 when none are left).
+        /// next batch, the first record of the batch being the current one (002 Form1.8 and 017 RepairGenRec
+        /// read it without MoveTop). Returns the number of records in the buffer (0 when none are left).
         /// </summary>
         public short Select(short mode)
         {
@@ -244,6 +245,7 @@ namespace PantbLib
             pos = 0;
             cur = null;
             curRecno = 0;
+            if (buf.Count > 0) Load();
             return (short)buf.Count;
         }
 

@@ -1,5 +1,6 @@
 // Makes the sample master tables of this folder through the DBF engine stand-in (stubs/Pantb), for the OLEMAS32
-// stand-in (stubs/Olemas): masver.dbf (the generations) and the tables and indexes it names. From the root:
+// stand-in (stubs/Olemas): masver.dbf (the generations) and the tables and indexes it names; also the test results
+// ../win3/mkensa.dbf that 018 reads. From the root:
 //   dotnet build stubs/Olemas/OLEMAS32.csproj
 //   (cd stubs/drs/dbf && csharp -r:../../Olemas/bin/Debug/net48/Interop.PantbLib.dll masters.csx)
 using PantbLib;
@@ -46,40 +47,63 @@ static class Masters
     public static void Run()
     {
         int gen15 = Cvisit(2023, 4, 1), end15 = Cvisit(2024, 3, 31), gen = Cvisit(2024, 4, 1), end = Cvisit(2099, 12, 31);
+        // The drug master of April 2024 (kusuri16.dbf) until the June 2024 revision (kusuri.dbf); the full master of
+        // March 2024 holds the prices on both sides of the April revision.
+        int gen16 = gen, end16 = Cvisit(2024, 5, 31), gen06 = Cvisit(2024, 6, 1), genKumas = Cvisit(2024, 3, 1);
         string ku = "KU_ID B 1,KU_NCODE I 2,KU_SEQ B 1,KU_YOMI C 20,KU_NAME C 40,KU_FULLNA2 C 80,KU_KCODE C 12,KU_DCODE C 9,KU_DENCD C 9,"
             + "KU_MKUBUN C 2,KU_TANNI B 1,KU_TEN N 11.2,KU_MAKER N 3,KU_KIGEN I 4,KU_LOGIC I 4,KU_LOGIC2 I 4,KU_GCODE C 40,UPDTIME C 14"
             // the rest of a drug record, which 002's updates read and write
             + ",KU_DAYS N 9.2,KU_VOL N 12.3,KU_CC B 1,KU_TIMES N 5,KU_GENKA N 12.3,KU_FLAG B 1,KU_FLAG2 B 1,KU_CDAYS N 4,KU_JNVOL N 12.3,KU_JTVOL N 5,KU_KMAS B 1,KU_ZORO B 1";
         string[] kusuriIdx = KuIndexes("ku_idcod", "ku_idyom", "ku_yomi", "kutaba", "ku_kcode", "ku_dcode", "ku_mkubu");
         string[] kusuri15Idx = KuIndexes("ku15idcod", "ku15idyom", "ku15yomi", "ku15taba", "ku15kcode", "ku15dcode", "ku15mkubu");
+        string[] kusuri16Idx = KuIndexes("ku16idcod", "ku16idyom", "ku16yomi", "ku16taba", "ku16kcode", "ku16dcode", "ku16mkubu");
         string[] kumasIdx = KuIndexes("kumidcod", "kumidyom", "kumyomi", "kumtaba", "kumkcode", "kumdcode", "kummkubu");
         string[] kumas15Idx = KuIndexes("ku15midcod", "ku15midyom", "ku15myomi", "ku15mtaba", "ku15mkcod", "ku15mdcode", "ku15mmkubu");
 
         // The drugs: two brands of the kind 0x96 (150, internal use), a second maker's loxoprofen, the generic-name
         // entries (KU_MAKER 30) of the full master, and in kusuri the registered generic name of loxoprofen (KU_SEQ 0x33).
+        // Loxonin's price went from 10.10 to 9.80 on 2024/04/01: the full master holds both records, kusuri16 (made
+        // before the April prices were brought in) the old one, twice; kusuri keeps a deleted generic name that
+        // expired on 2024/03/31.
         string[] kumas15 = {
             Drug(150, 101, 0, "ﾛｷｿﾆﾝ", "ロキソニン錠６０ｍｇ", "1149019F1560", "620098801", 10.10, 1, 0, 65537),
             Drug(150, 102, 0, "ﾑｺｽﾀ", "ムコスタ錠１００ｍｇ", "2329021F1021", "620098901", 10.10, 1, 0, 0),
             Drug(150, 901, 0, "ﾛｷｿﾌﾟﾛﾌｪﾝ", "【般】ロキソプロフェンＮａ錠６０ｍｇ", "1149019F1ZZZ", "620099001", 9.80, 30, 0, 0),
             Drug(150, 902, 0, "ﾚﾊﾞﾐﾋﾟﾄﾞ", "【般】レバミピド錠１００ｍｇ", "2329021F1ZZZ", "620099101", 10.10, 30, 0, 0) };
+        uint before = Both(Kigen(2023, 4, 1), Kigen(2024, 3, 31)), after = Both(Kigen(2024, 4, 1), 0);
         string[] kumas = {
-            Drug(150, 101, 0, "ﾛｷｿﾆﾝ", "ロキソニン錠６０ｍｇ", "1149019F1560", "620098801", 9.80, 1, 0, 65537),
+            Drug(150, 101, 0, "ﾛｷｿﾆﾝ", "ロキソニン錠６０ｍｇ", "1149019F1560", "620098801", 10.10, 1, before, 65537),
+            Drug(150, 101, 0, "ﾛｷｿﾆﾝ", "ロキソニン錠６０ｍｇ", "1149019F1560", "620098801", 9.80, 1, after, 65537),
             Drug(150, 102, 0, "ﾑｺｽﾀ", "ムコスタ錠１００ｍｇ", "2329021F1021", "620098901", 10.10, 1, 0, 0),
             Drug(150, 103, 0, "ﾛｷｿﾌﾟﾛﾌｪﾝ", "ロキソプロフェンＮａ錠６０ｍｇ「サワイ」", "1149019F1609", "620099201", 5.70, 2, 0, 0),
             Drug(150, 901, 0, "ﾛｷｿﾌﾟﾛﾌｪﾝ", "【般】ロキソプロフェンＮａ錠６０ｍｇ", "1149019F1ZZZ", "620099001", 5.70, 30, 0, 0),
-            Drug(150, 902, 0, "ﾚﾊﾞﾐﾋﾟﾄﾞ", "【般】レバミピド錠１００ｍｇ", "2329021F1ZZZ", "620099101", 10.10, 30, 0, 0) };
+            Drug(150, 902, 0, "ﾚﾊﾞﾐﾋﾟﾄﾞ", "【般】レバミピド錠１００ｍｇ", "2329021F1ZZZ", "620099101", 10.10, 30, 0, 0),
+            // For 018's selectable comments: the comment codes (group 194; a tag <> takes a value, the fields
+            // after the first comma name the tags' kinds) and a test (group 96) whose results they quote.
+            Drug(194, 1, 0, "ｲﾘｮｳｼﾞｮｳﾉﾋﾂﾖｳｾｲ", "医療上の必要性があるため", "", "820100001", 0, 0, 0, 0),
+            Drug(194, 2, 0, "ｺｳﾊﾂｻﾞｲｺﾅｼ", "後発医薬品の在庫がないため", "", "820100002", 0, 0, 0, 0),
+            Drug(194, 3, 0, "ｹﾝｻｼﾞｯｼﾋﾞ", "検査実施日", "", "850100003", 0, 0, 0, 0) + ",KU_FULLNA2 \"検査実施日（<>年<>月<>日）,gy,m,d\"",
+            Drug(96, 1, 0, "HBA1C", "ＨｂＡ１ｃ", "", "160010010", 49, 0, 0, 0) };
         string[] kusuri15 = { kumas15[0], kumas15[1], Drug(150, 901, 0x33, "ﾛｷｿﾌﾟﾛﾌｪﾝ", "【般】ロキソプロフェンＮａ錠６０ｍｇ", "1149019F1ZZZ", "620099001", 9.80, 30, 0, 0) };
-        string[] kusuri = { kumas[0], kumas[1], Drug(150, 901, 0x33, "ﾛｷｿﾌﾟﾛﾌｪﾝ", "【般】ロキソプロフェンＮａ錠６０ｍｇ", "1149019F1ZZZ", "620099001", 9.80, 30, 0, 0) };
+        string[] kusuri16 = { kumas15[0], kumas15[1], kumas15[1], kusuri15[2] };
+        string[] kusuri = { Drug(150, 101, 0, "ﾛｷｿﾆﾝ", "ロキソニン錠６０ｍｇ", "1149019F1560", "620098801", 9.80, 1, 0, 65537), kumas[2],
+            Drug(150, 901, 0x33, "ﾛｷｿﾌﾟﾛﾌｪﾝ", "【般】ロキソプロフェンＮａ錠６０ｍｇ", "1149019F1ZZZ", "620099001", 9.80, 30, 0, 0),
+            "*" + Drug(150, 903, 0x33, "ｱﾑﾛｼﾞﾋﾟﾝ", "【般】アムロジピン錠５ｍｇ", "2171022F1ZZZ", "620099301", 10.10, 30, before, 0) };
         Make("ku_mast15.dbf", ku, kumas15, kumas15Idx);
         Make("ku_maste.dbf", ku, kumas, kumasIdx);
         Make("kusuri15.dbf", ku, kusuri15, kusuri15Idx);
+        Make("kusuri16.dbf", ku, kusuri16, kusuri16Idx);
         Make("kusuri.dbf", ku, kusuri, kusuriIdx);
 
         // logic.dbf: the individual logics of each bundle (a bundle of group 1 is 0x10000 + n).
         string lg = "TABANE N 10,LOGIC N 10";
         string[] logics = { "TABANE 65537,LOGIC 997", "TABANE 65537,LOGIC 984" };
-        Make("logic15.dbf", lg, logics, "lg15taba.ndx=TABANE", "lg15logic.ndx=LOGIC");
-        Make("logic.dbf", lg, logics, "lgtaba.ndx=TABANE", "lglogic.ndx=LOGIC");
+        Make("logic15.dbf", lg, logics, "tabane15.ndx=TABANE", "logic15.ndx=LOGIC");
+        Make("logic.dbf", lg, logics, "tabane.ndx=TABANE", "logic.ndx=LOGIC");
+
+        // kum_ex.dbf, kus_ex.dbf: the extension tables of the full and the site's drug master, here without records.
+        Make("kum_ex.dbf", "KU_ID B 1,KU_NCODE I 2,KU_SEQ B 1", new string[0], "kum_ex.ndx=KU_ID KU_NCODE KU_SEQ");
+        Make("kus_ex.dbf", "KU_ID B 1,KU_NCODE I 2,KU_SEQ B 1", new string[0], "kus_ex.ndx=KU_ID KU_NCODE KU_SEQ");
 
         // govmas.dbf: the government masters, one line of the master file a code (the kind in column 2, the code in 3).
         string gm = "GM_DENCD C 9,GM_TYPE C 1,GM_KIGEN I 4,GM_FIELDS C 2000";
@@ -89,11 +113,23 @@ static class Masters
             Gov("620098801", "Y", Both(Kigen(2023, 4, 1), Kigen(2024, 3, 31)), "0,\"Y\",\"620098801\",10,\"ロキソニン錠６０ｍｇ\",5,\"ﾛｷｿﾆﾝ\",\"053\",\"錠\",1,10.10"),
             Gov("8842116", "B", 0, "0,\"B\",\"8842116\",\"\",4,\"高血圧症\",4,\"ｺｳｹﾂｱﾂｼｮｳ\"") }, "govdencd.ndx=GM_DENCD");
 
-        // sbcmt.dbf: the selectable-comment rules, for an item (SB_ID3, SB_NCODE) and, when SB_LOGIC is not 0, a logic.
-        string sb = "SB_KID N 8,SB_ID3 N 4,SB_NCODE N 8,SB_LOGIC N 8,SB_LID N 8,SB_BP N 2,SB_BECL N 2,SB_KIGEN I 4,SB_EXP C 1000,SB_LGC C 1000";
+        // sbcmt.dbf: the selectable-comment rules, for an item (SB_ID3, SB_NCODE) and, when SB_LOGIC is not 0, a logic,
+        // each row offering one comment (SB_SID3, SB_SNCODE) of the rule (SB_KID): its text (SB_EXP) and its
+        // conditions and values (SB_LGC), XML as 018 reads them. SB_BP 2: the window shows by default.
+        string sb = "SB_KID N 8,SB_ID3 N 4,SB_NCODE N 8,SB_LOGIC N 8,SB_SID3 N 4,SB_SNCODE N 8,SB_LID N 8,SB_BP N 2,SB_BECL N 2,SB_KIGEN I 4,SB_EXP C 1000,SB_LGC C 1000";
+        string why = "SB_EXP \"<sbc><exp>長期収載品を処方した理由を選択すること。</exp></sbc>\",SB_LGC \"<sbc/>\"";
+        // Rule 2 holds when the patient had the test 96-1 (hex 60 0001) in the three months up to the visit, and
+        // offers its dates and results.
+        string test = "<ky d='m'>600001</ky><rg u='m' v1='3' v2='0'/>";
         Make("sbcmt.dbf", sb, new[] {
-            "SB_KID 1,SB_ID3 150,SB_NCODE 101,SB_LOGIC 0,SB_LID 0,SB_BP 2,SB_BECL 0,SB_KIGEN 0,SB_EXP \"長期収載品の選定療養の理由を記載すること。\",SB_LGC \"\"",
-            "SB_KID 2,SB_ID3 0,SB_NCODE 0,SB_LOGIC 997,SB_LID 1,SB_BP 1,SB_BECL 0,SB_KIGEN 0,SB_EXP \"算定日を記載すること。\",SB_LGC \"\"" }, "sbcmt.ndx=SB_ID3 SB_NCODE");
+            "SB_KID 1,SB_ID3 150,SB_NCODE 101,SB_LOGIC 0,SB_SID3 194,SB_SNCODE 1,SB_LID 0,SB_BP 2,SB_BECL 0,SB_KIGEN 0," + why,
+            "SB_KID 1,SB_ID3 150,SB_NCODE 101,SB_LOGIC 0,SB_SID3 194,SB_SNCODE 2,SB_LID 0,SB_BP 2,SB_BECL 0,SB_KIGEN 0," + why,
+            "SB_KID 2,SB_ID3 150,SB_NCODE 101,SB_LOGIC 0,SB_SID3 194,SB_SNCODE 3,SB_LID 0,SB_BP 2,SB_BECL 0,SB_KIGEN 0,SB_EXP \"<sbc><exp>直近の検査の実施日を記載すること。</exp></sbc>\","
+                + "SB_LGC \"<sbc><cd><cl>" + test + "<r/></cl></cd><rt t='u'>" + test + "<rv t='d'/><rv t='v'/></rt></sbc>\"" }, "sbcmt.ndx=SB_ID3 SB_NCODE");
+
+        // ../win3/mkensa.dbf: the patients' test results (018's deal document, dbfName 5): patient 1 had the test 96-1 on 2025-03-03.
+        Make("../win3/mkensa.dbf", "DIDNUM B 4,DVISIT B 3,DID3 B 1,DNCODE I 2,DCHANGE B 1,DKDATA C 40", new[] {
+            "DIDNUM 1,DVISIT " + Cvisit(2025, 3, 3) + ",DID3 96,DNCODE 1,DCHANGE 0,DKDATA \"6.8\"" }, "../win3/mkensa.ndx=DIDNUM DVISIT");
 
         // kum_exya.dbf, kus_exya.dbf: the extension records of the full and the small drug master (002), empty.
         string exya = "KU_ID B 1,KU_NCODE I 2,KU_SEQ B 1,KU_KIGEN I 4,KU_NCODEP C 40,KU_NCODEN C 80,KU_SEIBUN C 12,KU_STANNI C 20,KU_GROSS N 5,KU_GTANNI N 12.3,KU_KIKAKUS C 40,KU_KIKAKUC C 40,KU_FULLNAM C 80,KU_FULLNA2 C 80";
@@ -111,13 +147,14 @@ static class Masters
         Make("byoumei.dbf", by, diseases, "by_idcod.ndx=BY_ID BY_NCODE", "by_yomi.ndx=BY_YOMI", "by_code.ndx=BY_CODE");
 
         // masver.dbf: the generations, by master.
-        Make("masver.dbf", "KIND C 10,TBLNAME C 12,VERCHAR C 4,STARTDATE N 8,ENDDATE N 8,NDXNAMES C 160", new[] {
+        Make("masver.dbf", "KIND C 10,TBLNAME C 16,VERCHAR C 4,STARTDATE N 8,ENDDATE N 8,NDXNAMES C 160", new[] {
             Ver("KUSURI", "kusuri15.dbf", "15", gen15, end15, kusuri15Idx),
-            Ver("KUSURI", "kusuri.dbf", "", gen, end, kusuriIdx),
+            Ver("KUSURI", "kusuri16.dbf", "16", gen16, end16, kusuri16Idx),
+            Ver("KUSURI", "kusuri.dbf", "", gen06, end, kusuriIdx),
             Ver("KUMAS", "ku_mast15.dbf", "15", gen15, end15, kumas15Idx),
-            Ver("KUMAS", "ku_maste.dbf", "", gen, end, kumasIdx),
-            Ver("LOGIC", "logic15.dbf", "15", gen15, end15, new[] { "lg15taba.ndx", "lg15logic.ndx" }),
-            Ver("LOGIC", "logic.dbf", "", gen, end, new[] { "lgtaba.ndx", "lglogic.ndx" }),
+            Ver("KUMAS", "ku_maste.dbf", "", genKumas, end, kumasIdx),
+            Ver("LOGIC", "logic15.dbf", "15", gen15, end15, new[] { "tabane15.ndx", "logic15.ndx" }),
+            Ver("LOGIC", "logic.dbf", "", gen, end, new[] { "tabane.ndx", "logic.ndx" }),
             Ver("GOVMASTER", "govmas.dbf", "", gen15, end, new[] { "govdencd.ndx" }),
             Ver("SBCOMMENT", "sbcmt.dbf", "", gen15, end, new[] { "sbcmt.ndx" }) });
     }
