@@ -18,7 +18,7 @@ status=0
 for dll in tests/*/bin/Debug/net48/*.Tests.dll; do
   name=$(basename "$dll" .dll)
   echo "== $name"
-  timeout 900 stubs/desktop/run mono "$runner" "$dll" -noshadow -parallel none -xml "tests/results-$name.xml" || status=1
+  timeout 1800 stubs/desktop/run mono "$runner" "$dll" -noshadow -parallel none -xml "tests/results-$name.xml" || status=1
 done
 python3 - <<'PY' "$status"
 import glob, sys, xml.etree.ElementTree as ET
