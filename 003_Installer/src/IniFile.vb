@@ -10,27 +10,27 @@ Public Class IniFile
     ''' file is converted to Shift-JIS before these calls touch it.
     ''' </summary>
     Public Declare Function GetPrivateProfileString Lib "KERNEL32.DLL" Alias "GetPrivateProfileStringA" (
-        <MarshalAs(UnmanagedType.VBByRefStr)> ByRef lpAppName As String,
-        <MarshalAs(UnmanagedType.VBByRefStr)> ByRef lpKeyName As String,
-        <MarshalAs(UnmanagedType.VBByRefStr)> ByRef lpDefault As String,
+        <MarshalAs(UnmanagedType.LPStr)> ByVal lpAppName As String,
+        <MarshalAs(UnmanagedType.LPStr)> ByVal lpKeyName As String,
+        <MarshalAs(UnmanagedType.LPStr)> ByVal lpDefault As String,
         ByVal lpReturnedString As StringBuilder,
         ByVal nSize As Integer,
-        <MarshalAs(UnmanagedType.VBByRefStr)> ByRef lpFileName As String
+        <MarshalAs(UnmanagedType.LPStr)> ByVal lpFileName As String
     ) As Integer
     Public Declare Function GetPrivateProfileStringByByteArray Lib "KERNEL32.DLL" Alias "GetPrivateProfileStringA" (
-        <MarshalAs(UnmanagedType.VBByRefStr)> ByRef lpAppName As String,
-        <MarshalAs(UnmanagedType.VBByRefStr)> ByRef lpKeyName As String,
-        <MarshalAs(UnmanagedType.VBByRefStr)> ByRef lpDefault As String,
+        <MarshalAs(UnmanagedType.LPStr)> ByVal lpAppName As String,
+        <MarshalAs(UnmanagedType.LPStr)> ByVal lpKeyName As String,
+        <MarshalAs(UnmanagedType.LPStr)> ByVal lpDefault As String,
         ByVal lpReturnedString As Byte(),
         ByVal nSize As Integer,
-        <MarshalAs(UnmanagedType.VBByRefStr)> ByRef lpFileName As String
+        <MarshalAs(UnmanagedType.LPStr)> ByVal lpFileName As String
     ) As Integer
 
     Public Declare Function GetPrivateProfileInt Lib "KERNEL32.DLL" Alias "GetPrivateProfileIntA" (
-        <MarshalAs(UnmanagedType.VBByRefStr)> ByRef lpAppName As String,
-        <MarshalAs(UnmanagedType.VBByRefStr)> ByRef lpKeyName As String,
+        <MarshalAs(UnmanagedType.LPStr)> ByVal lpAppName As String,
+        <MarshalAs(UnmanagedType.LPStr)> ByVal lpKeyName As String,
         ByVal nDefault As Integer,
-        <MarshalAs(UnmanagedType.VBByRefStr)> ByRef lpFileName As String
+        <MarshalAs(UnmanagedType.LPStr)> ByVal lpFileName As String
     ) As Integer
 
 
@@ -39,10 +39,10 @@ Public Class IniFile
     ''' lpString deletes the whole section. Actions 3 and 4 rely on this.
     ''' </summary>
     Public Declare Function WritePrivateProfileString Lib "KERNEL32.DLL" Alias "WritePrivateProfileStringA" (
-        <MarshalAs(UnmanagedType.VBByRefStr)> ByRef lpAppName As String,
-        <MarshalAs(UnmanagedType.VBByRefStr)> ByRef lpKeyName As String,
-        <MarshalAs(UnmanagedType.VBByRefStr)> ByRef lpString As String,
-        <MarshalAs(UnmanagedType.VBByRefStr)> ByRef lpFileName As String
+        <MarshalAs(UnmanagedType.LPStr)> ByVal lpAppName As String,
+        <MarshalAs(UnmanagedType.LPStr)> ByVal lpKeyName As String,
+        <MarshalAs(UnmanagedType.LPStr)> ByVal lpString As String,
+        <MarshalAs(UnmanagedType.LPStr)> ByVal lpFileName As String
     ) As Integer
 
     ''' <summary>

@@ -5,10 +5,11 @@ Imports System.Text
 Imports Microsoft.Win32
 Public Class Log
     'ログファイルの場合
-    Public Shared hDirInfo As New DirectoryInfo(Environment.GetFolderPath(Environment.SpecialFolder.System))
-    Public Shared hRootInfo As DirectoryInfo = hDirInfo.Root
+    ' The system drive's root, e.g. C:\ (Mono has no System folder to take its root from).
+    Public Shared hDirInfo As New DirectoryInfo(Environment.GetEnvironmentVariable("SystemDrive") & "\")
+    Public Shared hRootInfo As DirectoryInfo = hDirInfo
     ''' <summary>
-    ''' The root of the system folder ends with a backslash, so no separator is added, e.g. "C:\"
+    ''' The root ends with a backslash, so no separator is added, e.g. "C:\"
     ''' gives "C:\Installer.log".
     ''' </summary>
     Public Shared gstrInstallerLogFileName As String = hRootInfo.FullName & "Installer.log"

@@ -215,7 +215,7 @@ Public Class SystemIO
             Else
                 'システムフォルダにコピーしてregsrv32で登録
                 File.Copy(gstrCdDrive & "\Tool\" & strSpdFile, strSystem32 & "\" & strSpdFile)
-                If clsSystemDiagnostics.ProcessStart("Regsvr32 " & strSystem32 & "\" & strSpdFile & " /s") Then
+                If CommonModule.clsSystemDiagnostics.ProcessStart("Regsvr32 " & strSystem32 & "\" & strSpdFile & " /s") Then
                     CheckSpreadFile = strSystem32 & "\" & strSpdFile
                 End If
             End If
@@ -897,7 +897,7 @@ L_ERROR:
                         ' After a fixed 90 s wait, REGSVR32.EXE processes are ended through
                         ' ProcessEnd. The script itself is then waited for with no timeout.
                         Threading.Thread.Sleep(90000)
-                        clsSystemDiagnostics.ProcessEnd("REGSVR32.EXE")
+                        CommonModule.clsSystemDiagnostics.ProcessEnd("REGSVR32.EXE")
                         p.WaitForExit()
                     Case "belsadex_register_exeserver_nb7sb.bat"
                         Dim p As Process = Diagnostics.Process.Start(New ProcessStartInfo() With _
@@ -1410,7 +1410,7 @@ L_ERROR:
         Select Case ToNumber(InstallerXml.ReadInstallerXml("OPEN_LOG_FILE"))
             Case 1
                 psi.Arguments = Log.gstrInstallerLogFileName
-                clsSystemDiagnostics.ProcessStartInfo(psi)
+                CommonModule.clsSystemDiagnostics.ProcessStartInfo(psi)
             ' Modes 2 and 3 put the framework log (plus ExecVermng.log when present) before or
             ' after the installer log. Mode 4 opens the framework log alone. When the framework
             ' log is missing, nothing is opened.
@@ -1455,10 +1455,10 @@ L_ERROR:
                         ' merged log read-only.
                         File.SetAttributes(Log.gstrInstallerLogFileName, File.GetAttributes(Log.gstrInstallerLogFileName) Xor System.IO.FileAttributes.ReadOnly)
                         psi.Arguments = Log.gstrInstallerLogFileName
-                        clsSystemDiagnostics.ProcessStartInfo(psi)
+                        CommonModule.clsSystemDiagnostics.ProcessStartInfo(psi)
                     Else
                         psi.Arguments = strFrameLogPath
-                        clsSystemDiagnostics.ProcessStartInfo(psi)
+                        CommonModule.clsSystemDiagnostics.ProcessStartInfo(psi)
                     End If
                 End If
         End Select
@@ -2059,3 +2059,9 @@ L_ERROR:
 #End Region
 
 End Class
+
+''' <summary>What SystemIO.Exists looks for: its intFileFolder, 0 a file, 1 a folder.</summary>
+Public Enum FolderOrFile
+    File = 0
+    Folder = 1
+End Enum

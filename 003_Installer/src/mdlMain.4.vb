@@ -30,7 +30,7 @@ Partial Module mdlMain
         ' Errors are shown in a message box and do not stop the update.
         Try
             If ToNumber(InstallerXml.ReadInstallerXml("EXEC_COPY_KEIYOLICENSE")) >= 1 Then
-                SystemIO.ExexCopyeLorronixLicense()
+                SystemIO.ExexCopyeKeiyoLicense()
             Else
                 Log.Write("EXEC_COPY_KEIYOLICENSE = SKIP " & NowDateTime())
             End If

@@ -379,7 +379,7 @@ Partial Module mdlMain
             Log.Write("MBR版［DBMAN /M］START" & NowDateTime())
 
             '既にDBMAN32.EXEが起動している場合、強制終了する
-            clsSystemDiagnostics.ProcessEnd("DBMAN32.EXE")
+            CommonModule.clsSystemDiagnostics.ProcessEnd("DBMAN32.EXE")
 
             '処理完了まで待機
             System.Threading.Thread.Sleep(5000)

@@ -166,7 +166,7 @@ Partial Module mdlMain
             Call ExexUpdateRecednCheckerxml()
 
             '鍵更新
-            Call ExexCopyeKeiyoLicense()
+            Call ExexCopyeLorronixLicense()
 
             ' RUNMASPATCHファイルコピー
             Call ExecRunmaspatch()
@@ -181,7 +181,7 @@ Partial Module mdlMain
             Call deleteTempFiles()
 
             '不要ファイルを削除
-            Call deleteNoneedFiles()
+            Call ExexDeleteDrsFiles()
 
             '一時ファイルを追加（ブレインズファイル更新ダウンローダ内で使用）
             Call prepareBrainsUpdateDownloader()
@@ -307,6 +307,45 @@ Partial Module mdlMain
             comfn.MessageBoxShow(ex.Message, "Main()", MessageBoxButtons.OK, MessageBoxIcon.Exclamation, "", 0, True)
         End Try
     End Function
+
+    ''' <summary>
+    ''' Writes to the log whether UAC is on (EnableLUA) and whether this run has administrator
+    ''' rights, so that a later step that fails for want of rights can be told from the log.
+    ''' </summary>
+    Private Sub UAC()
+        Try
+            Dim strLua As String = ""
+            Dim objReg As RegistryKey = Registry.LocalMachine.OpenSubKey("SOFTWARE\Microsoft\Windows\CurrentVersion\Policies\System", False)
+            If objReg IsNot Nothing Then strLua = CStr(objReg.GetValue("EnableLUA", ""))
+            Dim blnAdmin As Boolean = New WindowsPrincipal(WindowsIdentity.GetCurrent()).IsInRole(WindowsBuiltInRole.Administrator)
+            Call Log.Write("UAC = " & IIf(strLua = "1", "ON", "OFF") & " 管理者権限 = " & IIf(blnAdmin, "あり", "なし") & NowDateTime())
+        Catch ex As Exception
+            Call Log.Write("UAC = " & ex.Message)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Deletes the work files ($*.*) that the utilities and the ini rewrite leave in drs\dbf and
+    ''' drs\win3 (win3's *.bad kept), as the restore does when it ends.
+    ''' </summary>
+    Private Sub deleteTempFiles()
+        Try
+            Call Log.Write("")
+            Call Log.Write("-----     一時ファイル削除      -----")
+            For Each strFile As String In Directory.GetFiles(gstrDrsDir & "\dbf", "$*.*")
+                File.Delete(strFile)
+                Call Log.Write("削除 : " & strFile & NowDateTime())
+            Next
+            For Each strFile As String In Directory.GetFiles(gstrDrsDir & "\win3", "$*.*")
+                If LCase(Path.GetExtension(strFile)) <> ".bad" Then
+                    File.Delete(strFile)
+                    Call Log.Write("削除 : " & strFile & NowDateTime())
+                End If
+            Next
+        Catch ex As Exception
+            Call Log.Write(ex.Message)
+        End Try
+    End Sub
 
     ' 設定ファイル存在チェック
     Private Sub CheckInstallerXml()
