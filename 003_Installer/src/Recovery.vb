@@ -37,8 +37,11 @@ Public Class Recovery
             Dim MaxDirNo As Integer = 0
             For Each wDrive As System.IO.DriveInfo In System.IO.DriveInfo.GetDrives()
                 If wDrive.IsReady Then
-                    For Each wPath As String In System.IO.Directory.GetDirectories(wDrive.Name, "DRS*", IO.SearchOption.TopDirectoryOnly)
-                        Dim wDirNo As Double = ToNumber(wPath.ToLower.Replace(wDrive.Name.ToLower, "").Replace("drs", "").Replace("_", ""))
+                    ' The drive's root. Mono has the one drive "/", where the system drive (%SystemDrive%)
+                    ' stands for C:.
+                    Dim wRoot As String = IIf(wDrive.Name = "/", Environment.GetEnvironmentVariable("SystemDrive") & "/", wDrive.Name)
+                    For Each wPath As String In System.IO.Directory.GetDirectories(wRoot, "DRS*", IO.SearchOption.TopDirectoryOnly)
+                        Dim wDirNo As Double = ToNumber(wPath.ToLower.Replace(wRoot.ToLower, "").Replace("drs", "").Replace("_", ""))
                         ' A name with no underscore is multiplied by 100. A folder like "DRS5"
                         ' (500) therefore outranks "DRS_0412" (412).
                         If wPath.ToLower.IndexOf("_") < 0 Then wDirNo = wDirNo * 100
@@ -102,10 +105,10 @@ Public Class Recovery
                     For Each strSrc As String In objInstallXml.copyFiles
                         Dim wCopyFlg As Boolean = True
                         ' Files under gstrDrsDir are mapped into the backup folder by swapping
-                        ' that prefix. For example, with gstrDrsDir "C:\drs" and backup
-                        ' "D:\DRS_12", "C:\drs\win3\a.exe" maps to "d:\drs_12\win3\a.exe".
-                        ' Lowercasing does not matter because Windows paths ignore case.
-                        Dim wBackupDir As String = strSrc.ToLower.Replace(gstrDrsDir.ToLower, wDir.ToLower)
+                        ' that prefix, whatever its case. For example, with gstrDrsDir "C:\drs" and
+                        ' backup "D:\DRS_12", "C:\DRS\win3\a.exe" maps to "D:\DRS_12\win3\a.exe". The
+                        ' rest keeps its case, as paths on Mono do not ignore it.
+                        Dim wBackupDir As String = System.Text.RegularExpressions.Regex.Replace(strSrc, System.Text.RegularExpressions.Regex.Escape(gstrDrsDir), wDir.Replace("$", "$$"), System.Text.RegularExpressions.RegexOptions.IgnoreCase)
                         '共有フォルダのファイルか？
                         If strSrc.ToLower.IndexOf(gstrDrsDir.ToLower) < 0 Then
                             '共有フォルダのファイル

@@ -918,7 +918,14 @@ L_ERROR:
 
                         Dim p As ProcessStartInfo = New ProcessStartInfo
                         With p
-                            .FileName = strBatFileName
+                            ' A batch file runs in the command interpreter: cmd on Windows, which starts
+                            ' it by its name; the shell on Mono's Unix, which is named with the file.
+                            If Environment.OSVersion.Platform = PlatformID.Unix Then
+                                .FileName = "sh"
+                                .Arguments = """" & strBatFileName.Replace("\", "/") & """"
+                            Else
+                                .FileName = strBatFileName
+                            End If
                             .RedirectStandardError = True
                             .RedirectStandardInput = False
                             .RedirectStandardOutput = True
@@ -979,10 +986,8 @@ L_ERROR:
             ' the system drive root.
             If strOS <> "7" Then      'win7以外
                 strAllUserFolderName = Replace(strAllUserFolderName, strUserName, "All Users", , , vbBinaryCompare)
-                Dim di As New System.IO.DirectoryInfo( _
-                    System.Environment.GetFolderPath(System.Environment.SpecialFolder.System))
-                ' root 値を取得
-                strAllUserFolderName = di.Root.FullName & "Documents and Settings\All Users\スタート メニュー\プログラム"
+                ' root 値を取得: the system drive, e.g. C: (Mono has no System folder to take its root from)
+                strAllUserFolderName = Environment.GetEnvironmentVariable("SystemDrive") & "\Documents and Settings\All Users\スタート メニュー\プログラム"
             End If
 
             Log.Write("AllUserFolderName = " & strAllUserFolderName)
@@ -1334,8 +1339,9 @@ L_ERROR:
             strArgument = gstrDrsDir & "\win3\" & strArgument
 
             Log.Write("> " & gstrDrsDir & "\win3\M16UTI32.exe /e " & strArgument & " --- " & NowDateTime())
-            ' The utility is waited for with no timeout.
-            Process.Start(gstrDrsDir & "\win3\M16UTI32.exe", " /e " & strArgument).WaitForExit()
+            ' The utility is waited for with no timeout. Mono splits the arguments as a shell does,
+            ' dropping backslashes, so there the script's path goes with slashes.
+            Process.Start(gstrDrsDir & "\win3\M16UTI32.exe", " /e " & IIf(Environment.OSVersion.Platform = PlatformID.Unix, strArgument.Replace("\", "/"), strArgument)).WaitForExit()
 
             'SETLOGでのログ出力取得　作成しLogに記録
             Dim strLogFileName As String = ""
@@ -1927,11 +1933,9 @@ L_ERROR:
         getOfficeVersion = ""
         Dim strver As String = ""
         Try
-            Dim xlsobject As Object
-            ' Excel is started through COM only to read its Version. Without Excel, CreateInstance
+            ' Excel is started through COM only to read its Version. Without Excel, CreateObject
             ' fails and "" is returned.
-            xlsobject = Type.GetTypeFromProgID("Excel.Application")
-            Dim xlsapp As Object = Activator.CreateInstance(xlsobject)
+            Dim xlsapp As Object = Interaction.CreateObject("Excel.Application")
 
             If xlsapp Is Nothing Then
                 getOfficeVersion = ""

@@ -521,7 +521,9 @@ Partial Module mdlMain
                     Arg1 = gstrCdDrive & "\" & Arg1
                     If SystemIO.Exists(Arg1, 0) Then
                         Dim proc As Process
-                        proc = System.Diagnostics.Process.Start(gstrDrsDir & "\win3\M16UTI32.exe", " /e " & Arg1)
+                        ' Mono splits the arguments as a shell does, dropping backslashes: there the
+                        ' script's path goes with slashes.
+                        proc = System.Diagnostics.Process.Start(gstrDrsDir & "\win3\M16UTI32.exe", " /e " & IIf(Environment.OSVersion.Platform = PlatformID.Unix, Arg1.Replace("\", "/"), Arg1))
                         proc.WaitForExit()
 
                         'M16UTIのログファイル取得

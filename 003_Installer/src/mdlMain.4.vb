@@ -745,17 +745,18 @@ Partial Module mdlMain
 
             If borderdtstr <> "" Then
                 ' C:DRSドライブの場合
-                Dim drc As String() = Directory.GetDirectories(gstrDrsDir.Substring(0, 1) & ":\", "DRS20*", SearchOption.TopDirectoryOnly)
+                ' The drive is the folder that holds the DRS folder (C:\ for C:\DRS), the paths on Mono
+                ' having no drive letter.
+                Dim drc As String() = Directory.GetDirectories(Path.GetDirectoryName(gstrDrsDir), "DRS20*", SearchOption.TopDirectoryOnly)
                 For Each drcStrFullPath As String In drc
                     ' フルパス名後半の日付から削除判定
                     Dim ckeckcd() As String
                     ckeckcd = drcStrFullPath.Split("_"c)
 
                     If Not ckeckcd Is Nothing Then
-                        ' For example, C:\DRS20230915_1200 splits to C:\DRS20230915, which is
-                        ' stripped to 20230915. The drive prefix matches because the paths were
-                        ' listed from the same root string.
-                        Dim ckdt As Double = ToNumber(ckeckcd(0).Replace(gstrDrsDir.Substring(0, 1) & ":\", "").ToLower.Replace("drs", ""))
+                        ' For example, C:\DRS20230915_1200 splits to C:\DRS20230915, whose folder name
+                        ' is stripped to 20230915.
+                        Dim ckdt As Double = ToNumber(Path.GetFileName(ckeckcd(0)).ToLower.Replace("drs", ""))
                         ' The cutoff is six calendar months before the border date: 2024/04/01
                         ' gives 20231001, so 20230915 is deleted. A name that yields 0 is never
                         ' deleted.

@@ -199,9 +199,10 @@ Partial Module mdlMain
                 End If
             Next
 
-            ' If no drive qualified, c:\drs_belsadex is the fallback and is created when absent.
+            ' If no drive qualified, c:\drs_belsadex is the fallback and is created when absent:
+            ' the system drive's (on Mono a path with a drive letter is not one).
             If gstrServerDrsDir = "" Then
-                gstrServerDrsDir = "c:\drs_belsadex"
+                gstrServerDrsDir = Environment.GetEnvironmentVariable("SystemDrive") & "\drs_belsadex"
                 If System.IO.Directory.Exists(gstrServerDrsDir) = False Then
                     System.IO.Directory.CreateDirectory(gstrServerDrsDir)
                     Log.Write("フォルダ作成： " & gstrServerDrsDir)

@@ -355,10 +355,10 @@ Partial Module mdlMain
                 Log.Write("os = " & os)
                 If os <> "7" Then
                     strAllUserFolderName = Replace(strAllUserFolderName, userName, "All Users")
-                    Dim dir As New System.IO.DirectoryInfo(System.Environment.GetFolderPath(System.Environment.SpecialFolder.System))
                     ' For any version string other than "7", the path is rebuilt under the root of
-                    ' the system folder's drive, e.g. "C:\Documents and Settings\All Users\...".
-                    strAllUserFolderName = dir.Root.FullName & "Documents and Settings\All Users\スタート メニュー\プログラム"
+                    ' the system drive, e.g. "C:\Documents and Settings\All Users\..." (Mono has no
+                    ' System folder to take the drive from).
+                    strAllUserFolderName = Environment.GetEnvironmentVariable("SystemDrive") & "\Documents and Settings\All Users\スタート メニュー\プログラム"
                 End If
                 Log.Write("AllUserFolderName = " & strAllUserFolderName)
 
