@@ -95,6 +95,11 @@ static class Masters
         Make("kum_ex.dbf", "KU_ID B 1,KU_NCODE I 2,KU_SEQ B 1", new string[0], "kum_ex.ndx=KU_ID KU_NCODE KU_SEQ");
         Make("kus_ex.dbf", "KU_ID B 1,KU_NCODE I 2,KU_SEQ B 1", new string[0], "kus_ex.ndx=KU_ID KU_NCODE KU_SEQ");
 
+        // algopxy.dbf: the forms (PAPER) and their labels by year, here 2024's (003's update CD adds 2025's).
+        string ap = "PAPER C 10,LABEL C 10,NAME C 40";
+        Make("algopxy.dbf", ap, new[] { "PAPER \"bg24\",LABEL \"01\",NAME \"算定データ\"", "PAPER \"bg24\",LABEL \"02\",NAME \"算定データ\"",
+            "PAPER \"bn24\",LABEL \"01\",NAME \"算定データ\"", "PAPER \"bn24\",LABEL \"02\",NAME \"算定データ\"" }, "algopxy.ndx=PAPER LABEL");
+
         // govmas.dbf: the government masters, one line of the master file a code (the kind in column 2, the code in 3).
         string gm = "GM_DENCD C 9,GM_TYPE C 1,GM_KIGEN I 4,GM_FIELDS C 2000";
         Make("govmas.dbf", gm, new[] {
