@@ -119,7 +119,9 @@ Public Class Recovery
                                 'まとめての確認があるか
                                 If wAllCopy = True Then
                                     wCopyFlg = True
-                                    wBackupDir = wDir & "\" & strSrc
+                                    ' The backup holds the file under its path without the drive's
+                                    ' colon (as the licence file's copy is made).
+                                    wBackupDir = wDir & "\" & strSrc.Replace(":", "")
                                 Else
                                     '個別に確認する
                                     wMsg = ""
@@ -152,7 +154,7 @@ Public Class Recovery
                                             End If
                                         End If
                                         wCopyFlg = True
-                                        wBackupDir = wDir & "\" & strSrc
+                                        wBackupDir = wDir & "\" & strSrc.Replace(":", "")
                                     ElseIf wAns = vbNo Then
                                         If wNoCopy = False Then
                                             '全てに適用する確認
