@@ -1,0 +1,66 @@
+Imports System.Text
+
+' The runs on the quick update (Machine.QuickUpdate): the ODBC (Oracle) mode, the main form's buttons, a PC
+' updated already.
+Public Class ModeTests
+
+    <Fact>
+    Public Sub OracleMode_UpperCasesTheLogin_AndAddsTheCdsLinesToFileTbl()
+        Using m As New Machine()
+            m.QuickUpdate()
+            m.Settings("EXEC_FILETBL", "1")
+            Dim ini As String = Path.Combine(m.Drs, "win3", "drs.ini")
+            File.WriteAllText(ini, File.ReadAllText(ini).Replace("UseODBC=0", "UseODBC=1" & vbCrLf & "OdbcDrv=BRAINS" & vbCrLf & "OdbcUID=brains" & vbCrLf & "OdbcPass=secret"))
+            Dim server As String = Path.Combine(m.Root, "srv", "drs")
+            Directory.CreateDirectory(server)
+
+            m.Run(120, False, "/auto", "/drsdir=" & m.Drs, "/serverdrsdir=" & server)
+
+            Dim drsIni As String = m.Text("win3", "drs.ini")
+            Assert.Contains("OdbcUID=BRAINS", drsIni)
+            Assert.Contains("OdbcPass=SECRET", drsIni)
+            Assert.DoesNotContain("SECRET", m.LogText())
+            Assert.Contains("#define " & server & "\dbf\algopxy.dbf", m.Text("win3", "file.tbl"))
+            Assert.DoesNotContain(server, File.ReadAllText(Path.Combine(m.Backup, "win3", "File.tbl")))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub WithoutSwitches_TheFormOpens_StartRunsTheUpdate_EndCloses()
+        Using m As New Machine()
+            m.QuickUpdate()
+            Using p = m.Start("/drsdir=" & m.Drs)
+                Desktop.WaitFor("Installer", 60)
+                Desktop.Click(Desktop.WaitFor("更新開始", 10))
+                ' The update ends with its message ("更新は完了しました。"), answered OK.
+                Dim done As String = Path.Combine(m.Drs, "Installer" & Machine.Version & ".log")
+                For i As Integer = 1 To 120
+                    If File.Exists(done) Then Exit For
+                    For Each w In Desktop.Windows().Where(Function(x) x.Value = "OK")
+                        Desktop.Click(w.Key)
+                    Next
+                    Threading.Thread.Sleep(1000)
+                Next
+                Desktop.Click(Desktop.WaitFor("終了", 30))
+                Assert.True(p.WaitForExit(30000))
+            End Using
+            Dim log As String = m.LogText()
+            Assert.Contains("[E N D]", log)
+            Assert.DoesNotContain("【自動実行】", log)
+            Assert.True(File.Exists(Path.Combine(m.Drs, "exe", "BrainsVersion.txt")))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub APcUpdatedAlready_StopsBeforeAnyChange()
+        Using m As New Machine()
+            File.WriteAllText(Path.Combine(m.Drs, "Installer" & Machine.Version & ".log"), "")
+
+            m.Run(60, True, "/auto", "/drsdir=" & m.Drs)
+
+            Assert.False(Directory.Exists(m.Backup))
+            Assert.False(File.Exists(Path.Combine(m.Drs, "exe", "BrainsVersion.txt")))
+            Assert.Contains("このＰＣは更新が完了しています。", File.ReadAllText(Path.Combine(m.Root, "c:", "Installer.log"), Encoding.GetEncoding(932)))
+        End Using
+    End Sub
+End Class
