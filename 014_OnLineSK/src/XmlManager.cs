@@ -670,6 +670,11 @@ namespace OnLineSK
             List<FileInfo> fi2 = new List<FileInfo>();
             for (int i = 0; i < waitingList.Count; i++)
             {
+                // A writer without a PDF has an empty name, which matches nothing (and throws on Mono).
+                if (waitingList[i].PDFName == "")
+                {
+                    continue;
+                }
                 fi2.AddRange(diXML.GetFiles(Path.GetFileName(waitingList[i].PDFName)));
             }
             aFi = fi2.ToArray();
@@ -1093,7 +1098,8 @@ namespace OnLineSK
                         System.Threading.Thread thread = null;
                         pts = new System.Threading.ParameterizedThreadStart((target) =>
                         {
-                            System.Diagnostics.Process.Start(key);
+                            // Mono 6 no longer hands a file on to xdg-open itself, so it is named there.
+                            System.Diagnostics.Process.Start(Environment.OSVersion.Platform == PlatformID.Unix ? new System.Diagnostics.ProcessStartInfo("xdg-open", "\"" + key + "\"") : new System.Diagnostics.ProcessStartInfo(key));
                         });
                         thread = new System.Threading.Thread(pts);
                         thread.Start(thread);
@@ -1526,6 +1532,8 @@ namespace OnLineSK
             {
                 timer.Stop();
             }
+            // Ended before the client is told, so a next import that the notice starts is not refused.
+            bThreadEnd = true;
 
             if (SChWnd != System.IntPtr.Zero)
             {
@@ -1537,7 +1545,6 @@ namespace OnLineSK
                                     this.OKOrNG(),
                                     null, null, "XML返送あり");
             }
-            bThreadEnd = true;
         }
 
         //ファイル監視スレッドでのデータ返送処理のタイムアウトイベント
@@ -1631,13 +1638,15 @@ namespace OnLineSK
         public void fsw_Created(object sender, EventArgs e)
         {
             Logger.LogOut("fsw_Created");
-            ProcessXML(sender, e);
+            // The watcher may raise events on several threads at once: one scan at a time.
+            lock (lockObj) ProcessXML(sender, e);
         }
         //結果XMLファイルに追記されたイベント
         public void fsw_Changed(object sender, EventArgs e)
         {
             Logger.LogOut("fsw_Changed");
-            ProcessXML(sender, e);
+            // The watcher may raise events on several threads at once: one scan at a time.
+            lock (lockObj) ProcessXML(sender, e);
         }
         //結果XML取得待ちタイムアウトイベント
         public void timer_Timeout(object sender, EventArgs e)
@@ -2068,7 +2077,8 @@ namespace OnLineSK
             {
                 return 0;
             }
-            System.Diagnostics.Process.Start(path);
+            // Mono 6 no longer hands a file on to xdg-open itself, so it is named there.
+            System.Diagnostics.Process.Start(Environment.OSVersion.Platform == PlatformID.Unix ? new System.Diagnostics.ProcessStartInfo("xdg-open", "\"" + path + "\"") : new System.Diagnostics.ProcessStartInfo(path));
             return 1;
         }
 
@@ -2085,7 +2095,8 @@ namespace OnLineSK
             {
                 return 0;
             }
-            System.Diagnostics.Process.Start(path);
+            // Mono 6 no longer hands a file on to xdg-open itself, so it is named there.
+            System.Diagnostics.Process.Start(Environment.OSVersion.Platform == PlatformID.Unix ? new System.Diagnostics.ProcessStartInfo("xdg-open", "\"" + path + "\"") : new System.Diagnostics.ProcessStartInfo(path));
             return 1;
         }
 
@@ -2102,7 +2113,8 @@ namespace OnLineSK
             {
                 return 0;
             }
-            System.Diagnostics.Process.Start(path);
+            // Mono 6 no longer hands a file on to xdg-open itself, so it is named there.
+            System.Diagnostics.Process.Start(Environment.OSVersion.Platform == PlatformID.Unix ? new System.Diagnostics.ProcessStartInfo("xdg-open", "\"" + path + "\"") : new System.Diagnostics.ProcessStartInfo(path));
             return 1;
         }
         #endregion
