@@ -42,6 +42,16 @@ static class SampleCd
         }
         k.Release();
 
+        // The expiry seeds of the drug master (the names with _z: the master's last field is KU_ZORO): a
+        // drug whose record the old generation and the current master get, with its KIGEN.
+        foreach (string seed in new[] { "server/dbf/kusuri_kigen_z.dbf", "server/dbf/kusuri_kigen_new_z.dbf" })
+        {
+            var drugs = DbfTable.Open(Path.GetFullPath("../drs/dbf/kusuri.dbf"));
+            string fields = drugs.FieldInfo();
+            drugs.Release();
+            Rows(seed, fields, new[] { "KU_ID 150,KU_NCODE 104,KU_SEQ 0,KU_YOMI \"ｾﾚｺｷｼﾌﾞ\",KU_NAME \"セレコックス錠１００ｍｇ\",KU_KCODE \"1149037F1020\",KU_TEN 28.90,KU_KIGEN 1703936" });
+        }
+
         // The Start menu folder of the update and the downloader's shortcut, pointing at c:\drs.
         Link("Menu/BRAINS202504/BRAINS.lnk", @"c:\drs\win3\nb8sc.exe", @"c:\drs\win3");
         Directory.CreateDirectory("Menu/BRAINS202504/帳票");
