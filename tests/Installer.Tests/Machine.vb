@@ -70,7 +70,7 @@ Public Class Machine
     End Function
 
     ''' <summary>A registry key of the run as Mono keeps it: a folder (lower case), its values in values.xml.</summary>
-    Private Sub Registry(ByVal key As String, ParamArray nameValues() As String)
+    Public Sub Registry(ByVal key As String, ParamArray nameValues() As String)
         Dim dir As String = Path.Combine(Root, key)
         Directory.CreateDirectory(dir)
         If nameValues.Length = 0 Then Return

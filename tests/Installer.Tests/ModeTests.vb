@@ -52,6 +52,26 @@ Public Class ModeTests
     End Sub
 
     <Fact>
+    Public Sub TwoDrsFoldersRegistered_TheOneChosenIsUpdated()
+        Using m As New Machine()
+            m.QuickUpdate()
+            m.Settings("DRS_DRIVE_CHECK_MULTI", "1")
+            Dim other As String = Path.Combine(m.Root, "d:", "DRS")
+            FileIO.FileSystem.CopyDirectory(m.Drs, other)
+            ' The programs registered in the registry's classes: the DRS folders are found from them.
+            m.Registry("reg/LocalMachine/software/classes/drs.dbman/shell/open/command", "", m.Drs & "\win3\DBMAN32.exe")
+            m.Registry("reg/LocalMachine/software/classes/drs.dbman2/shell/open/command", "", other & "\win3\DBMAN32.exe")
+
+            ' No /drsdir: the choice between the two is asked (OK takes the one shown first).
+            m.Run(120, True, "/auto")
+
+            Dim updated = {m.Drs, other}.Where(Function(d) File.Exists(Path.Combine(d, "exe", "BrainsVersion.txt"))).ToList()
+            Assert.Single(updated)
+            Assert.Equal({updated(0) & DateTime.Now.ToString("yyyyMMdd")}, {m.Drs, other}.Select(Function(d) d & DateTime.Now.ToString("yyyyMMdd")).Where(AddressOf Directory.Exists))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub APcUpdatedAlready_StopsBeforeAnyChange()
         Using m As New Machine()
             File.WriteAllText(Path.Combine(m.Drs, "Installer" & Machine.Version & ".log"), "")
