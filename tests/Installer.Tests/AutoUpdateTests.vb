@@ -76,7 +76,7 @@ Public Class AutoUpdateTests
         Assert.True(File.Exists(Path.Combine(m.Drs, "standard", "dbf", "hokenini.txt")))
         Assert.True(File.Exists(Path.Combine(m.Drs, "win3", "common.ini")))
         Assert.Equal("update.bat ran in " & Path.Combine(m.Drs, "win3") & vbLf, m.Text("win3", "update.txt"))
-        Assert.Contains("yndxmak ku_maste.dbf kumyomi.ndx KU_YOMI KU_NCODE : ok", log)
+        Assert.Contains("yndxmak ku_maste.dbf kumyomi.ndx KU_YOMI KU_NCODE : OK", log)
     End Sub
 
     <Fact>
@@ -132,7 +132,7 @@ Public Class AutoUpdateTests
     <Fact>
     Public Sub TheMasterUpdate_DbmanRestarted_017_AndTheMasterProgram()
         Assert.True(File.Exists(Path.Combine(m.Drs, "UPDAGENT" & Machine.Version & ".log")))
-        Assert.Contains("dbman32.exe: started", m.Text("win3", "dbg.txt"))
+        Assert.Contains("dbman32.exe: end", m.Text("win3", "dbg.txt"))
         Assert.Contains("2件の一般名レコードを処理しました。", log)
         Assert.Contains(Records("kusuri.dbf"), Function(r) r.Contains("KU_NCODE I 2 902,") AndAlso r.Contains("KU_SEQ B 1 0x33"))
         Assert.StartsWith("RunMaspatch /K : started", m.Text("win3", "RunMaspatch.log"))

@@ -3,9 +3,9 @@ Imports System.Text
 Imports System.Xml.Linq
 
 ' A scratch machine for the installer in a temporary folder, its path all in lower case (the installer
-' lower-cases the CD's path): c:/DRS, the DRS folder (the sample tree stubs/drs with the utility stand-in
-' in win3; c: stands for the system drive, %SystemDrive%), cd, the update CD (stubs/installercd, the
-' program in cd/Tool, 017's exe in cd/Files/win3), the Start menu under c:, the keiyo server's licence
+' lower-cases the CD's path): c:/DRS, the DRS folder (the sample tree stubs/drs with the utility and
+' DBMAN32 stand-ins in win3; c: stands for the system drive, %SystemDrive%), cd, the update CD
+' (stubs/installercd, the program in cd/Tool, 017's exe in cd/Files/win3), the Start menu under c:, the keiyo server's licence
 ' folder, and the run's own registry (reg for HKEY_LOCAL_MACHINE; .mono, HOME being the folder, for
 ' HKEY_CURRENT_USER). The program runs as a process on the display the tests run on.
 Public Class Machine
@@ -30,9 +30,7 @@ Public Class Machine
         Keiyo = Path.Combine(Root, "c:", "gardalio", "keiyolicense")
         Backup = Drs & DateTime.Now.ToString("yyyyMMdd")
         FileIO.FileSystem.CopyDirectory(Path.Combine(Repo, "stubs", "drs"), Drs)
-        For Each f As String In {"M16UTI32.exe", "Interop.PantbLib.dll"}
-            File.Copy(Path.Combine(Bin, f), Path.Combine(Drs, "win3", f))
-        Next
+        FileIO.FileSystem.CopyDirectory(Path.Combine(Repo, "stubs", "M16UTI32", "bin", "Debug", "net48"), Path.Combine(Drs, "win3"), True)
         FileIO.FileSystem.CopyDirectory(Path.Combine(Repo, "stubs", "installercd"), Cd)
         FileIO.FileSystem.CopyDirectory(Output("003_Installer"), Path.Combine(Cd, "Tool"), True)
         FileIO.FileSystem.CopyDirectory(Output("017_RegOBBENIARecToKusuriDbf"), Path.Combine(Cd, "Files", "win3"), True)

@@ -64,198 +64,6 @@ namespace Brains8sc移行ツール
         // --------------------
 
         private System.ComponentModel.IContainer components;
-        internal ImageList ImageList1;
-        internal Label lblMsg;
-        private TabPage tabPageClientUpdate;
-        internal Button btnExecClientUpdate;
-        internal Panel pnlPCList;
-        internal Label lblPCListUpdatedCount;
-        internal Label label11;
-        internal Label label8;
-        internal Label lblPCListSelectCount;
-        internal Label label10;
-        internal Label lblPCListCount;
-        internal Label label4;
-        internal Button btnNetworkModeTest;
-        private Panel pnlPC05;
-        private Panel pnlPCsub05;
-        internal Label lblUpdated05;
-        internal CheckBox chkPC05;
-        private Panel pnlPCbox05;
-        internal Label label24;
-        internal Label label25;
-        internal TextBox txtPassword05;
-        internal TextBox txtUser05;
-        internal Label lblProductName05;
-        internal Label lblPC05;
-        internal TextBox txtDrsDir05;
-        internal Button btnDrsDir05;
-        internal PictureBox pbPCfalse05;
-        internal PictureBox pbPC05;
-        internal Label lblIP05;
-        private Panel pnlPC04;
-        private Panel pnlPCsub04;
-        internal Label lblUpdated04;
-        internal CheckBox chkPC04;
-        private Panel pnlPCbox04;
-        internal Label label18;
-        internal Label label20;
-        internal TextBox txtPassword04;
-        internal TextBox txtUser04;
-        internal Label lblProductName04;
-        internal Label lblPC04;
-        internal TextBox txtDrsDir04;
-        internal Button btnDrsDir04;
-        internal PictureBox pbPCfalse04;
-        internal PictureBox pbPC04;
-        internal Label lblIP04;
-        private Panel pnlPC03;
-        private Panel pnlPCsub03;
-        internal Label lblUpdated03;
-        internal CheckBox chkPC03;
-        private Panel pnlPCbox03;
-        internal Label label16;
-        internal Label label17;
-        internal TextBox txtPassword03;
-        internal TextBox txtUser03;
-        internal Label lblProductName03;
-        internal Label lblPC03;
-        internal TextBox txtDrsDir03;
-        internal Button btnDrsDir03;
-        internal PictureBox pbPCfalse03;
-        internal PictureBox pbPC03;
-        internal Label lblIP03;
-        private Panel pnlPC02;
-        private Panel pnlPCsub02;
-        internal Label lblUpdated02;
-        internal CheckBox chkPC02;
-        private Panel pnlPCbox02;
-        internal Label label13;
-        internal Label lblProductName02;
-        internal Label lblPC02;
-        internal Label label14;
-        internal TextBox txtDrsDir02;
-        internal Button btnDrsDir02;
-        internal TextBox txtPassword02;
-        internal TextBox txtUser02;
-        internal PictureBox pbPCfalse02;
-        internal PictureBox pbPC02;
-        internal Label lblIP02;
-        private Panel pnlPC01;
-        private Panel pnlPCsub01;
-        internal Label lblUpdated01;
-        internal CheckBox chkPC01;
-        private Panel pnlPCbox01;
-        internal Label label12;
-        internal Label label9;
-        internal TextBox txtPassword01;
-        internal TextBox txtUser01;
-        internal Label lblProductName01;
-        internal Label lblPC01;
-        internal TextBox txtDrsDir01;
-        internal Button btnDrsDir01;
-        internal PictureBox pbPCfalse01;
-        internal PictureBox pbPC01;
-        internal Label lblIP01;
-        internal CheckBox chkShutDown;
-        internal Panel pnlShutdown;
-        internal Label Label5;
-        internal ComboBox cboShutDown;
-        internal Label label6;
-        internal TextBox txtShutdownTime;
-        internal Label label7;
-        internal VScrollBar vsb;
-        internal Panel pnlNetworkMode;
-        internal TextBox txtEndIP;
-        internal TextBox txtStartIP;
-        internal Label lblEndIP;
-        internal Label lblStartIP;
-        internal Button btnGetPCList;
-        internal Label lblGetPCList;
-        internal Button btnAbortGetPCList;
-        internal Label label3;
-        internal GroupBox groupBox8;
-        internal RadioButton optModeLocal;
-        internal RadioButton optModeNetwork;
-        internal Button btnPrev04;
-        internal Button btnEnd04;
-        internal GroupBox groupBox7;
-        private TabPage tabPage8sblM161st;
-        internal Button btnOpen8sblM161st_ServerDrsDir;
-        internal TextBox txt8sblM161st_ServerDrsDir;
-        internal Button btnOpenDialog8sblM161st_ServerDrsDir;
-        internal Button btnNext03_4;
-        internal Button btnPrev03_4;
-        internal Button btnEnd03_4;
-        internal Button btnExec8sblM161st;
-        internal GroupBox groupBox11;
-        internal Label label19;
-        private TabPage tabPage8sblOracle1st;
-        internal Button btnOpen8sblOracle1st_ServerDrsDir;
-        internal TextBox txt8sblOracle1st_ServerDrsDir;
-        internal Button btnOpenDialog8sblOracle1st_ServerDrsDir;
-        internal Button btnNext03_3;
-        internal Button btnPrev03_3;
-        internal Button btnEnd03_3;
-        internal Button btnExec8sblOracle1st;
-        internal GroupBox groupBox10;
-        internal Label label27;
-        private TabPage tabPage7sbOracle1st;
-        internal Button btnOpen7sbOracle1st_ServerDrsDir;
-        internal TextBox txt7sbOracle1st_ServerDrsDir;
-        internal Button btnOpenDialog7sbOracle1st_ServerDrsDir;
-        internal Button btnNext03_2;
-        internal Button btnPrev03_2;
-        internal Button btnEnd03_2;
-        internal Button btnExec7sbOracle1st;
-        internal GroupBox groupBox9;
-        internal Label label26;
-        private TabPage tabPage7sbM161st;
-        internal Label label28;
-        internal Button btnNext02;
-        internal Button btnPrev02;
-        internal Button btnEnd02;
-        internal Button btnExec7sbM161st;
-        internal GroupBox groupBox1;
-        private TabPage tabPageStart;
-        internal GroupBox GroupBox3;
-        internal RadioButton optM16;
-        internal RadioButton optOracle;
-        internal Panel pnlOracle;
-        internal Button btnOracleTest;
-        internal TextBox txtOraDrv;
-        internal Label Label21;
-        internal TextBox txtOraPwd;
-        internal Label Label22;
-        internal TextBox txtOraUid;
-        internal Label Label23;
-        internal Button btnEnd01;
-        internal Button btnNext01;
-        internal GroupBox groupBox4;
-        internal RadioButton opt8sbl;
-        internal RadioButton opt7sb;
-        internal GroupBox GroupBox2;
-        internal Button btnOpenBackupDir;
-        internal Button btnOpenLogDir;
-        internal Button btnOpenDrsDir;
-        internal TextBox txtLogDir;
-        internal TextBox txtBackupDir;
-        internal TextBox txtDrsDir;
-        internal Button btnDialogLogDir;
-        internal Label Label1;
-        internal Button btnDialogBackupDir;
-        internal Button btnDialogDrsDir;
-        internal GroupBox GroupBox5;
-        internal RadioButton optToClientUpdate;
-        internal RadioButton optToSchemaUpdate;
-        internal Label Label15;
-        private TabControl TabControl1;
-        private CheckBox chkSchemaUpdateUseSQL;
-        private CheckBox chkSchemaUpdateUseSQL8sbl;
-        internal Label label2;
-        private CheckBox chkMdealNotUse;
-        private CheckBox chkMdealCsvImportOnly;
-        private CheckBox chk8sblOracleSchemaUpdateOnly;
 
         #endregion
 
@@ -469,9 +277,10 @@ namespace Brains8sc移行ツール
 
                     //・Drsフォルダがある時は取得する。
                     Utility.IniFile drsini2 = new Utility.IniFile(txtDrsDir.Text + @"\win3\drs.ini");
-                    // Here only UseODBC == 1 selects Oracle. The value 0 from above, or the -1
-                    // default, keeps the native database type.
-                    if (Utility.comfn.ToNumber(drsini2.GetValue("dbman", "UseODBC", "-1")) == 1)
+                    // Here only UseODBC == 1 selects Oracle. The value 0, or a missing key, keeps
+                    // the native database type. (The missing key reads as 0: ToNumber drops "-" as
+                    // a date separator, so a default of "-1" would read as 1.)
+                    if (Utility.comfn.ToNumber(drsini2.GetValue("dbman", "UseODBC", "0")) == 1)
                     {
                         optOracle.Checked = true;
                         // Each credential falls back to "brains" when drs.ini lacks the key.
@@ -680,11 +489,12 @@ namespace Brains8sc移行ツール
         }
 
         // OpenDrsボタン
+        // (Here and below: Mono 6 no longer hands a folder on to xdg-open itself, so it is named there.)
         private void btnOpenDrsDir_Click(System.Object sender, System.EventArgs e)
         {
             if (txtDrsDir.Text != null && Directory.Exists(txtDrsDir.Text.Trim()))
             {
-                Process.Start(txtDrsDir.Text.Trim());
+                Process.Start(Environment.OSVersion.Platform == PlatformID.Unix ? new ProcessStartInfo("xdg-open", "\"" + txtDrsDir.Text.Trim() + "\"") : new ProcessStartInfo(txtDrsDir.Text.Trim()));
             }
         }
 
@@ -693,7 +503,7 @@ namespace Brains8sc移行ツール
         {
             if (txtLogDir.Text != null && Directory.Exists(txtLogDir.Text.Trim()))
             {
-                Process.Start(txtLogDir.Text.Trim());
+                Process.Start(Environment.OSVersion.Platform == PlatformID.Unix ? new ProcessStartInfo("xdg-open", "\"" + txtLogDir.Text.Trim() + "\"") : new ProcessStartInfo(txtLogDir.Text.Trim()));
             }
         }
 
@@ -702,7 +512,7 @@ namespace Brains8sc移行ツール
         {
             if (txtBackupDir.Text != null && Directory.Exists(txtBackupDir.Text.Trim()))
             {
-                Process.Start(txtBackupDir.Text.Trim());
+                Process.Start(Environment.OSVersion.Platform == PlatformID.Unix ? new ProcessStartInfo("xdg-open", "\"" + txtBackupDir.Text.Trim() + "\"") : new ProcessStartInfo(txtBackupDir.Text.Trim()));
             }
         }
 
@@ -711,7 +521,7 @@ namespace Brains8sc移行ツール
         {
             if (txt7sbOracle1st_ServerDrsDir.Text != null && Directory.Exists(txt7sbOracle1st_ServerDrsDir.Text.Trim()))
             {
-                Process.Start(txt7sbOracle1st_ServerDrsDir.Text.Trim());
+                Process.Start(Environment.OSVersion.Platform == PlatformID.Unix ? new ProcessStartInfo("xdg-open", "\"" + txt7sbOracle1st_ServerDrsDir.Text.Trim() + "\"") : new ProcessStartInfo(txt7sbOracle1st_ServerDrsDir.Text.Trim()));
             }
         }
 
@@ -719,7 +529,7 @@ namespace Brains8sc移行ツール
         {
             if (txt8sblOracle1st_ServerDrsDir.Text != null && Directory.Exists(txt8sblOracle1st_ServerDrsDir.Text.Trim()))
             {
-                Process.Start(txt8sblOracle1st_ServerDrsDir.Text.Trim());
+                Process.Start(Environment.OSVersion.Platform == PlatformID.Unix ? new ProcessStartInfo("xdg-open", "\"" + txt8sblOracle1st_ServerDrsDir.Text.Trim() + "\"") : new ProcessStartInfo(txt8sblOracle1st_ServerDrsDir.Text.Trim()));
             }
         }
 
