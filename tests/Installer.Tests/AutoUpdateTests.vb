@@ -29,8 +29,9 @@ Public Class AutoUpdateTests
         log = m.LogText()
     End Sub
 
-    Private Function Records(ByVal table As String) As List(Of String)
-        Dim t As DbfTable = DbfTable.Open(Path.Combine(m.Drs, "dbf", table))
+    ''' <summary>The records of a table of the DRS folder's dbf (or of the folder given).</summary>
+    Private Function Records(ByVal table As String, Optional ByVal folder As String = Nothing) As List(Of String)
+        Dim t As DbfTable = DbfTable.Open(Path.Combine(If(folder, m.Drs), "dbf", table))
         Try
             Return Enumerable.Range(1, t.RecordCount).Select(Function(r) t.FormatRecord(t.Read(r))).ToList()
         Finally
@@ -93,7 +94,8 @@ Public Class AutoUpdateTests
     Public Sub TheYearsFormsAreAddedToAlgopxy()
         Assert.Contains("ALGOPXY.DBF追加 = OK", log)
         Assert.Equal(8, Records("algopxy.dbf").Count)
-        Assert.True(File.Exists(Path.Combine(m.Backup, "dbf", "ALGOPXY.DBF")))
+        ' The table as it was, copied into the backup first.
+        Assert.Equal(4, Records("algopxy.dbf", m.Backup).Count)
     End Sub
 
     <Fact>
