@@ -215,7 +215,7 @@ Public Class SystemIO
             Else
                 'システムフォルダにコピーしてregsrv32で登録
                 File.Copy(gstrCdDrive & "\Tool\" & strSpdFile, strSystem32 & "\" & strSpdFile)
-                If clsSystemDiagnostics.ProcessStart("Regsvr32 " & strSystem32 & "\" & strSpdFile & " /s") Then
+                If CommonModule.clsSystemDiagnostics.ProcessStart("Regsvr32 " & strSystem32 & "\" & strSpdFile & " /s") Then
                     CheckSpreadFile = strSystem32 & "\" & strSpdFile
                 End If
             End If
@@ -897,7 +897,7 @@ L_ERROR:
                         ' After a fixed 90 s wait, REGSVR32.EXE processes are ended through
                         ' ProcessEnd. The script itself is then waited for with no timeout.
                         Threading.Thread.Sleep(90000)
-                        clsSystemDiagnostics.ProcessEnd("REGSVR32.EXE")
+                        CommonModule.clsSystemDiagnostics.ProcessEnd("REGSVR32.EXE")
                         p.WaitForExit()
                     Case "belsadex_register_exeserver_nb7sb.bat"
                         Dim p As Process = Diagnostics.Process.Start(New ProcessStartInfo() With _
@@ -918,7 +918,14 @@ L_ERROR:
 
                         Dim p As ProcessStartInfo = New ProcessStartInfo
                         With p
-                            .FileName = strBatFileName
+                            ' A batch file runs in the command interpreter: cmd on Windows, which starts
+                            ' it by its name; the shell on Mono's Unix, which is named with the file.
+                            If Environment.OSVersion.Platform = PlatformID.Unix Then
+                                .FileName = "sh"
+                                .Arguments = """" & strBatFileName.Replace("\", "/") & """"
+                            Else
+                                .FileName = strBatFileName
+                            End If
                             .RedirectStandardError = True
                             .RedirectStandardInput = False
                             .RedirectStandardOutput = True
@@ -979,10 +986,8 @@ L_ERROR:
             ' the system drive root.
             If strOS <> "7" Then      'win7以外
                 strAllUserFolderName = Replace(strAllUserFolderName, strUserName, "All Users", , , vbBinaryCompare)
-                Dim di As New System.IO.DirectoryInfo( _
-                    System.Environment.GetFolderPath(System.Environment.SpecialFolder.System))
-                ' root 値を取得
-                strAllUserFolderName = di.Root.FullName & "Documents and Settings\All Users\スタート メニュー\プログラム"
+                ' root 値を取得: the system drive, e.g. C: (Mono has no System folder to take its root from)
+                strAllUserFolderName = Environment.GetEnvironmentVariable("SystemDrive") & "\Documents and Settings\All Users\スタート メニュー\プログラム"
             End If
 
             Log.Write("AllUserFolderName = " & strAllUserFolderName)
@@ -1334,8 +1339,9 @@ L_ERROR:
             strArgument = gstrDrsDir & "\win3\" & strArgument
 
             Log.Write("> " & gstrDrsDir & "\win3\M16UTI32.exe /e " & strArgument & " --- " & NowDateTime())
-            ' The utility is waited for with no timeout.
-            Process.Start(gstrDrsDir & "\win3\M16UTI32.exe", " /e " & strArgument).WaitForExit()
+            ' The utility is waited for with no timeout. Mono splits the arguments as a shell does,
+            ' dropping backslashes, so there the script's path goes with slashes.
+            Process.Start(gstrDrsDir & "\win3\M16UTI32.exe", " /e " & IIf(Environment.OSVersion.Platform = PlatformID.Unix, strArgument.Replace("\", "/"), strArgument)).WaitForExit()
 
             'SETLOGでのログ出力取得　作成しLogに記録
             Dim strLogFileName As String = ""
@@ -1410,7 +1416,7 @@ L_ERROR:
         Select Case ToNumber(InstallerXml.ReadInstallerXml("OPEN_LOG_FILE"))
             Case 1
                 psi.Arguments = Log.gstrInstallerLogFileName
-                clsSystemDiagnostics.ProcessStartInfo(psi)
+                CommonModule.clsSystemDiagnostics.ProcessStartInfo(psi)
             ' Modes 2 and 3 put the framework log (plus ExecVermng.log when present) before or
             ' after the installer log. Mode 4 opens the framework log alone. When the framework
             ' log is missing, nothing is opened.
@@ -1455,10 +1461,10 @@ L_ERROR:
                         ' merged log read-only.
                         File.SetAttributes(Log.gstrInstallerLogFileName, File.GetAttributes(Log.gstrInstallerLogFileName) Xor System.IO.FileAttributes.ReadOnly)
                         psi.Arguments = Log.gstrInstallerLogFileName
-                        clsSystemDiagnostics.ProcessStartInfo(psi)
+                        CommonModule.clsSystemDiagnostics.ProcessStartInfo(psi)
                     Else
                         psi.Arguments = strFrameLogPath
-                        clsSystemDiagnostics.ProcessStartInfo(psi)
+                        CommonModule.clsSystemDiagnostics.ProcessStartInfo(psi)
                     End If
                 End If
         End Select
@@ -1927,11 +1933,9 @@ L_ERROR:
         getOfficeVersion = ""
         Dim strver As String = ""
         Try
-            Dim xlsobject As Object
-            ' Excel is started through COM only to read its Version. Without Excel, CreateInstance
+            ' Excel is started through COM only to read its Version. Without Excel, CreateObject
             ' fails and "" is returned.
-            xlsobject = Type.GetTypeFromProgID("Excel.Application")
-            Dim xlsapp As Object = Activator.CreateInstance(xlsobject)
+            Dim xlsapp As Object = Interaction.CreateObject("Excel.Application")
 
             If xlsapp Is Nothing Then
                 getOfficeVersion = ""
@@ -2059,3 +2063,9 @@ L_ERROR:
 #End Region
 
 End Class
+
+''' <summary>What SystemIO.Exists looks for: its intFileFolder, 0 a file, 1 a folder.</summary>
+Public Enum FolderOrFile
+    File = 0
+    Folder = 1
+End Enum

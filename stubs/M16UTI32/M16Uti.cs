@@ -6,7 +6,10 @@
 //   yndxmak <table> <index> <field>...  (re)builds an index of the table on the fields
 //   sp_list -d <table> <scm> <csv>      lists the table's fields (scm, "add <field> [global]
 //                                       type=<type> len=<n>" a line) and its records (csv: the
-//                                       field values in order, binary ones as 0x and hex)
+//                                       field values in order, binary ones as 0x and hex); with -s
+//                                       for <csv> the fields alone
+//   dbupdate -A <table> <index> <from> <A+B>  adds the records of <from> whose key (the fields A,
+//                                       B, ...) the table lacks (DBF tables), the index kept up to date
 //   chgmdcont <table> <index> <to> <n> <m>  copies the table with m MDCONT fields instead of n
 //                                       (MDCONT, MDCONT1, ...; the new ones empty, after the last)
 //   exmdcont <table> <index> <to> <size>    copies the table with its MDCONT fields <size> bytes long
@@ -18,6 +21,9 @@
 // a field, named <field>0<type><length> (CNTNTUPT0B5: CNTNTUPT, binary, 5 bytes), binary values as
 // hex text; an index x.ndx is the Oracle index X_NDX. The records of chgmdcont and exmdcont are
 // taken in stored order (the index argument names the table's index, which the copy does not need).
+// Text files are written as the Windows utility writes them, each line ended by CR LF. The working
+// folder is the program's own (started by a path with backslashes, as Windows programs name it,
+// Mono takes the program's folder wrongly: the folder and the libraries beside it are found here).
 using System;
 using System.Collections.Generic;
 using System.Data.OleDb;
@@ -33,6 +39,13 @@ namespace M16UTI32
     {
         static int Main(string[] args)
         {
+            string folder = Path.GetDirectoryName(typeof(Program).Assembly.Location.Replace('\\', '/'));
+            AppDomain.CurrentDomain.AssemblyResolve += (s, e) =>
+            {
+                string dll = Path.Combine(folder, new System.Reflection.AssemblyName(e.Name).Name + ".dll");
+                return File.Exists(dll) ? System.Reflection.Assembly.LoadFrom(dll) : null;
+            };
+            Environment.CurrentDirectory = folder;
             int i = Array.FindIndex(args, a => a.Equals("/e", StringComparison.OrdinalIgnoreCase));
             if (i < 0 || i + 1 >= args.Length)
             {
@@ -123,11 +136,19 @@ namespace M16UTI32
                 case "sp_list":
                     {
                         var p = a.Where(x => !x.StartsWith("-")).ToArray();
-                        Need(p, 3);
+                        bool fieldsOnly = a.Contains("-s");
+                        Need(p, fieldsOnly ? 2 : 3);
                         var d = Read(p[0]);
-                        File.WriteAllLines(Local(p[1]), d.Fields.Select(f => "add " + f.Name.ToLowerInvariant() + " [global] type=" + TypeName(f.Type) + " len=" + f.Length), Sjis);
-                        File.WriteAllLines(Local(p[2]), d.Rows.Where(r => !r.Deleted).Select(r => string.Join(",", r.Values)), Sjis);
+                        Lines(Local(p[1]), d.Fields.Select(f => "add " + f.Name.ToLowerInvariant() + " [global] type=" + TypeName(f.Type) + " len=" + f.Length));
+                        if (fieldsOnly) return "OK " + d.Fields.Count + " fields";
+                        Lines(Local(p[2]), d.Rows.Where(r => !r.Deleted).Select(r => string.Join(",", r.Values)));
                         return "OK " + d.Fields.Count + " fields, " + d.Rows.Count(r => !r.Deleted) + " records";
+                    }
+                case "dbupdate":
+                    {
+                        var p = a.Where(x => !x.StartsWith("-")).ToArray();
+                        Need(p, 4);
+                        return "OK " + Add(p[0], p[1], p[2], p[3].Split('+')) + " records added";
                     }
                 case "chgmdcont":
                     {
@@ -160,6 +181,11 @@ namespace M16UTI32
                 default:
                     throw new NotSupportedException("unknown command");
             }
+        }
+
+        static void Lines(string file, IEnumerable<string> lines)
+        {
+            File.WriteAllText(file, string.Concat(lines.Select(l => l + "\r\n")), Sjis);
         }
 
         static void Need(string[] a, int n)
@@ -359,6 +385,45 @@ namespace M16UTI32
                     }
                     Sql(cn, insert, args.ToArray());
                 }
+            }
+        }
+
+        /// <summary>Adds the records of from whose key the DBF table lacks; the number added.</summary>
+        static int Add(string table, string index, string from, string[] key)
+        {
+            var src = Read(from);
+            int[] at = key.Select(k => src.Fields.FindIndex(f => f.Name.Equals(k, StringComparison.OrdinalIgnoreCase))).ToArray();
+            if (at.Contains(-1)) throw new ArgumentException("no key field in " + from);
+            string path = DbfPath(table);
+            if (!File.Exists(path)) throw new FileNotFoundException("no table " + path);
+            var t = DbfTable.Open(path);
+            try
+            {
+                t.Index(DbfPath(IsFile(index) ? index : Path.Combine(Path.GetDirectoryName(path), index)));
+                var held = new HashSet<string>();
+                for (int r = 1; r <= t.RecordCount; r++)
+                {
+                    byte[] rec = t.Read(r);
+                    held.Add(string.Join("\t", key.Select(k => t.Value(t.Field(k), rec).Trim())));
+                }
+                int added = 0;
+                foreach (var row in src.Rows.Where(r => !r.Deleted))
+                {
+                    if (!held.Add(string.Join("\t", at.Select(i => row.Values[i].Trim())))) continue;
+                    byte[] rec = t.Blank();
+                    for (int i = 0; i < src.Fields.Count; i++)
+                    {
+                        var f = t.Field(src.Fields[i].Name);
+                        if (f != null) t.Put(f, rec, row.Values[i] ?? "", false);
+                    }
+                    t.Write(0, rec);
+                    added++;
+                }
+                return added;
+            }
+            finally
+            {
+                t.Release();
             }
         }
 
