@@ -479,7 +479,8 @@ namespace gardalio
         {
             if (Directory.Exists(Path.GetDirectoryName(txtDrstblInfo_SourceCsv.Text.Trim())))
             {
-                System.Diagnostics.Process.Start(Path.GetDirectoryName(txtDrstblInfo_SourceCsv.Text.Trim()));
+                // Mono 6 no longer hands a folder on to xdg-open itself, so it is named there (as in 006).
+                System.Diagnostics.Process.Start(Environment.OSVersion.Platform == PlatformID.Unix ? new System.Diagnostics.ProcessStartInfo("xdg-open", "\"" + Path.GetDirectoryName(txtDrstblInfo_SourceCsv.Text.Trim()) + "\"") : new System.Diagnostics.ProcessStartInfo(Path.GetDirectoryName(txtDrstblInfo_SourceCsv.Text.Trim())));
             }
         }
 
@@ -487,7 +488,7 @@ namespace gardalio
         {
             if (Directory.Exists(Path.GetDirectoryName(txtKHSourceDir.Text.Trim())))
             {
-                System.Diagnostics.Process.Start(Path.GetDirectoryName(txtKHSourceDir.Text.Trim()));
+                System.Diagnostics.Process.Start(Environment.OSVersion.Platform == PlatformID.Unix ? new System.Diagnostics.ProcessStartInfo("xdg-open", "\"" + Path.GetDirectoryName(txtKHSourceDir.Text.Trim()) + "\"") : new System.Diagnostics.ProcessStartInfo(Path.GetDirectoryName(txtKHSourceDir.Text.Trim())));
             }
         }
 
@@ -495,7 +496,7 @@ namespace gardalio
         {
             if (Directory.Exists(Path.GetDirectoryName(txtKHDestDir.Text.Trim())))
             {
-                System.Diagnostics.Process.Start(Path.GetDirectoryName(txtKHDestDir.Text.Trim()));
+                System.Diagnostics.Process.Start(Environment.OSVersion.Platform == PlatformID.Unix ? new System.Diagnostics.ProcessStartInfo("xdg-open", "\"" + Path.GetDirectoryName(txtKHDestDir.Text.Trim()) + "\"") : new System.Diagnostics.ProcessStartInfo(Path.GetDirectoryName(txtKHDestDir.Text.Trim())));
             }
         }
 
@@ -503,7 +504,7 @@ namespace gardalio
         {
             if (Directory.Exists(Path.GetDirectoryName(txtDrsDir.Text.Trim())))
             {
-                System.Diagnostics.Process.Start(Path.GetDirectoryName(txtDrsDir.Text.Trim()));
+                System.Diagnostics.Process.Start(Environment.OSVersion.Platform == PlatformID.Unix ? new System.Diagnostics.ProcessStartInfo("xdg-open", "\"" + Path.GetDirectoryName(txtDrsDir.Text.Trim()) + "\"") : new System.Diagnostics.ProcessStartInfo(Path.GetDirectoryName(txtDrsDir.Text.Trim())));
             }
         }
 
@@ -511,7 +512,7 @@ namespace gardalio
         {
             if (Directory.Exists(Path.GetDirectoryName(txtLogDir.Text.Trim())))
             {
-                System.Diagnostics.Process.Start(Path.GetDirectoryName(txtLogDir.Text.Trim()));
+                System.Diagnostics.Process.Start(Environment.OSVersion.Platform == PlatformID.Unix ? new System.Diagnostics.ProcessStartInfo("xdg-open", "\"" + Path.GetDirectoryName(txtLogDir.Text.Trim()) + "\"") : new System.Diagnostics.ProcessStartInfo(Path.GetDirectoryName(txtLogDir.Text.Trim())));
             }
         }
 
@@ -519,7 +520,7 @@ namespace gardalio
         {
             if (Directory.Exists(Path.GetDirectoryName(txtServerDrsDir.Text.Trim())))
             {
-                System.Diagnostics.Process.Start(Path.GetDirectoryName(txtServerDrsDir.Text.Trim()));
+                System.Diagnostics.Process.Start(Environment.OSVersion.Platform == PlatformID.Unix ? new System.Diagnostics.ProcessStartInfo("xdg-open", "\"" + Path.GetDirectoryName(txtServerDrsDir.Text.Trim()) + "\"") : new System.Diagnostics.ProcessStartInfo(Path.GetDirectoryName(txtServerDrsDir.Text.Trim())));
             }
         }
 

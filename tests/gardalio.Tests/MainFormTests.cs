@@ -31,6 +31,7 @@ namespace gardalio.Tests
         string Db => Path.Combine(tmp, "ora", "BRAINS.db");
         readonly List<string> said = new List<string>();
         readonly System.Windows.Forms.Timer answering = new System.Windows.Forms.Timer { Interval = 50 };
+        string folderChoice;
 
         public MainFormTests()
         {
@@ -98,6 +99,13 @@ namespace gardalio.Tests
                     {
                         said.Add((string)f.GetType().GetField("msgbox_text", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(f));
                         f.DialogResult = DialogResult.Yes;
+                    }
+                    // The folder dialog (Mono's DialogForm of a FolderBrowserDialog) is answered with folderChoice.
+                    foreach (Form f in Application.OpenForms.Cast<Form>().Where(f => f.GetType().Name == "DialogForm").ToList())
+                    {
+                        var dialog = (FolderBrowserDialog)f.GetType().GetField("owner", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(f);
+                        typeof(FolderBrowserDialog).GetField("selectedPath", BindingFlags.NonPublic | BindingFlags.Instance).SetValue(dialog, folderChoice);
+                        f.DialogResult = DialogResult.OK;
                     }
                 };
                 answering.Start();
@@ -250,6 +258,26 @@ namespace gardalio.Tests
             Assert.True(File.Exists(Path.Combine(KhDir, "kh02.dbf")));
             string log = File.ReadAllText(Directory.GetFiles(Path.Combine(tmp, "log")).Single(), Sjis);
             Assert.Contains("コマンドラインから実行のため、アプリを終了します。", log);
+        }
+
+        [Fact]
+        public void FolderPickers_FillTheirBoxes_AndTheOpenButtonsHandTheFolderToTheFileBrowser()
+        {
+            Save();
+            var form = Open();
+            folderChoice = Server;
+            Click(form, "btnOpenDialogKHDestDir");
+            Assert.Equal(Server, Ctl<TextBox>(form, "txtKHDestDir").Text);
+
+            string repo = Bin;
+            while (!File.Exists(Path.Combine(repo, "Enterprise.sln"))) repo = Path.GetDirectoryName(repo);
+            string log = Path.Combine(tmp, "xdg-open.log");
+            Environment.SetEnvironmentVariable("PATH", Path.Combine(repo, "stubs", "xdg-open") + ":" + Environment.GetEnvironmentVariable("PATH"));
+            Environment.SetEnvironmentVariable("XDG_OPEN_LOG", log);
+            Click(form, "btnOpenKHDestDir");
+            for (int i = 0; i < 50 && !File.Exists(log); i++) Thread.Sleep(50);
+            Assert.Equal(Path.GetDirectoryName(Server), File.ReadAllText(log).Trim());
+            form.Close();
         }
 
         [Fact]
