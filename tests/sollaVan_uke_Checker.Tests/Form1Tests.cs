@@ -103,11 +103,13 @@ namespace sollaVan_uke_Checker.Tests
             }
         }
 
+        /// <summary>The rows of a query on the work database, each as its values joined by "|".</summary>
+        string[] Lines(string sql) { return Query("sollaVan_uke_Checker.mdb", sql).Rows.Cast<DataRow>().Select(r => string.Join("|", r.ItemArray)).ToArray(); }
+
         /// <summary>行番号, 状態, コメントコード1, コメント文字データ1 of each edited line.</summary>
         string[] Edited()
         {
-            return Query("sollaVan_uke_Checker.mdb", "select 行番号, 状態, コメントコード1, コメント文字データ1 from uke_edit order by 行番号")
-                .Rows.Cast<DataRow>().Select(r => string.Join("|", r.ItemArray)).ToArray();
+            return Lines("select 行番号, 状態, コメントコード1, コメント文字データ1 from uke_edit order by 行番号");
         }
 
         static string[] Column(C1FlexGrid g, string heading)
@@ -145,8 +147,7 @@ namespace sollaVan_uke_Checker.Tests
             // without a comment, the 検査 line the master doesn't know and the 画像 line whose
             // comment follows as a CO line are left out; the CO line takes that line's code.
             Assert.Equal(new[] { "4|*|SI|40|140000610|810000001|算定日：２０２４年４月５日", "5|*|SI|40|140000710||", "6|*|SI|40|140000810|810000001|処置実施", "9|*|CO|70|170000410|810000001|右膝関節Ｘ－Ｐ（単純撮影）" },
-                Query("sollaVan_uke_Checker.mdb", "select 行番号, 状態, 識別, 診療識別, コード, コメントコード1, コメント文字データ1 from uke order by 行番号")
-                .Rows.Cast<DataRow>().Select(r => string.Join("|", r.ItemArray)).ToArray());
+                Lines("select 行番号, 状態, 識別, 診療識別, コード, コメントコード1, コメント文字データ1 from uke order by 行番号"));
         }
 
         [Fact]
@@ -169,16 +170,14 @@ namespace sollaVan_uke_Checker.Tests
             Master("insert into コメント (コメント, 分類, KU_DENCD, 診療コード, 開始日) values ('{351}部位:', '830', '830999999', '140000710', 20240601)");
             Read();
             Assert.Equal(new[] { "4|850|850100001|創傷処置（１００ｃｍ２未満）", "5|851|851100001|創傷処置（１００ｃｍ２以上５００ｃｍ２未満）", "6|820|820100001|熱傷処置（１００ｃｍ２未満）", "9|830|830100105|単純撮影（イ）の写真診断" },
-                Query("sollaVan_uke_Checker.mdb", "select 行番号, パターン, KU_DENCD, 名称 from uke_edit order by 行番号")
-                .Rows.Cast<DataRow>().Select(r => string.Join("|", r.ItemArray)).ToArray());
+                Lines("select 行番号, パターン, KU_DENCD, 名称 from uke_edit order by 行番号"));
 
             // A revision of the claim month replaces the older one: what it and later revisions
             // hold is known, the rest not (the 熱傷処置 line is left out; CO lines stay).
             Master("update コメント set 開始日 = 20240401 where 診療コード = '140000610'");
             Read();
             Assert.Equal(new[] { "4|850|850100001", "5|830|830999999", "9|830|830100105" },
-                Query("sollaVan_uke_Checker.mdb", "select 行番号, パターン, KU_DENCD from uke_edit order by 行番号")
-                .Rows.Cast<DataRow>().Select(r => string.Join("|", r.ItemArray)).ToArray());
+                Lines("select 行番号, パターン, KU_DENCD from uke_edit order by 行番号"));
         }
 
         [Fact]
