@@ -5,10 +5,8 @@
 // record, the person's MedicalSubsidies, PrescriptionInfo and SpecificHealthCheckupInfo). Reference
 // numbers that are registered are written back into the register. It also writes the readings of the
 // face-recognition card reader (card). Replies are written aside and moved into place, so a folder
-// watcher sees whole files; each request file is removed once answered.
-//
-//   mono OnLineSKTerminal.exe REQUESTFOLDER RESULTFOLDER REGISTER.xml   answers requests until stopped
-//   mono OnLineSKTerminal.exe card FOLDER REGISTER.xml INSUREDNUMBER    one card reading into FOLDER
+// watcher sees whole files; each request file is removed once answered. A host (the example, the
+// tests) starts it beside the library: Start answers until Stop, ReadCard writes one card reading.
 using System;
 using System.Collections.Generic;
 using System.IO;
@@ -38,28 +36,6 @@ namespace OnLineSKTerminal
             register.Load(registerFile);
         }
 
-        public static int Main(string[] args)
-        {
-            if (args.Length == 4 && args[0] == "card")
-            {
-                Console.WriteLine(new Terminal(null, null, args[2]).ReadCard(args[1], args[3]));
-                return 0;
-            }
-            if (args.Length == 3)
-            {
-                Terminal terminal = new Terminal(args[0], args[1], args[2]);
-                Console.WriteLine("answering the requests in " + args[0]);
-                while (true)
-                {
-                    terminal.AnswerPending();
-                    Thread.Sleep(200);
-                }
-            }
-            Console.Error.WriteLine("usage: OnLineSKTerminal.exe REQUESTFOLDER RESULTFOLDER REGISTER.xml\n"
-                                  + "       OnLineSKTerminal.exe card FOLDER REGISTER.xml INSUREDNUMBER");
-            return 1;
-        }
-
         /// <summary>Answers the requests as they come, on a thread of its own, until Stop.</summary>
         public void Start()
         {
@@ -86,9 +62,8 @@ namespace OnLineSKTerminal
         }
 
         /// <summary>Answers every whole request file in the request folder, oldest first.</summary>
-        public int AnswerPending()
+        private void AnswerPending()
         {
-            int answered = 0;
             foreach (FileInfo fi in new DirectoryInfo(requestFolder).GetFiles("*.xml").OrderBy(f => f.LastWriteTime))
             {
                 // A request is taken once it has rested a moment, as the terminal sends it on.
@@ -110,9 +85,7 @@ namespace OnLineSKTerminal
                     Answer(fi.Name, request);
                 }
                 fi.Delete();
-                answered++;
             }
-            return answered;
         }
 
         /// <summary>
