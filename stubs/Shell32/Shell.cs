@@ -1,7 +1,7 @@
 // Stand-in for the Windows shell's automation objects (the Shell32 interop; ProgId "Shell.Application")
 // as far as the callers use them to unpack zip files: Shell.NameSpace gives the Folder of a folder or of
-// a zip file, Folder.Items its top-level items, Folder.CopyHere copies items (from a zip: unpacks them)
-// into the folder, replacing what is there. The zip files are read with System.IO.Compression; entry
+// a zip file, Folder.Items its top-level items, Folder.CopyHere unpacks a zip's items into the folder,
+// replacing what is there. The zip files are read with System.IO.Compression; entry
 // names without the UTF-8 flag are in code page 932, as Windows writes them.
 using System;
 using System.Collections;
@@ -45,12 +45,11 @@ namespace Shell32
             }
         }
 
-        /// <summary>Copies vItem (a FolderItems, a FolderItem or a path) into this folder. vOptions
-        /// (the shell's dialog flags) asks nothing here: what is there is replaced.</summary>
+        /// <summary>Unpacks vItem (the FolderItems of a zip) into this folder. vOptions (the shell's
+        /// dialog flags) asks nothing here: what is there is replaced.</summary>
         public void CopyHere(object vItem, object vOptions = null)
         {
-            IEnumerable items = vItem as FolderItems ?? (IEnumerable)new[] { vItem as FolderItem ?? new FolderItem(Convert.ToString(vItem), null, null) };
-            foreach (FolderItem item in items) item.CopyTo(path);
+            foreach (FolderItem item in (FolderItems)vItem) item.CopyTo(path);
         }
     }
 
@@ -91,38 +90,21 @@ namespace Shell32
             this.entry = entry;
         }
 
-        public string Name
-        {
-            get { return System.IO.Path.GetFileName(Path); }
-        }
-
         public string Path { get; private set; }
 
+        /// <summary>Unpacks this zip entry (or folder entry, with what it holds) into folder.</summary>
         internal void CopyTo(string folder)
         {
-            string target = System.IO.Path.Combine(folder, Name);
-            if (zipPath != null)
+            using (ZipArchive zip = OpenZip(zipPath))
             {
-                using (ZipArchive zip = OpenZip(zipPath))
+                foreach (ZipArchiveEntry e in zip.Entries)
                 {
-                    foreach (ZipArchiveEntry e in zip.Entries)
-                    {
-                        string name = EntryName(e);
-                        if (name != entry && !name.StartsWith(entry + "/")) continue;
-                        string to = System.IO.Path.Combine(folder, name.Replace('/', System.IO.Path.DirectorySeparatorChar));
-                        Directory.CreateDirectory(name.EndsWith("/") ? to : System.IO.Path.GetDirectoryName(to));
-                        if (!name.EndsWith("/")) e.ExtractToFile(to, true);
-                    }
+                    string name = EntryName(e);
+                    if (name != entry && !name.StartsWith(entry + "/")) continue;
+                    string to = System.IO.Path.Combine(folder, name.Replace('/', System.IO.Path.DirectorySeparatorChar));
+                    Directory.CreateDirectory(name.EndsWith("/") ? to : System.IO.Path.GetDirectoryName(to));
+                    if (!name.EndsWith("/")) e.ExtractToFile(to, true);
                 }
-            }
-            else if (Directory.Exists(Path))
-            {
-                Directory.CreateDirectory(target);
-                foreach (string p in Directory.GetFileSystemEntries(Path)) new FolderItem(p, null, null).CopyTo(target);
-            }
-            else
-            {
-                File.Copy(Path, target, true);
             }
         }
 
