@@ -247,10 +247,9 @@ namespace SBLBase
             sum = R4SHA5NYU((double)sum);
         }
 
-        /// <summary>Count, points billed and drug amount in yen (points a time of the rows) in decimals.</summary>
-        public void SBL_COUNT_SUM_LC_DECIMAL2(int loc, uint[] lcs, int kind, int PtKiteKbn, int HosyuKbn, int Hks, int KouhiKbn, int SinKbn, int Kikan, out int count, out decimal sum, out decimal sum2)
+        /// <summary>CountSum's count of the rows; sum their master points times the times, sum2 their points billed, in decimals.</summary>
+        private void CountSumDecimal(List<int> rows, int kind, out int count, out decimal sum, out decimal sum2)
         {
-            List<int> rows = Find(loc, h => HasAnyLogic(h, lcs), PtKiteKbn, HosyuKbn, Hks, KouhiKbn, SinKbn, Kikan, 0, 0);
             double s;
             CountSum(rows, kind, out count, out s);
             sum = 0;
@@ -262,19 +261,16 @@ namespace SBLBase
             }
         }
 
+        /// <summary>Count, points billed and drug amount in yen (points a time of the rows) in decimals.</summary>
+        public void SBL_COUNT_SUM_LC_DECIMAL2(int loc, uint[] lcs, int kind, int PtKiteKbn, int HosyuKbn, int Hks, int KouhiKbn, int SinKbn, int Kikan, out int count, out decimal sum, out decimal sum2)
+        {
+            CountSumDecimal(Find(loc, h => HasAnyLogic(h, lcs), PtKiteKbn, HosyuKbn, Hks, KouhiKbn, SinKbn, Kikan, 0, 0), kind, out count, out sum, out sum2);
+        }
+
         /// <summary>As SBL_COUNT_SUM_LC_DECIMAL2 over rows whose order has one of the codes (ids, ncodes).</summary>
         public void SBL_COUNT_SUM_LC_DECIMAL_SAMEPARENT(int loc, uint[] lcs, int[] ids, int[] ncodes, int kind, int PtKiteKbn, int HosyuKbn, int Hks, int KouhiKbn, int SinKbn, int Kikan, out int count, out decimal sum, out decimal sum2)
         {
-            List<int> rows = Find(loc, h => HasAnyLogic(h, lcs) && InList(ids, h.OYA_ID3()) && InList(ncodes, h.OYA_NCODE()), PtKiteKbn, HosyuKbn, Hks, KouhiKbn, SinKbn, Kikan, 0, 0);
-            double s;
-            CountSum(rows, kind, out count, out s);
-            sum = 0;
-            sum2 = 0;
-            foreach (int i in rows)
-            {
-                sum += (decimal)hoken[i].MASTER_TEN_D() * (decimal)Math.Max(hoken[i].id_13, 1);
-                sum2 += (decimal)hoken[i].id_sum;
-            }
+            CountSumDecimal(Find(loc, h => HasAnyLogic(h, lcs) && InList(ids, h.OYA_ID3()) && InList(ncodes, h.OYA_NCODE()), PtKiteKbn, HosyuKbn, Hks, KouhiKbn, SinKbn, Kikan, 0, 0), kind, out count, out sum, out sum2);
         }
 
         /// <summary>
