@@ -59,7 +59,7 @@ namespace SailBoatLib
             foreach (object o in made)
             {
                 claim.Phase = (short)Call(o, "SBPhase");
-                RunOver(phAlgo, o, (uint[])Call(o, "GetLogicsHP"), null);
+                RunOver(phAlgo, o, (uint[])Call(o, "GetLogicsHP"));
             }
             for (int k = 0; k < claim.Deferred.Count; k++)
             {
@@ -72,7 +72,7 @@ namespace SailBoatLib
             }
         }
 
-        private void RunOver(int phAlgo, object logic, uint[] numbers, object unused)
+        private void RunOver(int phAlgo, object logic, uint[] numbers)
         {
             SBClaim claim = Claim(phAlgo);
             List<uint> mine = new List<uint>(numbers);
@@ -368,7 +368,6 @@ namespace SailBoatLib
         {
             if (hoFlag == 0) return;
             SBClaim c = C(phAlgo);
-            int oya = c.Rows[rec].oya < 0 ? rec : c.Rows[rec].oya;
             int to = 0;
             InsertKo2(phAlgo, ref rec, ref to, logic, id3, (int)ncode, 0);
             CHoken k = c.Rows[to];
