@@ -59,7 +59,6 @@ namespace SailBoatLib
         public DateTime Birth = new DateTime(1960, 1, 1);
         /// <summary>The patient's number (pidnum of the DRS tables), on every row as person_no.</summary>
         public uint PersonNo;
-        public int Sex = 1;
         /// <summary>Care level (HokenDefined.YOUSHIEN_1 ... YOUKAIGO_5 values).</summary>
         public int Youkaigo;
         public List<string> Errors = new List<string>();
@@ -95,8 +94,6 @@ namespace SailBoatLib
         public bool IsUnder(int i, int loc) { return Rows[i].oya == loc; }
 
         public bool IsKouhi(int hoken) { return hoken >= 0 && hoken < Hokens.Count && Hokens[hoken].kind == 2; }
-
-        public SBHokenInfo HokenOf(CHoken h) { return h.hoken >= 0 && h.hoken < Hokens.Count ? Hokens[h.hoken] : null; }
 
         /// <summary>A new row for the item (id3, ncode) on the visit and date of like, taking the item's logics.</summary>
         public CHoken NewRow(CHoken like, int id3, int ncode, int oya)
@@ -160,7 +157,7 @@ namespace SailBoatLib
 
         /// <summary>
         /// Builds a claim from lines of words (key=value; # starts a comment):
-        ///   patient birth=1950-04-01 sex=1 kaigo=23 id=1
+        ///   patient birth=1950-04-01 kaigo=23 id=1
         ///   hoken houbetsu=1 kind=1 logics=10075
         ///   master 2 1060 ten=75,80 name=再診料 logics=1060 dencd=112007410 kcode=... kusuri=... kind=...
         ///   kaigosc 131111 units=816
@@ -196,7 +193,6 @@ namespace SailBoatLib
                 {
                     case "patient":
                         if (kv.ContainsKey("birth")) c.Birth = Date(kv["birth"]);
-                        c.Sex = Int(kv, "sex", 1);
                         c.Youkaigo = Int(kv, "kaigo", 0);
                         c.PersonNo = (uint)Int(kv, "id", 0);
                         break;
