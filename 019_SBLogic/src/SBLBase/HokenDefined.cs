@@ -71,7 +71,7 @@ namespace SBLBase
         }
         public static readonly HBool TRUE = new HBool(true), FALSE = new HBool(false);
         public const int NOT_EXIST = -1;
-        public const int IDYES = 6, IDNO = 7, IDRETRY = 4, IDCANCEL = 2;
+        public const int IDYES = 6, IDRETRY = 4;
 
         // ---- results of a logic on a row ----
         public const int HO_YUKOU = 1, HO_MUKOU = 2, HO_YUMU_MA = 3, HO_HYOUKA = 4;
