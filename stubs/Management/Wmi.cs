@@ -1,8 +1,8 @@
 // Stand-in for System.Management's WMI queries, which Mono does not implement (they throw
 // NotImplementedException). Answers the one class its callers ask for, from this machine's network
 // interfaces: "Select * From Win32_NetworkAdapterConfiguration [Where IPEnabled = True]" gives one
-// object per adapter (loopback excluded) with its IPv4 addresses in IPAddress and their masks in
-// IPSubnet, both string[] as WMI gives them; IPEnabled is true when the adapter has an address.
+// object per adapter (loopback excluded; with the condition, only those that have an IPv4 address)
+// with its IPv4 addresses in IPAddress and their masks in IPSubnet, both string[] as WMI gives them.
 using System.Collections;
 using System.Collections.Generic;
 using System.Linq;
@@ -33,11 +33,8 @@ namespace System.Management
                 var v4 = nic.GetIPProperties().UnicastAddresses.Where(a => a.Address.AddressFamily == AddressFamily.InterNetwork).ToList();
                 if (enabledOnly && v4.Count == 0) continue;
                 var o = new ManagementObject();
-                o.Properties.Set("Description", nic.Description);
-                o.Properties.Set("IPEnabled", v4.Count != 0);
                 o.Properties.Set("IPAddress", v4.Count == 0 ? null : v4.Select(a => a.Address.ToString()).ToArray());
                 o.Properties.Set("IPSubnet", v4.Count == 0 ? null : v4.Select(a => a.IPv4Mask == null ? "" : a.IPv4Mask.ToString()).ToArray());
-                o.Properties.Set("MACAddress", nic.GetPhysicalAddress().ToString());
                 list.Add(o);
             }
             return new ManagementObjectCollection(list);
@@ -52,8 +49,6 @@ namespace System.Management
         {
             this.items = items;
         }
-
-        public int Count { get { return items.Count; } }
 
         public IEnumerator GetEnumerator()
         {
@@ -77,7 +72,7 @@ namespace System.Management
 
         internal void Set(string name, object value)
         {
-            props[name] = new PropertyData(name, value);
+            props[name] = new PropertyData(value);
         }
 
         public PropertyData this[string propertyName]
@@ -93,13 +88,11 @@ namespace System.Management
 
     public class PropertyData
     {
-        internal PropertyData(string name, object value)
+        internal PropertyData(object value)
         {
-            Name = name;
             Value = value;
         }
 
-        public string Name { get; }
         public object Value { get; }
     }
 
