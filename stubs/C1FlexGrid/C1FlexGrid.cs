@@ -68,7 +68,7 @@ namespace C1.Win.C1FlexGrid
             }
         }
 
-        /// <summary>A DataTable, DataView or DataSet (its first table); null unbinds.</summary>
+        /// <summary>A DataTable; null unbinds.</summary>
         public new object DataSource
         {
             get { return _dataSource; }
@@ -81,13 +81,11 @@ namespace C1.Win.C1FlexGrid
             DataTable table = null;
             if (dataSource is DataSet)
             {
-                DataSet ds = (DataSet)dataSource;
-                table = string.IsNullOrEmpty(dataMember) ? (ds.Tables.Count > 0 ? ds.Tables[0] : null) : ds.Tables[dataMember];
-                if (table == null && !string.IsNullOrEmpty(dataMember)) throw new ArgumentException("Cannot find the table " + dataMember + ".");
+                table = ((DataSet)dataSource).Tables[dataMember];
+                if (table == null) throw new ArgumentException("Cannot find the table " + dataMember + ".");
             }
-            else if (dataSource is DataView) table = ((DataView)dataSource).ToTable();
             else if (dataSource is DataTable) table = (DataTable)dataSource;
-            else if (dataSource != null) throw new ArgumentException("The data source must be a DataTable, DataView or DataSet.");
+            else if (dataSource != null) throw new ArgumentException("The data source must be a DataTable or DataSet.");
 
             _cells.Clear();
             if (table == null)
