@@ -35,7 +35,6 @@ Module PELSANIAMAIN
         Get
             If _localXMLPath = "" Then
                 Dim torvilio As String
-                Dim current As String = Directory.GetCurrentDirectory()
                 torvilio = CurrentDrive()
                 _localXMLPath = torvilio & "\torvilio\WIN3\" & "RunMaspatchList.xml"
             End If
@@ -329,7 +328,6 @@ Module PELSANIAMAIN
         Dim xnList As System.Xml.XmlNodeList
 
         Dim torvilio As String
-        Dim current As String = Directory.GetCurrentDirectory()
         ' Same drive rule as LocalXMLPath, so the spreadsheets sit in the list's folder.
         torvilio = CurrentDrive()
         ' A missing or malformed list file shows a message, and End stops the whole process at
