@@ -136,6 +136,17 @@ namespace DataAccessStandIn
         public virtual string ServerVersion { get { return ""; } }
         public abstract void Dispose();
 
+        /// <summary>An empty TABLES schema rowset, for Tables to fill.</summary>
+        protected static DataTable NewTablesSchema()
+        {
+            var t = new DataTable("Tables");
+            foreach (var c in new[] { "TABLE_CATALOG", "TABLE_SCHEMA", "TABLE_NAME", "TABLE_TYPE", "DESCRIPTION" })
+                t.Columns.Add(c, typeof(string));
+            t.Columns.Add("DATE_CREATED", typeof(DateTime));
+            t.Columns.Add("DATE_MODIFIED", typeof(DateTime));
+            return t;
+        }
+
         public static Store Open(ConnectionInfo info)
         {
             switch (info.Kind)
@@ -336,11 +347,7 @@ namespace DataAccessStandIn
 
         public override DataTable Tables(object[] restrictions)
         {
-            var t = new DataTable("Tables");
-            foreach (var c in new[] { "TABLE_CATALOG", "TABLE_SCHEMA", "TABLE_NAME", "TABLE_TYPE", "DESCRIPTION" })
-                t.Columns.Add(c, typeof(string));
-            t.Columns.Add("DATE_CREATED", typeof(DateTime));
-            t.Columns.Add("DATE_MODIFIED", typeof(DateTime));
+            var t = NewTablesSchema();
             bool oracle = _dialect == SqlDialect.Oracle;
             string schema = oracle ? RawQuery("select USER from DUAL").Rows[0][0].ToString() : null;
             foreach (DataRow m in RawQuery("select type, name from sqlite_master where type in ('table', 'view') order by upper(name)").Rows)
@@ -565,11 +572,7 @@ CREATE TEMP VIEW USER_TRIGGERS AS SELECT TRIGGER_NAME, TABLE_NAME FROM ALL_TRIGG
 
         public override DataTable Tables(object[] restrictions)
         {
-            var t = new DataTable("Tables");
-            foreach (var c in new[] { "TABLE_CATALOG", "TABLE_SCHEMA", "TABLE_NAME", "TABLE_TYPE", "DESCRIPTION" })
-                t.Columns.Add(c, typeof(string));
-            t.Columns.Add("DATE_CREATED", typeof(DateTime));
-            t.Columns.Add("DATE_MODIFIED", typeof(DateTime));
+            var t = NewTablesSchema();
             foreach (string sheet in _order.OrderBy(s => s, StringComparer.OrdinalIgnoreCase))
             {
                 // Names with other than letters, digits and underscores come back quoted.
