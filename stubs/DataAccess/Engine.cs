@@ -102,23 +102,7 @@ namespace DataAccessStandIn
         public static string Local(string path)
         {
             if (string.IsNullOrEmpty(path) || Path.DirectorySeparatorChar == '\\') return path;
-            string p = path.Replace('\\', '/');
-            if (File.Exists(p) || Directory.Exists(p)) return p;
-            bool rooted = p.StartsWith("/");
-            string[] parts = p.Split(new[] { '/' }, StringSplitOptions.RemoveEmptyEntries);
-            string cur = rooted ? "/" : ".";
-            for (int i = 0; i < parts.Length; i++)
-            {
-                string next = Path.Combine(cur, parts[i]);
-                if (!File.Exists(next) && !Directory.Exists(next) && Directory.Exists(cur))
-                {
-                    string found = Directory.EnumerateFileSystemEntries(cur)
-                        .FirstOrDefault(e => string.Equals(Path.GetFileName(e), parts[i], StringComparison.OrdinalIgnoreCase));
-                    if (found != null) next = found;
-                }
-                cur = next;
-            }
-            return rooted ? cur : (cur.StartsWith("./") ? cur.Substring(2) : cur);
+            return PantbLib.PathMap.MatchCase(Path.GetFullPath(path.Replace('\\', '/')));
         }
     }
 

@@ -522,7 +522,7 @@ namespace PantbLib
     /// ("#define dir\*.dbf" or "#define dir\name.dbf"), else the working folder; an index beside its
     /// table. Backslashes are taken as folder separators and letter case is matched to the files there.
     /// </summary>
-    static class PathMap
+    public static class PathMap
     {
         public static string Table(string name)
         {
