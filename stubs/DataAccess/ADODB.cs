@@ -92,7 +92,6 @@ namespace ADODB
         }
 
         public void CommitTrans() { Store.Commit(); }
-        public void RollbackTrans() { Store.Rollback(); }
     }
 
     [ProgId("ADODB.Recordset")]
