@@ -41,7 +41,6 @@ namespace DataAccessStandIn
 
         public override string Database { get { return ""; } }
         public override string DataSource { get { return Part(i => i.DataSource); } }
-        public string Provider { get { return Part(i => i.Provider); } }
 
         string Part(Func<ConnectionInfo, string> part)
         {

@@ -29,7 +29,6 @@ namespace System.Data.OleDb
 
         public new OleDbCommand CreateCommand() { return (OleDbCommand)base.CreateCommand(); }
         public new OleDbTransaction BeginTransaction() { return (OleDbTransaction)base.BeginTransaction(); }
-        public new OleDbTransaction BeginTransaction(IsolationLevel isolationLevel) { return (OleDbTransaction)base.BeginTransaction(isolationLevel); }
 
         public DataTable GetOleDbSchemaTable(Guid schema, object[] restrictions)
         {
@@ -40,7 +39,6 @@ namespace System.Data.OleDb
 
     internal sealed class OleDbTransaction : StandInTransaction
     {
-        public new OleDbConnection Connection { get { return (OleDbConnection)DbConnection; } }
     }
 
     internal sealed class OleDbCommand : StandInCommand
@@ -60,7 +58,6 @@ namespace System.Data.OleDb
         public new OleDbTransaction Transaction { get { return (OleDbTransaction)DbTransaction; } set { DbTransaction = value; } }
         public new OleDbParameterCollection Parameters { get { return (OleDbParameterCollection)DbParameterCollection; } }
         public new OleDbDataReader ExecuteReader() { return (OleDbDataReader)base.ExecuteReader(); }
-        public new OleDbDataReader ExecuteReader(CommandBehavior behavior) { return (OleDbDataReader)base.ExecuteReader(behavior); }
     }
 
     internal sealed class OleDbDataReader : StandInDataReader
@@ -89,14 +86,10 @@ namespace System.Data.OleDb
         public OleDbParameter Add(OleDbParameter value) { base.Add(value); return value; }
         public OleDbParameter Add(string parameterName, OleDbType oleDbType) { return Add(new OleDbParameter(parameterName, oleDbType)); }
         public OleDbParameter AddWithValue(string parameterName, object value) { return Add(new OleDbParameter(parameterName, value)); }
-        public new OleDbParameter this[int index] { get { return (OleDbParameter)GetParameter(index); } set { SetParameter(index, value); } }
-        public new OleDbParameter this[string parameterName] { get { return (OleDbParameter)GetParameter(parameterName); } set { SetParameter(parameterName, value); } }
     }
 
     internal sealed class OleDbDataAdapter : StandInDataAdapter
     {
-        public OleDbDataAdapter() { }
-        public OleDbDataAdapter(OleDbCommand selectCommand) { SelectCommand = selectCommand; }
         public OleDbDataAdapter(string selectCommandText, OleDbConnection selectConnection)
         {
             SelectCommand = new OleDbCommand(selectCommandText, selectConnection);

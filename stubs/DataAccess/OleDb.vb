@@ -37,10 +37,6 @@ Namespace Global.System.Data.OleDb
             Return DirectCast(MyBase.CreateCommand(), OleDbCommand)
         End Function
 
-        Public Shadows Function BeginTransaction() As OleDbTransaction
-            Return DirectCast(MyBase.BeginTransaction(), OleDbTransaction)
-        End Function
-
         Public Function GetOleDbSchemaTable(schema As Guid, restrictions As Object()) As DataTable
             If schema <> OleDbSchemaGuid.Tables Then Throw New NotSupportedException("Only OleDbSchemaGuid.Tables is supported by this stand-in.")
             Return GetTablesSchema(restrictions)
@@ -49,22 +45,12 @@ Namespace Global.System.Data.OleDb
 
     Public NotInheritable Class OleDbTransaction
         Inherits StandInTransaction
-
-        Public Shadows ReadOnly Property Connection As OleDbConnection
-            Get
-                Return DirectCast(DbConnection, OleDbConnection)
-            End Get
-        End Property
     End Class
 
     Public NotInheritable Class OleDbCommand
         Inherits StandInCommand
 
         Public Sub New()
-        End Sub
-
-        Public Sub New(cmdText As String)
-            CommandText = cmdText
         End Sub
 
         Public Sub New(cmdText As String, connection As OleDbConnection)
@@ -90,15 +76,6 @@ Namespace Global.System.Data.OleDb
             End Get
             Set(value As OleDbConnection)
                 DbConnection = value
-            End Set
-        End Property
-
-        Public Shadows Property Transaction As OleDbTransaction
-            Get
-                Return DirectCast(DbTransaction, OleDbTransaction)
-            End Get
-            Set(value As OleDbTransaction)
-                DbTransaction = value
             End Set
         End Property
 
