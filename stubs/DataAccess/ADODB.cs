@@ -7,7 +7,6 @@
 namespace ADODB
 {
     using System;
-    using System.Collections;
     using System.Collections.Generic;
     using System.Data;
     using System.Linq;
@@ -46,9 +45,6 @@ namespace ADODB
         Store _store;
 
         public CursorLocationEnum CursorLocation { get; set; } = CursorLocationEnum.adUseServer;
-        public string ConnectionString { get; set; } = "";
-        /// <summary>0 closed, 1 open (ObjectStateEnum).</summary>
-        public int State { get { return _store == null ? 0 : 1; } }
 
         internal Store Store
         {
@@ -62,8 +58,7 @@ namespace ADODB
         public void Open(string ConnectionString = "", string UserID = "", string Password = "", int Options = -1)
         {
             if (_store != null) throw new AdoException("Operation is not allowed when the object is open.");
-            if (!string.IsNullOrEmpty(ConnectionString)) this.ConnectionString = ConnectionString;
-            _store = Store.Open(ConnectionInfo.Parse(this.ConnectionString));
+            _store = Store.Open(ConnectionInfo.Parse(ConnectionString));
         }
 
         public void Close()
@@ -102,7 +97,6 @@ namespace ADODB
         static readonly Regex LeadingSelect = new Regex(@"^\s*SELECT\s", RegexOptions.IgnoreCase);
 
         Connection _cn;
-        bool _ownConnection;
         DataTable _rows;
         string _table;
         int _pos;
@@ -115,8 +109,6 @@ namespace ADODB
         public CursorTypeEnum CursorType { get; set; } = CursorTypeEnum.adOpenUnspecified;
         public LockTypeEnum LockType { get; set; } = LockTypeEnum.adLockUnspecified;
         public object ActiveConnection { get; set; }
-        /// <summary>0 closed, 1 open (ObjectStateEnum).</summary>
-        public int State { get { return _rows == null ? 0 : 1; } }
 
         public void Open(object Source = null, object ActiveConnection = null,
             CursorTypeEnum CursorType = CursorTypeEnum.adOpenUnspecified, LockTypeEnum LockType = LockTypeEnum.adLockUnspecified, int Options = -1)
@@ -127,12 +119,6 @@ namespace ADODB
             if (CursorType != CursorTypeEnum.adOpenUnspecified) this.CursorType = CursorType;
             if (LockType != LockTypeEnum.adLockUnspecified) this.LockType = LockType;
             _cn = this.ActiveConnection as Connection;
-            if (_cn == null && this.ActiveConnection is string)
-            {
-                _cn = new Connection();
-                _cn.Open((string)this.ActiveConnection);
-                _ownConnection = true;
-            }
             if (_cn == null) throw new AdoException("The connection cannot be used to perform this operation. It is either closed or invalid in this context.");
             string sql = Convert.ToString(this.Source);
             var store = _cn.Store;
@@ -162,7 +148,6 @@ namespace ADODB
             Live();
             _rows = null;
             _fields = null;
-            if (_ownConnection) { _cn.Close(); _ownConnection = false; }
             _cn = null;
         }
 
@@ -174,7 +159,6 @@ namespace ADODB
 
         public bool BOF { get { return Live().Rows.Count == 0 || _pos < 0; } }
         public bool EOF { get { return Live().Rows.Count == 0 || _pos >= _rows.Rows.Count; } }
-        public int RecordCount { get { return Live().Rows.Count - _deleted.Count; } }
 
         public Fields Fields
         {
@@ -291,7 +275,7 @@ namespace ADODB
         }
     }
 
-    public class Fields : IEnumerable
+    public class Fields
     {
         readonly Recordset _rs;
         internal Fields(Recordset rs) { _rs = rs; }
@@ -319,11 +303,6 @@ namespace ADODB
             {
                 this[Index].Value = value == null ? DBNull.Value : value.Value;
             }
-        }
-
-        public IEnumerator GetEnumerator()
-        {
-            return _rs.Names.Select(n => new Field(_rs, n)).ToList().GetEnumerator();
         }
     }
 
