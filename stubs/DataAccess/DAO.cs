@@ -116,12 +116,9 @@ namespace DAO
             get
             {
                 var names = Names;
-                string name = Item is string ? names.FirstOrDefault(n => string.Equals(n, (string)Item, StringComparison.OrdinalIgnoreCase))
-                    : Convert.ToInt32(Item) >= 0 && Convert.ToInt32(Item) < names.Count ? names[Convert.ToInt32(Item)] : null;
-                if (name == null) throw new IndexOutOfRangeException("Item not found in this collection.");
-                var index = new Index(name);
-                index.Fields.Names.AddRange(_table.Db.Query("select name from pragma_index_info(@p0) order by seqno", name));
-                return index;
+                int i = Convert.ToInt32(Item);
+                if (i < 0 || i >= names.Count) throw new IndexOutOfRangeException("Item not found in this collection.");
+                return new Index(names[i]);
             }
         }
 
@@ -132,13 +129,11 @@ namespace DAO
             if (index.Fields.Names.Count == 0) throw new InvalidOperationException("No field defined -- cannot append Index.");
             using (var cmd = _table.Db.Connection.CreateCommand())
             {
-                cmd.CommandText = "CREATE INDEX " + Quote(index.Name) + " ON " + Quote(_table.Name)
-                    + " (" + string.Join(", ", index.Fields.Names.Select(Quote)) + ")";
+                cmd.CommandText = "CREATE INDEX " + SqliteStore.Quote(index.Name) + " ON " + SqliteStore.Quote(_table.Name)
+                    + " (" + string.Join(", ", index.Fields.Names.Select(SqliteStore.Quote)) + ")";
                 cmd.ExecuteNonQuery();
             }
         }
-
-        static string Quote(string name) { return "\"" + name.Replace("\"", "\"\"") + "\""; }
     }
 
     public class Index
@@ -154,7 +149,6 @@ namespace DAO
     public class IndexFields
     {
         internal readonly List<string> Names = new List<string>();
-        public int Count { get { return Names.Count; } }
         public void Append(object Object) { Names.Add(((Field)Object).Name); }
     }
 
