@@ -15,11 +15,6 @@ namespace Scripting
         private readonly Dictionary<object, LinkedListNode<KeyValuePair<object, object>>> index = new Dictionary<object, LinkedListNode<KeyValuePair<object, object>>>();
         private readonly LinkedList<KeyValuePair<object, object>> items = new LinkedList<KeyValuePair<object, object>>();
 
-        public int Count
-        {
-            get { return items.Count; }
-        }
-
         public object this[object Key]
         {
             get
