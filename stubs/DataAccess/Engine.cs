@@ -102,23 +102,7 @@ namespace DataAccessStandIn
         public static string Local(string path)
         {
             if (string.IsNullOrEmpty(path) || Path.DirectorySeparatorChar == '\\') return path;
-            string p = path.Replace('\\', '/');
-            if (File.Exists(p) || Directory.Exists(p)) return p;
-            bool rooted = p.StartsWith("/");
-            string[] parts = p.Split(new[] { '/' }, StringSplitOptions.RemoveEmptyEntries);
-            string cur = rooted ? "/" : ".";
-            for (int i = 0; i < parts.Length; i++)
-            {
-                string next = Path.Combine(cur, parts[i]);
-                if (!File.Exists(next) && !Directory.Exists(next) && Directory.Exists(cur))
-                {
-                    string found = Directory.EnumerateFileSystemEntries(cur)
-                        .FirstOrDefault(e => string.Equals(Path.GetFileName(e), parts[i], StringComparison.OrdinalIgnoreCase));
-                    if (found != null) next = found;
-                }
-                cur = next;
-            }
-            return rooted ? cur : (cur.StartsWith("./") ? cur.Substring(2) : cur);
+            return PantbLib.PathMap.MatchCase(Path.GetFullPath(path.Replace('\\', '/')));
         }
     }
 
@@ -135,6 +119,17 @@ namespace DataAccessStandIn
         public virtual void Rollback() { }
         public virtual string ServerVersion { get { return ""; } }
         public abstract void Dispose();
+
+        /// <summary>An empty TABLES schema rowset, for Tables to fill.</summary>
+        protected static DataTable NewTablesSchema()
+        {
+            var t = new DataTable("Tables");
+            foreach (var c in new[] { "TABLE_CATALOG", "TABLE_SCHEMA", "TABLE_NAME", "TABLE_TYPE", "DESCRIPTION" })
+                t.Columns.Add(c, typeof(string));
+            t.Columns.Add("DATE_CREATED", typeof(DateTime));
+            t.Columns.Add("DATE_MODIFIED", typeof(DateTime));
+            return t;
+        }
 
         public static Store Open(ConnectionInfo info)
         {
@@ -336,11 +331,7 @@ namespace DataAccessStandIn
 
         public override DataTable Tables(object[] restrictions)
         {
-            var t = new DataTable("Tables");
-            foreach (var c in new[] { "TABLE_CATALOG", "TABLE_SCHEMA", "TABLE_NAME", "TABLE_TYPE", "DESCRIPTION" })
-                t.Columns.Add(c, typeof(string));
-            t.Columns.Add("DATE_CREATED", typeof(DateTime));
-            t.Columns.Add("DATE_MODIFIED", typeof(DateTime));
+            var t = NewTablesSchema();
             bool oracle = _dialect == SqlDialect.Oracle;
             string schema = oracle ? RawQuery("select USER from DUAL").Rows[0][0].ToString() : null;
             foreach (DataRow m in RawQuery("select type, name from sqlite_master where type in ('table', 'view') order by upper(name)").Rows)
@@ -565,11 +556,7 @@ CREATE TEMP VIEW USER_TRIGGERS AS SELECT TRIGGER_NAME, TABLE_NAME FROM ALL_TRIGG
 
         public override DataTable Tables(object[] restrictions)
         {
-            var t = new DataTable("Tables");
-            foreach (var c in new[] { "TABLE_CATALOG", "TABLE_SCHEMA", "TABLE_NAME", "TABLE_TYPE", "DESCRIPTION" })
-                t.Columns.Add(c, typeof(string));
-            t.Columns.Add("DATE_CREATED", typeof(DateTime));
-            t.Columns.Add("DATE_MODIFIED", typeof(DateTime));
+            var t = NewTablesSchema();
             foreach (string sheet in _order.OrderBy(s => s, StringComparer.OrdinalIgnoreCase))
             {
                 // Names with other than letters, digits and underscores come back quoted.
