@@ -275,6 +275,7 @@ namespace BRAINSファイル更新
                         dgvHistory.DefaultCellStyle.ForeColor = Color.White;
                         dgvHistory.DefaultCellStyle.BackColor = Color.LightSlateGray;
                         dgvHistory.DefaultCellStyle.SelectionBackColor = Color.IndianRed;
+                        foreach (DataGridViewRow row in dgvHistory.Rows) row.Height = dgvHistory.DefaultCellStyle.Font.Height + 8;   // fits the rows to the font
 
                         // The array has at least one element here, so row 0 exists.
                         dgvHistory.Rows[0].Selected = true;
@@ -487,6 +488,7 @@ namespace BRAINSファイル更新
                         dgvSubkey.DefaultCellStyle.ForeColor = Color.White;
                         dgvSubkey.DefaultCellStyle.BackColor = Color.LightSlateGray;
                         dgvSubkey.DefaultCellStyle.SelectionBackColor = Color.IndianRed;
+                        foreach (DataGridViewRow row in dgvSubkey.Rows) row.Height = dgvSubkey.DefaultCellStyle.Font.Height + 8;   // fits the rows to the font
 
                         // The array is non-null only when at least one subkey exists, so row 0
                         // exists.
