@@ -192,5 +192,16 @@ namespace sollaVan_MasterMente.Tests
             Assert.Equal(3, Query("sollaVan.mdb", "select * from コメント").Rows.Count);
             Assert.Equal("", Ctl<Label>("lblID").Text);
         }
+
+        [Fact]
+        public void ARecordTypePickedFromTheList_IsSavedAsItsNumber()
+        {
+            Tab("tabComment");
+            Click("btnAdd");
+            Ctl<TextBox>("txtコメント").Text = "{351}手術日：";
+            Ctl<ComboBox>("cboレコード識別").SelectedItem = "新規";
+            Click("btnUpdate");
+            Assert.Equal(3L, Query("sollaVan.mdb", "select レコード識別 from コメント where コメント = '{351}手術日：'").Rows[0][0]);
+        }
     }
 }

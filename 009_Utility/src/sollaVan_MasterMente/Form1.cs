@@ -1070,6 +1070,9 @@ namespace sollaVan_MasterMente
                     OleDbCommand cmd = new OleDbCommand();
                     cmd = conn.CreateCommand();
                     sb.Length = 0;
+                    // A name picked from the list is saved as its place in _レコード識別, a typed or loaded number as it is.
+                    int picked = Array.IndexOf(this._レコード識別, this.cboレコード識別.Text.Trim());
+                    string レコード識別 = (picked >= 0 ? picked : comfn.ToNumber(this.cboレコード識別.Text.Trim())).ToString();
                     if (isUpdate)
                     {
                         sb.Append("update コメント set ");
@@ -1100,8 +1103,7 @@ namespace sollaVan_MasterMente
                             // empty cell.
                             sb.Append("終了日 = 0").Append(",");
                         }
-                        // The record type is stored through ToNumber, so it is saved as a number.
-                        sb.Append("レコード識別 = ").Append(comfn.ToNumber(this.cboレコード識別.Text.Trim()).ToString());
+                        sb.Append("レコード識別 = ").Append(レコード識別);
                         sb.Append(" where ID = ").Append(id.ToString());
                     }
                     else
@@ -1130,7 +1132,7 @@ namespace sollaVan_MasterMente
                         {
                             sb.Append("0").Append(",");
                         }
-                        sb.Append(comfn.ToNumber(this.cboレコード識別.Text.Trim()).ToString());
+                        sb.Append(レコード識別);
                         sb.Append(") ");
                     }
 
