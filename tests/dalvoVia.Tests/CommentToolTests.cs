@@ -77,17 +77,24 @@ namespace dalvoVia.Tests
         static string[] Items(ListBox l) => l.Items.Cast<object>().Select(o => o.ToString()).ToArray();
 
         [Fact]
-        public void Start_MigratesTheThreeDatabases_ThenOpensTheWindow()
+        public void Start_MigratesTheThreeDatabases_ThenOpensTheWindow_WhichASecondCopyLeavesOpen()
         {
             Sql(Client, "create table 使用したコメント (コメント text, 使用日 datetime, 開始日 integer, 終了日 integer)");
             Sql(Master, "create table コメント (診療区分 text, 診療区分分類名 text, 診療行為 text, コメント text, 開始日 integer)", "insert into コメント values ('B001', '医学管理', '特定疾患療養管理料', 'x', 20240401)");
             Sql(Generator, "create table 使用したコメント (コメント text, 使用日 datetime)");
             var close = new System.Windows.Forms.Timer { Interval = 200 };
             bool opened = false;
-            close.Tick += (s, e) => { foreach (Form f in Application.OpenForms.Cast<Form>().ToList()) { opened |= f is lormeLia.Form1; f.Close(); } };
+            bool? secondExited = null;
+            close.Tick += (s, e) =>
+            {
+                // A second copy, started while the window is open, exits at once.
+                if (secondExited == null) using (var p = Process.Start(new ProcessStartInfo("mono", "\"" + Path.Combine(Bin, "dalvoVia.exe") + "\"") { UseShellExecute = false })) if (!(secondExited = p.WaitForExit(30000)).Value) p.Kill();
+                foreach (Form f in Application.OpenForms.Cast<Form>().ToList()) { opened |= f is lormeLia.Form1; f.Close(); }
+            };
             close.Start();
             typeof(lormeLia.Form1).Assembly.GetType("lormeLia.Program").GetMethod("Main", BindingFlags.NonPublic | BindingFlags.Static).Invoke(null, null);
             close.Stop();
+            Assert.True(secondExited);
             Assert.True(opened);
             Assert.Contains("診療区分", Columns(Client, "使用したコメント"));
             Assert.Contains("ID", Columns(Master, "コメント"));

@@ -20,6 +20,10 @@ namespace lormeLia
             // A zero timeout checks without blocking; a second instance exits at once while the
             // first holds the mutex.
             if (!cMutex.WaitOne(0, false)) { return; }
+            // Mono's named mutex is seen by its own process only, and there every program is named
+            // after mono: a lock on a file beside the exe is the check between processes.
+            FileStream cLock = Environment.OSVersion.Platform == PlatformID.Unix ? new FileStream(Path.Combine(comfn.AppPath, comfn.AppName + ".lock"), FileMode.OpenOrCreate) : null;
+            try { cLock?.Lock(0, 1); } catch (IOException) { return; }
 
 
 
