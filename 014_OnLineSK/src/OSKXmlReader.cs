@@ -170,8 +170,8 @@ namespace OnLineSK
             {
                 oli.ErrorCode = code;
                 oli.ErrorMessage = message;
-                oli.Error = 2;
             }
+            oli.Error = string.IsNullOrEmpty(code) ? 0 : 2;
 
             oli.Result = Util.NodeValueInt(body, "QualificationValidity", oli.Result);
             // 照会番号の登録結果: the number now registered
