@@ -1634,6 +1634,10 @@ namespace OnLineSK
         /// <param name="strFile">要求に使うファイル名</param>
         public int ExportMultiDownloadRequestXml(string strFile)
         {
+            if (!System.IO.File.Exists(xm.GetMultiXmlFolder() + @"\" + strFile))
+            {
+                return 0;
+            }
             xm.ExportAndReadyXmlIkkatsuDownload(strFile);
             return 1;
         }
