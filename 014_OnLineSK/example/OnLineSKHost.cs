@@ -28,6 +28,12 @@ static class Host
         return ho;
     }
 
+    /// <summary>The named tags of a tag string, in its order.</summary>
+    static string Tags(string tags, params string[] names)
+    {
+        return string.Join(",", Array.FindAll(tags.Split(','), t => Array.Exists(names, n => t.StartsWith(n + "="))));
+    }
+
     static void Show(string title, object value)
     {
         Console.WriteLine(title + ": " + value);
@@ -174,6 +180,28 @@ static class Host
         }
         string itaku = sk.GetMultiDownloadResultFile(0);
         Show("import " + itaku, sk.ImportMultiResultXml(itaku) + ": " + sk.GetHokenCount() + " patients, errors " + sk.GetErrorMsgCount());
+        for (int i = 0; i < sk.GetHokenCount(); i++)
+        {
+            string pe = "", ho = "";
+            sk.GetHokenStr(i, ref pe, ref ho);
+            Show("  row " + i, Tags(pe, "TG_P_PNAME", "TG_P_PIDNUM") + "," + Tags(ho, "TG_H_HO_SHURUI", "TG_H_HO_NO", "TG_H_HO_HIHONO", "TG_H_HO_JIKORITU", "TG_H_HO_HONAME"));
+        }
+        Show("download of no file", sk.ExportMultiDownloadRequestXml(""));
+
+        // an NG reply and the exchanges after it: the registration of a number the register does not
+        // know (003); the number mended, the import after the NG is refused at once (the NG is posted
+        // to the host's window), the next one takes the inquiry's reply (001); then the registration
+        sk.ClearAllHoken();
+        sk.AddHokenStr(pe1, ho1.Replace("1234 5678", "1234 9999"));
+        sk.SetReference(0, "REF109");
+        Show("register 003, unknown number", Wait(h => sk.RegisterHokenReferenceCS(0, 10000, 1, h)));
+        sk.SetHokenStr(0, pe1, ho1);
+        sk.ExportShikakuRequestXml(0);
+        Show("inquiry 001, number mended", "import " + sk.ImportShikakuResultXmlCS(10000, 1, null) + ", again " + Wait(h => sk.ImportShikakuResultXmlCS(10000, 1, h)));
+        sk.GetShikakuResult(0, ref result, ref reason, ref change);
+        Show("  result", "validity " + result + ", HOBUF " + Tags(Hoken(0), "TG_H_HO_NO", "TG_H_HO_HIHONO"));
+        sk.SetReference(0, "REF109");
+        Show("register 003 again", Wait(h => sk.RegisterHokenReferenceCS(0, 10000, 1, h)) + " reference " + sk.GetReference(0));
 
         // welfare tickets: the inquiry of a welfare recipient
         sk.ClearAllHoken();
