@@ -189,15 +189,14 @@ static class Host
         Show("download of no file", sk.ExportMultiDownloadRequestXml(""));
 
         // an NG reply and the exchanges after it: the registration of a number the register does not
-        // know (003); the number mended, the import after the NG is refused at once (the NG is posted
-        // to the host's window), the next one takes the inquiry's reply (001); then the registration
+        // know (003); the number mended, the inquiry (001), told through the handler; then the registration
         sk.ClearAllHoken();
         sk.AddHokenStr(pe1, ho1.Replace("1234 5678", "1234 9999"));
         sk.SetReference(0, "REF109");
         Show("register 003, unknown number", Wait(h => sk.RegisterHokenReferenceCS(0, 10000, 1, h)));
         sk.SetHokenStr(0, pe1, ho1);
         sk.ExportShikakuRequestXml(0);
-        Show("inquiry 001, number mended", "import " + sk.ImportShikakuResultXmlCS(10000, 1, null) + ", again " + Wait(h => sk.ImportShikakuResultXmlCS(10000, 1, h)));
+        Show("inquiry 001, number mended", Wait(h => sk.ImportShikakuResultXmlCS(10000, 1, h)));
         sk.GetShikakuResult(0, ref result, ref reason, ref change);
         Show("  result", "validity " + result + ", HOBUF " + Tags(Hoken(0), "TG_H_HO_NO", "TG_H_HO_HIHONO"));
         sk.SetReference(0, "REF109");

@@ -161,6 +161,9 @@ namespace OnLineSK
 
             string code = Util.NodeValueStr(header, "ErrorCode");
             string message = Util.NodeValueStr(header, "ErrorMessage");
+            // A header error is this reply's error state (2, else 0); a processing result in the body
+            // is reported NG through Logger as the reply is matched, and OKOrNG clears it there.
+            oli.Error = string.IsNullOrEmpty(code) ? 0 : 2;
             if (string.IsNullOrEmpty(code))
             {
                 code = Util.NodeValueStr(body, "ProcessingResultCode");
@@ -171,7 +174,6 @@ namespace OnLineSK
                 oli.ErrorCode = code;
                 oli.ErrorMessage = message;
             }
-            oli.Error = string.IsNullOrEmpty(code) ? 0 : 2;
 
             oli.Result = Util.NodeValueInt(body, "QualificationValidity", oli.Result);
             // 照会番号の登録結果: the number now registered
