@@ -78,5 +78,21 @@ namespace bellaTec.Tests
             Assert.True(File.Exists(Path.Combine(tmp, "job.out")));
             Assert.True(File.Exists(Path.Combine(App, "bellaTec.chk")));
         }
+
+        [Fact]
+        public void Shortcut_RenamesAnNb8sblShortcutWithinTheBrainsFolder_ThenRunsTheBatch()
+        {
+            // The BRAINS folder's path has capitals, as on Windows; only the file name is renamed.
+            string desk = Path.Combine(tmp, "users", Environment.UserName, "desktop");
+            string brains = Path.Combine(tmp, "C:", "ProgramData", "Microsoft", "Windows", "Start Menu", "Programs", "BRAINS202204");
+            foreach (var d in new[] { desk, brains }) Directory.CreateDirectory(d);
+            MakeLnk(Path.Combine(brains, "ｶﾙﾃ(NB8SBL).lnk"), @"c:\drs\win3\nb8sbl.exe");
+
+            Run("file=" + Path.Combine(tmp, "job.bat"), desk);
+
+            Assert.Equal(new[] { "ｶﾙﾃ(nb8sc).lnk" }, Directory.GetFiles(brains).Select(Path.GetFileName));
+            Assert.True(File.Exists(Path.Combine(tmp, "job.out")));
+            Assert.True(File.Exists(Path.Combine(App, "bellaTec.chk")));
+        }
     }
 }

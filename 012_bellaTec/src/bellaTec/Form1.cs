@@ -308,7 +308,8 @@ namespace bellaTec
                                         string fPath = Path.GetFileName(f);
                                         if (fPath.ToLower().Contains("nb8sbl"))
                                         {
-                                            File.Move(f, f.ToLower().Replace("nb8sbl", "nb8sc"));
+                                            // Within the shortcut's own folder: the folder's path keeps its case.
+                                            File.Move(f, Path.Combine(Path.GetDirectoryName(f), fPath.ToLower().Replace("nb8sbl", "nb8sc")));
                                             Logger.Info("ファイル名変更: " + f + "(nb8sbl.exe→nb8sc.exe)");
                                         }
 
