@@ -1713,6 +1713,7 @@ namespace Brains8sc移行ツール
             this.btnOpen8sblM161st_ServerDrsDir.Text = "サーバのDRSフォルダ";
             this.btnOpen8sblM161st_ServerDrsDir.TextAlign = System.Drawing.ContentAlignment.MiddleLeft;
             this.btnOpen8sblM161st_ServerDrsDir.UseVisualStyleBackColor = true;
+            this.btnOpen8sblM161st_ServerDrsDir.Click += new System.EventHandler(this.btnOpen7sbOracle1st_ServerDrsDir_Click);
             // 
             // txt8sblM161st_ServerDrsDir
             // 
@@ -1740,6 +1741,7 @@ namespace Brains8sc移行ツール
             this.btnOpenDialog8sblM161st_ServerDrsDir.TabIndex = 143;
             this.btnOpenDialog8sblM161st_ServerDrsDir.TextAlign = System.Drawing.ContentAlignment.MiddleLeft;
             this.btnOpenDialog8sblM161st_ServerDrsDir.UseVisualStyleBackColor = true;
+            this.btnOpenDialog8sblM161st_ServerDrsDir.Click += new System.EventHandler(this.btnOpenDialog7sbOracle1st_ServerDrsDir_Click);
             // 
             // btnNext03_4
             // 

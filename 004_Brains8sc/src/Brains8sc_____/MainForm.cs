@@ -442,15 +442,17 @@ namespace Brains8sc移行ツール
         // 【7sb+Oracleで共通で使用】
         private void btnOpenDialog7sbOracle1st_ServerDrsDir_Click(System.Object sender, System.EventArgs e)
         {
+            // The 8SBL M16 page's button chooses its own server folder.
+            TextBox txt = sender == btnOpenDialog8sblM161st_ServerDrsDir ? txt8sblM161st_ServerDrsDir : txt7sbOracle1st_ServerDrsDir;
             using (FolderBrowserDialog Dialog = new FolderBrowserDialog())
             {
                 Dialog.Description = "サーバのDRSフォルダを指定してください。";
                 Dialog.RootFolder = System.Environment.SpecialFolder.Desktop;
 
                 //指定Dirがあれば、そのDirから
-                if (txtDrsDir.Text.Trim() != null && Directory.Exists(txt7sbOracle1st_ServerDrsDir.Text.Trim()))
+                if (txtDrsDir.Text.Trim() != null && Directory.Exists(txt.Text.Trim()))
                 {
-                    Dialog.SelectedPath = txt7sbOracle1st_ServerDrsDir.Text;
+                    Dialog.SelectedPath = txt.Text;
                 }
 
                 // 新しいフォルダボタンを無効にする場合はfalseにする
@@ -458,8 +460,8 @@ namespace Brains8sc移行ツール
 
                 if (Dialog.ShowDialog(this) == DialogResult.OK)
                 {
-                    txt7sbOracle1st_ServerDrsDir.Text = Dialog.SelectedPath;
-                    txt7sbOracle1st_ServerDrsDir.Focus();
+                    txt.Text = Dialog.SelectedPath;
+                    txt.Focus();
                 }
             }
         }
@@ -519,9 +521,11 @@ namespace Brains8sc移行ツール
         // Openサーバフォルダボタン
         private void btnOpen7sbOracle1st_ServerDrsDir_Click(System.Object sender, System.EventArgs e)
         {
-            if (txt7sbOracle1st_ServerDrsDir.Text != null && Directory.Exists(txt7sbOracle1st_ServerDrsDir.Text.Trim()))
+            // The 8SBL M16 page's button opens its own server folder.
+            TextBox txt = sender == btnOpen8sblM161st_ServerDrsDir ? txt8sblM161st_ServerDrsDir : txt7sbOracle1st_ServerDrsDir;
+            if (txt.Text != null && Directory.Exists(txt.Text.Trim()))
             {
-                Process.Start(Environment.OSVersion.Platform == PlatformID.Unix ? new ProcessStartInfo("xdg-open", "\"" + txt7sbOracle1st_ServerDrsDir.Text.Trim() + "\"") : new ProcessStartInfo(txt7sbOracle1st_ServerDrsDir.Text.Trim()));
+                Process.Start(Environment.OSVersion.Platform == PlatformID.Unix ? new ProcessStartInfo("xdg-open", "\"" + txt.Text.Trim() + "\"") : new ProcessStartInfo(txt.Text.Trim()));
             }
         }
 
