@@ -342,8 +342,10 @@ namespace Brains8sc移行ツール
 	
 									log.Info(shutdownexe + shutdownarg, "", "", "");
 	
-									// The name without the space that joins it to the arguments in the log line.
-									Process.Start(shutdownexe.Trim(), shutdownarg);
+									// The name without the space that joins it to the arguments in the log line. On Mono,
+									// which parses the argument string like a shell (a backslash escapes), the backslashes
+									// of "/m \\<PC>" are doubled so that they arrive as they are on Windows.
+									Process.Start(shutdownexe.Trim(), Environment.OSVersion.Platform == PlatformID.Unix ? shutdownarg.Replace("\\", "\\\\") : shutdownarg);
 								}
 								catch (Exception) {
 									throw;
