@@ -697,6 +697,10 @@ namespace SBAddCmt
                 // Reassigning refreshes the displayed text.
                 lstExp.Items[idx] = cmpExpElem;
             }
+            // Mono raises the second click's SelectedIndexChanged after this (Windows raises none): it must
+            // neither toggle the row off nor apply lstVal over the edited value.
+            bEvent = bValChanging = true;
+            BeginInvoke((Action)(() => bEvent = bValChanging = false));
         }
 
         /// <summary>

@@ -1,8 +1,9 @@
 using System;
 using System.Collections.Generic;
+using System.Diagnostics;
+using System.Drawing;
 using System.IO;
 using System.Linq;
-using System.Reflection;
 using System.Windows.Forms;
 using PantbLib;
 using SailBoatLib;
@@ -341,9 +342,10 @@ ko 150 102");
             {
                 Ctl<ListBox>(w, "lstKirikae").SelectedIndex = 1;
                 ListBox exp = Ctl<ListBox>(w, "lstExp");
-                exp.SelectedIndex = 0;
-                typeof(Control).GetMethod("OnMouseDoubleClick", BindingFlags.NonPublic | BindingFlags.Instance)
-                    .Invoke(exp, new object[] { new MouseEventArgs(MouseButtons.Left, 2, 10, 10, 0) });
+                // A real double-click on the row, through the window system of the stand-in desktop (xdotool).
+                Point p = exp.PointToScreen(new Point(10, exp.GetItemRectangle(0).Top + 5));
+                Process.Start(new ProcessStartInfo("xdotool", "mousemove " + p.X + " " + p.Y + " click --repeat 2 1") { UseShellExecute = false }).Dispose();
+                for (DateTime end = DateTime.Now.AddSeconds(10); given == null && DateTime.Now < end; ) Application.DoEvents();
                 Assert.Equal("検査実施日（<2025>年<2>月<1>日）", exp.Items[0].ToString());
                 Ctl<Button>(w, "btnOK").PerformClick();
             }, DialogResult.No, s => { given = s; return s.Replace(",gy,m,d,", ",gy=2025,m=2,d=1,").Replace("（<>年<>月<>日）", "（<2025>年<2>月<1>日）"); }));
