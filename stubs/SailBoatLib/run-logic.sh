@@ -3,6 +3,7 @@
 # path), creates the logic class by name from SBLogic_HP202404.dll, hands it the engine (Init), calls CalcHP for
 # each row carrying one of its logic numbers, and prints the claim after.
 #   stubs/SailBoatLib/run-logic.sh CLAIM LOGIC      e.g.  run-logic.sh tax-997 SBL997ShouhizeiHP_HKS202410
+# With HOKEN7=1 the host runs the logic as the receipt program 7 does (Hoken7Mode).
 # LOGIC SBAddCmt is 018's selectable-comment plug-in (SBAddCmt.dll): the host, as the receipt program 7
 # (Hoken7Mode), hands it the master database too (InitOlemas, OLEMAS32 stand-in) and runs it once for the claim in
 # the DRS win3 folder DRS_WIN3 (drs.ini, file.tbl, the tables; its window needs a display).
@@ -26,5 +27,6 @@ D=019_SBLogic/src/bin/Debug/net48
 MONO_IOMAP=all csharp -r:$D/SailBoatLib.dll -r:$D/SBLBase.dll -r:$D/SBLogic_HP202404.dll -e "
 var engine = new SailBoatLib.SBEngine();
 int h = engine.Open(SailBoatLib.SBClaim.Load(\"$claim\"));
+SBLBase.HokenDefined.Hoken7Mode = \"${HOKEN7:-}\" == \"1\";
 engine.Calculate(h, typeof(SBLBase.SBLogicBasicInfo).Assembly, \"SBLogic.$2\");
-print(SailBoatLib.SBEngine.Claim(h).Dump());"
+Console.Write(SailBoatLib.SBEngine.Claim(h).Dump());"
