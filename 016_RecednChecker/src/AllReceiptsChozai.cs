@@ -119,8 +119,7 @@ namespace RecednChecker
             bool kariReceiptSetZumi = false;
             foreach (IReceipt receipt in this.receipts)
             {
-                Receipt rec = receipt as Receipt;
-                // Receipts that are not Receipt objects are skipped entirely.
+                ReceiptChouzai rec = receipt as ReceiptChouzai;
                 if (rec != null)
                 {
                     if (!kariReceiptSetZumi && rec.IsKariReceipt)
