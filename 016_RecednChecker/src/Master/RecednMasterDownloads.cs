@@ -171,6 +171,9 @@ namespace RecednChecker.Master
 
         private static void WaitForCopyHere(Shell32.Folder destinationFolder, Folder sourceFolder)
         {
+            // Only the COM shell copies in the background and is released: a managed folder has
+            // copied everything when CopyHere returns.
+            if (!Marshal.IsComObject(destinationFolder)) return;
             while (true)
             {
                 try
