@@ -135,7 +135,7 @@ namespace RecednChecker.Master
             int cvisit = RecDnInfo.make_cvisit(fullDate);
 
             //まずはもともとの処理。
-            MasterCollection ret = null;
+            MasterCollection ret = Get(date);
             for (int i = 0; i < list.Count; i++)
             {
                 // Unlike Get, this loop keeps going, so the last matching collection wins.
