@@ -56,13 +56,34 @@ namespace RecednChecker.Tests
         {
             using (var drs = new Drs(yakkyoku: 1))
             {
-                // The month overload ends up in the same check.
+                // The month overload ends up in the same check. The file's records and its receipt
+                // are checked.
                 drs.Domain<Host>().Check(Path.Combine(drs.Rece, "CHOZAI.UKE"), "0606");
                 Assert.Equal(new[]
                 {
                     "1,0,,YK,5,FIELD_SIZE_DIFFERENT,薬局コード:サイズが異なります。(正:7 誤:6)",
+                    "2,0,テスト花子,RE,0,RE_NAME_NO_SPACE,氏名にスペースが入力されていません。",
+                    "3,0,テスト花子,HO,0,HO_GOUKEI_TENSU_DIFFERENT,HOレコードの合計点数が集計結果と不一致です。(合計点数:999 集計結果:0)",
+                    "6,0,テスト花子,,0,IY_DENCD_NOT_FOUND,[629999999医薬品の電算コードがマスタで見つかりません。",
                     "7,0,,GO,3,FIELD_TYPE_DIFFERENT,総合計点数:数値フィールドに数値以外が出力されています。",
                 }, Results(drs));
+            }
+        }
+
+        [Fact]
+        public void Check_FindsTheFileMasters_InAMonthTheGovernmentMasterCovers()
+        {
+            using (var drs = new Drs(yakkyoku: 0))
+            {
+                LibraryTests.GovernmentMaster();
+                // The second patient alone: no drug of the claim has loaded the file masters before
+                // the procedures are looked up in the government master.
+                string uke = Path.Combine(drs.Rece, "IKA.UKE");
+                Encoding sjis = Encoding.GetEncoding(932);
+                string[] lines = File.ReadAllLines(uke, sjis);
+                File.WriteAllLines(uke, lines.Take(1).Concat(lines.Skip(7)).ToArray(), sjis);
+                drs.Domain<Host>().Check(uke);
+                Assert.Equal(IkaErrors.Select(e => (int.Parse(e.Split(',')[0]) - 6) + e.Substring(e.IndexOf(','))), Results(drs));
             }
         }
 
@@ -102,6 +123,7 @@ namespace RecednChecker.Tests
                 Assert.Equal(IkaErrors.Where(e => !e.Contains("SHOHO_TEN_TOTAL_DIFFERENT")), Results(drs));
                 string log = File.ReadAllText(Path.Combine(drs.Win3, "RecednMasterInstall.log"));
                 Assert.Contains("RecednMasterDownloads Start", log);
+                Assert.Contains(@"drs\win3\recdnchk_s.csvをダウンロードしました", log);
                 Assert.Contains("RecednMasterDownloads Finished", log);
             }
         }

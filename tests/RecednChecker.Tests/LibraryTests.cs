@@ -17,7 +17,7 @@ namespace RecednChecker.Tests
         /// The government master (OLEMAS32) in the working folder: a generation from April 2024 in
         /// which 初診料 is 300 points, and a drug whose price changed to 9.80 in April 2024.
         /// </summary>
-        static void GovernmentMaster()
+        internal static void GovernmentMaster()
         {
             Encoding sjis = Encoding.GetEncoding(932);
             string shoshin = File.ReadAllLines(Path.Combine("drs", "win3", "recdnchk_s.csv"), sjis)[0].Replace("\"3\",\"291\"", "\"3\",\"300\"");
