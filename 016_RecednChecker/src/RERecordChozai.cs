@@ -312,13 +312,11 @@ namespace RecednChecker
             }
         }
         /// <summary>
-        /// Base checks run first, so their errors are written before the name-space error for the
-        /// same record.
+        /// The base checks include the name-space check, so the name error is written once.
         /// </summary>
         public override void Check(ErrorWriter ew)
         {
             base.Check(ew);
-            CheckName(ew);
         }
 
         /// <summary>
