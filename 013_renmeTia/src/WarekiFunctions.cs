@@ -102,6 +102,9 @@ namespace renmeTia
                 }
             }
 
+            // The registry need not give the values in date order (Mono's does not); ChangeWareki needs it.
+            Array.Sort(gengoSettings, (a, b) => a.StartYmd.CompareTo(b.StartYmd));
+
             // A registry list of exactly four eras gets the fixed fifth entry appended, as
             // ChangeWareki reads index 4.
             if (gengoSettings.Length == 4)

@@ -54,19 +54,37 @@ namespace renmeTia.Tests
             Assert.Equal(new[] { "明治", "大正", "昭和", "平成", "令和" }, new WarekiFunctions().getGengoList());
             Assert.Equal(new[] { "M", "T", "S", "H", "R" }, new WarekiFunctions().getGengoList(true));
 
-            var key = Registry.LocalMachine.CreateSubKey(ErasKey);
-            try
+            WithEras(() =>
             {
-                key.SetValue("1868 01 01", "明治_明_Meiji_M");
-                key.SetValue("1912 07 30", "大正_大_Taisho_T");
-                key.SetValue("1926 12 25", "昭和_昭_Showa_S");
-                key.SetValue("1989 01 08", "平成_平_Heisei_X");
-                key.SetValue("bad", "skipped_too_short");
                 // Mono's registry gives the values in its own order; the fifth, Reiwa, is appended last.
                 var list = new WarekiFunctions().getGengoList(true);
                 Assert.Equal("R", list[4]);
                 Array.Sort(list, 0, 4);
                 Assert.Equal(new[] { "M", "S", "T", "X" }, list.Take(4).ToArray());
+            }, "1868 01 01", "明治_明_Meiji_M", "1912 07 30", "大正_大_Taisho_T", "1926 12 25", "昭和_昭_Showa_S",
+                "1989 01 08", "平成_平_Heisei_X", "bad", "skipped_too_short");
+        }
+
+        [Fact]
+        public void ChangeWareki_TakesTheEraFromTheRegistrysTableByStartDate()
+        {
+            WithEras(() =>
+            {
+                var w = new WarekiFunctions();
+                Assert.Equal("平成12年01月01日", w.ChangeWareki("2000/01/01"));
+                Assert.Equal("令和01年05月01日", w.ChangeWareki("2019/05/01"));
+            }, "1868 01 01", "明治_明_Meiji_M", "1912 07 30", "大正_大_Taisho_T", "1926 12 25", "昭和_昭_Showa_S",
+                "1989 01 08", "平成_平_Heisei_H", "2019 05 01", "令和_令_Reiwa_R");
+        }
+
+        // The era table in the registry (value name, value, ...) while the check runs.
+        static void WithEras(Action check, params string[] values)
+        {
+            var key = Registry.LocalMachine.CreateSubKey(ErasKey);
+            try
+            {
+                for (int i = 0; i < values.Length; i += 2) key.SetValue(values[i], values[i + 1]);
+                check();
             }
             finally
             {
