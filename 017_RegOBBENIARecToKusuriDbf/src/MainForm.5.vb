@@ -66,7 +66,7 @@ Partial Public Class MainForm
 		GetCount = pantbc1.Select(1)
 		While GetCount > 0
 			i = pantbc1.MoveTop
-			For index = 0 To GetCount
+			For index = 1 To GetCount
 				sta_dat = pantbc1.GetFields
 				If sta_dat.StartsWith("*") Then
 					' The cursor is advanced before skipping, for the same reason as below.
