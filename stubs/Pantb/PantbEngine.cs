@@ -100,9 +100,12 @@ namespace PantbLib
             return table == null ? "" : table.FieldInfo();
         }
 
+        /// <summary>The records of the table that a walk of the whole table reads: the live ones (the deleted too with fReadDeletedRecord).</summary>
         public int GetRecordNumInTable()
         {
-            return table == null ? 0 : table.RecordCount;
+            int n = 0;
+            for (int r = 1; table != null && r <= table.RecordCount; r++) if (fReadDeletedRecord || !table.IsDeleted(r)) n++;
+            return n;
         }
 
         /// <summary>Creates an empty table from a field list "NAME T LEN,..." (the GetFieldInfo form); an old file is replaced.</summary>

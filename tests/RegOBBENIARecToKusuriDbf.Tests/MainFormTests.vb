@@ -146,6 +146,27 @@ Public Class MainFormTests
     End Sub
 
     <Fact>
+    Public Sub Button6AndButton3_ListEachBrandOnce_WhenABrandIsTheLastRecordBehindADeletedOne()
+        ' A second loxoprofen brand after the deleted generic name 903 in the order of ku_idcod.
+        Dim t As DbfTable = DbfTable.Open(SampleDrs.Master(win3, "kusuri.dbf"))
+        t.Index(SampleDrs.Master(win3, "ku_idcod.ndx"))
+        Dim rec As Byte() = t.Blank()
+        t.Apply(rec, "KU_ID 0x96,KU_NCODE 904,KU_SEQ 0x00,KU_YOMI ""ﾛｷｿﾌﾟﾛﾌｪﾝ"",KU_NAME ""ロキソプロフェンＮａ錠６０ｍｇ「サワイ」"",KU_KCODE ""1149019F1609"",KU_DENCD ""620099201"",KU_TEN 5.7,KU_MAKER 2,KU_KIGEN 0")
+        t.Write(0, rec)
+        t.Release()
+
+        Click("Button6")
+        Assert.Equal({"150,101,0", "150,102,0", "150,904,0"},
+                     File.ReadAllLines(Path.Combine(win3, "ippanmeilist.csv"), Encoding.GetEncoding(932)).Skip(1).Select(Function(l) l.Substring(0, 9)).ToArray())
+
+        CType(form.Controls.Find("cbOutCsv", True).Single(), CheckBox).Checked = True
+        Click("Button3")
+        Assert.Equal({"0x96,101,", "0x96,102,", "0x96,904,"},
+                     File.ReadAllLines(Path.Combine(win3, "ippanmeilist.csv"), Encoding.GetEncoding(932)).Skip(1).Select(Function(l) l.Substring(0, 9)).ToArray())
+        Assert.Contains("3件の一般名レコードを処理しました。", Log())
+    End Sub
+
+    <Fact>
     Public Sub Button8_SplitsTheApril2024MastersRecordAtThePriceRevision_WithBackupsBeforeAndAfter()
         Click("Button8")
 

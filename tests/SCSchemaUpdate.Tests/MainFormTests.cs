@@ -41,8 +41,8 @@ namespace SCSchemaUpdate.Tests
                 };
                 form.Press("btnStart");
 
-                // 5 of the 9 records (mdeal.dbf's) are done: half of the 90% that the records take.
-                Assert.Equal(50, barMidway);
+                // 4 of the 8 live records (mdeal.dbf's; its deleted one is not counted) are done: half of the 90% that the records take.
+                Assert.Equal(45, barMidway);
                 Assert.Matches("^予想残り時間：0分[1-9]秒$", restMidway);
                 Assert.Matches("^mdeal.dbf変換\r\n開始時刻：.+ 経過時間：0分\\d秒 終了時刻：.+\r\ncomeh.dbf変換\r\n開始時刻：.+ 経過時間：0分\\d秒\r\n通算処理速度：\\d+rec/s 直近1万レコードの処理速度：\\d+rec/s$", progressMidway);
                 Assert.Equal(100, bar.Value);
