@@ -185,7 +185,7 @@ Public Class Recovery
                             End If
                         End If
                         If wCopyFlg = True Then
-                            Dim wSrcFile As String = strSrc
+                            Dim wSrcFile As String = SystemIO.NameOnDisk(strSrc)
                             ' The backup overwrites the current file. A missing backup file
                             ' throws, which stops every remaining step.
                             System.IO.File.Copy(wBackupDir, wSrcFile, True)
@@ -345,8 +345,8 @@ Public Class Recovery
                         Log.Write(">>法改正対応で更新したDBFファイルを戻します")
                         For Each strSrc As String In objInstallXml.copyDBUpdateFiles
                             ' One answer covers all DBF files. Each goes to gstrDrsDir\dbf under
-                            ' its own file name, whatever folder it came from.
-                            Dim strDest As String = gstrDrsDir & "\dbf\" & IO.Path.GetFileName(strSrc)
+                            ' its own file name (in the case the DRS has it), whatever folder it came from.
+                            Dim strDest As String = SystemIO.NameOnDisk(gstrDrsDir & "\dbf\" & IO.Path.GetFileName(strSrc))
                             System.IO.File.Copy(strSrc, strDest, True)
                             Log.Write("[copy] " & strSrc & " → " & strDest)
                         Next

@@ -837,6 +837,18 @@ L_ERROR:
         Log.Write(strTitle & " " & strSourceFile & " → " & strDestFile & " " & NowDateTime())
     End Sub
 
+    ''' <summary>
+    ''' The file's path under the name it has on disk, where that name differs only in case (a file
+    ''' system that keeps case); else the path as given.
+    ''' </summary>
+    Public Shared Function NameOnDisk(ByVal strFile As String) As String
+        If File.Exists(strFile) OrElse Not Directory.Exists(Path.GetDirectoryName(strFile)) Then Return strFile
+        For Each strOnDisk As String In Directory.GetFiles(Path.GetDirectoryName(strFile))
+            If String.Compare(Path.GetFileName(strOnDisk), Path.GetFileName(strFile), True) = 0 Then Return strOnDisk
+        Next
+        Return strFile
+    End Function
+
     Public Shared Sub ExecBatFile(ByVal strBatFileName As String, Optional ByVal strSleep As String = "", Optional ByVal intKbn As Integer = 0)
         'intKbn 0=drsディレクトリに対してBatパス指定 1=ディレクトリを含むフルパス入力 2.Term配下で起動したりする場合フルパス
         Try
@@ -1827,11 +1839,11 @@ L_ERROR:
                             End If
                             If blnTargetSession Then
                                 ReDim Preserve sDeleteFiles(intCount)
-                                ' Entries are upper-cased, and "\DRS" is replaced by gstrDrsDir.
-                                ' "\drs\exe\old.dll" with gstrDrsDir "D:\drs" gives
-                                ' "D:\drs\EXE\OLD.DLL". Blank lines become empty entries, which
+                                ' A leading "\drs", in any case, is replaced by gstrDrsDir; the rest
+                                ' stays as written. "\drs\exe\old.dll" with gstrDrsDir "D:\drs" gives
+                                ' "D:\drs\exe\old.dll". Blank lines become empty entries, which
                                 ' match no file.
-                                sDeleteFiles(intCount) = strLine.ToUpper.Replace("\DRS", gstrDrsDir)
+                                sDeleteFiles(intCount) = System.Text.RegularExpressions.Regex.Replace(strLine, "^\\drs", gstrDrsDir.Replace("$", "$$"), System.Text.RegularExpressions.RegexOptions.IgnoreCase)
                                 intCount += 1
                             End If
                         End If

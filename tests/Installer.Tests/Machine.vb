@@ -34,9 +34,10 @@ Public Class Machine
         FileIO.FileSystem.CopyDirectory(Path.Combine(Repo, "stubs", "installercd"), Cd)
         FileIO.FileSystem.CopyDirectory(Output("003_Installer"), Path.Combine(Cd, "Tool"), True)
         FileIO.FileSystem.CopyDirectory(Output("017_RegOBBENIARecToKusuriDbf"), Path.Combine(Cd, "Files", "win3"), True)
-        ' The previous update's log, a file the update makes obsolete, the licence installed on the keiyo server.
+        ' The previous update's log, files the update makes obsolete, the licence installed on the keiyo server.
         File.WriteAllText(Path.Combine(Drs, "Installer202410.log"), "")
         File.WriteAllText(Path.Combine(Drs, "OLDTOOL.EXE"), "")
+        File.WriteAllText(Path.Combine(Drs, "win3", "vcold.txt"), "")
         Directory.CreateDirectory(Menu)
         Directory.CreateDirectory(Keiyo)
         File.Copy(Path.Combine(Cd, "keiyoLicense", "old", "license.ini"), Path.Combine(Keiyo, "license.ini"))
