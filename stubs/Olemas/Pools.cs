@@ -470,7 +470,7 @@ namespace OLEMAS32
         internal int Id3, Ncode, Logic, Kigen;
     }
 
-    /// <summary>A pool of logic.dbf: the individual logics (LOGIC) of each bundle (TABANE), in record order.</summary>
+    /// <summary>A pool of logic.dbf: the individual logics (LOGIC) of each bundle (TABANELC), in record order.</summary>
     public class LogicPool : Pool
     {
         internal LogicPool(MasterVersion version, int cvisit) : base(version, cvisit) { }
@@ -481,7 +481,7 @@ namespace OLEMAS32
             buf.Clear();
             using (Table t = Open())
                 foreach (var r in t.Rows())
-                    buf.Add(new LogicRecord { Tabane = (int)t.Number(r.Value, "TABANE"), Logic = (int)t.Number(r.Value, "LOGIC") });
+                    buf.Add(new LogicRecord { Tabane = (int)t.Number(r.Value, "TABANELC"), Logic = (int)t.Number(r.Value, "LOGIC") });
             return (short)(buf.Count > 0 ? 0 : -1);
         }
 
@@ -501,7 +501,7 @@ namespace OLEMAS32
             var k = new List<int>();
             using (Table t = Open())
                 foreach (var r in t.Rows())
-                    if (t.Number(r.Value, "TABANE") == tabane) k.Add((int)t.Number(r.Value, "LOGIC"));
+                    if (t.Number(r.Value, "TABANELC") == tabane) k.Add((int)t.Number(r.Value, "LOGIC"));
             return k;
         }
     }

@@ -25,6 +25,9 @@ Public Class CommandLineTests
         Assert.Equal("テスト錠１０ｍｇ", Record(root, "ku_maste.dbf", &H96, 9001)("KU_NAME"))
         Assert.Equal("8.50", Record(root, "kusuri.dbf", &H96, 101)("KU_TEN"))
         Assert.Equal("/BATCH /REPAIR /REPAIR202304", RepairLog)
+        ' The logic sheet's rows are stored with their bundle keys, and TABANE.NDX is built on them.
+        Assert.Equal({"65537 997", "65537 984", "65538 990", "65539 991"}, Rows(root, "logic.dbf", "tabane.ndx", "TABANELC", "LOGIC"))
+        Assert.DoesNotContain("TABANE.NDXの作成に失敗しました", File.ReadAllText(Path.Combine(Win3(root), "YAKUZAI_APPEND_AND_UPDATE.LOG")))
         Dim log As String = File.ReadAllText(Path.Combine(Win3(root), "PELSANIA.log"), Text.Encoding.GetEncoding(932))
         Assert.Contains("PELSANIA.EXEを自動終了します。", log)
     End Sub

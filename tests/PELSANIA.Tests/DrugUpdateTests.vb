@@ -48,7 +48,8 @@ Public Class DrugUpdateTests
         Assert.Equal({"""シート名"",""作成日時"",""ログ""",
                       """20240601"",""2025/03/10"",""テスト錠を追加""",
                       """20240601-2"",""2025/03/20"",""ロキソニン錠の薬価を改定""",
-                      """20240601-3"",""2025/03/25"",""一般名レコードを小マスタへ一括登録"""},
+                      """20240601-3"",""2025/03/25"",""一般名レコードを小マスタへ一括登録""",
+                      """20240601-4"",""2025/03/28"",""束ね論理に個別論理を追加"""},
                      File.ReadAllLines(csv, Text.Encoding.GetEncoding(932)))
         Assert.True(Pump(Function() File.Exists(opened), 10000))
         Assert.Equal(csv, File.ReadAllText(opened).Trim())

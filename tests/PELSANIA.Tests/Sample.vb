@@ -199,6 +199,27 @@ Public Module Runs
         Diagnostics.Process.Start("chmod", "+x """ & tool & """").WaitForExit()
     End Sub
 
+    ''' <summary>The records of a table in the order of one of its indexes, each the named fields' values joined by blanks.</summary>
+    Public Function Rows(ByVal root As String, ByVal table As String, ByVal index As String, ParamArray fields() As String) As String()
+        Dim keep As String = Directory.GetCurrentDirectory()
+        Directory.SetCurrentDirectory(Win3(root))
+        Try
+            Dim e As New PantbLib.PantbEngine()
+            e.OpenDB(table, index)
+            Dim found As New List(Of String)
+            Dim n As Integer = e.Select(1)
+            e.MoveTop()
+            For i As Integer = 1 To n
+                found.Add(String.Join(" ", fields.Select(Function(f) Trim(e.GetFieldValue(f)))))
+                e.MoveNext()
+            Next
+            e.CloseDB()
+            Return found.ToArray()
+        Finally
+            Directory.SetCurrentDirectory(keep)
+        End Try
+    End Function
+
     ''' <summary>One record of a master table read through the table engine: its fields by name.</summary>
     Public Function Record(ByVal root As String, ByVal table As String, ByVal id As Integer, ByVal ncode As Integer, Optional ByVal prefix As String = "KU") As Dictionary(Of String, String)
         Dim keep As String = Directory.GetCurrentDirectory()

@@ -34,7 +34,7 @@ Public Class WorkbookTests
         End Using
         Assert.Equal(chosen, CStr(GetMain("KuExcelName")))
         Assert.Equal(chosen, DirectCast(Member(form, "lblUPDAGENT_KUMAS_FILEPATH"), Label).Text)
-        Assert.Equal({"reqenv", "20240601", "20240601-2", "20240601-3"}, SheetList.Items.Cast(Of String)().ToArray())
+        Assert.Equal({"reqenv", "20240601", "20240601-2", "20240601-3", "20240601-4"}, SheetList.Items.Cast(Of String)().ToArray())
     End Sub
 
     <Fact>

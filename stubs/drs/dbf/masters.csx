@@ -96,10 +96,10 @@ static class Masters
         Make("kusuri.dbf", ku, kusuri, kusuriIdx);
 
         // logic.dbf: the individual logics of each bundle (a bundle of group 1 is 0x10000 + n).
-        string lg = "TABANE N 10,LOGIC N 10";
-        string[] logics = { "TABANE 65537,LOGIC 997", "TABANE 65537,LOGIC 984" };
-        Make("logic15.dbf", lg, logics, "tabane15.ndx=TABANE", "logic15.ndx=LOGIC");
-        Make("logic.dbf", lg, logics, "tabane.ndx=TABANE", "logic.ndx=LOGIC");
+        string lg = "TABANELC N 10,LOGIC N 10";
+        string[] logics = { "TABANELC 65537,LOGIC 997", "TABANELC 65537,LOGIC 984" };
+        Make("logic15.dbf", lg, logics, "tabane15.ndx=TABANELC", "logic15.ndx=LOGIC");
+        Make("logic.dbf", lg, logics, "tabane.ndx=TABANELC", "logic.ndx=LOGIC");
 
         // kum_ex.dbf, kus_ex.dbf: the extension tables of the full and the site's drug master, here without records.
         Make("kum_ex.dbf", "KU_ID B 1,KU_NCODE I 2,KU_SEQ B 1", new string[0], "kum_ex.ndx=KU_ID KU_NCODE KU_SEQ");
