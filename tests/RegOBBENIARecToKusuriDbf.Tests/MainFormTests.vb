@@ -130,7 +130,8 @@ Public Class MainFormTests
 
         Dim records As List(Of String) = SampleDrs.Records(SampleDrs.Master(win3, "kusuri.dbf"))
         Assert.False(records(3).StartsWith("*"), records(3))
-        Assert.True(records(4).StartsWith("*"), records(4))
+        ' Record 5 is the copy added above (4 is the sample's drug 201 of the kind 0x98).
+        Assert.True(records(5).StartsWith("*"), records(5))
         Assert.Contains("Add Deleted Ippanmei ID3=0x96 NCODE=903 KU_KIGEN=1393123065 total=1", Log())
     End Sub
 
