@@ -83,12 +83,14 @@ static class Masters
             Drug(194, 1, 0, "ｲﾘｮｳｼﾞｮｳﾉﾋﾂﾖｳｾｲ", "医療上の必要性があるため", "", "820100001", 0, 0, 0, 0),
             Drug(194, 2, 0, "ｺｳﾊﾂｻﾞｲｺﾅｼ", "後発医薬品の在庫がないため", "", "820100002", 0, 0, 0, 0),
             Drug(194, 3, 0, "ｹﾝｻｼﾞｯｼﾋﾞ", "検査実施日", "", "850100003", 0, 0, 0, 0) + ",KU_FULLNA2 \"検査実施日（<>年<>月<>日）,gy,m,d\"",
-            Drug(96, 1, 0, "HBA1C", "ＨｂＡ１ｃ", "", "160010010", 49, 0, 0, 0) };
+            Drug(96, 1, 0, "HBA1C", "ＨｂＡ１ｃ", "", "160010010", 49, 0, 0, 0),
+            // A drug of a kind other than 0x96, 0x98 (152), for 008's drug lookup; 017 keeps no generic names of that kind.
+            Drug(152, 201, 0, "ﾋﾙﾄﾞｲﾄﾞ", "ヒルドイドソフト軟膏０．３％", "3339950M1027", "620099401", 18.50, 1, 0, 0) };
         string[] kusuri15 = { kumas15[0], kumas15[1], Drug(150, 901, 0x33, "ﾛｷｿﾌﾟﾛﾌｪﾝ", "【般】ロキソプロフェンＮａ錠６０ｍｇ", "1149019F1ZZZ", "620099001", 9.80, 30, 0, 0) };
         string[] kusuri16 = { kumas15[0], kumas15[1], kumas15[1], kusuri15[2] };
         string[] kusuri = { Drug(150, 101, 0, "ﾛｷｿﾆﾝ", "ロキソニン錠６０ｍｇ", "1149019F1560", "620098801", 9.80, 1, 0, 65537), kumas[2],
             Drug(150, 901, 0x33, "ﾛｷｿﾌﾟﾛﾌｪﾝ", "【般】ロキソプロフェンＮａ錠６０ｍｇ", "1149019F1ZZZ", "620099001", 9.80, 30, 0, 0),
-            "*" + Drug(150, 903, 0x33, "ｱﾑﾛｼﾞﾋﾟﾝ", "【般】アムロジピン錠５ｍｇ", "2171022F1ZZZ", "620099301", 10.10, 30, before, 0) };
+            "*" + Drug(150, 903, 0x33, "ｱﾑﾛｼﾞﾋﾟﾝ", "【般】アムロジピン錠５ｍｇ", "2171022F1ZZZ", "620099301", 10.10, 30, before, 0), kumas[10] };
         Make("ku_mast15.dbf", ku, kumas15, kumas15Idx);
         Make("ku_maste.dbf", ku, kumas, kumasIdx);
         Make("kusuri15.dbf", ku, kusuri15, kusuri15Idx);
@@ -96,10 +98,10 @@ static class Masters
         Make("kusuri.dbf", ku, kusuri, kusuriIdx);
 
         // logic.dbf: the individual logics of each bundle (a bundle of group 1 is 0x10000 + n).
-        string lg = "TABANE N 10,LOGIC N 10";
-        string[] logics = { "TABANE 65537,LOGIC 997", "TABANE 65537,LOGIC 984" };
-        Make("logic15.dbf", lg, logics, "tabane15.ndx=TABANE", "logic15.ndx=LOGIC");
-        Make("logic.dbf", lg, logics, "tabane.ndx=TABANE", "logic.ndx=LOGIC");
+        string lg = "TABANELC N 10,LOGIC N 10";
+        string[] logics = { "TABANELC 65537,LOGIC 997", "TABANELC 65537,LOGIC 984" };
+        Make("logic15.dbf", lg, logics, "tabane15.ndx=TABANELC", "logic15.ndx=LOGIC");
+        Make("logic.dbf", lg, logics, "tabane.ndx=TABANELC", "logic.ndx=LOGIC");
 
         // kum_ex.dbf, kus_ex.dbf: the extension tables of the full and the site's drug master, here without records.
         Make("kum_ex.dbf", "KU_ID B 1,KU_NCODE I 2,KU_SEQ B 1", new string[0], "kum_ex.ndx=KU_ID KU_NCODE KU_SEQ");
