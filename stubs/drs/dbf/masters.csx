@@ -112,12 +112,13 @@ static class Masters
         Make("algopxy.dbf", ap, new[] { "PAPER \"bg24\",LABEL \"01\",NAME \"算定データ\"", "PAPER \"bg24\",LABEL \"02\",NAME \"算定データ\"",
             "PAPER \"bn24\",LABEL \"01\",NAME \"算定データ\"", "PAPER \"bn24\",LABEL \"02\",NAME \"算定データ\"" }, "algopxy.ndx=PAPER LABEL");
 
-        // govmas.dbf: the government masters, one line of the master file a code (the kind in column 2, the code in 3).
+        // govmas.dbf: the government masters, one whole line of the master file a code (the kind in column 2, the code in
+        // 3), as 016 reads it: 初診料 as in the sample ../win3/recdnchk_s.csv, a drug in the layout of recdnchk_y.csv.
         string gm = "GM_DENCD C 9,GM_TYPE C 1,GM_KIGEN I 4,GM_FIELDS C 2000";
         Make("govmas.dbf", gm, new[] {
-            Gov("111000110", "S", 0, "0,\"S\",\"111000110\",3,\"初診料\",3,\"ｼｮｼﾝﾘｮｳ\",0,\"\",0,\"\",1,291"),
-            Gov("620098801", "Y", Both(Kigen(2024, 4, 1), 0), "0,\"Y\",\"620098801\",10,\"ロキソニン錠６０ｍｇ\",5,\"ﾛｷｿﾆﾝ\",\"053\",\"錠\",1,9.80"),
-            Gov("620098801", "Y", Both(Kigen(2023, 4, 1), Kigen(2024, 3, 31)), "0,\"Y\",\"620098801\",10,\"ロキソニン錠６０ｍｇ\",5,\"ﾛｷｿﾆﾝ\",\"053\",\"錠\",1,10.10"),
+            Gov("111000110", "S", 0, System.IO.File.ReadAllLines("../win3/recdnchk_s.csv", System.Text.Encoding.GetEncoding(932))[0]),
+            Gov("620098801", "Y", Both(Kigen(2024, 4, 1), 0), "\"0\",\"Y\",\"620098801\",\"10\",\"ロキソニン錠６０ｍｇ\",\"5\",\"ﾛｷｿﾆﾝ\",\"053\",\"1\",\"錠\",\"1\",\"9.80\",\"0\",\"0\",\"0\",\"0\",\"0\",\"0\",\"0\",\"0\",\"0\",\"0\",\"0\",\"0\",\"0\",\"0\",\"0\",\"0\",\"0\",\"20240401\",\"99999999\",\"0\""),
+            Gov("620098801", "Y", Both(Kigen(2023, 4, 1), Kigen(2024, 3, 31)), "\"0\",\"Y\",\"620098801\",\"10\",\"ロキソニン錠６０ｍｇ\",\"5\",\"ﾛｷｿﾆﾝ\",\"053\",\"1\",\"錠\",\"1\",\"10.10\",\"0\",\"0\",\"0\",\"0\",\"0\",\"0\",\"0\",\"0\",\"0\",\"0\",\"0\",\"0\",\"0\",\"0\",\"0\",\"0\",\"0\",\"20230401\",\"20240331\",\"0\""),
             Gov("8842116", "B", 0, "0,\"B\",\"8842116\",\"\",4,\"高血圧症\",4,\"ｺｳｹﾂｱﾂｼｮｳ\"") }, "govdencd.ndx=GM_DENCD");
 
         // sbcmt.dbf: the selectable-comment rules, for an item (SB_ID3, SB_NCODE) and, when SB_LOGIC is not 0, a logic,
