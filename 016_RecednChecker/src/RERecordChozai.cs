@@ -300,26 +300,6 @@ namespace RecednChecker
         }
 
         /// <summary>
-        /// A full-width space (U+3000) counts as a separator as well as an ASCII space, since
-        /// Japanese names are usually split with the full-width one. A name with either kind
-        /// anywhere in it, including leading or trailing, passes.
-        /// </summary>
-        void CheckName(ErrorWriter ew)
-        {
-            if (Pname.IndexOfAny(new[] { ' ', '　' }) == -1)
-            {
-                ErrorOut(ew, ErrorID.RE_NAME_NO_SPACE, "氏名にスペースが入力されていません。", "");
-            }
-        }
-        /// <summary>
-        /// The base checks include the name-space check, so the name error is written once.
-        /// </summary>
-        public override void Check(ErrorWriter ew)
-        {
-            base.Check(ew);
-        }
-
-        /// <summary>
         /// Record identifier written in the first field of every line of this record type.
         /// </summary>
         public override string GetShikibetsu()

@@ -56,7 +56,7 @@ namespace renmeTia.Tests
 
             WithEras(() =>
             {
-                // Mono's registry gives the values in its own order; the fifth, Reiwa, is appended last.
+                // The fifth, Reiwa, is appended last; the four read are compared as a set.
                 var list = new WarekiFunctions().getGengoList(true);
                 Assert.Equal("R", list[4]);
                 Array.Sort(list, 0, 4);
