@@ -82,7 +82,8 @@ namespace renmeTia
                     if (array != null)
                     {
                         // A value with fewer than four underscore-separated parts or an unparsable
-                        // name is skipped, and i stays put so the next era reuses the slot.
+                        // name is skipped, and i stays put so the next era reuses the slot; after the
+                        // loop the array is cut to the i eras read.
                         try
                         {
                             Array.Resize(ref gengoSettings, i + 1);
@@ -101,6 +102,8 @@ namespace renmeTia
                     }
                 }
             }
+
+            Array.Resize(ref gengoSettings, i);
 
             // The registry need not give the values in date order (Mono's does not); ChangeWareki needs it.
             Array.Sort(gengoSettings, (a, b) => a.StartYmd.CompareTo(b.StartYmd));

@@ -62,7 +62,7 @@ namespace renmeTia.Tests
                 Array.Sort(list, 0, 4);
                 Assert.Equal(new[] { "M", "S", "T", "X" }, list.Take(4).ToArray());
             }, "1868 01 01", "明治_明_Meiji_M", "1912 07 30", "大正_大_Taisho_T", "1926 12 25", "昭和_昭_Showa_S",
-                "1989 01 08", "平成_平_Heisei_X", "bad", "skipped_too_short");
+                "1989 01 08", "平成_平_Heisei_X", "bad name", "skipped_too_short");
         }
 
         [Fact]
