@@ -120,8 +120,9 @@ namespace RecednChecker {
         }
         //処方以外レコード
         private void CheckHOTensu(ErrorWriter ew) {
-            // The expected total is a fixed zero, so any non-zero HO total is reported.
-            int calcTen = 0;
+            // The HO total must equal the main-insurance points of the prescription units and KI
+            // records.
+            int calcTen = GetTensu(FutanHoken.SHUHOKEN);
             if (ho.Ten != calcTen)
                 ho.ErrorOut(ew, ErrorID.HO_GOUKEI_TENSU_DIFFERENT, "HOレコードの合計点数が集計結果と不一致です。(合計点数:" + ho.Ten + " 集計結果:" + calcTen + ")", "");
         }
@@ -135,11 +136,10 @@ namespace RecednChecker {
             if (rr.Ten != calcTen)
                 rr.ErrorOut(ew, ErrorID.RR_GOUKEI_TENSU_DIFFERENT, "RRレコードの小計点数が集計結果と不一致です。(小計点数:" + rr.Ten + " 集計結果:" + calcTen + ")", "");
         }
-        //処方箋なのでこっちはないはず
         private void CheckKOTensu(ErrorWriter ew, int i) {
             int calcTen;
-            // Only the first four KO records are compared. From the fifth one on, nothing is
-            // checked here.
+            // Only the first four KO records are compared, the i-th with the points of public
+            // payer i+1 (KOUHI1 to KOUHI4). From the fifth one on, nothing is checked here.
             switch (i) {
                 default:
                     return;
@@ -148,11 +148,20 @@ namespace RecednChecker {
                 case 1:
                 case 2:
                 case 3:
-                    calcTen = 0;
+                    calcTen = GetTensu((FutanHoken)((int)FutanHoken.KOUHI1 << i));
                     if (ko[i].Ten != calcTen)
                         ko[i].ErrorOut(ew, ErrorID.KO_GOUKEI_TENSU_DIFFERENT, "KOレコードの合計点数が集計結果と不一致です。(合計点数:" + ko[i].Ten + " 集計結果:" + calcTen + ")", "");
                     break;
             }
+        }
+        // Points billed to the given payer by the prescription units and KI records.
+        private int GetTensu(FutanHoken hoken) {
+            int ten = 0;
+            foreach (ShohoChozai sho in shoho)
+                ten += sho.GetTensu(hoken);
+            foreach (KIRecord kiRecord in ki)
+                ten += kiRecord.GetTensu(hoken);
+            return ten;
         }
         //処方レベル系
         private void CheckSIKI(ErrorWriter ew) {

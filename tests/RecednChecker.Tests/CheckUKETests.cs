@@ -63,7 +63,7 @@ namespace RecednChecker.Tests
                 {
                     "1,0,,YK,5,FIELD_SIZE_DIFFERENT,薬局コード:サイズが異なります。(正:7 誤:6)",
                     "2,0,テスト花子,RE,0,RE_NAME_NO_SPACE,氏名にスペースが入力されていません。",
-                    "3,0,テスト花子,HO,0,HO_GOUKEI_TENSU_DIFFERENT,HOレコードの合計点数が集計結果と不一致です。(合計点数:999 集計結果:0)",
+                    "3,0,テスト花子,HO,0,HO_GOUKEI_TENSU_DIFFERENT,HOレコードの合計点数が集計結果と不一致です。(合計点数:999 集計結果:98)",
                     "6,0,テスト花子,,0,IY_DENCD_NOT_FOUND,[629999999医薬品の電算コードがマスタで見つかりません。",
                     "7,0,,GO,3,FIELD_TYPE_DIFFERENT,総合計点数:数値フィールドに数値以外が出力されています。",
                 }, Results(drs));
