@@ -202,6 +202,16 @@ namespace sollaVan_MasterMente.Tests
             Ctl<ComboBox>("cboレコード識別").SelectedItem = "新規";
             Click("btnUpdate");
             Assert.Equal(3L, Query("sollaVan.mdb", "select レコード識別 from コメント where コメント = '{351}手術日：'").Rows[0][0]);
+
+            // The same name picked again on the next record shown (ID 3, loaded with 0).
+            var g = (C1FlexGrid)Ctl<DataGridView>("fgComment");
+            g.Row = 3;
+            typeof(Control).GetMethod("OnDoubleClick", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(g, new object[] { EventArgs.Empty });
+            Pump();
+            Assert.Equal("0", Ctl<ComboBox>("cboレコード識別").Text);
+            Ctl<ComboBox>("cboレコード識別").SelectedItem = "新規";
+            Click("btnUpdate");
+            Assert.Equal(3L, Query("sollaVan.mdb", "select レコード識別 from コメント where ID = 3").Rows[0][0]);
         }
     }
 }

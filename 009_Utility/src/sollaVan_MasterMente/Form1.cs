@@ -781,6 +781,7 @@ namespace sollaVan_MasterMente
             this.dtp終了日.Value = DateTime.Now;
             // An unchecked end date is saved as 0, meaning no end date.
             this.dtp終了日.Checked = false;
+            this.cboレコード識別.SelectedIndex = -1;
             this.cboレコード識別.Text = "";
 
             // Both actions stay off until a row is loaded or a new entry is started.
@@ -1007,6 +1008,7 @@ namespace sollaVan_MasterMente
                             this.dtp終了日.Value = DateTime.Parse(comfn.ToNumber(dr["終了日"].ToString()).ToString("0000/00/00"));
                             this.dtp終了日.Checked = true;
                         }
+                        this.cboレコード識別.SelectedIndex = -1;
                         this.cboレコード識別.Text = dr["レコード識別"].ToString().Trim();
                         this.txtコメント.Focus();
                     }
