@@ -28,6 +28,13 @@ Public Class CommandLineTests
         ' The logic sheet's rows are stored with their bundle keys, and TABANE.NDX is built on them.
         Assert.Equal({"65537 997", "65537 984", "65538 990", "65539 991"}, Rows(root, "logic.dbf", "tabane.ndx", "TABANELC", "LOGIC"))
         Assert.DoesNotContain("TABANE.NDXの作成に失敗しました", File.ReadAllText(Path.Combine(Win3(root), "YAKUZAI_APPEND_AND_UPDATE.LOG")))
+        ' Run again, the sheet finds its rows on TABANE.NDX and adds none; a DELETE sheet removes one.
+        Assert.Equal(137, RunProgram(root, "/K /A /H"))
+        Assert.Equal({"65537 997", "65537 984", "65538 990", "65539 991"}, Rows(root, "logic.dbf", "tabane.ndx", "TABANELC", "LOGIC"))
+        Dim delete As String = Path.Combine(root, "UPDAGENT_KUMAS_20240602.xlsx")
+        LogicWorkbook(delete, "20240601-5", "DELETE", {"65538", "990"})
+        Assert.Equal(137, RunProgram(root, "/K """ & delete & """ /A /H"))
+        Assert.Equal({"65537 997", "65537 984", "65539 991"}, Rows(root, "logic.dbf", "tabane.ndx", "TABANELC", "LOGIC"))
         Dim log As String = File.ReadAllText(Path.Combine(Win3(root), "PELSANIA.log"), Text.Encoding.GetEncoding(932))
         Assert.Contains("PELSANIA.EXEを自動終了します。", log)
     End Sub

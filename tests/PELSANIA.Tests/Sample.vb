@@ -1,5 +1,9 @@
 Imports System.Reflection
 Imports System.Windows.Forms
+' the parts of an .xlsx workbook
+Imports <xmlns="http://schemas.openxmlformats.org/spreadsheetml/2006/main">
+Imports <xmlns:r="http://schemas.openxmlformats.org/officeDocument/2006/relationships">
+Imports <xmlns:pr="http://schemas.openxmlformats.org/package/2006/relationships">
 
 ''' <summary>
 ''' The sample DRS tree copied into a temp folder that stands for the drive: root\drs\win3 (file.tbl,
@@ -197,6 +201,37 @@ Public Module Runs
         Dim tool As String = Path.Combine(Win3(root), "RegOBBENIARecToKusuriDbf.exe")
         File.WriteAllText(tool, "#!/bin/sh" & vbLf & "echo ""$*"" >> ""$(dirname ""$0"")/017.log""" & vbLf)
         Diagnostics.Process.Start("chmod", "+x """ & tool & """").WaitForExit()
+    End Sub
+
+    ''' <summary>
+    ''' Writes a drug agent workbook (.xlsx) of a reqenv sheet (its index section and W3 naming the last
+    ''' sheet, as the pre-shipping step leaves it) and one logic-master sheet of the verb given, its rows
+    ''' each a bundle (TABANELC) and a logic.
+    ''' </summary>
+    Public Sub LogicWorkbook(ByVal file As String, ByVal sheet As String, ByVal verb As String, ParamArray rows()() As String)
+        Dim reqenv As String()() = {New String() {"sblogic.dll", "2012/05/09 22:00:00", "", "", "", "", "DebugFileLevel", "0"},
+            New String() {"", "", "", "", "", "", "ku_maste", "kumidcod.NDX", "KU_ID KU_NCODE KU_SEQ"},
+            New String() {"", "", "", "", "", "", "kusuri", "ku_idcod.NDX", "KU_ID KU_NCODE KU_SEQ"}.Concat(Enumerable.Repeat("", 13)).Concat({sheet}).ToArray(),
+            New String() {"", "", "", "", "", "", "", "", "<NDXINFO_E>"}}
+        Dim logic As String()() = {"<SOAP-ENV:Envelope xmlns:SOAP-ENV=""http://schemas.xmlsoap.org/soap/envelope/"">", "<SOAP-ENV:Body xmlns:TRANSACTION="".:TRANSACTION:IKA"">",
+            "<TRANSACTION:" & verb & ">", "<MASTER_NAME>論理マスター</MASTER_NAME>", "<T>" & sheet.Substring(0, 8) & "</T>", "", "", "", "", "TABANELC,LOGIC"}.Select(Function(c) c.Split(","c)).Concat(rows).Concat({({"</MASTER_DATA>"})}).ToArray()
+        Dim sheets = {Tuple.Create("reqenv", reqenv), Tuple.Create(sheet, logic)}
+        Using zip As New IO.Compression.ZipArchive(IO.File.Create(file), IO.Compression.ZipArchiveMode.Create)
+            Dim put = Sub(name As String, x As XElement)
+                          Using s As Stream = zip.CreateEntry(name).Open()
+                              x.Save(s)
+                          End Using
+                      End Sub
+            put("xl/workbook.xml", <workbook><sheets>
+                                       <%= sheets.Select(Function(t, i) <sheet name=<%= t.Item1 %> sheetId=<%= i + 1 %> r:id=<%= "s" & i %>/>) %></sheets></workbook>)
+            put("xl/_rels/workbook.xml.rels", <pr:Relationships>
+                                                  <%= sheets.Select(Function(t, i) <pr:Relationship Id=<%= "s" & i %> Type="http://schemas.openxmlformats.org/officeDocument/2006/relationships/worksheet" Target=<%= "sheet" & i & ".xml" %>/>) %></pr:Relationships>)
+            For i As Integer = 0 To sheets.Length - 1
+                put("xl/sheet" & i & ".xml", <worksheet><sheetData>
+                                                 <%= sheets(i).Item2.Select(Function(r, y) <row r=<%= y + 1 %>><%= r.Select(Function(v, x) If(v = "", Nothing, <c r=<%= ChrW(65 + x) & (y + 1) %> t="inlineStr"><is><t><%= v %></t></is></c>)) %></row>) %>
+                                             </sheetData></worksheet>)
+            Next
+        End Using
     End Sub
 
     ''' <summary>The records of a table in the order of one of its indexes, each the named fields' values joined by blanks.</summary>

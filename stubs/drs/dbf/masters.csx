@@ -98,7 +98,7 @@ static class Masters
         Make("kusuri.dbf", ku, kusuri, kusuriIdx);
 
         // logic.dbf: the individual logics of each bundle (a bundle of group 1 is 0x10000 + n).
-        string lg = "TABANELC N 10,LOGIC N 10";
+        string lg = "TABANELC I 4,LOGIC I 4";
         string[] logics = { "TABANELC 65537,LOGIC 997", "TABANELC 65537,LOGIC 984" };
         Make("logic15.dbf", lg, logics, "tabane15.ndx=TABANELC", "logic15.ndx=LOGIC");
         Make("logic.dbf", lg, logics, "tabane.ndx=TABANELC", "logic.ndx=LOGIC");
@@ -161,8 +161,9 @@ static class Masters
             Ver("KUSURI", "kusuri.dbf", "", gen06, end, kusuriIdx),
             Ver("KUMAS", "ku_mast15.dbf", "15", gen15, end15, kumas15Idx),
             Ver("KUMAS", "ku_maste.dbf", "", genKumas, end, kumasIdx),
-            Ver("LOGIC", "logic15.dbf", "15", gen15, end15, new[] { "tabane15.ndx", "logic15.ndx" }),
-            Ver("LOGIC", "logic.dbf", "", gen, end, new[] { "tabane.ndx", "logic.ndx" }),
+            // the bundle index (TABANELC) second: 002 looks a bundle's logics up on the second one
+            Ver("LOGIC", "logic15.dbf", "15", gen15, end15, new[] { "logic15.ndx", "tabane15.ndx" }),
+            Ver("LOGIC", "logic.dbf", "", gen, end, new[] { "logic.ndx", "tabane.ndx" }),
             Ver("GOVMASTER", "govmas.dbf", "", gen15, end, new[] { "govdencd.ndx" }),
             Ver("SBCOMMENT", "sbcmt.dbf", "", gen15, end, new[] { "sbcmt.ndx" }) });
     }
