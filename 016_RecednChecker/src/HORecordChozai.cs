@@ -35,5 +35,13 @@ namespace RecednChecker
 				internal HORecordChozai(string line, int lineNo) : base(line, lineNo)
         {
         }
+
+				/// <summary>
+				/// 各レコードクラスが持つ定義情報
+				/// </summary>
+				public override FieldDefCollection Defs
+				{
+					get { return _defs; }
+				}
     }
 }

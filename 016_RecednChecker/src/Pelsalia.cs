@@ -847,6 +847,14 @@ namespace RecednChecker {
         internal KORecordChozai(string line, int lineNo) : base(line, lineNo)
         {
         }
+
+        /// <summary>
+        /// 各レコードクラスが持つ定義情報
+        /// </summary>
+        public override FieldDefCollection Defs
+        {
+            get { return _defs; }
+        }
     }
 
     public abstract class IChouzaiShohouRecord : PelsaliaRecord

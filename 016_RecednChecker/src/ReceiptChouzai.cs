@@ -172,13 +172,13 @@ namespace RecednChecker {
         }
 
         private void CheckHokensuu(ErrorWriter ew) {
-            // The hundreds digit of the form type is the number of insurances. For example, form
-            // type 1234 gives 1234 / 100 % 10 = 2, so it expects HO and RR plus KO records to add
-            // up to 2.
-            int hokensuu = RE.PaperId / 100 % 10;
+            // The third digit (tens) of the form type is the number of insurances. For example, form
+            // type 1234 gives 1234 / 10 % 10 = 3, so it expects HO and RR plus KO records to add
+            // up to 3.
+            int hokensuu = RE.PaperId / 10 % 10;
             int n = ((ho == null) ? 0 : 1) + ((rr == null) ? 0 : 1) + ko.Count;
             if (hokensuu != n)
-                RE.ErrorOut(ew, ErrorID.RE_NOT_MATCH_HOKEN_NUM, 3, "この項目にある数字の3桁目は保険の数（HO,KO等保険を表すレコードの、1レセプト中の数)と一致しなければならない。3桁目の数:{0}, 保険の数:{1}", "");
+                RE.ErrorOut(ew, ErrorID.RE_NOT_MATCH_HOKEN_NUM, 3, string.Format("この項目にある数字の3桁目は保険の数（HO,KO等保険を表すレコードの、1レセプト中の数)と一致しなければならない。3桁目の数:{0}, 保険の数:{1}", hokensuu, n), "");
         }
 
         //ここらへんはCheck(errNum5)

@@ -56,8 +56,8 @@ namespace RecednChecker.Tests
         {
             using (var drs = new Drs(yakkyoku: 1))
             {
-                // The month overload ends up in the same check. The file's records and its receipt
-                // are checked.
+                // The month overload ends up in the same check. The file's records and its receipts
+                // are checked: the second (4122, HO and KO) is correct, the third's KO total is wrong.
                 drs.Domain<Host>().Check(Path.Combine(drs.Rece, "CHOZAI.UKE"), "0606");
                 Assert.Equal(new[]
                 {
@@ -65,7 +65,8 @@ namespace RecednChecker.Tests
                     "2,0,テスト花子,RE,0,RE_NAME_NO_SPACE,氏名にスペースが入力されていません。",
                     "3,0,テスト花子,HO,0,HO_GOUKEI_TENSU_DIFFERENT,HOレコードの合計点数が集計結果と不一致です。(合計点数:999 集計結果:98)",
                     "6,0,テスト花子,,0,IY_DENCD_NOT_FOUND,[629999999医薬品の電算コードがマスタで見つかりません。",
-                    "7,0,,GO,3,FIELD_TYPE_DIFFERENT,総合計点数:数値フィールドに数値以外が出力されています。",
+                    "15,0,テスト　太郎,KO,0,KO_GOUKEI_TENSU_DIFFERENT,KOレコードの合計点数が集計結果と不一致です。(合計点数:50 集計結果:98)",
+                    "19,0,,GO,3,FIELD_TYPE_DIFFERENT,総合計点数:数値フィールドに数値以外が出力されています。",
                 }, Results(drs));
             }
         }
