@@ -756,6 +756,8 @@ namespace Brains8sc移行ツール
                                     catch (Exception ex)
                                     {
                                         _Logger.Info(ex.Message);
+                                        cmd.Dispose();
+                                        return blnRval;
                                     }
                                     cmd.Dispose();
                                 }
