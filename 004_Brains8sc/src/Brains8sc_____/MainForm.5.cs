@@ -849,9 +849,9 @@ namespace Brains8sc移行ツール
 						Application.DoEvents();
 						//移動に失敗くさいので退避して削除にした
 						_Logger.Info("[フォルダ退避] " + path);
-						// _BackupDir + path keeps the full server path under the backup folder, so
-						// the backup sits at <backup><server path>.
-						CopyDirectory(path, _BackupDir + path, _Logger);
+						// The full server path, with the drive colon removed, is kept under the backup
+						// folder, so the backup sits at <backup>\<server path>.
+						CopyDirectory(path, _BackupDir + "\\" + path.Replace(":", "").TrimStart('\\'), _Logger);
 						_Logger.Info("[フォルダ削除] " + path);
 						DeleteDirectory(path);
 					}
@@ -863,7 +863,7 @@ namespace Brains8sc移行ツール
 						Application.DoEvents();
 						//移動に失敗くさいので退避して削除にした
 						_Logger.Info("[フォルダ退避] " + path);
-						CopyDirectory(path, _BackupDir + path, _Logger);
+						CopyDirectory(path, _BackupDir + "\\" + path.Replace(":", "").TrimStart('\\'), _Logger);
 						_Logger.Info("[フォルダ削除] " + path);
 						DeleteDirectory(path);
 					}
