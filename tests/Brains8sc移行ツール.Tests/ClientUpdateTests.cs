@@ -138,8 +138,8 @@ namespace Brains8sc移行ツール.Tests
             Assert.Contains("shutdown /r /f /t 60 /c", File.ReadAllText(Path.Combine(site.Root, "shutdown.log")));
             string log = site.Log("Brains8sc移行ツール_" + pc + "_");
             Assert.Contains(@"shutdown.exe /r /f /t 60 /c ""コンピュータを60秒以内に再起動します。コマンド「shutdown /a」実行で中止します。）"" /m \\" + pc, log);
-            Assert.Contains("/user:administrator /password:****", log);
-            Assert.DoesNotContain("/password:pw", log);
+            Assert.Contains("/user:\"administrator\" /password:\"****\"", log);
+            Assert.DoesNotContain("/password:\"pw", log);
             Assert.Equal(new[] { "更新済", "1", "0" }, new[] { "lblUpdated01", "lblPCListUpdatedCount", "lblPCListSelectCount" }.Select(n => Ctl<Label>(n).Text));
         }
 

@@ -984,7 +984,7 @@ namespace Brains8sc移行ツール
 				try {
 					string user = "";
 					if (m.User != "" && m.Password != "") {
-						user = " /user:" + m.User + " /password:" + m.Password;
+						user = " /user:\"" + m.User + "\" /password:\"" + m.Password + "\"";
 					}
 					
 					/* WMICコマンドで指定したディスク上にある指定したバッチを実行する<br />
@@ -995,15 +995,15 @@ namespace Brains8sc移行ツール
 					 */
 					
 					//リモート実行
-					string batch = "WMIC /NODE:" + m.IP + user + " process call create \"" + belsadexRemoteBatExecute + " file=" + batchFile + "\"";
+					string batch = "/NODE:" + m.IP + user + " process call create \"" + belsadexRemoteBatExecute + " file=" + batchFile + "\"";
 						
 					// The password is masked only in the log. It is still passed on the command
 					// line.
-					_Logger.Info(batch.Replace(" /password:" + m.Password, " /password:****"),"実行","","");
+					_Logger.Info("WMIC " + batch.Replace(" /password:\"" + m.Password + "\"", " /password:\"****\""),"実行","","");
 					Process p = new Process();
-					p.StartInfo.FileName = System.Environment.GetEnvironmentVariable("ComSpec");
+					p.StartInfo.FileName = "WMIC";
 					p.StartInfo.CreateNoWindow = true;
-					p.StartInfo.Arguments = "/c " + batch;
+					p.StartInfo.Arguments = batch;
 					if (comfn.ToNumber(comfn.getOSver()) >= 6.0) {
 						p.StartInfo.Verb = "runas";
 					}
