@@ -354,6 +354,7 @@ namespace BRAINSファイル更新CDコピー
             catch (Exception ex)
             {
                 comfn.MessageBoxShow(ex.Message, ".Execute()", true);
+                return;
             }
             finally
             {
@@ -365,8 +366,8 @@ namespace BRAINSファイル更新CDコピー
             {
                 MessageBox.Show("コピーしました。", "コピー開始", MessageBoxButtons.OK, MessageBoxIcon.Information);
             }
-            // Reached after any copy attempt. The two early returns above skip it, so the form
-            // stays open for the user to correct the path.
+            // Reached only after a copy that ran without an exception. The early returns above
+            // skip it, so the form stays open for the user to correct the path.
             this.Close();
             this.Dispose();
         }

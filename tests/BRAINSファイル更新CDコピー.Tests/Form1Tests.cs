@@ -130,6 +130,38 @@ namespace BRAINSファイル更新CDコピー.Tests
         }
 
         [Fact]
+        public void Execute_WhenTheCopyFails_SaysNoSuccessAndKeepsTheWindow()
+        {
+            Registry.LocalMachine.DeleteSubKeyTree(Root, false);
+            var root = Registry.LocalMachine.CreateSubKey(Root);
+            root.SetValue("DrsDir", Path.Combine(tmp, "drs")); root.SetValue("LogDir", Path.Combine(tmp, "log")); root.SetValue("FileDir", tmp);
+            CopyTree(SampleCd, Path.Combine(Bin, "BRAINSファイル更新"));
+            // A file where the CD has the downloader's folder: the copy throws.
+            File.WriteAllText(Path.Combine(tmp, "BRAINSファイル更新ダウンローダ"), "");
+            Form1.subkey = "";
+            var said = new System.Collections.Generic.List<string>();
+            var answer = new System.Windows.Forms.Timer { Interval = 50 };
+            answer.Tick += (s, e) =>
+            {
+                foreach (Form f in Application.OpenForms.Cast<Form>().Where(f => f.GetType().Name == "MessageBoxForm").ToList())
+                {
+                    said.Add((string)f.GetType().GetField("msgbox_text", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance).GetValue(f));
+                    f.DialogResult = DialogResult.OK;
+                }
+            };
+            var form = new Form1();
+            form.Show();
+            Application.DoEvents();
+            answer.Start();
+            ((Button)form.Controls.Find("btnExecute", true)[0]).PerformClick();
+            answer.Stop();
+            Assert.NotEmpty(said);
+            Assert.DoesNotContain("コピーしました。", said);
+            Assert.False(form.IsDisposed);
+            form.Close();
+        }
+
+        [Fact]
         public void OpenFolderButtons_HandTheFoldersToTheFileBrowser()
         {
             Registry.LocalMachine.DeleteSubKeyTree(Root, false);
