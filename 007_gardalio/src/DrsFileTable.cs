@@ -68,10 +68,11 @@ namespace gardalio {
                         if (System.IO.File.Exists(netNameIni)) {
                             IniFile kini = new IniFile(netNameIni);
                             string netkeyname = kini.GetValue("dbman", "NetName", "").Trim();
-                            if (dirkh.ToLower().Contains(@"\\\" + netkeyname.ToLower())) {
+                            if (dirkh.ToLower().Contains(@"\\\" + netkeyname.ToLower())
+                                && !string.Equals(DrsDir, ex.ServerDrsDir, StringComparison.OrdinalIgnoreCase)) {
                                 // When the name matches this server, the server's own file table
                                 // is read instead. If the server's table again points at this
-                                // server, the call repeats with no limit.
+                                // server, the path found there is returned as it is.
                                 dirkh = DrsFileTable.getFiletblKHdir(ex.ServerDrsDir);
                             }
                         }

@@ -243,6 +243,24 @@ namespace gardalio.Tests
         }
 
         [Fact]
+        public void KhSourceFolder_OnTheServer_WhoseFileTblNamesItselfByNetName()
+        {
+            // This PC is the server: its file.tbl names the KH folder through the server's NetName.
+            File.WriteAllText(Path.Combine(Drs, "win3", "file.tbl"), "#define \\\\\\SRV\\drs\\khdata\\kh*.dbf\r\n", Sjis);
+            // The server's drs.ini, in the case the program names it.
+            File.WriteAllText(Path.Combine(Drs, "win3", "drs.ini"), "[dbman]\r\nNetName=SRV\r\n", Sjis);
+            Save();
+            File.WriteAllText(Settings, File.ReadAllText(Settings).Replace("<ServerDrsDir>" + Server + "<", "<ServerDrsDir>" + Drs + "<").Replace("<KHSourceDir>" + KhDir + "</KHSourceDir>", "<KHSourceDir />"));
+            var form = Open();
+            var tabs = Ctl<TabControl>(form, "tabControl1");
+            tabs.SelectedTab = tabs.TabPages.Cast<TabPage>().First(p => p.Name == "tabKH");
+            Pump();
+            Assert.Equal(@"\\\srv\drs\khdata", Ctl<TextBox>(form, "txtKHSourceDir").Text);
+            Assert.Empty(said);
+            form.Close();
+        }
+
+        [Fact]
         public void CommandLineExecKh_RunsTheKhDeletionAndCloses()
         {
             string app = Path.Combine(tmp, "app");
