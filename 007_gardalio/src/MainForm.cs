@@ -751,6 +751,14 @@ namespace gardalio
                     return;
                 }
 
+                if (chkUseTimerDrstbl_info.Checked && comfn.ToNumber(txtDrstblInfo_TimerInterval.Text) < 1)
+                {
+                    comfn.MessageBoxShow("タイマー間隔を設定してください。", this.Text, true);
+                    tabControl1.SelectedTab = tabDrstbl_info;
+                    txtDrstblInfo_TimerInterval.Focus();
+                    return;
+                }
+
                 if (txtDrstblInfo_SourceCsv.Text != "" && (!File.Exists(txtDrstblInfo_SourceCsv.Text)))
                 {
                     comfn.MessageBoxShow("csvが存在しません。。設定を確認してください。", this.Text, true);
@@ -889,7 +897,10 @@ namespace gardalio
                 // The setting is stored in seconds; for example, 60 becomes 60000 ms.
                 // Timer.Interval must be at least 1, so the saved value must be at least 1 second
                 // when the timer is used.
-                timerDrstbl_info.Interval = 1000 * env.DrstblInfo_TimerInterval;
+                if (env.DrstblInfo_TimerInterval > 0)
+                {
+                    timerDrstbl_info.Interval = 1000 * env.DrstblInfo_TimerInterval;
+                }
                 txtDrstblInfo_TimerInterval.Text = env.DrstblInfo_TimerInterval.ToString();
             }
 

@@ -160,6 +160,21 @@ namespace gardalio.Tests
         }
 
         [Fact]
+        public void TimerWithoutInterval_SaveAsksForIt_AndStoredZeroStillLoads()
+        {
+            // Settings kept with the timer on and no interval, as a save once allowed.
+            Save(timer: true);
+            File.WriteAllText(Settings, File.ReadAllText(Settings).Replace("<DrstblInfo_TimerInterval>1<", "<DrstblInfo_TimerInterval>0<"));
+            var form = Open();
+            Assert.Equal("0", Ctl<TextBox>(form, "txtDrstblInfo_TimerInterval").Text);
+            Ctl<TextBox>(form, "txtDrstblInfo_TimerInterval").Text = "";
+            Directory.CreateDirectory(Path.Combine(KhDir, "KH退避"));
+            Click(form, "btnSaveSetting");
+            Assert.Equal("タイマー間隔を設定してください。", said.Last());
+            form.Dispose();
+        }
+
+        [Fact]
         public void ConnectionTest_SaysWhetherTheOracleSchemaOpens()
         {
             Save();
