@@ -56,7 +56,7 @@ namespace Utility {
                 sr.Close();
             } catch (Exception ex) {  }
             //念の為、誤ってinterval値ゼロ設定されていた場合500msにセットしておく。
-          if (obj.interval == 0) {
+          if (obj != null && obj.interval == 0) {
             obj.interval = 500;
           }
             return obj;

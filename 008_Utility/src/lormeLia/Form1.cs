@@ -29,7 +29,7 @@ namespace lormeLia
             try
             {
                 Settings settings = Env.Read();
-                if (settings.FormLocation != Point.Empty) { this.StartPosition = FormStartPosition.Manual; this.Location = settings.FormLocation; }
+                if (settings != null && settings.FormLocation != Point.Empty) { this.StartPosition = FormStartPosition.Manual; this.Location = settings.FormLocation; }
             }
             catch (Exception ex)
             {
@@ -43,7 +43,7 @@ namespace lormeLia
             try
             {
                 Settings settings;
-                try { settings = Env.Read(); } catch { settings = new Settings(); }
+                try { settings = Env.Read() ?? new Settings(); } catch { settings = new Settings(); }
                 settings.FormLocation = this.Location;
                 Env.Write(settings);
             }
