@@ -186,6 +186,8 @@ namespace dalvoVia.Tests
             File.SetLastWriteTime(Path.Combine(app, "dalvoVia.exe"), DateTime.Now.AddDays(-3));
             File.SetLastWriteTime(Path.Combine(source, "dalvoVia.exe"), DateTime.Now.AddDays(-1));
             File.WriteAllText(Path.Combine(source, "readme.txt"), "new");
+            Directory.CreateDirectory(Path.Combine(source, "sub"));
+            File.WriteAllText(Path.Combine(source, "sub", "notes.txt"), "sub");
             File.WriteAllText(Path.Combine(app, "dalvoVia.xml"), "<Settings><UpdateSourceDir>" + source + "</UpdateSourceDir></Settings>");
             foreach (var d in new[] { app, source }) Sql(Path.Combine(d, "dalvoVia.mdb"), "create table 使用したコメント (コメント text, 診療区分 text)");
             Sql(Path.Combine(app, "belsadex_pelsaliaComment.mdb"), "create table コメント (ID integer, 終了日 integer)");
@@ -195,6 +197,7 @@ namespace dalvoVia.Tests
                 using (var p = Process.Start(new ProcessStartInfo("mono", "\"" + Path.Combine(app, "dalvoVia.exe") + "\"") { UseShellExecute = false })) Assert.True(p.WaitForExit(60000));
                 Assert.Equal(File.GetLastWriteTime(Path.Combine(source, "dalvoVia.exe")), File.GetLastWriteTime(Path.Combine(app, "dalvoVia.exe")));
                 Assert.Equal("new", File.ReadAllText(Path.Combine(app, "readme.txt")));
+                Assert.Equal("sub", File.ReadAllText(Path.Combine(app, "sub", "notes.txt")));
                 for (int i = 0; i < 100 && File.Exists(Path.Combine(app, "dalvoVia.old")); i++) Thread.Sleep(100);
                 Assert.False(File.Exists(Path.Combine(app, "dalvoVia.old")));
             }

@@ -18,12 +18,17 @@ namespace lormeLia
             // 重複起動チェック
             System.Threading.Mutex cMutex = new System.Threading.Mutex(false, Utility.comfn.AppName);
             // A zero timeout checks without blocking; a second instance exits at once while the
-            // first holds the mutex.
-            if (!cMutex.WaitOne(0, false)) { return; }
+            // first holds the mutex, except a relaunch after self-update, which waits for it.
+            bool isRelaunch = Array.Exists(System.Environment.GetCommandLineArgs(), a => a.ToLower() == "up");
+            if (!cMutex.WaitOne(0, false))
+            {
+                if (!isRelaunch) { return; }
+                try { cMutex.WaitOne(); } catch (AbandonedMutexException) { }
+            }
             // Mono's named mutex is seen by its own process only, and there every program is named
-            // after mono: a lock on a file beside the exe is the check between processes.
+            // after mono: a lock on a file beside the exe is the check between processes (a relaunch waits).
             FileStream cLock = Environment.OSVersion.Platform == PlatformID.Unix ? new FileStream(Path.Combine(comfn.AppPath, comfn.AppName + ".lock"), FileMode.OpenOrCreate) : null;
-            try { cLock?.Lock(0, 1); } catch (IOException) { return; }
+            while (true) { try { cLock?.Lock(0, 1); break; } catch (IOException) { if (!isRelaunch) { return; } Thread.Sleep(100); } }
 
 
 
@@ -282,11 +287,10 @@ namespace lormeLia
 
 
 
-                            // Files found in subfolders are still resolved by bare name in the top
-                            // folder of both sides, so a nested file maps to a top-level target
-                            // path, and the source path may not exist.
-                            string SimpleFileName = path4 + "\\" + Path.GetFileName(file);
-                            string UpDateFileName = path3 + "\\" + Path.GetFileName(file);
+                            // Files found in subfolders keep their path relative to the source
+                            // folder on the target side.
+                            string SimpleFileName = Path.Combine(path4, file.Substring(path3.Length).TrimStart('\\', '/'));
+                            string UpDateFileName = file;
 
 
 
@@ -316,6 +320,7 @@ namespace lormeLia
                                 comfn.Logger.Info("> " + Path.GetFileName(file));
                                 try
                                 {
+                                    Directory.CreateDirectory(Path.GetDirectoryName(SimpleFileName));
                                     File.Copy(UpDateFileName, SimpleFileName, true);
                                     comfn.Logger.Info(UpDateFileName + " → " + SimpleFileName, "copy");
                                 }
