@@ -23,6 +23,7 @@ namespace Utility
             {
                 string user_name = System.Environment.UserName.ToLower();
                 string desktop_dir = System.Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory).ToLower();
+                int user_pos = desktop_dir.LastIndexOf(Path.DirectorySeparatorChar + user_name + Path.DirectorySeparatorChar, StringComparison.Ordinal);
 
                 int iのＦＴＳ = 0;
                 // The WinNT provider enumerates this machine's accounts, groups and services; only
@@ -34,7 +35,8 @@ namespace Utility
                     {
                         if (existDesktopOnly)
                         {
-                            if (Directory.Exists(desktop_dir.Replace(user_name, child.Name.ToLower())))
+                            if (Directory.Exists(user_pos < 0 ? desktop_dir.Replace(user_name, child.Name.ToLower())
+                                : desktop_dir.Substring(0, user_pos + 1) + child.Name.ToLower() + desktop_dir.Substring(user_pos + 1 + user_name.Length)))
                             {
                                 // The array grows by one per match, so n users cost n copies; fine
                                 // for the few accounts on a workstation.

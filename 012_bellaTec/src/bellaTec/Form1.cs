@@ -260,6 +260,7 @@ namespace bellaTec
                 Logger.Info("[この端末] ショートカット");
                 string user_name = System.Environment.UserName.ToLower();
                 string desktop_dir = System.Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory).ToLower();
+                int user_pos = desktop_dir.LastIndexOf(Path.DirectorySeparatorChar + user_name + Path.DirectorySeparatorChar, StringComparison.Ordinal);
                 foreach (string use_name in Utility.AppEnvironment.getUserLists())
                 {
                     string dir = "";
@@ -278,7 +279,8 @@ namespace bellaTec
                         {
                             //デスクトップ
                             Logger.Info("> デスクトップ [" + use_name + "]");
-                            dir = desktop_dir.Replace(user_name, use_name.ToLower());
+                            dir = user_pos < 0 ? desktop_dir.Replace(user_name, use_name.ToLower())
+                                : desktop_dir.Substring(0, user_pos + 1) + use_name.ToLower() + desktop_dir.Substring(user_pos + 1 + user_name.Length);
                         }
                         // On pass 1 for any user other than the current one, dir stays empty and
                         // the pass is skipped.
