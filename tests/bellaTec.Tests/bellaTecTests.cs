@@ -80,6 +80,21 @@ namespace bellaTec.Tests
         }
 
         [Fact]
+        public void Shortcut_SkipsAnUnreadableShortcut_AndFindsEveryDesktopUnderAFolderNamedLikeTheUser()
+        {
+            // The profiles' folder holds this user's name, as c:\users does for a user "user".
+            string me = Environment.UserName, other = File.ReadAllLines("/etc/passwd").Select(l => l.Split(':')[0]).First(u => u != me);
+            string myDesk = Path.Combine(tmp, me + "s", me, "desktop"), otherDesk = Path.Combine(tmp, me + "s", other, "desktop");
+            foreach (var d in new[] { myDesk, otherDesk }) Directory.CreateDirectory(d);
+            File.WriteAllText(Path.Combine(myDesk, "broken.lnk"), "");
+
+            Run("file=" + Path.Combine(tmp, "job.bat"), myDesk);
+
+            Assert.True(File.Exists(Path.Combine(otherDesk, "ﾏﾙﾁﾒﾃﾞｨｱ患者登録 ｶﾙﾃ記入(nb8sc).lnk")));
+            Assert.True(File.Exists(Path.Combine(tmp, "job.out")));
+        }
+
+        [Fact]
         public void Shortcut_RenamesAnNb8sblShortcutWithinTheBrainsFolder_ThenRunsTheBatch()
         {
             // The BRAINS folder's path has capitals, as on Windows; only the file name is renamed.

@@ -294,9 +294,10 @@ namespace bellaTec
                             foreach (string f in lnks)
                             {
                                 WshShellClass shell = new WshShellClass();
-                                WshShortcut shortcut = (WshShortcut)shell.CreateShortcut(f);
+                                WshShortcut shortcut = null;
                                 try
                                 {
+                                    shortcut = (WshShortcut)shell.CreateShortcut(f);
                                     if (shortcut.TargetPath.Trim().ToLower().Contains("nb8sbl.exe"))
                                     {
 
@@ -332,12 +333,11 @@ namespace bellaTec
                                         }
                                     }
                                 }
-                                catch
+                                catch (Exception ex)
                                 {
-                                    // Rethrowing makes one unreadable shortcut abort the whole
-                                    // shortcut pass, unlike the copy scan below, which logs the
-                                    // error and continues.
-                                    throw;
+                                    // One unreadable shortcut is logged and skipped, like in the
+                                    // copy scan below, so the rest of the pass continues.
+                                    Logger.Error(ex.Message);
                                 }
                                 finally
                                 {
@@ -345,7 +345,7 @@ namespace bellaTec
                                     // released explicitly; otherwise the COM objects would hold
                                     // the .lnk files until finalisation. Only COM objects can be
                                     // released (a managed stand-in has nothing to release).
-                                    if (System.Runtime.InteropServices.Marshal.IsComObject(shortcut)) System.Runtime.InteropServices.Marshal.FinalReleaseComObject(shortcut);
+                                    if (shortcut != null && System.Runtime.InteropServices.Marshal.IsComObject(shortcut)) System.Runtime.InteropServices.Marshal.FinalReleaseComObject(shortcut);
                                     if (System.Runtime.InteropServices.Marshal.IsComObject(shell)) System.Runtime.InteropServices.Marshal.FinalReleaseComObject(shell);
                                 }
                             }
@@ -357,9 +357,10 @@ namespace bellaTec
                             foreach (string f in Directory.GetFiles(dir, "*.lnk", SearchOption.TopDirectoryOnly))
                             {
                                 WshShellClass shell = new WshShellClass();
-                                WshShortcut shortcut = (WshShortcut)shell.CreateShortcut(f);
+                                WshShortcut shortcut = null;
                                 try
                                 {
+                                    shortcut = (WshShortcut)shell.CreateShortcut(f);
                                     if (shortcut.TargetPath.Trim().ToLower().Contains("nb8sc.exe"))
                                     {
                                         Logger.Info("8scのショートカットあり：" + f);
@@ -373,7 +374,7 @@ namespace bellaTec
                                 }
                                 finally
                                 {
-                                   if (System.Runtime.InteropServices.Marshal.IsComObject(shortcut)) System.Runtime.InteropServices.Marshal.FinalReleaseComObject(shortcut);
+                                   if (shortcut != null && System.Runtime.InteropServices.Marshal.IsComObject(shortcut)) System.Runtime.InteropServices.Marshal.FinalReleaseComObject(shortcut);
                                     if (System.Runtime.InteropServices.Marshal.IsComObject(shell)) System.Runtime.InteropServices.Marshal.FinalReleaseComObject(shell);
                                 }
                             }
