@@ -516,11 +516,11 @@ namespace OnLineSK
             ho_seq = Util.ToByte(ts.GetValue("TG_H_HO_SEQ"));
             hrecno = Util.ToUInt(ts.GetValue("TG_H_HO_RECNO"));
 
-            // Codes are space-separated and a 0 ends the list. ushort.Parse throws on any empty or
-            // non-numeric token, and if the tag is absent, GetValue may return null and Split
-            // would then throw. Codes are appended to what is already in ho_logic, so a second
-            // import duplicates them unless Clear runs first.
-            string[] hologgen = ts.GetValue("TG_H_HO_LOGIC").Split(' ');
+            // Codes are space-separated and a 0 ends the list. Empty tokens and an absent tag are
+            // skipped, and ushort.Parse throws on any non-numeric token. Codes are appended to
+            // what is already in ho_logic, so a second import duplicates them unless Clear runs
+            // first.
+            string[] hologgen = (ts.GetValue("TG_H_HO_LOGIC") ?? "").Split(new[] { ' ' }, StringSplitOptions.RemoveEmptyEntries);
             foreach (string hoittem in hologgen)
             {
                 ushort hoit = ushort.Parse(hoittem);
