@@ -119,8 +119,8 @@ namespace OnLineSK
             {
                 hihono = oli.HobufUpdate.ho_hihono;
             }
-            // With a null insured number the array stays empty and reading its first element below
-            // throws.
+            // With a null insured number the array stays empty and the number element below is left
+            // blank.
             if (hihono != null)
             {
                 hihoubans = hihono.Split(' ');
@@ -157,7 +157,7 @@ namespace OnLineSK
             {
                 elementC.InnerText = hihoubans[1];
             }
-            else
+            else if (hihoubans.Length >= 1)
             {
                 elementC.InnerText = hihoubans[0];
             }
@@ -329,8 +329,8 @@ namespace OnLineSK
 
             // ルートディレクトリ
             XmlElement root = doc.CreateElement("XmlMsg");
-            // The root carries this fixed text before its header and body children are added.
-            root.InnerText = "薬剤情報閲覧要求 YZKsiquc01req TKK-IF-001";
+            // The root carries this fixed text as a comment before its header and body children are added.
+            root.AppendChild(doc.CreateComment("薬剤情報閲覧要求 YZKsiquc01req TKK-IF-001"));
             doc.AppendChild(root);
 
             // ヘッダー
@@ -482,7 +482,7 @@ namespace OnLineSK
 
             // ルートディレクトリ
             XmlElement root = doc.CreateElement("XmlMsg");
-            root.InnerText = "特定健診情報閲覧要求 TKKsiquc01req TKK-IF-001";
+            root.AppendChild(doc.CreateComment("特定健診情報閲覧要求 TKKsiquc01req TKK-IF-001"));
             doc.AppendChild(root);
 
             // ヘッダー
@@ -951,7 +951,12 @@ namespace OnLineSK
 
                 // Medical tickets are moved under one PublicExpenseResultList, which is attached
                 // only when there is at least one ticket.
-                foreach (XmlNode ticketnode in medicalTicketlist)
+                List<XmlNode> ticketnodes = new List<XmlNode>();
+                foreach (XmlNode listednode in medicalTicketlist)
+                {
+                    ticketnodes.Add(listednode);
+                }
+                foreach (XmlNode ticketnode in ticketnodes)
                 {
                     newResultOfQualificationConfirmationNode.RemoveChild(ticketnode);
                     newPublicExpenseResultListNode.AppendChild(ticketnode);
