@@ -516,12 +516,12 @@ namespace OnLineSK
 			//有効期間終了日は以下の条件で有効期間終了日（後期高齢者の施設入所等の医療非該当通知を使用している場合）、
 			//有効期間終了日（限度額適用認定証の有効期間終了日）を使用する。
 			if ((compareMode & 0x0002) != 0 && m_HobufUpdate.ho_shurui.Hobetu == 39 &&
-			    (m_HobufUpdate.gendoKaishibi.Year > 0) &&
+			    (m_HobufUpdate.gendoKaishibi.Year > 1900) &&
 			    (upd.Year < 1900 || m_HobufUpdate.gendoShuryobi < upd))
 			{
 				upd = m_HobufUpdate.gendoShuryobi;
 			}
-			else if ((compareMode & 0x0004) != 0 && age >= 70 && age <= 74 && m_HobufUpdate.koureiKaishibi.Year > 0)
+			else if ((compareMode & 0x0004) != 0 && age >= 70 && age <= 74 && m_HobufUpdate.koureiKaishibi.Year > 1900)
 			{
 				if (upd.Year < 1900 || m_HobufUpdate.koureiShuryobi < upd)
 				{
