@@ -1292,7 +1292,7 @@ namespace OnLineSK
 
                 // nIndex equal to Count is allowed here, unlike the other accessors, and means
                 // append. The new entry is added first and then any dependents after it, each
-                // taking its list position as OrgLoc.
+                // taking the new entry's OrgLoc.
                 if (nIndex == oliArr.Count)
                 {   //  末端の場合、新規ノードを作成する
                     OnLineInfo oli = new OnLineInfo(this);
@@ -1306,7 +1306,7 @@ namespace OnLineSK
                         foreach (OnLineInfo o in aDepend)
                         {
                             oliArr.Add(o);
-                            o.OrgLoc = oliArr.Count - 1;
+                            o.OrgLoc = oli.OrgLoc;
                         }
                     }
                 }
@@ -1319,11 +1319,11 @@ namespace OnLineSK
                         foreach (OnLineInfo o in aDepend)
                         {
                             // Dependent entries returned by the parse are inserted directly after
-                            // the entry just updated, in order. Each one records its own new
-                            // position as OrgLoc. Entries that sat after nIndex shift right by the
+                            // the entry just updated, in order. Each one takes that entry's
+                            // OrgLoc. Entries that sat after nIndex shift right by the
                             // number inserted, but their stored OrgLoc values are not renumbered.
+                            o.OrgLoc = oliArr[nIndex].OrgLoc;
                             oliArr.Insert(++nIndex, o);
-                            o.OrgLoc = nIndex;
                         }
                     }
                 }
