@@ -280,6 +280,10 @@ namespace RecednChecker
         public override void Check(ErrorWriter ew)
         {
             base.Check(ew);
+            CheckSanteisaki(ew);
+            CheckSanteiKubun(ew);
+            CheckYakuzairyou(ew);
+            CheckCyozaiSuuryo(ew);
         }
 
         #endregion
