@@ -17,9 +17,9 @@ namespace RecednChecker
         [DispId(3)]
         void setUkeFileName(string FileName);
         /// <summary>
-        /// Has the same DispId 3 as setUkeFileName, so dispatch by ID cannot tell the two apart.
+        /// Sets the nine master paths.
         /// </summary>
-        [DispId(3)]
+        [DispId(4)]
         void SetMaster(string m1, string m2, string m3, string m4, string m5, string m6, string m7, string m8 , string m9);
     }
 }
