@@ -51,7 +51,9 @@ namespace RecednChecker
 
             // Basic fee item starts at field 3, right after the record id (0), the reserved field
             // (1) and the receipt count (2).
-            this.choki = new KIItem(fields, 3);
+            this.choki = fields.Length > 6
+                ? new KIItem(new string[] { fields[3], fields[4], null, fields[5] }, 0)
+                : new KIItem(fields, 3);
 
             // Up to 12 management fee slots of 4 fields each, at fields 7 to 54. For example, slot
             // 3 (i = 2) starts at 7 + 2 * 4 = 15.
