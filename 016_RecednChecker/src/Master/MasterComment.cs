@@ -46,8 +46,8 @@ namespace RecednChecker.Master
         ss[j] = ss[j].Trim(new char[] {'"'});
       }
 
-      // Unlike Init, rows added here are keyed by field 2 alone.
-      string key = ss[2];
+      // As in Init, rows added here are keyed by fields 2 to 4 joined.
+      string key = ss[2] + ss[3] + ss[4];
       if (!org.ContainsKey(key)) {
         org.Add(key, ss);
       } else {
