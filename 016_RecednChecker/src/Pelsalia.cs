@@ -371,7 +371,19 @@ namespace RecednChecker {
             int day = GYYMMDD % 100;
 
             // 存在しない日付
-            DateTime tmp = ShinryobiToDateTime(GYYMMDD);
+            DateTime tmp;
+            if (!TryShinryobiToDateTime(GYYMMDD, out tmp))
+            {
+                DateTime firstOfMonth;
+                if (TryShinryobiToDateTime(GYYMMDD - day + 1, out firstOfMonth) &&
+                    (DateTime.DaysInMonth(firstOfMonth.Year, firstOfMonth.Month) < day || day < 1))
+                {
+                    ErrorOut(ew, ErrorID.FIELD_TYPE_DIFFERENT, column,
+                        firstOfMonth.ToString("yyyy/MM") + "には" + day + "日は存在しません。", "");
+                }
+                CheckGYYMM(ew, GYYMMDD / 100, column);
+                return;
+            }
             if (DateTime.DaysInMonth(tmp.Year, tmp.Month) < day || day < 1)
             {
                 ErrorOut(ew, ErrorID.FIELD_TYPE_DIFFERENT, column,
@@ -400,8 +412,23 @@ namespace RecednChecker {
 
             // The first and last day of the month are both converted, so that a month split by an
             // era change is still accepted.
-            DateTime firstDay = ShinryobiToDateTime(GYYMM * 100 + 1);
-            DateTime endDay = ShinryobiToDateTime(GYYMM * 100 + DateTime.DaysInMonth(firstDay.Year, firstDay.Month));
+            DateTime firstDay;
+            DateTime endDay;
+            if (!TryShinryobiToDateTime(GYYMM * 100 + 1, out firstDay) ||
+                !TryShinryobiToDateTime(GYYMM * 100 + DateTime.DaysInMonth(firstDay.Year, firstDay.Month), out endDay))
+            {
+                if (month < 1 || 12 < month)
+                {
+                    ErrorOut(ew, ErrorID.FIELD_TYPE_DIFFERENT, column,
+                        month + "は不正な月です。", "");
+                }
+                else
+                {
+                    ErrorOut(ew, ErrorID.FIELD_TYPE_DIFFERENT, column,
+                        string.Format("{0}は存在しません。", GYYMM), "");
+                }
+                return;
+            }
 
             JapaneseCalendar jc = new JapaneseCalendar();
             int gengo = GYYMM / 10000;
@@ -466,6 +493,20 @@ namespace RecednChecker {
             catch (Exception e)
             {
                 throw e;
+            }
+        }
+
+        private static bool TryShinryobiToDateTime(int GYYMMDD, out DateTime result)
+        {
+            try
+            {
+                result = ShinryobiToDateTime(GYYMMDD);
+                return true;
+            }
+            catch (Exception)
+            {
+                result = DateTime.MinValue;
+                return false;
             }
         }
 
@@ -1027,7 +1068,7 @@ namespace RecednChecker {
                 return false;
             }
             int yyyymmdd = MasterManager.Get(ShinryoTsuki).HaishiIyakuhin[Dencd].YYYYMMDD;
-            DateTime endDay = ShinryobiToDateTime(ShinryoTsuki * 100 + 31);
+            DateTime endDay = ShinryobiToDateTime(ShinryoTsuki * 100 + 1).AddMonths(1).AddDays(-1);
             int xenrei_yyyymmdd = endDay.Year * 10000 + endDay.Month * 100 + endDay.Day;
             // This is true when the converted end of the treatment month falls after the abolition
             // date, with both dates compared as YYYYMMDD integers.

@@ -38,6 +38,24 @@ namespace RecednChecker.Tests
         }
 
         [Fact]
+        public void Check_ReportsADayOrMonthThatDoesNotExist_InAnEraDateField()
+        {
+            using (var drs = new Drs(yakkyoku: 0))
+            {
+                // Billed in May 2020 (50205), the layout in which RE dates are era dates: 入院年月日
+                // is 31 April 2020 and 記録条件仕様年月情報 has month 13.
+                string uke = Path.Combine(drs.Rece, "IKA.UKE");
+                Encoding sjis = Encoding.GetEncoding(932);
+                File.WriteAllText(uke, File.ReadAllText(uke, sjis).Replace(",202407,", ",50205,").Replace(",202406,", ",50204,")
+                    .Replace("19600101,,,", "19600101,,5020431,").Replace("1001,,,,,,", "1001,,,,,,50213"), sjis);
+                drs.Domain<Host>().Check(uke);
+                string[] results = Results(drs);
+                Assert.Contains("2,1001,テスト　一郎,RE,9,FIELD_TYPE_DIFFERENT,入院年月日:2020/04には31日は存在しません。", results);
+                Assert.Contains("2,1001,テスト　一郎,RE,20,FIELD_TYPE_DIFFERENT,記録条件仕様年月情報:13は不正な月です。", results);
+            }
+        }
+
+        [Fact]
         public void Check_TekiyoRecordsTakeTheLayoutOfTheBillingMonth()
         {
             using (var drs = new Drs(yakkyoku: 0))
@@ -68,6 +86,26 @@ namespace RecednChecker.Tests
                     "15,0,テスト　太郎,KO,0,KO_GOUKEI_TENSU_DIFFERENT,KOレコードの合計点数が集計結果と不一致です。(合計点数:50 集計結果:98)",
                     "19,0,,GO,3,FIELD_TYPE_DIFFERENT,総合計点数:数値フィールドに数値以外が出力されています。",
                 }, Results(drs));
+            }
+        }
+
+        [Fact]
+        public void Check_PharmacyClaim_CountsTheBasicFee_AndReportsTheDrugFeeAndAnAbolishedDrug()
+        {
+            using (var drs = new Drs(yakkyoku: 1))
+            {
+                // The first patient: a KI record with a basic fee of 45 points, a CZ record whose
+                // quantity 15 times the unit drug fee 7 is not its drug fee 98, and a drug abolished
+                // in March 2024 that the June claim (30 days) still gives.
+                string uke = Path.Combine(drs.Rece, "CHOZAI.UKE");
+                Encoding sjis = Encoding.GetEncoding(932);
+                File.WriteAllText(uke, File.ReadAllText(uke, sjis).Replace("5060603,1,14,1,1,01,", "5060603,1,15,1,1,01,")
+                    .Replace("IY,1,629999999,1,,,,,,\r\n", "IY,1,620000002,1,,,,,,\r\nKI,,1,1,042000110,45" + new string(',', 79) + "\r\n"), sjis);
+                drs.Domain<Host>().Check(uke);
+                string[] results = Results(drs);
+                Assert.Contains("3,0,テスト花子,HO,0,HO_GOUKEI_TENSU_DIFFERENT,HOレコードの合計点数が集計結果と不一致です。(合計点数:999 集計結果:143)", results);
+                Assert.Contains("5,0,テスト花子,,14,CZ_YAKUZAIRYO_DIFFERENT,薬剤料 点数:単位薬剤料*調剤数量の値が薬剤料と一致しない。", results);
+                Assert.Contains("6,0,テスト花子,,0,IY_DENCD_HAISHI,[620000002:旧テスト錠]廃止された医薬品です。", results);
             }
         }
 
