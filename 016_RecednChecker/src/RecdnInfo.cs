@@ -153,7 +153,7 @@ namespace RecednChecker
                 {
                     line = sReader.ReadLine();
                     // The first two characters are the record tag that selects the record type.
-                    string f2 = line.Substring(0, 2);
+                    string f2 = line.Length >= 2 ? line.Substring(0, 2) : line;
                     //IR
                     if (f2 == "IR")
                     {
@@ -244,7 +244,7 @@ namespace RecednChecker
 
                     // lines[n] is the tag of file line n, 0-based. Each record constructor reads
                     // its neighbours' tags from here.
-                    lines[i_TS] = line.Substring(0, 2);
+                    lines[i_TS] = line.Length >= 2 ? line.Substring(0, 2) : line;
 
                     i_TS++;
                 }
@@ -281,7 +281,7 @@ namespace RecednChecker
                 while (sReader.Peek() >= 0)
                 {
                     line = sReader.ReadLine();
-                    f = line.Substring(0, 2);
+                    f = line.Length >= 2 ? line.Substring(0, 2) : line;
                     if (f == "IR")
                     {
                         // RECLINE is the 0-based file line number, and lines supplies the
@@ -476,6 +476,11 @@ namespace RecednChecker
                     {
                         HENRecords[(nextClass.PrevRec).LocalNo].NextRec = nextClass;
                         nextClass = HENRecords[(nextClass.PrevRec).LocalNo];
+                    }
+                    else if (nextClass.PrevRec != null)
+                    {
+                        nextClass.PrevRec.NextRec = nextClass;
+                        nextClass = nextClass.PrevRec;
                     }
                 }
             }//using
@@ -953,17 +958,17 @@ namespace RecednChecker
             string ret = "";
             // Each finding has the form "line/item," with the line 1-based and the item number
             // matching the record layout. The trailing comma is trimmed below.
-            for (long i = 0; i < ii.Length - 1; i++)
+            for (long i = 0; i < ii.Length; i++)
             {
                 ret += CheckLength(ii[i].kikan.ToString(), 1, "審査支払機関", ii[i].LineNo, 2);
                 ret += CheckLength(ii[i].prefecture.ToString(), 2, "都道府県", ii[i].LineNo, 3);
                 ret += CheckLength(ii[i].ten.ToString(), 1, "点数表", ii[i].LineNo, 4);
                 ret += CheckLength(ii[i].iryouCode.ToString(), 7, "医療機関コード", ii[i].LineNo, 5);
                 ret += CheckLength(ii[i].shinryouCode.ToString(), 2, "診療科コード", ii[i].LineNo, 6);
-                ret += CheckLength(ii[i].iryouName.ToString(), 40, "医療機関名称", ii[i].LineNo, 7);
+                ret += CheckLength(ii[i].iryouName, 40, "医療機関名称", ii[i].LineNo, 7);
                 ret += CheckLength(ii[i].date.ToString(), 5, "請求年月", ii[i].LineNo, 8);
                 ret += CheckLength(ii[i].multiVol.ToString(), 2, "マルチボリューム識別情報", ii[i].LineNo, 9);
-                ret += CheckLength(ii[i].tel.ToString(), 15, "電話番号", ii[i].LineNo, 10);
+                ret += CheckLength(ii[i].tel, 15, "電話番号", ii[i].LineNo, 10);
             }
             if (ret != "")
             {
@@ -978,28 +983,28 @@ namespace RecednChecker
         public string CheckDataLength_RE(RecdnRecCommon[] com)
         {
             string ret = "";
-            for (long i = 0; i < com.Length - 1; i++)
+            for (long i = 0; i < com.Length; i++)
             {
                 ret += CheckLength(com[i].recno.ToString(), 6, "レセプト番号", com[i].LineNo, 2);
                 ret += CheckLength(com[i].recSyubetu.ToString(), 4, "レセプト種別", com[i].LineNo, 3);
                 ret += CheckLength(com[i].shinryoDate.ToString(), 5, "診療年月", com[i].LineNo, 4);
-                ret += CheckLength(com[i].name.ToString(), 40, "氏名", com[i].LineNo, 5);
+                ret += CheckLength(com[i].name, 40, "氏名", com[i].LineNo, 5);
                 ret += CheckLength(com[i].sex.ToString(), 1, "性別", com[i].LineNo, 6);
                 ret += CheckLength(com[i].birth.ToString(), 7, "生年月日", com[i].LineNo, 7);
                 ret += CheckLength(com[i].kyufuwariai.ToString(), 3, "給付割合", com[i].LineNo, 8);
                 ret += CheckLength(com[i].nyuinDate.ToString(), 7, "入院年月日", com[i].LineNo, 9);
-                ret += CheckLength(com[i].byoutou.ToString(), 8, "病棟区分", com[i].LineNo, 10);
+                ret += CheckLength(com[i].byoutou, 8, "病棟区分", com[i].LineNo, 10);
                 ret += CheckLength(com[i].futan.ToString(), 1, "負担額区分", com[i].LineNo, 11);
-                ret += CheckLength(com[i].rectokki.ToString(), 10, "レセプト特記事項", com[i].LineNo, 12);
+                ret += CheckLength(com[i].rectokki, 10, "レセプト特記事項", com[i].LineNo, 12);
                 ret += CheckLength(com[i].byousyou.ToString(), 4, "病床数", com[i].LineNo, 13);
-                ret += CheckLength(com[i].karteNo.ToString(), 20, "カルテ番号等", com[i].LineNo, 14);
+                ret += CheckLength(com[i].karteNo, 20, "カルテ番号等", com[i].LineNo, 14);
                 ret += CheckLength(com[i].waribikitanka.ToString(), 2, "割引点数単価", com[i].LineNo, 15);
                 ret += CheckLength(com[i].yobi1.ToString(), 1, "予備", com[i].LineNo, 16);
                 ret += CheckLength(com[i].yobi2.ToString(), 1, "予備", com[i].LineNo, 17);
                 ret += CheckLength(com[i].kobetuSinryou.ToString(), 2, "個別診療費", com[i].LineNo, 18);
                 ret += CheckLength(com[i].kensakunum, 30, "検索番号", com[i].LineNo, 19);
                 ret += CheckLength(com[i].ShiyouDateInfo.ToString(), 5, "記録条件使用年月情報", com[i].LineNo, 20);
-                ret += CheckLength(com[i].seikyuInfo.ToString(), 40, "請求情報", com[i].LineNo, 21);
+                ret += CheckLength(com[i].seikyuInfo, 40, "請求情報", com[i].LineNo, 21);
                 ret += CheckLength(com[i].yobi3.ToString(), 2, "予備", com[i].LineNo, 22);
                 ret += CheckLength(com[i].yobi4.ToString(), 3, "予備", com[i].LineNo, 23);
                 ret += CheckLength(com[i].yobi5.ToString(), 3, "予備", com[i].LineNo, 24);
@@ -1019,11 +1024,11 @@ namespace RecednChecker
         public string CheckDataLength_HO(RecdnRecHoken[] ho)
         {
             string ret = "";
-            for (long i = 0; i < ho.Length - 1; i++)
+            for (long i = 0; i < ho.Length; i++)
             {
-                ret += CheckLength(ho[i].name.ToString(), 8, "保険者番号", ho[i].LineNo, 2);
-                ret += CheckLength(ho[i].kigou.ToString(), 40, "被保険者証等の記号", ho[i].LineNo, 3);
-                ret += CheckLength(ho[i].bangou.ToString(), 40, "被保険者証等の番号", ho[i].LineNo, 4);
+                ret += CheckLength(ho[i].name, 8, "保険者番号", ho[i].LineNo, 2);
+                ret += CheckLength(ho[i].kigou, 40, "被保険者証等の記号", ho[i].LineNo, 3);
+                ret += CheckLength(ho[i].bangou, 40, "被保険者証等の番号", ho[i].LineNo, 4);
                 ret += CheckLength(ho[i].days.ToString(), 2, "診療実日数", ho[i].LineNo, 5);
                 ret += CheckLength(ho[i].ten.ToString(), 8, "合計点数", ho[i].LineNo, 6);
                 ret += CheckLength(ho[i].yobi.ToString(), 5, "予備", ho[i].LineNo, 7);
@@ -1049,9 +1054,9 @@ namespace RecednChecker
         public string CheckDataLength_KO(RecdnRecKouhi[] ko)
         {
             string ret = "";
-            for (long i = 0; i < ko.Length - 1; i++)
+            for (long i = 0; i < ko.Length; i++)
             {
-                ret += CheckLength(ko[i].name.ToString(), 8, "負担者番号", ko[i].LineNo, 2);
+                ret += CheckLength(ko[i].name, 8, "負担者番号", ko[i].LineNo, 2);
                 ret += CheckLength(ko[i].jyukyusyabangou.ToString(), 7, "受給者番号", ko[i].LineNo, 3);
                 ret += CheckLength(ko[i].ninnikyufukubun.ToString(), 1, "任意給付区分", ko[i].LineNo, 4);
                 ret += CheckLength(ko[i].days.ToString(), 2, "診療実日数", ko[i].LineNo, 5);
@@ -1076,15 +1081,15 @@ namespace RecednChecker
         public string CheckDataLength_SY(RecdnRecByoumei[] sy)
         {
             string ret = "";
-            for (long i = 0; i < sy.Length - 1; i++)
+            for (long i = 0; i < sy.Length; i++)
             {
-                ret += CheckLength(sy[i].dencd.ToString(), 7, "傷病名コード", sy[i].LineNo, 2);
+                ret += CheckLength(sy[i].dencd, 7, "傷病名コード", sy[i].LineNo, 2);
                 ret += CheckLength(sy[i].kaishibi.ToString(), 7, "診療開始日", sy[i].LineNo, 3);
                 ret += CheckLength(sy[i].tenki.ToString(), 1, "転帰区分", sy[i].LineNo, 4);
-                ret += CheckLength(sy[i].syuusyoku.ToString(), 80, "修飾語コード", sy[i].LineNo, 5);
-                ret += CheckLength(sy[i].byname.ToString(), 40, "傷病名称", sy[i].LineNo, 6);
-                ret += CheckLength(sy[i].syusyoubyou.ToString(), 2, "主傷病", sy[i].LineNo, 7);
-                ret += CheckLength(sy[i].comment.ToString(), 40, "補足コメント", sy[i].LineNo, 8);
+                ret += CheckLength(sy[i].syuusyoku, 80, "修飾語コード", sy[i].LineNo, 5);
+                ret += CheckLength(sy[i].byname, 40, "傷病名称", sy[i].LineNo, 6);
+                ret += CheckLength(sy[i].syusyoubyou, 2, "主傷病", sy[i].LineNo, 7);
+                ret += CheckLength(sy[i].comment, 40, "補足コメント", sy[i].LineNo, 8);
             }
             if (ret != "")
             {
@@ -1099,14 +1104,14 @@ namespace RecednChecker
         public string CheckDataLength_TJ(RecdnRecTekiyo[] tj)
         {
             string ret = "";
-            for (long i = 0; i < tj.Length - 1; i++)
+            for (long i = 0; i < tj.Length; i++)
             {
                 // SI and IY share most of their layout. Item 5 is the quantity for SI and the
                 // usage amount for IY.
                 if (tj[i].RecShikibetsu == "SI" || tj[i].RecShikibetsu == "IY")
                 {
                     ret += CheckLength(tj[i].recShinryoShikibetsu.ToString(), 2, "診療識別", tj[i].LineNo, 2);
-                    ret += CheckLength(tj[i].FutanKubun.ToString(), 1, "負担区分", tj[i].LineNo, 3);
+                    ret += CheckLength(tj[i].FutanKubun, 1, "負担区分", tj[i].LineNo, 3);
                     ret += CheckLength(tj[i].Dencd.ToString(), 9, "診療行為コード", tj[i].LineNo, 4);
                     if (tj[i].RecShikibetsu == "SI")
                     {
@@ -1114,42 +1119,42 @@ namespace RecednChecker
                     }
                     else
                     {
-                        ret += CheckLength(tj[i].Siyouryou.ToString(), 11, "使用料", tj[i].LineNo, 5);
+                        ret += CheckLength(tj[i].Siyouryou, 11, "使用料", tj[i].LineNo, 5);
                     }
                     ret += CheckLength(tj[i].Ten.ToString(), 7, "点数", tj[i].LineNo, 6);
                     ret += CheckLength(tj[i].Times.ToString(), 3, "回数", tj[i].LineNo, 7);
                     ret += CheckLength(tj[i].CommentCode1.ToString(), 9, "コメントコード", tj[i].LineNo, 8);
-                    ret += CheckLength(tj[i].CommentStr1.ToString(), 100, "文字データ", tj[i].LineNo, 9);
+                    ret += CheckLength(tj[i].CommentStr1, 100, "文字データ", tj[i].LineNo, 9);
                     ret += CheckLength(tj[i].CommentCode2.ToString(), 9, "コメントコード", tj[i].LineNo, 10);
-                    ret += CheckLength(tj[i].CommentStr2.ToString(), 100, "文字データ", tj[i].LineNo, 11);
+                    ret += CheckLength(tj[i].CommentStr2, 100, "文字データ", tj[i].LineNo, 11);
                     ret += CheckLength(tj[i].CommentCode3.ToString(), 9, "コメントコード", tj[i].LineNo, 12);
-                    ret += CheckLength(tj[i].CommentStr3.ToString(), 100, "文字データ", tj[i].LineNo, 13);
+                    ret += CheckLength(tj[i].CommentStr3, 100, "文字データ", tj[i].LineNo, 13);
                 }
                 else if (tj[i].RecShikibetsu == "TO")
                 {
                     ret += CheckLength(tj[i].recShinryoShikibetsu.ToString(), 2, "診療識別", tj[i].LineNo, 2);
-                    ret += CheckLength(tj[i].FutanKubun.ToString(), 1, "負担区分", tj[i].LineNo, 3);
+                    ret += CheckLength(tj[i].FutanKubun, 1, "負担区分", tj[i].LineNo, 3);
                     ret += CheckLength(tj[i].Dencd.ToString(), 9, "特定器材コード", tj[i].LineNo, 4);
-                    ret += CheckLength(tj[i].Siyouryou.ToString(), 9, "使用料", tj[i].LineNo, 5);
+                    ret += CheckLength(tj[i].Siyouryou, 9, "使用料", tj[i].LineNo, 5);
                     ret += CheckLength(tj[i].Ten.ToString(), 7, "点数", tj[i].LineNo, 6);
                     ret += CheckLength(tj[i].Times.ToString(), 3, "回数", tj[i].LineNo, 7);
                     ret += CheckLength(tj[i].Tanni.ToString(), 3, "単位コード", tj[i].LineNo, 8);
-                    ret += CheckLength(tj[i].Tanka.ToString(), 11, "単価", tj[i].LineNo, 9);
-                    ret += CheckLength(tj[i].TokuteiKizaiName.ToString(), 40, "特定器材名称", tj[i].LineNo, 10);
-                    ret += CheckLength(tj[i].NameOrSize.ToString(), 300, "商品名及び企画又はサイズ", tj[i].LineNo, 11);
+                    ret += CheckLength(tj[i].Tanka, 11, "単価", tj[i].LineNo, 9);
+                    ret += CheckLength(tj[i].TokuteiKizaiName, 40, "特定器材名称", tj[i].LineNo, 10);
+                    ret += CheckLength(tj[i].NameOrSize, 300, "商品名及び企画又はサイズ", tj[i].LineNo, 11);
                     ret += CheckLength(tj[i].CommentCode1.ToString(), 9, "コメントコード", tj[i].LineNo, 12);
-                    ret += CheckLength(tj[i].CommentStr1.ToString(), 100, "文字データ", tj[i].LineNo, 13);
+                    ret += CheckLength(tj[i].CommentStr1, 100, "文字データ", tj[i].LineNo, 13);
                     ret += CheckLength(tj[i].CommentCode2.ToString(), 9, "コメントコード", tj[i].LineNo, 14);
-                    ret += CheckLength(tj[i].CommentStr2.ToString(), 100, "文字データ", tj[i].LineNo, 15);
+                    ret += CheckLength(tj[i].CommentStr2, 100, "文字データ", tj[i].LineNo, 15);
                     ret += CheckLength(tj[i].CommentCode3.ToString(), 9, "コメントコード", tj[i].LineNo, 16);
-                    ret += CheckLength(tj[i].CommentStr3.ToString(), 100, "文字データ", tj[i].LineNo, 17);
+                    ret += CheckLength(tj[i].CommentStr3, 100, "文字データ", tj[i].LineNo, 17);
                 }
                 else if (tj[i].RecShikibetsu == "CO")
                 {
                     ret += CheckLength(tj[i].recShinryoShikibetsu.ToString(), 2, "診療識別", tj[i].LineNo, 2);
-                    ret += CheckLength(tj[i].FutanKubun.ToString(), 1, "負担区分", tj[i].LineNo, 3);
+                    ret += CheckLength(tj[i].FutanKubun, 1, "負担区分", tj[i].LineNo, 3);
                     ret += CheckLength(tj[i].CommentCode1.ToString(), 9, "コメントコード", tj[i].LineNo, 4);
-                    ret += CheckLength(tj[i].CommentStr1.ToString(), 76, "文字データ", tj[i].LineNo, 5);
+                    ret += CheckLength(tj[i].CommentStr1, 76, "文字データ", tj[i].LineNo, 5);
                 }
             }
             if (ret != "")
@@ -1165,7 +1170,7 @@ namespace RecednChecker
         public string CheckDataLength_NI(RecdnRecNikkei[] ni)
         {
             string ret = "";
-            for (long i = 0; i < ni.Length - 1; i++)
+            for (long i = 0; i < ni.Length; i++)
             {
                 // info is indexed by day of month, 1 to 31. Item numbers are day + 1, because item
                 // 1 is the record tag.
@@ -1187,10 +1192,10 @@ namespace RecednChecker
         public string CheckDataLength_SJ(RecdnRecDetail[] sj)
         {
             string ret = "";
-            for (long i = 0; i < sj.Length - 1; i++)
+            for (long i = 0; i < sj.Length; i++)
             {
-                ret += CheckLength(sj[i].kubun.ToString(), 2, "症状詳記区分", sj[i].LineNo, 2);
-                ret += CheckLength(sj[i].data.ToString(), 2400, "症状詳記データ", sj[i].LineNo, 3);
+                ret += CheckLength(sj[i].kubun, 2, "症状詳記区分", sj[i].LineNo, 2);
+                ret += CheckLength(sj[i].data, 2400, "症状詳記データ", sj[i].LineNo, 3);
             }
             if (ret != "")
             {
@@ -1205,7 +1210,7 @@ namespace RecednChecker
         public string CheckDataLength_TI(RecdnRecZouki[] ti)
         {
             string ret = "";
-            for (long i = 0; i < ti.Length - 1; i++)
+            for (long i = 0; i < ti.Length; i++)
             {
                 ret += CheckLength(ti[i].zoukiKubun.ToString(), 1, "臓器提供区分", ti[i].LineNo, 2);
                 ret += CheckLength(ti[i].iryouKubun.ToString(), 1, "臓器提供医療機関区分", ti[i].LineNo, 3);
@@ -1213,9 +1218,9 @@ namespace RecednChecker
                 ret += CheckLength(ti[i].ten.ToString(), 1, "点数表", ti[i].LineNo, 5);
                 ret += CheckLength(ti[i].iryouCode.ToString(), 7, "医療機関コード", ti[i].LineNo, 6);
                 ret += CheckLength(ti[i].shinryouCode.ToString(), 2, "診療科コード", ti[i].LineNo, 7);
-                ret += CheckLength(ti[i].iryouName.ToString(), 40, "医療機関名称", ti[i].LineNo, 8);
-                ret += CheckLength(ti[i].iryouPlace.ToString(), 80, "医療機関所在地", ti[i].LineNo, 9);
-                ret += CheckLength(ti[i].tel.ToString(), 15, "電話番号", ti[i].LineNo, 10);
+                ret += CheckLength(ti[i].iryouName, 40, "医療機関名称", ti[i].LineNo, 8);
+                ret += CheckLength(ti[i].iryouPlace, 80, "医療機関所在地", ti[i].LineNo, 9);
+                ret += CheckLength(ti[i].tel, 15, "電話番号", ti[i].LineNo, 10);
             }
             if (ret != "")
             {
@@ -1230,21 +1235,21 @@ namespace RecednChecker
         public string CheckDataLength_TR(RecdnRecZoukiRec[] tr)
         {
             string ret = "";
-            for (long i = 0; i < tr.Length - 1; i++)
+            for (long i = 0; i < tr.Length; i++)
             {
                 ret += CheckLength(tr[i].RecNo.ToString(), 6, "レセプト番号", tr[i].LineNo, 2);
                 ret += CheckLength(tr[i].RecSyubetu.ToString(), 4, "臓器提供者レセプト種別", tr[i].LineNo, 3);
                 ret += CheckLength(tr[i].shinryouDate.ToString(), 5, "診療年月", tr[i].LineNo, 4);
-                ret += CheckLength(tr[i].name.ToString(), 40, "氏名", tr[i].LineNo, 5);
+                ret += CheckLength(tr[i].name, 40, "氏名", tr[i].LineNo, 5);
                 ret += CheckLength(tr[i].sex.ToString(), 1, "男女区分", tr[i].LineNo, 6);
                 ret += CheckLength(tr[i].birth.ToString(), 7, "生年月日", tr[i].LineNo, 7);
                 ret += CheckLength(tr[i].yobi1.ToString(), 3, "予備", tr[i].LineNo, 8);
                 ret += CheckLength(tr[i].nyuinDate.ToString(), 7, "入院年月", tr[i].LineNo, 9);
-                ret += CheckLength(tr[i].byoutou.ToString(), 9, "病棟区分", tr[i].LineNo, 10);
+                ret += CheckLength(tr[i].byoutou, 9, "病棟区分", tr[i].LineNo, 10);
                 ret += CheckLength(tr[i].yobi2.ToString(), 1, "予備", tr[i].LineNo, 11);
-                ret += CheckLength(tr[i].rectokki.ToString(), 10, "レセプト特記事項", tr[i].LineNo, 12);
+                ret += CheckLength(tr[i].rectokki, 10, "レセプト特記事項", tr[i].LineNo, 12);
                 ret += CheckLength(tr[i].yobi3.ToString(), 4, "予備", tr[i].LineNo, 13);
-                ret += CheckLength(tr[i].karteNo.ToString(), 20, "カルテ番号等", tr[i].LineNo, 14);
+                ret += CheckLength(tr[i].karteNo, 20, "カルテ番号等", tr[i].LineNo, 14);
                 ret += CheckLength(tr[i].waribikitanka.ToString(), 2, "割引点数単価", tr[i].LineNo, 15);
                 ret += CheckLength(tr[i].yobi4.ToString(), 1, "予備", tr[i].LineNo, 16);
                 ret += CheckLength(tr[i].yobi5.ToString(), 1, "予備", tr[i].LineNo, 17);
@@ -1263,7 +1268,7 @@ namespace RecednChecker
         public string CheckDataLength_TS(RecdnRecZoukiSeikyu[] ts)
         {
             string ret = "";
-            for (long i = 0; i < ts.Length - 1; i++)
+            for (long i = 0; i < ts.Length; i++)
             {
                 ret += CheckLength(ts[i].days.ToString(), 2, "診療実日数", ts[i].LineNo, 2);
                 ret += CheckLength(ts[i].ten.ToString(), 8, "合計点数", ts[i].LineNo, 3);
@@ -1283,7 +1288,7 @@ namespace RecednChecker
         public string CheckDataLength_GO(RecdnRecShinryou[] go)
         {
             string ret = "";
-            for (long i = 0; i < go.Length - 1; i++)
+            for (long i = 0; i < go.Length; i++)
             {
                 ret += CheckLength(go[i].total.ToString(), 6, "総件数", go[i].LineNo, 2);
                 ret += CheckLength(go[i].ten.ToString(), 10, "総合計点数", go[i].LineNo, 3);
@@ -1306,7 +1311,7 @@ namespace RecednChecker
             {
                 return ret;
             }
-            if (data.Length > bytes)
+            if (Encoding.GetEncoding("Shift_Jis").GetByteCount(data) > bytes)
             {
                 line++;
                 ret = line.ToString() + "/" + index.ToString() + ",";
