@@ -151,7 +151,7 @@ namespace RecednChecker
 
         public bool haveFuntanKubun()
         {
-            if (this.FutanKubun.Length == 0)
+            if (string.IsNullOrEmpty(this.FutanKubun))
             {
                 return false;
             }
@@ -226,7 +226,7 @@ namespace RecednChecker
                         else if (str == "IY")
                         {
                             // Drugs with column 10 equal to "1" may omit points and count.
-                            if (ymas.MasterRec[this.Dencd.ToString()][10] != "1" && (this.Ten.ToString().Length == 0 || this.Times.ToString().Length == 0) && !IsKari)
+                            if (ymas.MasterRec.ContainsKey(this.Dencd.ToString()) && ymas.MasterRec[this.Dencd.ToString()][10] != "1" && (this.Ten.ToString().Length == 0 || this.Times.ToString().Length == 0) && !IsKari)
                             {
                                 ret = 1;
                             }
@@ -332,7 +332,7 @@ namespace RecednChecker
         }
         /// <summary>
         /// Return codes: 1 for a code only in hmas, 2 for a different group, 3 for the same or
-        /// out-of-order position group, 4 for a previous code not in the master, 5 for a column-67
+        /// out-of-order position group, 4 for this or the previous code not in the master, 5 for a column-67
         /// value of 7 with points.
         /// </summary>
         public int isCorrectRelation(RecDnInfo ri, RecdnRecTekiyo prevTekiyo, RecDnInfo.RecdnMaster master, RecdnRecTekiyo[] TJRecords, RecDnInfo.RecdnMaster hmas)
@@ -350,6 +350,8 @@ namespace RecednChecker
                         ret = 1;
                         goto Er;
                     }
+                    ret = 4;
+                    goto Er;
                 }
 
                 if (master.MasterRec[this.Dencd.ToString()][67] == "1"
@@ -370,7 +372,7 @@ namespace RecednChecker
                     if (!master.MasterRec.ContainsKey(prevTekiyo.Dencd.ToString())) flg = false;
                     if (flg)
                     {
-                        if ((master.MasterRec[this.Dencd.ToString()][37] == master.MasterRec[this.Dencd.ToString()][37])
+                        if ((master.MasterRec[this.Dencd.ToString()][37] == master.MasterRec[prevTekiyo.Dencd.ToString()][37])
                         && (master.MasterRec[this.Dencd.ToString()][37] != "0"))
                         {
                             ret = 0;
@@ -1462,7 +1464,6 @@ namespace RecednChecker
                                             {
                                                 string[] mas2 = ri.recmaster_s.MasterRec[this.Dencd.ToString()];
                                                 count++;
-                                                lx--;
                                                 if (float.Parse(mas2[11]) > 0)
                                                 {
                                                     baseTen = baseTen + float.Parse(mas2[11]);
@@ -1471,6 +1472,7 @@ namespace RecednChecker
                                                 {
                                                     baseTen2 = baseTen2 + ri.TJRecords[lx].Ten.Value;
                                                 }
+                                                lx--;
                                             }
                                         }
                                         else
@@ -1977,7 +1979,8 @@ namespace RecednChecker
                     {
                         string tenTime = this.getTenTime(ri.TJRecords);
                         string[] kaisu = tenTime.Split(new char[] { ',' });
-                        // Element 1 of the string is this line's count.
+                        // Element 1 of the string is the count of the first line at or after this
+                        // one that carries points or count.
                         if (int.Parse(kaisu[1]) > maxTimes)
                         {
                             // The result is column 67 plus one, so 0 selects message 1 and 1
@@ -2245,7 +2248,7 @@ namespace RecednChecker
             for (; (TJRecords[pi].Ten == null) && (TJRecords[pi].Times == null); pi++)
             {
             }
-            string strss = this.Ten + "," + this.Times;
+            string strss = TJRecords[pi].Ten + "," + TJRecords[pi].Times;
             return strss;
         }
         private string getIchirenCode(RecdnRecTekiyo[] TJRecords)
@@ -2427,7 +2430,7 @@ namespace RecednChecker
             System.Globalization.CultureInfo ci = new System.Globalization.CultureInfo("ja-JP", true);
             ci.DateTimeFormat.Calendar = new System.Globalization.JapaneseCalendar();
             // The input is an era digit followed by yy, mm and dd. For example, "4280315" becomes
-            // 平成28年3月15日. A digit outside 1 to 4 leaves the era name empty, and ParseExact throws.
+            // 平成28年3月15日. A digit outside 1 to 5 leaves the era name empty, and ParseExact throws.
             era = int.Parse(str.Substring(0, 1));
             switch (era)
             {
@@ -2444,6 +2447,10 @@ namespace RecednChecker
 
                 case 4:
                     year = "平成";
+                    break;
+
+                case 5:
+                    year = "令和";
                     break;
             }
             year = year + int.Parse(str.Substring(1, 2)).ToString() + "年" +
