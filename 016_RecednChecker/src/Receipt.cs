@@ -357,9 +357,9 @@ namespace RecednChecker
             int tensu=0;
             foreach (Shoho s in shoho)
             {
-                tensu += s.GetTensu(hokenType);
                 if (s.IsKubunChigai())
-                    return; //点数集計から除外します。
+                    continue; //点数集計から除外します。
+                tensu += s.GetTensu(hokenType);
             }
             if (ko[i].Ten != tensu) 
             {

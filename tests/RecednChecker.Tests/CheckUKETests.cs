@@ -56,6 +56,29 @@ namespace RecednChecker.Tests
         }
 
         [Fact]
+        public void Check_KOTotal_LeavesOutOnlyTheGroupOfMixedBurdenClasses()
+        {
+            using (var drs = new Drs(yakkyoku: 0))
+            {
+                // The 血液検査 group has burden classes 2 and 1; the 再診料 group alone counts for KO.
+                string uke = Path.Combine(drs.Rece, "KO.UKE");
+                File.WriteAllLines(uke, new[]
+                {
+                    "IR,1,13,1,1234567,,テスト診療所,202407,00,0312345678",
+                    "RE,1,1122,202406,テスト　一郎,1,19600101,,,,,,,1001,,,,,,,,,,,,,,,,,,,,,,,,",
+                    "HO,06123456,12,345,1,250,,,,,,,,,",
+                    "KO,12130010,1234567,,1,999,,,,",
+                    "SI,60,2,160000310,,100,1,,,,,,,,,,,,,,,,1,,,,,,,,,,,,,,,,,,,,,",
+                    "SI,,1,112007410,,75,1,,,,,,,,,,,,,,,,1,,,,,,,,,,,,,,,,,,,,,",
+                    "SI,12,2,112007410,,75,1,,,,,,,,,,,,,,,,1,,,,,,,,,,,,,,,,,,,,,",
+                    "GO,1,250,99",
+                }, Encoding.GetEncoding(932));
+                drs.Domain<Host>().Check(uke);
+                Assert.Contains("4,1001,テスト　一郎,KO,0,KO_GOUKEI_TENSU_DIFFERENT,KOレコードの合計点数が集計結果と不一致です。(合計点数:999 集計結果:75)", Results(drs));
+            }
+        }
+
+        [Fact]
         public void Check_TekiyoRecordsTakeTheLayoutOfTheBillingMonth()
         {
             using (var drs = new Drs(yakkyoku: 0))
