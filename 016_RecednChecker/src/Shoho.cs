@@ -1320,8 +1320,9 @@ namespace RecednChecker
                     nyusu[j].jikan = 0;
                 }
             }
-            // Throws when no anesthesia item was collected, because nyusu is empty even though the
+            // Returns when no anesthesia item was collected, because nyusu is empty even though the
             // first master item has a nonzero anesthesia class.
+            if (nyusu.Count == 0) return;
             MasuiItem master = nyusu[0];
             master.santei_ten = master.kihon_ten;
 
@@ -1741,6 +1742,7 @@ namespace RecednChecker
             CheckJikankasan(ew);
             CheckKasanKubun(ew);
             CheckShujutsuGazouKasan(ew);
+            CheckHeima(ew);
             CheckSanteibi(ew);
             CheckShinryoShikibetsu(ew);
             CheckSentakuComment(ew);
