@@ -156,9 +156,9 @@ namespace RecednChecker
 				}
 			}
 
-			// The sum is divided by ten and rounded half away from zero, e.g. 125.0 gives 12.5 and
-			// then 13.
-			int wari = (int)Math.Round(yakuzaisum / 10.0, MidpointRounding.AwayFromZero);
+			// Up to 15 yen is 1 point, and each further 10 yen or part of it adds 1 point, e.g.
+			// 125.0 gives 12 and 125.1 gives 13.
+			int wari = yakuzaisum > 0 ? Math.Max(1, (int)Math.Ceiling(Math.Round(yakuzaisum - 5, 5) / 10)) : 0;
 			if (sh.TanniYakuzairyo != wari)
 			{
 				sh.ErrorOut(ew, ErrorID.SH_TANIYAKUZAIRYO_DIFFERENT, "単位薬剤料の合計はSHの単位薬剤料と同じでなければならない。", "");
@@ -209,6 +209,9 @@ namespace RecednChecker
 			{
 				r.Check(ew);
 			}
+			CheckIYTO(ew);
+			CheckJikaKeiryo(ew);
+			CheckYakuzairyo(ew);
 		}
 
 		public int Line

@@ -98,7 +98,8 @@ namespace RecednChecker.Tests
             using (var drs = new Drs(yakkyoku: 1))
             {
                 // The month overload ends up in the same check. The file's records and its receipts
-                // are checked: the second (4122, HO and KO) is correct, the third's KO total is wrong.
+                // are checked: the second's (4122) HO and KO are right, the third's KO total is wrong;
+                // both give 7 points as the unit drug fee of one 10.10 yen tablet (1 point).
                 drs.Domain<Host>().Check(Path.Combine(drs.Rece, "CHOZAI.UKE"), "0606");
                 Assert.Equal(new[]
                 {
@@ -106,7 +107,9 @@ namespace RecednChecker.Tests
                     "2,0,テスト花子,RE,0,RE_NAME_NO_SPACE,氏名にスペースが入力されていません。",
                     "3,0,テスト花子,HO,0,HO_GOUKEI_TENSU_DIFFERENT,HOレコードの合計点数が集計結果と不一致です。(合計点数:999 集計結果:98)",
                     "6,0,テスト花子,,0,IY_DENCD_NOT_FOUND,[629999999医薬品の電算コードがマスタで見つかりません。",
+                    "10,0,テスト　太郎,,0,SH_TANIYAKUZAIRYO_DIFFERENT,単位薬剤料の合計はSHの単位薬剤料と同じでなければならない。",
                     "15,0,テスト　太郎,KO,0,KO_GOUKEI_TENSU_DIFFERENT,KOレコードの合計点数が集計結果と不一致です。(合計点数:50 集計結果:98)",
+                    "16,0,テスト　太郎,,0,SH_TANIYAKUZAIRYO_DIFFERENT,単位薬剤料の合計はSHの単位薬剤料と同じでなければならない。",
                     "19,0,,GO,3,FIELD_TYPE_DIFFERENT,総合計点数:数値フィールドに数値以外が出力されています。",
                 }, Results(drs));
             }
