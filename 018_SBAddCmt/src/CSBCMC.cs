@@ -113,7 +113,7 @@ namespace SBAddCmt
                 if (xmlNode5 != null)
                 {
                     // A missing "exp" node keeps the previous exp, and with none at all the loop
-                    // below throws.
+                    // below is skipped.
                     this.exp = new CmtExp(xmlNode5, sID3, sNcode);
                 }
             }
@@ -129,6 +129,7 @@ namespace SBAddCmt
             // safe only while ncodes stay well inside the int range.
             this.m_SBCoptArray.Sort((CSBCOpt l, CSBCOpt r) => l.m_sNCODE - r.m_sNCODE);
             // Adds every gathered item again each call, not just the new one.
+            if (this.exp != null)
             foreach (CSBCOpt current in this.m_SBCoptArray)
             {
                 this.exp.AddId3Ncode(current.m_sID3, current.m_sNCODE);

@@ -342,7 +342,7 @@ namespace SBAddCmt {
 
                         check.End();
 
-                        if (chk == 2) {
+                        if (chk == 2 && cmc.Exp != null) {
                             // For code 2, the dialog is pre-filled with the matches and with the
                             // records that already hold them. Those records are flagged deleted if
                             // the user confirms.
@@ -357,7 +357,7 @@ namespace SBAddCmt {
                                 }
                             }
                             select.Add(prop);
-                        } else if (chk == 0) {
+                        } else if (chk == 0 && cmc.Exp != null) {
                             select.Add(prop);
                         } else if (chk == 1) {
                             // なにもしない(右クリメニューを開かない)

@@ -203,6 +203,25 @@ ko 150 101
         }
 
         [Fact]
+        public void CalcHP_RulesWithoutExpOrRange_AndADateWithTheYearOnly_DoNotStopTheClaim()
+        {
+            AddRule("SB_KID 4,SB_ID3 150,SB_NCODE 102,SB_SID3 194,SB_SNCODE 1,SB_BP 2,SB_EXP \"<sbc/>\",SB_LGC \"<sbc s='i'/>\"");
+            AddRule("SB_KID 5,SB_ID3 150,SB_NCODE 103,SB_SID3 194,SB_SNCODE 2,SB_BP 2,SB_LGC \"<sbc><rt t='u'><ky d='m'>600001</ky><rv t='d'/></rt></sbc>\"");
+            Remember(101, 1, 1, 1);
+            Remember(103, 5, 1, 2);
+            ResDicCS rd = new ResDicCS();
+            rd.SetId3NcKidUid(150, 101, 2, 1);
+            rd.rgRdElem = new object[] { new ResDicElem(194, 3, new[] { "2025", "", "" }) };
+            rd.Disp = 1;
+            rd.WriteResDic();
+            SBClaim c = Claim("ko 150 102\nko 150 103\n");
+            Assert.Equal(0, Run(c));
+            Assert.StartsWith("197-0 {351}検査実施日（<2025>年<>月<>日）", Rows(c)[3]);
+            // Nothing to offer for 150-102, no range to search for 150-103: its remembered comment is inserted.
+            Assert.Equal("150-102|150-103|194-2", string.Join("|", Rows(c).Skip(4)));
+        }
+
+        [Fact]
         public void CalcHP_SkipsRulesWhoseConditionFails_AndItemsWithoutRules()
         {
             // No test 96-1 in the three months up to 2025-08-01 (it was on 2025-03-03): only the reason is offered.
