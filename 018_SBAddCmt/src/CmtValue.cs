@@ -196,6 +196,10 @@ namespace SBAddCmt {
 
 			bool IsKeyKepe=false;
 
+			if (m_LogicRg == null) {
+				return;
+			}
+
 
 			/// database operate
 			DealObject Deal = null;
