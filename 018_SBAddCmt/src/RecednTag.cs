@@ -56,7 +56,7 @@ namespace SBAddCmt
 					}
 					else if (rdc.tagType == "m") {
 						if (gy!=null) {
-							gy.month = int.Parse(rdc.tagValue);
+							int.TryParse(rdc.tagValue, out gy.month);
 						}
 					}
 					else if (rdc.tagType == "id") {
