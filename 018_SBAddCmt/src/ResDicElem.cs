@@ -39,6 +39,10 @@ namespace SBAddCmt
 		}
 
 		public ResDicElem(XmlNode node) {
+			XmlAttribute dlAttr = node.Attributes["dl"];
+			if (dlAttr != null && dlAttr.Value == "1") {
+				ReadChokkin = true;
+			}
 			XmlNode chNode = node.SelectSingleNode("ky");
 			XmlAttribute chAttr;
 			if (chNode != null) {
