@@ -387,6 +387,8 @@ namespace SBAddCmt {
                                         }
                                     }
                                 }
+                            }
+                            for (int i = 0; i < select.Count; i++) {
 
                                 // A failed read of the selection skips only this kid. Later kids
                                 // are still applied.

@@ -296,6 +296,23 @@ ko 150 102");
         }
 
         [Fact]
+        public void Window_OfferedAgain_OtherChoiceReplacesTheCommentsOfEveryEntry()
+        {
+            // The delete flag offers the line again with the comments of both entries; 1/2 gets another reason.
+            SBClaim c = Claim("ko 194 1\nko 197 1 str={351}検査実施日（<2025>年<3>月<3>日）,gy=2025,m=3,d=3,id=194,nc=3,sq=0,dc=850100003,\n");
+            c.Rows[1].status.delete_sareta = 1;
+            Assert.Equal(1, Run(c, w =>
+            {
+                ListBox exp = Ctl<ListBox>(w, "lstExp");
+                exp.ClearSelected();
+                exp.SelectedIndex = 1;
+                Ctl<Button>(w, "btnOK").PerformClick();
+            }, DialogResult.No));
+            // The new comments come first; both old ones, shifted by them, are flagged deleted.
+            Assert.Equal("0 194-2|0 197-0|1 194-1|1 197-1", string.Join("|", c.Rows.Skip(2).Select(r => r.status.delete_sareta + " " + r.id3 + "-" + r.ncode)));
+        }
+
+        [Fact]
         public void Window_ShowAgain_RemembersTheChoiceAndOffersItSelected()
         {
             Assert.Equal(1, Run(Claim(), w =>
