@@ -150,6 +150,7 @@ namespace SBLogic
             HOKEN_IF(cm_CheckHisanteiKotsuenKensa(rec) == HokenDefined.TRUE);
             SET_NUM(ref TENsum_decimal, 0m);
             SET_NUM(ref TENsum2, 0.0);
+            SET_NUM(ref tensum2_decimal, 0m);
             SET_NUM(ref cnt, 0);
             HOKEN_END_IF();
 
@@ -160,6 +161,7 @@ namespace SBLogic
             HOKEN_IF(IS_GAIRAI(rec) && UGAI_ONLY(rec));
             SET_NUM(ref TENsum_decimal, 0m);
             SET_NUM(ref TENsum2, 0.0);
+            SET_NUM(ref tensum2_decimal, 0m);
             SET_NUM(ref cnt, 0);
             HOKEN_END_IF();
 
