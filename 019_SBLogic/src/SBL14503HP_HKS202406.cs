@@ -71,6 +71,7 @@ namespace SBLogic
             int i = 0;
             int youkaigo_kubun = GET_YOUKAIGO_KUBUN(rec);
             int hosei_dencd = 0;
+            int kasan_ten = 0;
 
             // Support-level cases (YOUSHIEN_1/2) shift add-on service codes by 340000, all other
             // care levels by 310000; the offset is added to each add-on's own code below.
@@ -115,8 +116,8 @@ namespace SBLogic
             // points with a level-dependent code.
             SBL_JYOUTAI_KETUSTEI(i, 16438, HokenDefined.HO_MUKOU);
             HOKEN_ELSE();
-            SET_NUM(ref tot_tanisuu, MASTER_TEN_KAIGO(i));
-            SBL_SANTEI(i, rec, 16438, tot_tanisuu, 1);
+            SET_NUM(ref kasan_ten, MASTER_TEN_KAIGO(i));
+            SBL_SANTEI(i, rec, 16438, kasan_ten, 1);
             HOKEN_IF(youkaigo_kubun == (int)SBLBase.HokenDefined.YOUSHIEN_1 ||
                 youkaigo_kubun == (int)SBLBase.HokenDefined.YOUSHIEN_2);
             SET_HOKEN_KU_DENCD(i, 348121);
@@ -129,8 +130,8 @@ namespace SBLogic
             i = SBL_SEARCH_1_BY_LC(rec, 16439, 6, 0, 0, 0, 0, 0, 0, 0, 0, 0);
 
             HOKEN_IF(HOKEN_EXIST(i));
-            SET_NUM(ref tot_tanisuu, MASTER_TEN_KAIGO(i));
-            SBL_SANTEI(i, rec, 16439, tot_tanisuu, 1);
+            SET_NUM(ref kasan_ten, MASTER_TEN_KAIGO(i));
+            SBL_SANTEI(i, rec, 16439, kasan_ten, 1);
             HOKEN_IF(youkaigo_kubun == (int)SBLBase.HokenDefined.YOUSHIEN_1 ||
                 youkaigo_kubun == (int)SBLBase.HokenDefined.YOUSHIEN_2);
             SET_HOKEN_KU_DENCD(i, 348122);

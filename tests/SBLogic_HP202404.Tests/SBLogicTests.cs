@@ -100,6 +100,24 @@ oya 50 18386";
             Assert.Equal(new[] { HokenDefined.halgo20_tmpstr4b }, c.Warnings.ToArray());
         }
 
+        [Fact]
+        public void CareService_AddOnRowLeavesTheMainItemsPointsAlone()
+        {
+            SBClaim c = Run(@"
+patient birth=1940-02-01 kaigo=3
+master 50 14503 name=訪問看護 ten=500 logics=14503 dencd=131111
+master 50 16439 name=加算B ten=100 logics=16439
+master 50 18933 name=加算C logics=18933 dencd=134000
+kaigosc 131111 units=500
+visit date=2024-07-03
+oya 50 14503
+ko 50 16439
+ko 50 18933", "SBL14503HP_HKS202406");
+            Assert.Equal(100f, c.Rows[1].id_sum);
+            // 15 % of the main item's own 500 units, not of 400.
+            Assert.Equal(75f, c.Rows[2].id_sum);
+        }
+
         // ---- whole-claim checks (998) ----
 
         [Fact]
