@@ -159,6 +159,12 @@ namespace SBLogic
                     if (!GetDateTimeFromSentakuComment(kaishi_loc, ref from))
                     {
                     }
+                    else
+                    {
+                        kaishibi[0] = from.Year;
+                        kaishibi[1] = from.Month;
+                        kaishibi[2] = from.Day;
+                    }
                 }
                 else
                 {
