@@ -61,11 +61,11 @@ namespace SBLogic
 				SET_NUM(ref oTen, wTen);
 			}
 			HOKEN_END_IF();
-			// The reductions run in sequence on wTen, each one applied to the total left by the
-			// previous one.
+			// The reductions run in sequence on wTen; the last one is computed from the saved
+			// fee in oTen.
 			cm_H14TokuteiNyuinGensan(rec, ref wTen);
 			cm_H14TokuteiNyuinRyouTouGensan(rec, HO_FLAG(), ref wTen, wTen);
-			H30_NYUUIN_GENSAN(rec, HO_FLAG(), ref wTen, wTen);
+			H30_NYUUIN_GENSAN(rec, HO_FLAG(), ref wTen, oTen);
 
 			//特定一般病棟入院医療管理料 Start
 
