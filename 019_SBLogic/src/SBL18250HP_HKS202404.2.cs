@@ -67,9 +67,9 @@ namespace SBLogic {
                 // added. With no flag set the block is used unchanged.
                 blockId += 0;
             } else if( f_gyoumu == true ) {
-                blockId += 31;
+                blockId += 21;
             } else if( f_sintai == true ) {
-                blockId += 62;
+                blockId += 42;
             }
 
 
