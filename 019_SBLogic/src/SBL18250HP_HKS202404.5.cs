@@ -42,11 +42,11 @@ namespace SBLogic
                 else if (f_gyoumu)
                 {
                     
-                    blockid = blockid + 32;
+                    blockid = blockid + 20;
                 }
                 else if (f_sintai)
                 {
-                    blockid = blockid + 64;
+                    blockid = blockid + 40;
                     }
 
                 // The table has 60 rows in three groups of 20 (C, D, E), and blockid is 1-based.
