@@ -65,9 +65,9 @@ namespace SBLogic
         /// </summary>
         /// <param name="blockId">サービス種類ブロック番号</param>
         /// <param name="youkaigokubun">要介護区分コード</param>
-        /// <param name="f_sintai">ブロック番号に62を加える場合true</param>
+        /// <param name="f_sintai">ブロック番号に42を加える場合true</param>
         /// <param name="f_kourei">ブロック番号をそのまま使う場合true</param>
-        /// <param name="f_gyoumu">ブロック番号に31を加える場合true</param>
+        /// <param name="f_gyoumu">ブロック番号に21を加える場合true</param>
         /// <returns>サービスコード</returns>
         private string GetServiceCode_KA22_GENSAN(int blockId, int youkaigokubun, bool f_sintai, bool f_kourei, bool f_gyoumu)
         {
@@ -109,11 +109,11 @@ namespace SBLogic
                 }
                 else if (f_gyoumu)
                 {
-                    blockId = blockId + 31;
+                    blockId = blockId + 21;
                 }
                 else if (f_sintai)
                 {
-                    blockId = blockId + 62;
+                    blockId = blockId + 42;
                 }
 
                 // There are 63 rows and 5 columns, one column for each care level from 1 to 5. A
