@@ -67,11 +67,11 @@ namespace SBLogic
 
         } else if (f_gyoumu) {
 
-          blockid = blockid + 32;
+          blockid = blockid + 20;
 
         } else if (f_sintai) {
 
-          blockid = blockid + 64;
+          blockid = blockid + 40;
 
         }
 
@@ -332,7 +332,7 @@ namespace SBLogic
 
 
         // blockid is 1-based, so the row is blockid minus 1 and must fall in 0 to 59. For example,
-        // blockid 3 with f_gyoumu becomes 35, which is row 34, "D265".
+        // blockid 3 with f_gyoumu becomes 23, which is row 22, "D253".
         rc = kannsan_tbl[blockid - 1, Mode];
 
 
