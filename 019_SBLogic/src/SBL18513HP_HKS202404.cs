@@ -96,10 +96,10 @@ namespace SBLogic
                 else
                 {
                     // Calculate only when rec is the last matching record, so the total is charged
-                    // once. This break also skips any codes not yet checked.
+                    // once. Otherwise this code is skipped and the next code is checked.
                     if ((int)arrAlgoRec.GetValue(ret - 1) != rec)
                     {
-                        break;
+                        continue;
                     }
                     int totalCal = 0;
                     for (int i = 0; i < ret; i++)
