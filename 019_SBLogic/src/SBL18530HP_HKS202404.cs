@@ -69,10 +69,11 @@ namespace SBLogic
 
             //再診算定可能歯科疾患があれば算定
             Recs_Count = this.SBL_SEARCH_BY_LC(_REC, 1406, 5, 0, 0, 0, 0, 0, 0, 0, 0, 0, ref TmpRecs);
-            // TmpRecs is a fixed five-slot array and this loop walks every slot, not just the
-            // Recs_Count hits, so unused slots are visited as well.
-            foreach (int REC_IKI in TmpRecs)
+            // TmpRecs is a fixed five-slot array and this loop walks only the Recs_Count hits,
+            // so unused slots are not visited.
+            for (i_ = 0; i_ < Recs_Count; i_++)
             {
+                int REC_IKI = (int)TmpRecs.GetValue(i_);
                 // A hit record with no 5895 entry of its own is marked not billable under logic
                 // 992.
                 if (!HOKEN_EXIST(SBL_SEARCH_1_BY_LC(REC_IKI, 5895, 6, 0, 0, 0, 0, 0, 0, 0, 0, 0))){
