@@ -54,13 +54,13 @@ namespace SBLogic
             {
                 algoRec = -1;
             }
-            SBL_SEARCH_1_BY_LC(algoRec, 16371, 8, 0, 0, 0, 0, 0, 0, 0, 0, 0);
+            algoRec = SBL_SEARCH_1_BY_LC(algoRec, 16371, 8, 0, 0, 0, 0, 0, 0, 0, 0, 0);
             HOKEN_IF(HOKEN_EXIST(algoRec));
             HOKEN_ELSE();
             SET_NUM(ref isJihiKouhi, true);
             HOKEN_END_IF();
-            // Calculate only when no other record of this logic was found. Otherwise this one is
-            // invalid.
+            // Calculate only when no other record of this logic with 16371 was found. Otherwise
+            // this one is invalid.
             HOKEN_IF(isJihiKouhi);
             SANTEI((int)GETTEN_LOC(tmpRec, 0, 0f));
             HOKEN_ELSE();
