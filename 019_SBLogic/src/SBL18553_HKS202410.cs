@@ -134,6 +134,7 @@ namespace SBLogic
                 if (hoken[BuffRec].OYA_REC() != hoken[h_rec].OYA_REC())
                 {
                     //同剤型以外は算定できない
+                    hoken[h_rec].id_hogai = hogaiID;
                     return;
                 }
 
@@ -142,6 +143,7 @@ namespace SBLogic
             // A zero count means no total record is made.
             if (TotalSenteiRyouyouKaisuu == 0)
             {
+                hoken[h_rec].id_hogai = hogaiID;
                 return;
             }
 

@@ -191,6 +191,23 @@ oya 80 100 hoken=1";
             Assert.Equal(330f, c.Rows.Find(h => h.ncode == HokenDefined.CM_KOWAKE_SHOUHIZEI).id_sum);
         }
 
+        // ---- selected care (18553) ----
+
+        [Fact]
+        public void SelectedCare_WithNothingToChargeKeepsTheLineOutsideTheClaim()
+        {
+            // Paper 107: the line's id_hogai is cleared while the total is built; a generic at the same price makes none.
+            SBClaim c = Run(@"
+master 5 100 name=内服薬
+master 21 610 name=先発薬A ten=50,50 logics=18553
+settings paper=107
+visit date=2024-11-10 past=1
+oya 5 100 days=7
+ko 21 610", "SBL18553_HKS202410");
+            Assert.Equal(2, c.Rows.Count);
+            Assert.Equal(1, c.Rows[1].id_hogai);
+        }
+
         // ---- error checks ----
 
         [Fact]
