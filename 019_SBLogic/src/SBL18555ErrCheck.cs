@@ -79,7 +79,7 @@ namespace SBLogic
 				for (int i = 0; i < c; i++)
 				{
 					int n = (int)tmp.GetValue(i);
-					if (hoken[n].id_hogai != 0)
+					if (hoken[n].id_hogai == 0)
 					{
 						// Only records from the same month as today's record are checked.
 						if (month == hoken[n].month)
