@@ -95,7 +95,7 @@ namespace SBLogic
                 shochiId = 35; //在宅として処理する
             }
 
-            int[] exCnodes = id3NcodeTbl[shochiId];
+            int[] exCnodes = id3NcodeTbl.ContainsKey(shochiId) ? id3NcodeTbl[shochiId] : new int[0];
 
 
 
@@ -212,10 +212,9 @@ namespace SBLogic
                     {
                         int nCode = exCnodes[5];
 
-                        // Unlike the 202410 class, the 1877 choice applies to all keys, including
-                        // 1 and 4, whose rows have no slots 6 or 7 and would throw
-                        // IndexOutOfRangeException.
-                        if (HOKEN_EXIST(SBL_SEARCH_1_BY_LC(rec, 1877, 8, 0, 0, 0, 0, HokenDefined.R_MUKOU_MUSHI_REC, 0, 0, 0, 0)))
+                        // Unlike the 202410 class, the 1877 check runs for all keys; rows
+                        // without slot 6, such as keys 1 and 4, keep slot 5.
+                        if (exCnodes.GetLength(0) > 6 && HOKEN_EXIST(SBL_SEARCH_1_BY_LC(rec, 1877, 8, 0, 0, 0, 0, HokenDefined.R_MUKOU_MUSHI_REC, 0, 0, 0, 0)))
                         {
                             nCode = exCnodes[6];
                         }
