@@ -98,8 +98,8 @@ namespace SBLogic
             }
 
 
-            // Any ID3 other than 1, 2, 4, 28, 35 or 55 throws KeyNotFoundException at the table
-            // lookup below, because the ContainsKey checks come only after it.
+            // Any ID3 other than 1, 2, 4, 28, 35 or 55 leaves exCnodes null at the table
+            // lookup below; every later use of it sits behind a ContainsKey check.
             int shochiId = SHOCHI_ID3(rec);
             // The ID3 before remapping is kept so the DX step can still tell a house call (28)
             // apart from other home-care records.
@@ -110,7 +110,7 @@ namespace SBLogic
                 shochiId = 35; //在宅として処理する
             }
 
-            int[] exCnodes = id3NcodeTbl[shochiId];
+            int[] exCnodes = id3NcodeTbl.ContainsKey(shochiId) ? id3NcodeTbl[shochiId] : null;
 
 
 
@@ -261,7 +261,7 @@ namespace SBLogic
                         }
                         else
                         {
-                            if (HOKEN_EXIST(SBL_SEARCH_1_BY_LC(rec, 1877, 8, 0, 0, 0, 0, HokenDefined.R_MUKOU_MUSHI_REC, 0, 0, 0, 0)))
+                            if (exCnodes.GetLength(0) > 6 && HOKEN_EXIST(SBL_SEARCH_1_BY_LC(rec, 1877, 8, 0, 0, 0, 0, HokenDefined.R_MUKOU_MUSHI_REC, 0, 0, 0, 0)))
                             {
                                 nCode = exCnodes[6];
                             }
