@@ -96,10 +96,10 @@ namespace SBLogic
             {
                  id3 = 35;
             }
-            // The indexer throws KeyNotFoundException when id3 is not a key, so any id3 other than
-            // 1, 2, 4, 28, 35 or 55 stops the run here. The later ContainsKey checks never see a
-            // missing key.
-            int[] work = id3NcodeTbl[id3];
+            // When id3 is not a key, work stays null and the later ContainsKey checks skip every
+            // insert.
+            int[] work;
+            id3NcodeTbl.TryGetValue(id3, out work);
 
             bool bExistNinsin = HOKEN_EXIST(SBL_SEARCH_1_BY_LC(refpn, 1000,6,0,0,0,0,0,0,0,0,0));  //加算１
             bool bExistKansen = HOKEN_EXIST(SBL_SEARCH_1_BY_LC(refpn, 3025,6,0,0,0,0,0,0,0,0,0));  //加算３

@@ -79,6 +79,34 @@ oya 4 4213", "SBL4213HP_HKS202406");
             Assert.All(bonus, b => Assert.Equal(130f, b.id_sum));
         }
 
+        [Fact]
+        public void MedicalFee_DxBonusPassesOverOtherItemsAndTakesTheBaseCodeWhere1877HasNone()
+        {
+            HokenDefined.Hoken7Mode = true;
+            SBLBaseHP_HKS202406.GS202406.SBL_JIDOU_IRYO_DX = SBLBaseHP_HKS202406.GS202406.SBL_JIDOU_IRYO_DX_SEISHIN = 1;
+            const string claim = @"
+master 1 100 name=初診料 ten=291
+master 55 100 name=精神科 ten=400
+master 40 100 name=処置 ten=50
+settings hoken_mode=1
+visit date=2024-11-10
+oya {0} 100 logics=18594,6507,1877
+answer 1";
+            try
+            {
+                // A treatment has no row of surcharges: nothing is added.
+                foreach (string logic in new[] { "SBL18594HP_HKS202406", "SBL18594HP_HKS202410", "SBL18594HP_HKS202504" })
+                    Assert.Single(Run(string.Format(claim, 40), logic).Rows);
+                // With 1877, a row without the 1877 code bills its base DX code.
+                Assert.Equal(2026, Run(string.Format(claim, 1), "SBL18594HP_HKS202406").Rows[1].ncode);
+                Assert.Equal(1694, Run(string.Format(claim, 55), "SBL18594HP_HKS202410").Rows[1].ncode);
+            }
+            finally
+            {
+                SBLBaseHP_HKS202406.GS202406.SBL_JIDOU_IRYO_DX = SBLBaseHP_HKS202406.GS202406.SBL_JIDOU_IRYO_DX_SEISHIN = 0;
+            }
+        }
+
         // ---- care service points ----
 
         [Fact]
