@@ -196,7 +196,7 @@ namespace SBLogic
                     else if (HOKEN_EXIST(SBL_SEARCH_1_BY_LC(rec, 16749, 8, 0, 0, 0, 0, HokenDefined.R_MUKOU_MUSHI_REC, 0, 0, 0, 0)))
                     {
                         //特別病名はあります
-                        if (HOKEN_NOT_EXIST(wRec1624))
+                        if (HOKEN_EXIST(wRec1624))
                         {
                             return;
                         }
