@@ -317,9 +317,9 @@ namespace SBLogic
                 buf = buf + "\r\n特定曜日入退院減算";
             }
 
-            // kin and rec are both output parameters here, so the earlier total is replaced by the
-            // value this call returns.
-            cm_H14_Over180DaysNyuinGengaku(out rec, logic, HO_FLAG(), out kin, maxTen);
+            // kin and rec are both passed by reference here, so the earlier total is read and
+            // adjusted by this call.
+            cm_H14_Over180DaysNyuinGengaku(ref rec, logic, HO_FLAG(), ref kin, maxTen);
 
             HOKEN_IF(CHECK_KEISAN_HANNI(GET_KEISAN_DATE(), 20021001L, (long)HokenDefined.KEISAN_END_DATE));
             loc = LOCATE_LC(HokenDefined.R_1SHOHOU, 5472);

@@ -107,6 +107,17 @@ answer 1";
             }
         }
 
+        [Fact]
+        public void MedicalFee_InpatientFeeKeepsThePeriodBonus()
+        {
+            SBClaim c = Run(@"
+master 11 4541 name=特定一般病棟入院料 ten=1000 logics=4541
+visit date=2024-07-05 nyuin=1 admitted=2024-07-01
+oya 11 4541", "SBL4541HP_HKS202406");
+            // Day 5 of the stay: the fee with the 14-day bonus of 712.
+            Assert.Equal(1712f, c.Rows[0].id_sum);
+        }
+
         // ---- care service points ----
 
         [Fact]

@@ -153,13 +153,13 @@ namespace SBLBase
             yobiKangen = false;
         }
 
-        /// <summary>Stays of over 180 days bill 85 percent of maxTen; loc gets rec.</summary>
-        public void cm_H14_Over180DaysNyuinGengaku(out int loc, uint lc, bool flag, out int ten, int maxTen)
+        /// <summary>Stays of over 180 days take 15 percent of maxTen off ten; loc gets rec.</summary>
+        public void cm_H14_Over180DaysNyuinGengaku(ref int loc, uint lc, bool flag, ref int ten, int maxTen)
         {
             loc = rec;
             int months, days, all;
             COUNT_NYUIN_KIKAN_NISUU(out months, out days, out all);
-            ten = flag && all > 180 ? R4SHA5NYU(maxTen * 0.85) : maxTen;
+            if (flag && all > 180) ten -= maxTen - R4SHA5NYU(maxTen * 0.85);
         }
 
         /// <summary>Care reduction of the row's points when its visit carries the reduction marker.</summary>
