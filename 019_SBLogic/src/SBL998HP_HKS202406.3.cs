@@ -182,7 +182,7 @@ namespace SBLogic
                 // Plain assignments like this one run whatever the enclosing HOKEN_IF has decided.
                 // They overwrite the values set by the SET_NUM calls above.
                 last2_off = SBL_SEARCH_1_BY_LC(rec, 1510, 5, 0, 0, 0, 0, HokenDefined.R_MUKOU_MUSHI_REC, 0, 0, 0, 0);        // 薬剤服用歴管理指導料(初回)
-                last3_off = -1;
+                last3_off = SBL_SEARCH_1_BY_LC(rec, 1058, 5, 0, 0, 0, 0, HokenDefined.R_MUKOU_MUSHI_REC, 0, 0, 0, 0);        // 薬剤服用歴管理指導料(２回目以降)
                 HOKEN_IF(HOKEN_EXIST(SBL_SEARCH_1_BY_LC(rec, 1058, 5, 0, 0, 0, 0, HokenDefined.R_MUKOU_MUSHI_REC, 0, 0, 0, 0))); // 薬剤服用歴管理指導料(２回目以降)
                 {
                     SET_NUM(ref last2_off, -1);
@@ -403,11 +403,11 @@ namespace SBLogic
                                                                 (int)hoken[last4_off].id_4,
                                                                 HokenDefined.COME,
                                                                 hoken[last4_off].id_ko);
-                        // Unlike the two branches above, the insertion here is made under rec, not
-                        // under last4_off, although the search used last4_off.
+                        // As in the two branches above, the insertion is made under last4_off,
+                        // the same anchor the search used.
                         if (dmy == 0)
                         {
-                            ((IMCINF07)HokenDefined.HC07).InsertOya(PHALGO_STRUCT(), ref rec, ref last3_off, logic, HokenDefined.SHIDOU_SONOTA, 1071, 0);
+                            ((IMCINF07)HokenDefined.HC07).InsertOya(PHALGO_STRUCT(), ref last4_off, ref last3_off, logic, HokenDefined.SHIDOU_SONOTA, 1071, 0);
                         }
                     }
                 }

@@ -195,6 +195,24 @@ answer 1", "SBL998HP_HKS202406");
             Assert.Null(c.Rows.Find(h => h.id3 == HokenDefined.HIHUKATOKU));
         }
 
+        [Fact]
+        public void WholeClaim_OffersTheDrugInformationFeeAfterALaterVisitGuidance()
+        {
+            HokenDefined.Hoken7Mode = true;
+            SBClaim c = Run(@"
+patient birth=1975-03-03
+master 2 1001 name=再診料 ten=75 logics=998
+master 13 1058 name=薬剤服用歴管理指導料 ten=45 logics=1058
+master 4 1071 name=薬剤情報提供料 ten=4
+settings hoken_mode=1
+visit date=2024-07-10
+oya 2 1001
+oya 13 1058
+answer 1", "SBL998HP_HKS202406");
+            Assert.StartsWith("薬剤情報提供料(4)", c.Questions[0]);
+            Assert.NotNull(c.Rows.Find(h => h.id3 == HokenDefined.SHIDOU_SONOTA && h.ncode == 1071));
+        }
+
         // ---- consumption tax (997) ----
 
         private const string TaxClaim = @"
