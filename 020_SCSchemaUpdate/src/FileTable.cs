@@ -182,13 +182,20 @@ namespace SCSchemaUpdate
             {
                 if (line.StartsWith("home_str9"))
                 {
-                    // int.Parse throws on a non-numeric value, and that exception escapes the
-                    // static initializer.
-                    kenBango = int.Parse(line.Substring(line.IndexOf("=") + 1));
+                    // An empty or non-numeric value is skipped and leaves the current value.
+                    int parsed;
+                    if (int.TryParse(line.Substring(line.IndexOf("=") + 1), out parsed))
+                    {
+                        kenBango = parsed;
+                    }
                 }
                 else if (line.StartsWith("DRS_DBHNDL"))
                 {
-                    dbhndl = int.Parse(line.Substring(line.IndexOf("=") + 1));
+                    int parsed;
+                    if (int.TryParse(line.Substring(line.IndexOf("=") + 1), out parsed))
+                    {
+                        dbhndl = parsed;
+                    }
                 }
                 else if (line.StartsWith("home_str3"))
                 {

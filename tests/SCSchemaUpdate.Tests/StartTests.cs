@@ -34,6 +34,19 @@ namespace SCSchemaUpdate.Tests
         }
 
         [Fact]
+        public void Auto_WithAnEmptyValueInHomeDat_StillUpdates()
+        {
+            using (var drs = new Drs())
+            {
+                File.WriteAllText(drs.P("home.dat"), "home_str9=\r\nDRS_DBHNDL=1\r\n");
+                drs.RunAuto();
+
+                Assert.StartsWith("MDCONT B 255,", Drs.FieldInfo("mdeal.dbf"));
+                Assert.Contains("処理終了", drs.Log);
+            }
+        }
+
+        [Fact]
         public void WithExecExmdcontZero_OnlyAddsTheFieldsAndLeavesMdcontAsItIs()
         {
             using (var drs = new Drs("[dbman]\r\nUseODBC=0\r\n[scschemaupdate]\r\nExecExmdcont=0\r\n"))
