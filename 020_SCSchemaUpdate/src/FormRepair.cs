@@ -891,6 +891,7 @@ namespace SCSchemaUpdate
 			// Rewrites the width of every MDCONT field in the field info to MDCONTSIZE_AFTER. The
 			// old width is taken from the first one found and kept unless already set.
 			mdcontNum = -1;
+			mdcontSizeBefore = -1;
 			do
 			{
 				mdcontNum++;
