@@ -281,6 +281,7 @@ namespace SCSchemaUpdate
             for (int fPos = fields.IndexOf("I "); fPos != -1; fPos = fields.IndexOf("I ", fPos + 1))
             {
                 int commaPos = fields.LastIndexOf(",", fPos);
+                if (fields.IndexOf(" ", commaPos + 1) != fPos - 1) continue;
                 // The name runs from after the previous comma up to the space before "I". When the
                 // first field is found, LastIndexOf returns -1, so the name starts at 0.
                 string fieldName = fields.Substring(commaPos + 1, fPos - 1 - commaPos - 1);
@@ -299,6 +300,7 @@ namespace SCSchemaUpdate
                 // The search is by name plus a space in the rebuilt string, so a value holding
                 // that text before the real field would be matched instead.
                 int fldScoringPos = retFields.IndexOf(fieldName + " ");
+                if (fldScoringPos == -1) continue;
                 int valPos = fldScoringPos + fieldName.Length + 1;
                 int comma = retFields.IndexOf(",", fldScoringPos);
                 if (comma == -1)
