@@ -1,3 +1,4 @@
+using System.Linq;
 using System.Xml;
 
 namespace OnLineSK
@@ -96,7 +97,7 @@ namespace OnLineSK
 					// Each MedicalTicketInfo is moved out of the result and into one
 					// PublicExpenseResultList that is then re-appended at the end; with no ticket
 					// nodes, no list is added. With three tickets the list holds all three.
-					foreach (XmlNode xnMti in mktis)
+					foreach (XmlNode xnMti in mktis.Cast<XmlNode>().ToList())
 					{
 						resultOfQC.RemoveChild(xnMti);        // 子ノードを削除
 						perl.AppendChild(xnMti);
