@@ -1,3 +1,4 @@
+using System.Linq;
 using System.Xml;
 using System.Windows.Forms;
 
@@ -65,12 +66,12 @@ namespace OnLineSK
                     // The MedicalTicketInfo nodes are moved under a single
                     // PublicExpenseResultList. Appending the same wrapper again inside the loop
                     // only moves it to the end, so it appears once, and only when at least one
-                    // ticket exists. SelectNodes returns a snapshot, so removing nodes during the
-                    // loop does not skip any.
+                    // ticket exists. The selection is copied first, as removing nodes from it
+                    // during the loop would skip some.
                     XmlNodeList mtLists = newRoq.SelectNodes("MedicalTicketInfo");
                     
                     XmlElement newMTListResult = newDoc.CreateElement("PublicExpenseResultList");
-                    foreach(XmlNode mtNode in mtLists)
+                    foreach(XmlNode mtNode in mtLists.Cast<XmlNode>().ToList())
                     {
                         newRoq.RemoveChild(mtNode);
                         newMTListResult.AppendChild(mtNode);
