@@ -155,6 +155,10 @@ namespace SBAddCmt
         /// </summary>
         public bool CheckMkensaDeal(int pidnum, int cvisit)
         {
+            if (this.m_LogicRg == null)
+            {
+                return false;
+            }
             DealObject dealObject = null;
             // Any table other than mkensa or deal leaves dealObject null and the next call throws.
             if (this.m_targetable == eTable.mkensa)
