@@ -192,6 +192,7 @@ namespace SBLogic
 			HOKEN_IF(cm_CheckHisanteiKotsuenKensa(rec) == HokenDefined.TRUE);
 			SET_NUM(ref dShinryouKasan, 0M);
 			SET_NUM(ref dMoto, 0d);
+			SET_NUM(ref dTotalKingaku, 0M);
 			SET_NUM(ref iSame, 0);
 			HOKEN_END_IF();
 
@@ -200,6 +201,7 @@ namespace SBLogic
 			HOKEN_IF(IS_GAIRAI(rec) && UGAI_ONLY(rec));
 			SET_NUM(ref dShinryouKasan, 0M);
 			SET_NUM(ref dMoto, 0d);
+			SET_NUM(ref dTotalKingaku, 0M);
 			SET_NUM(ref iSame, 0);
 			HOKEN_END_IF();
 			HOKEN_END_IF();
