@@ -79,6 +79,45 @@ oya 4 4213", "SBL4213HP_HKS202406");
             Assert.All(bonus, b => Assert.Equal(130f, b.id_sum));
         }
 
+        [Fact]
+        public void MedicalFee_DxBonusPassesOverOtherItemsAndTakesTheBaseCodeWhere1877HasNone()
+        {
+            HokenDefined.Hoken7Mode = true;
+            SBLBaseHP_HKS202406.GS202406.SBL_JIDOU_IRYO_DX = SBLBaseHP_HKS202406.GS202406.SBL_JIDOU_IRYO_DX_SEISHIN = 1;
+            const string claim = @"
+master 1 100 name=初診料 ten=291
+master 55 100 name=精神科 ten=400
+master 40 100 name=処置 ten=50
+settings hoken_mode=1
+visit date=2024-11-10
+oya {0} 100 logics=18594,6507,1877
+answer 1";
+            try
+            {
+                // A treatment has no row of surcharges: nothing is added.
+                foreach (string logic in new[] { "SBL18594HP_HKS202406", "SBL18594HP_HKS202410", "SBL18594HP_HKS202504" })
+                    Assert.Single(Run(string.Format(claim, 40), logic).Rows);
+                // With 1877, a row without the 1877 code bills its base DX code.
+                Assert.Equal(2026, Run(string.Format(claim, 1), "SBL18594HP_HKS202406").Rows[1].ncode);
+                Assert.Equal(1694, Run(string.Format(claim, 55), "SBL18594HP_HKS202410").Rows[1].ncode);
+            }
+            finally
+            {
+                SBLBaseHP_HKS202406.GS202406.SBL_JIDOU_IRYO_DX = SBLBaseHP_HKS202406.GS202406.SBL_JIDOU_IRYO_DX_SEISHIN = 0;
+            }
+        }
+
+        [Fact]
+        public void MedicalFee_InpatientFeeKeepsThePeriodBonus()
+        {
+            SBClaim c = Run(@"
+master 11 4541 name=特定一般病棟入院料 ten=1000 logics=4541
+visit date=2024-07-05 nyuin=1 admitted=2024-07-01
+oya 11 4541", "SBL4541HP_HKS202406");
+            // Day 5 of the stay: the fee with the 14-day bonus of 712.
+            Assert.Equal(1712f, c.Rows[0].id_sum);
+        }
+
         // ---- care service points ----
 
         [Fact]
@@ -98,6 +137,24 @@ oya 50 18386";
             c = Run(string.Format(claim, HokenDefined.YOUSHIEN_1) + "\nsettings hoken_mode=1", "SBL18250HP_HKS202508");
             Assert.False(Billed(c.Rows[0]));
             Assert.Equal(new[] { HokenDefined.halgo20_tmpstr4b }, c.Warnings.ToArray());
+        }
+
+        [Fact]
+        public void CareService_AddOnRowLeavesTheMainItemsPointsAlone()
+        {
+            SBClaim c = Run(@"
+patient birth=1940-02-01 kaigo=3
+master 50 14503 name=訪問看護 ten=500 logics=14503 dencd=131111
+master 50 16439 name=加算B ten=100 logics=16439
+master 50 18933 name=加算C logics=18933 dencd=134000
+kaigosc 131111 units=500
+visit date=2024-07-03
+oya 50 14503
+ko 50 16439
+ko 50 18933", "SBL14503HP_HKS202406");
+            Assert.Equal(100f, c.Rows[1].id_sum);
+            // 15 % of the main item's own 500 units, not of 400.
+            Assert.Equal(75f, c.Rows[2].id_sum);
         }
 
         // ---- whole-claim checks (998) ----
@@ -138,6 +195,24 @@ answer 1", "SBL998HP_HKS202406");
             Assert.Null(c.Rows.Find(h => h.id3 == HokenDefined.HIHUKATOKU));
         }
 
+        [Fact]
+        public void WholeClaim_OffersTheDrugInformationFeeAfterALaterVisitGuidance()
+        {
+            HokenDefined.Hoken7Mode = true;
+            SBClaim c = Run(@"
+patient birth=1975-03-03
+master 2 1001 name=再診料 ten=75 logics=998
+master 13 1058 name=薬剤服用歴管理指導料 ten=45 logics=1058
+master 4 1071 name=薬剤情報提供料 ten=4
+settings hoken_mode=1
+visit date=2024-07-10
+oya 2 1001
+oya 13 1058
+answer 1", "SBL998HP_HKS202406");
+            Assert.StartsWith("薬剤情報提供料(4)", c.Questions[0]);
+            Assert.NotNull(c.Rows.Find(h => h.id3 == HokenDefined.SHIDOU_SONOTA && h.ncode == 1071));
+        }
+
         // ---- consumption tax (997) ----
 
         private const string TaxClaim = @"
@@ -171,6 +246,23 @@ oya 80 100 hoken=1";
             HokenDefined.GS.SHOUHIZEI_HASUU = 4;
             c = Run(string.Format(TaxClaim, "2024-11-10", 3333), "SBL997ShouhizeiHP_HKS202410");
             Assert.Equal(330f, c.Rows.Find(h => h.ncode == HokenDefined.CM_KOWAKE_SHOUHIZEI).id_sum);
+        }
+
+        // ---- selected care (18553) ----
+
+        [Fact]
+        public void SelectedCare_WithNothingToChargeKeepsTheLineOutsideTheClaim()
+        {
+            // Paper 107: the line's id_hogai is cleared while the total is built; a generic at the same price makes none.
+            SBClaim c = Run(@"
+master 5 100 name=内服薬
+master 21 610 name=先発薬A ten=50,50 logics=18553
+settings paper=107
+visit date=2024-11-10 past=1
+oya 5 100 days=7
+ko 21 610", "SBL18553_HKS202410");
+            Assert.Equal(2, c.Rows.Count);
+            Assert.Equal(1, c.Rows[1].id_hogai);
         }
 
         // ---- error checks ----

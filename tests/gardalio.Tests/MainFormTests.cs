@@ -160,6 +160,21 @@ namespace gardalio.Tests
         }
 
         [Fact]
+        public void TimerWithoutInterval_SaveAsksForIt_AndStoredZeroStillLoads()
+        {
+            // Settings kept with the timer on and no interval, as a save once allowed.
+            Save(timer: true);
+            File.WriteAllText(Settings, File.ReadAllText(Settings).Replace("<DrstblInfo_TimerInterval>1<", "<DrstblInfo_TimerInterval>0<"));
+            var form = Open();
+            Assert.Equal("0", Ctl<TextBox>(form, "txtDrstblInfo_TimerInterval").Text);
+            Ctl<TextBox>(form, "txtDrstblInfo_TimerInterval").Text = "";
+            Directory.CreateDirectory(Path.Combine(KhDir, "KH退避"));
+            Click(form, "btnSaveSetting");
+            Assert.Equal("タイマー間隔を設定してください。", said.Last());
+            form.Dispose();
+        }
+
+        [Fact]
         public void ConnectionTest_SaysWhetherTheOracleSchemaOpens()
         {
             Save();
@@ -239,6 +254,24 @@ namespace gardalio.Tests
             Pump();
             Assert.Equal(Drs + @"\khdata", Ctl<TextBox>(form, "txtKHSourceDir").Text);
             Assert.Equal(Drs + @"\khdata\KH退避", Ctl<TextBox>(form, "txtKHDestDir").Text);
+            form.Close();
+        }
+
+        [Fact]
+        public void KhSourceFolder_OnTheServer_WhoseFileTblNamesItselfByNetName()
+        {
+            // This PC is the server: its file.tbl names the KH folder through the server's NetName.
+            File.WriteAllText(Path.Combine(Drs, "win3", "file.tbl"), "#define \\\\\\SRV\\drs\\khdata\\kh*.dbf\r\n", Sjis);
+            // The server's drs.ini, in the case the program names it.
+            File.WriteAllText(Path.Combine(Drs, "win3", "drs.ini"), "[dbman]\r\nNetName=SRV\r\n", Sjis);
+            Save();
+            File.WriteAllText(Settings, File.ReadAllText(Settings).Replace("<ServerDrsDir>" + Server + "<", "<ServerDrsDir>" + Drs + "<").Replace("<KHSourceDir>" + KhDir + "</KHSourceDir>", "<KHSourceDir />"));
+            var form = Open();
+            var tabs = Ctl<TabControl>(form, "tabControl1");
+            tabs.SelectedTab = tabs.TabPages.Cast<TabPage>().First(p => p.Name == "tabKH");
+            Pump();
+            Assert.Equal(@"\\\srv\drs\khdata", Ctl<TextBox>(form, "txtKHSourceDir").Text);
+            Assert.Empty(said);
             form.Close();
         }
 

@@ -260,6 +260,7 @@ namespace bellaTec
                 Logger.Info("[この端末] ショートカット");
                 string user_name = System.Environment.UserName.ToLower();
                 string desktop_dir = System.Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory).ToLower();
+                int user_pos = desktop_dir.LastIndexOf(Path.DirectorySeparatorChar + user_name + Path.DirectorySeparatorChar, StringComparison.Ordinal);
                 foreach (string use_name in Utility.AppEnvironment.getUserLists())
                 {
                     string dir = "";
@@ -278,7 +279,8 @@ namespace bellaTec
                         {
                             //デスクトップ
                             Logger.Info("> デスクトップ [" + use_name + "]");
-                            dir = desktop_dir.Replace(user_name, use_name.ToLower());
+                            dir = user_pos < 0 ? desktop_dir.Replace(user_name, use_name.ToLower())
+                                : desktop_dir.Substring(0, user_pos + 1) + use_name.ToLower() + desktop_dir.Substring(user_pos + 1 + user_name.Length);
                         }
                         // On pass 1 for any user other than the current one, dir stays empty and
                         // the pass is skipped.
@@ -292,9 +294,10 @@ namespace bellaTec
                             foreach (string f in lnks)
                             {
                                 WshShellClass shell = new WshShellClass();
-                                WshShortcut shortcut = (WshShortcut)shell.CreateShortcut(f);
+                                WshShortcut shortcut = null;
                                 try
                                 {
+                                    shortcut = (WshShortcut)shell.CreateShortcut(f);
                                     if (shortcut.TargetPath.Trim().ToLower().Contains("nb8sbl.exe"))
                                     {
 
@@ -330,12 +333,11 @@ namespace bellaTec
                                         }
                                     }
                                 }
-                                catch
+                                catch (Exception ex)
                                 {
-                                    // Rethrowing makes one unreadable shortcut abort the whole
-                                    // shortcut pass, unlike the copy scan below, which logs the
-                                    // error and continues.
-                                    throw;
+                                    // One unreadable shortcut is logged and skipped, like in the
+                                    // copy scan below, so the rest of the pass continues.
+                                    Logger.Error(ex.Message);
                                 }
                                 finally
                                 {
@@ -343,7 +345,7 @@ namespace bellaTec
                                     // released explicitly; otherwise the COM objects would hold
                                     // the .lnk files until finalisation. Only COM objects can be
                                     // released (a managed stand-in has nothing to release).
-                                    if (System.Runtime.InteropServices.Marshal.IsComObject(shortcut)) System.Runtime.InteropServices.Marshal.FinalReleaseComObject(shortcut);
+                                    if (shortcut != null && System.Runtime.InteropServices.Marshal.IsComObject(shortcut)) System.Runtime.InteropServices.Marshal.FinalReleaseComObject(shortcut);
                                     if (System.Runtime.InteropServices.Marshal.IsComObject(shell)) System.Runtime.InteropServices.Marshal.FinalReleaseComObject(shell);
                                 }
                             }
@@ -355,9 +357,10 @@ namespace bellaTec
                             foreach (string f in Directory.GetFiles(dir, "*.lnk", SearchOption.TopDirectoryOnly))
                             {
                                 WshShellClass shell = new WshShellClass();
-                                WshShortcut shortcut = (WshShortcut)shell.CreateShortcut(f);
+                                WshShortcut shortcut = null;
                                 try
                                 {
+                                    shortcut = (WshShortcut)shell.CreateShortcut(f);
                                     if (shortcut.TargetPath.Trim().ToLower().Contains("nb8sc.exe"))
                                     {
                                         Logger.Info("8scのショートカットあり：" + f);
@@ -371,7 +374,7 @@ namespace bellaTec
                                 }
                                 finally
                                 {
-                                   if (System.Runtime.InteropServices.Marshal.IsComObject(shortcut)) System.Runtime.InteropServices.Marshal.FinalReleaseComObject(shortcut);
+                                   if (shortcut != null && System.Runtime.InteropServices.Marshal.IsComObject(shortcut)) System.Runtime.InteropServices.Marshal.FinalReleaseComObject(shortcut);
                                     if (System.Runtime.InteropServices.Marshal.IsComObject(shell)) System.Runtime.InteropServices.Marshal.FinalReleaseComObject(shell);
                                 }
                             }
