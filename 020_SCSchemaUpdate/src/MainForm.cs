@@ -888,19 +888,19 @@ namespace SCSchemaUpdate
             while (nextOpenPos != -1)
             {
                 // スペースを探してバイト数の位置を求める
-                int tmp1 = fldInfos.IndexOf(' ', nextOpenPos);
-                int tmp2 = fldInfos.IndexOf(' ', tmp1 + 1);
-                nextOpenPos = fldInfos.IndexOf(',', tmp1);
+                int typeSpacePos = fldInfos.IndexOf(' ', nextOpenPos);
+                int sizeSpacePos = fldInfos.IndexOf(' ', typeSpacePos + 1);
+                nextOpenPos = fldInfos.IndexOf(',', typeSpacePos);
 
                 if (nextOpenPos != -1)
                 {
                     // 次のコンマが見つかった場合
-                    total += int.Parse(fldInfos.Substring(tmp2 + 1, nextOpenPos - tmp2 - 1));
+                    total += int.Parse(fldInfos.Substring(sizeSpacePos + 1, nextOpenPos - sizeSpacePos - 1));
                 }
                 else
                 {
                     // コンマがみつからない　＝＞　文末が来た
-                    total += int.Parse(fldInfos.Substring(tmp2 + 1));
+                    total += int.Parse(fldInfos.Substring(sizeSpacePos + 1));
                 }
             }
 
