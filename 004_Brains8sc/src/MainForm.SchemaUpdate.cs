@@ -730,13 +730,13 @@ namespace Brains8sc移行ツール
 
                                 // Each .txt file is copied into win3 with a '$' prefix and
                                 // executed through ExecM16Uti32 while DBMAN is running.
-                                foreach (var aaa in Directory.GetFiles(_AppPath + @"\SchemaUpdate\sql", "*.txt", SearchOption.AllDirectories))
+                                foreach (var txtFile in Directory.GetFiles(_AppPath + @"\SchemaUpdate\sql", "*.txt", SearchOption.AllDirectories))
                                 {
-                                    var copyDst = _DrsDir + @"\win3\$" + Path.GetFileName(aaa);
-                                    lblMsg.Text = $"[copy] {aaa} → {copyDst}";
+                                    var copyDst = _DrsDir + @"\win3\$" + Path.GetFileName(txtFile);
+                                    lblMsg.Text = $"[copy] {txtFile} → {copyDst}";
                                     Application.DoEvents();
-                                    _Logger.Info($@"{aaa} → {copyDst}", "copy");
-                                    File.Copy(aaa, copyDst, true);
+                                    _Logger.Info($@"{txtFile} → {copyDst}", "copy");
+                                    File.Copy(txtFile, copyDst, true);
 
                                     ExecM16Uti32(copyDst, 0);
                                 }
