@@ -535,11 +535,11 @@ Module BModule5
         Dim b() As Byte
 
         sjis = System.Text.Encoding.GetEncoding("Shift_JIS")
-        Dim aaa As String
+        Dim padded As String
         ' Padding to length characters guarantees at least length bytes, so GetString never reads
         ' past the array.
-        aaa = value.PadRight(length)
-        b = sjis.GetBytes(aaa)
+        padded = value.PadRight(length)
+        b = sjis.GetBytes(padded)
         LeftB = sjis.GetString(b, 0, length)
     End Function
 End Module

@@ -256,7 +256,7 @@ bb:
                     If InStr(1, nn(ii), "IDCOD") > 0 Or InStr(1, nn(ii), "MIDCO") > 0 Then   'ku_mast1.NDX ku_mastbu.NDX
                         KEY_NAME = "KU_ID KU_NCODE KU_SEQ"
                     Else
-                        GoTo bbb
+                        GoTo NextIndex
                     End If
                 ElseIf InStr(1, table_name, "logic") = 1 Then
                     If InStr(1, nn(ii), "LOGIC") = 1 Then   'logic_c.dbf
@@ -277,7 +277,7 @@ bb:
                 End If
                 MakeLogFile(LOG_FILENAME, Now & all_str & " " & nn(ii) & ".NDX " & KEY_NAME & " 作成終了")
                 total = total + brand_no
-bbb:
+NextIndex:
             End If
         Next
         create_ndx_ku_new_2 = total
