@@ -416,8 +416,8 @@ Module BModule5
         Do While tuika_kensu < ct
             dbdata = Obj.getFields()
             ' Here ZOKU matches on name, group and type, whereas the append routine matches ZOKU
-            ' on name alone. The literal 2 is RIN_ICD.
-            If taishou = 2 Then
+            ' on name alone.
+            If taishou = RIN_ICD Then
                 BY_ID = Trim$(Form1.read_CurRecord(dbdata, "BY_ID"))
                 BY_DENCD = Trim$(Form1.read_CurRecord(dbdata, "BY_NCODE"))
                 If BY_ID = Inf.BY_ID And BY_DENCD = Inf.BY_NCODE Then
