@@ -162,9 +162,9 @@ Partial Public Class Form1
         ReDim Preserve sh_temp(1)
         Dim sh_t As String
         sh_temp = UPDAGENTBYMAS.SheetNames.ToArray
-        Dim ttt As Integer
+        Dim sortRet As Integer
         For Each sh_t In sh_temp
-            ttt = sort_sheets(sh_t)
+            sortRet = sort_sheets(sh_t)
         Next
         ReDim sh_hit(UBound(sh))
         ReDim sh_hit_in_db(UBound(sh))
