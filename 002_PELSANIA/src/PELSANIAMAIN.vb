@@ -83,7 +83,7 @@ Module PELSANIAMAIN
         End If
         ' Element 0 is the program path; it falls to Case Else with no switch pending and is
         ' ignored.
-        Dim aargs As String() = Environment.GetCommandLineArgs()
+        Dim args As String() = Environment.GetCommandLineArgs()
         Dim bPrevArgIsKuExcelName As Boolean = False
         Dim bPrevArgIsByExcelName As Boolean = False
         Dim excelname As String
@@ -98,7 +98,7 @@ Module PELSANIAMAIN
         ' another switch comes first, setRunmaspatch turns the pending name into
         ' "Runmaspatch.xml", meaning read it from the list. Example: "/K /A" sets KuExcelName to
         ' "Runmaspatch.xml".
-        For Each excelname In aargs
+        For Each excelname In args
             Select Case excelname
                 Case "/K"
                     setRunmaspatch(bPrevArgIsByExcelName, ByExcelName)
@@ -229,7 +229,7 @@ Module PELSANIAMAIN
         Else
             ' A trailing switch with no file is resolved from the list only when it is the sole
             ' argument (program path plus one).
-            If (aargs.Length = 2) And bPrevArgIsKuExcelName Then
+            If (args.Length = 2) And bPrevArgIsKuExcelName Then
                 setExcelNameFromRunmaspatchList("KUMAS")
                 bCmdExecKu = True
             End If
@@ -241,7 +241,7 @@ Module PELSANIAMAIN
             End If
             bCmdExecBy = True
         Else
-            If (aargs.Length = 2) And bPrevArgIsByExcelName Then
+            If (args.Length = 2) And bPrevArgIsByExcelName Then
                 setExcelNameFromRunmaspatchList("BYMAS")
                 bCmdExecBy = True
             End If
