@@ -112,7 +112,7 @@ Partial Public Class Form1
         Dim KugunKcodeFieldName As String
         Dim logicTblName As String
         Dim udLogRet As Boolean
-        Dim shack As Object
+        Dim wshShell As Object
         Dim commandlines As String
         Dim ekk As Integer
         Dim ippanmeiStr As String
@@ -134,7 +134,7 @@ Partial Public Class Form1
         Dim tmpKigen4 As Long
         Dim result_accept As Boolean
         Dim kcodeKey As String
-        Dim shackRepair As Object
+        Dim wshShellRepair As Object
         Dim repairCmd As String
         Dim kk_temp As String
         Dim kk_tempSeq As String
@@ -1097,9 +1097,9 @@ Partial Public Class Form1
                         If j6 = 7 Then
                             ChDir(strmasterdir & "\drs\win3")
                             commandlines = "RegOBBENIARecToKusuriDbf.exe /BATCH"
-                            shack = CreateObject("WScript.Shell")
-                            shack.Run(commandlines, AppWinStyle.NormalFocus, True)
-                            shack = Nothing
+                            wshShell = CreateObject("WScript.Shell")
+                            wshShell.Run(commandlines, AppWinStyle.NormalFocus, True)
+                            wshShell = Nothing
 
                             ' Both plain tables are logged in mode 1 for this batch sheet.
                             For tmp_rwcnt = 1 To 2
@@ -3015,15 +3015,15 @@ NEXTSHEET:
             If NotFound = False Then
                 ChDir(strmasterdir & "\drs\win3")
                 repairCmd = "RegOBBENIARecToKusuriDbf.exe /REPAIR"
-                shackRepair = CreateObject("WScript.Shell")
+                wshShellRepair = CreateObject("WScript.Shell")
                 Call sw_reset_start(sw_part)
-                shackRepair.Run(repairCmd, AppWinStyle.NormalFocus, True)
+                wshShellRepair.Run(repairCmd, AppWinStyle.NormalFocus, True)
                 Call sw_stop_log(LOG_FILENAME, "RegOBBENIARecToKusuriDbf.exe /REPAIR", sw_part)
                 repairCmd = "RegOBBENIARecToKusuriDbf.exe /REPAIR202304"
                 Call sw_reset_start(sw_part)
-                shackRepair.Run(repairCmd, AppWinStyle.NormalFocus, True)
+                wshShellRepair.Run(repairCmd, AppWinStyle.NormalFocus, True)
                 Call sw_stop_log(LOG_FILENAME, "RegOBBENIARecToKusuriDbf.exe /REPAIR202304", sw_part)
-                shackRepair = Nothing
+                wshShellRepair = Nothing
             End If
 
             ' The lock taken before the sheet loop is released only by this call and by the
