@@ -17,7 +17,7 @@ Partial Public Class Form1
     '*********************************************************
     Private Function check_required_file(ByVal drstype As Integer, ByVal dt_reqenv As System.Data.DataTable) As String
         Dim flag As Boolean
-        Dim har As Object
+        Dim logicDb As Object
         Dim ret As Object
         Dim hantei As Integer
         Dim onamae As String
@@ -57,12 +57,12 @@ Partial Public Class Form1
                     If dt_reqenv.Rows(i)(0).ToString = "logic.dbf" Then
                         ' logic.dbf is checked through the COM index control instead of by file
                         ' date. Any -2 from that control returns "-5".
-                        har = VB.CreateObject("pantb32.CPantbCtrl")
-                        ret = har.opendb("logic.dbf", "TABANE.NDX")
+                        logicDb = VB.CreateObject("pantb32.CPantbCtrl")
+                        ret = logicDb.opendb("logic.dbf", "TABANE.NDX")
                         If (ret = -2) Then
                             GoTo err_handler
                         End If
-                        ret = har.AttachIndex("TABANE.NDX")
+                        ret = logicDb.AttachIndex("TABANE.NDX")
                         If (ret = -2) Then
                             GoTo err_handler
                         End If
@@ -73,26 +73,26 @@ Partial Public Class Form1
                             cnt = 0
                             cnt = Len(tname)
                             tname = "0x" & tname.PadLeft(4, "0"c)
-                            ret = har.setkeyvalueandkeylength(tname, 2)
+                            ret = logicDb.setkeyvalueandkeylength(tname, 2)
                             If (ret = -2) Then
                                 GoTo err_handler
                             End If
                             hantei = 0
 
-                            hantei = har.Select(1)
+                            hantei = logicDb.Select(1)
                             If (hantei = -2) Then
                                 GoTo err_handler
                             End If
                             ' A result below 1 means no record has that key.
-                            If (har.Select(1) < 1) Then
+                            If (logicDb.Select(1) < 1) Then
                                 msg = msg & vbCrLf & " 束ね論理(" & dt_reqenv.Rows(i)(2).ToString & ")の存在する" & dt_reqenv.Rows(i)(0).ToString
                             End If
-                            ret = har.closeDB()
+                            ret = logicDb.closeDB()
                             If (ret = -2) Then
                                 GoTo err_handler
                             End If
                         End If
-                        har = Nothing
+                        logicDb = Nothing
                     Else
                         filename = ""
                         If (Mid(dt_reqenv.Rows(i)(0), 1, 4) = "SBP_") Then
