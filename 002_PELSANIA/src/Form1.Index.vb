@@ -29,9 +29,9 @@ Partial Public Class Form1
         For i As Integer = 1 To j + 1
             m2 = main_no(sh(i))
             s2 = sub_no(sh(i))
-            If m2 < m1 Then GoTo bb
+            If m2 < m1 Then GoTo NextSlot
             If m2 = m1 Then
-                If s2 < s1 Then GoTo bb
+                If s2 < s1 Then GoTo NextSlot
                 ' Shifts from the top down so no entry is overwritten before it moves.
                 For ci As Integer = j To i Step -1
                     sh(ci + 1) = sh(ci)
@@ -45,7 +45,7 @@ Partial Public Class Form1
                 sh(i) = c_name
                 Exit For
             End If
-bb:
+NextSlot:
             If i = j + 1 Then
                 sh(i) = c_name
                 Exit For
@@ -327,7 +327,7 @@ NextIndex:
                 Next y
                 i = Len(IDX_STR) : IDX_STR = Mid(IDX_STR, 1, i - 1)
                 ret = obj.opendb(NDXs(u).DBName, IDX_STR)
-                If ret = -2 Then GoTo aa
+                If ret = -2 Then GoTo TimedOut
                 flg = True
                 DBNAME = NDXs(u).DBName
             End If
@@ -342,7 +342,7 @@ NextIndex:
         If ret <> -2 Then
             create_ndx_ku_2 = 0 : Exit Function '正常終了
         Else
-aa:
+TimedOut:
             create_ndx_ku_2 = -5 : Exit Function 'エラー！  2015/07 
         End If
 
