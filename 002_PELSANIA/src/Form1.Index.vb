@@ -327,7 +327,7 @@ NextIndex:
                 Next y
                 i = Len(IDX_STR) : IDX_STR = Mid(IDX_STR, 1, i - 1)
                 ret = obj.opendb(NDXs(u).DBName, IDX_STR)
-                If ret = -2 Then GoTo TimedOut
+                If ret = PANTB_RET_TIMEOUT Then GoTo TimedOut
                 flg = True
                 DBNAME = NDXs(u).DBName
             End If
@@ -339,11 +339,11 @@ NextIndex:
         Next u
 
         ret = obj.closeDB()
-        If ret <> -2 Then
+        If ret <> PANTB_RET_TIMEOUT Then
             create_ndx_ku_2 = 0 : Exit Function '正常終了
         Else
 TimedOut:
-            create_ndx_ku_2 = -5 : Exit Function 'エラー！  2015/07 
+            create_ndx_ku_2 = FUNC_RET_TIMEOUT : Exit Function 'エラー！  2015/07 
         End If
 
     End Function
