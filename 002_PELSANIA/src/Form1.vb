@@ -350,7 +350,7 @@ Partial Public Class Form1
     Public Const NotODBC As Integer = 0
 
     Public Const BLOG_FILENAME As String = "BYOUMEI_APPEND_AND_UPDATE_AND_DELETE.LOG"
-    ' Write_Record/BReadWrite_NewUDLog (Form1.22): the table engine's error code, the helpers' timeout code,
+    ' Write_Record/BReadWrite_NewUDLog: the table engine's error code, the helpers' timeout code,
     ' the StoreToDB mode of a rewrite, and m_i of BY_MASTE (1, hits in sh_hit_in_db_bymas) and byoumei (2).
     Public Const MODULE_ERROR As Integer = PANTB_RET_TIMEOUT
     Public Const MODULE_SYSTEM_ERROR As Integer = FUNC_RET_TIMEOUT
