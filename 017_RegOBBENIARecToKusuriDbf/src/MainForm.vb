@@ -175,17 +175,17 @@ Partial Public Class MainForm
         Dim m As Integer
 
         Dim tmpstr() As String
-        Dim tmpstr2 As String
-        Dim itmp As Integer
-        Dim dateipn As String
+        Dim kuKcode As String
+        Dim startDate As Integer
+        Dim kuDencd As String
 
-        Dim itmp2 As String
-        Dim ka As String
-        Dim ku As String
-        Dim ku9 As String
-        Dim kuid As String
-        Dim hitstr As String
-        Dim tentuuka3 As String
+        Dim kuKigen As String
+        Dim kuSeq As String
+        Dim kuId As String
+        Dim kuNcode As String
+        Dim kuYomi As String
+        Dim kuName As String
+        Dim kuMaker As String
         Dim tenstr As String
 
         pant = CreateObject("pantb32.CPantbCtrl")
@@ -195,7 +195,7 @@ Partial Public Class MainForm
         Else
             Me.LogOut(Date.Now.ToString & "一般名更新開始")
         End If
-        Dim iii As Integer
+        Dim genIndex As Integer
 
         count = 1
         FileOpen(1, "RegDMKYRecToKusuriDbf.txt", OpenMode.Append)
@@ -269,29 +269,29 @@ Partial Public Class MainForm
             ' first 40 characters of the field string.
             fmt = Replace(Mid(f, 1, 40), " ", ",")
             tmpstr = Split(fmt, ",")
-            ku = GetMasterTagData("getstr", f, "KU_ID", 0)
-            ku9 = GetMasterTagData("getstr", f, "KU_NCODE", 0)
-            ka = GetMasterTagData("getstr", f, "KU_SEQ", 0)
-            kuid = GetMasterTagData("getstr", f, "KU_YOMI", 0)
-            hitstr = GetMasterTagData("getstr", f, "KU_NAME", 0)
-            itmp2 = GetMasterTagData("getstr", f, "KU_KIGEN", 0)
-            tentuuka3 = GetMasterTagData("getstr", f, "KU_MAKER", 0)
-            tmpstr2 = GetMasterTagData("getstr", f, "KU_KCODE", 0)
+            kuId = GetMasterTagData("getstr", f, "KU_ID", 0)
+            kuNcode = GetMasterTagData("getstr", f, "KU_NCODE", 0)
+            kuSeq = GetMasterTagData("getstr", f, "KU_SEQ", 0)
+            kuYomi = GetMasterTagData("getstr", f, "KU_YOMI", 0)
+            kuName = GetMasterTagData("getstr", f, "KU_NAME", 0)
+            kuKigen = GetMasterTagData("getstr", f, "KU_KIGEN", 0)
+            kuMaker = GetMasterTagData("getstr", f, "KU_MAKER", 0)
+            kuKcode = GetMasterTagData("getstr", f, "KU_KCODE", 0)
             tenstr = GetMasterTagData("getstr", f, "KU_TEN", 0)
-            dateipn = GetMasterTagData("getstr", f, "KU_DENCD", 0)
+            kuDencd = GetMasterTagData("getstr", f, "KU_DENCD", 0)
 
             ' Records whose KU_MAKER is "30" are skipped even when the kind code matches.
-            If (InStr(tmpstr(3), "0x96") + InStr(tmpstr(3), "0x97") + InStr(tmpstr(3), "0x99") + InStr(tmpstr(3), "0xa0") + InStr(tmpstr(3), "0xa1") + InStr(tmpstr(3), "0xa5")) > 0 And tentuuka3 <> "30" Then
+            If (InStr(tmpstr(3), "0x96") + InStr(tmpstr(3), "0x97") + InStr(tmpstr(3), "0x99") + InStr(tmpstr(3), "0xa0") + InStr(tmpstr(3), "0xa1") + InStr(tmpstr(3), "0xa5")) > 0 And kuMaker <> "30" Then
                 ' The last two hex digits become the kind: "0xa5" gives 165.
                 jgn(k) = Val("&H" & Strings.Right(tmpstr(3), 2))
                 zjcode(k) = CLng(tmpstr(7))
 
                 ' KU_SEQ is hex text: "0x33" gives 51.
-                nrekNo(k) = Convert.ToInt32(ka, 16)
-                ipnname(k) = hitstr.Trim
-                ipncodes(k) = tmpstr2
+                nrekNo(k) = Convert.ToInt32(kuSeq, 16)
+                ipnname(k) = kuName.Trim
+                ipncodes(k) = kuKcode
                 sngUnitprice(k) = CovDouble3(Double.Parse(tenstr))
-                denno(k) = dateipn.Trim
+                denno(k) = kuDencd.Trim
                 k = k + 1
             End If
             p = pant.MoveNext()
@@ -323,8 +323,8 @@ Partial Public Class MainForm
         End If
         ' This check runs only after the full read; every early exit must close file number 1 and,
         ' when open, the CSV.
-        itmp = pool.StartDate
-        If itmp < 83720 Then
+        startDate = pool.StartDate
+        If startDate < 83720 Then
             MsgBox("kusuri.dbfの有効期限が2012/04/01以降でないので、一般名レコードを更新できません。")
             If cbOutCsv.Checked Then
                 file1.Close()
@@ -334,9 +334,9 @@ Partial Public Class MainForm
         End If
         While k > m
             Me.UpdStatus("一般名レコードの登録中..." & m.ToString & "/" & k.ToString & "レコード目")
-            iii = pool.FindAndRegOBBENIARec(jgn(m), zjcode(m), "")
+            genIndex = pool.FindAndRegOBBENIARec(jgn(m), zjcode(m), "")
             ' A negative result still writes a CSV row, with the generic-name columns left empty.
-            If iii < 0 Then
+            If genIndex < 0 Then
                 count = count + 1
                 If cbOutCsv.Checked Then
                     ' X2 writes two uppercase hex digits: 51 becomes "0x33".
@@ -348,15 +348,15 @@ Partial Public Class MainForm
 
                     ' The non-negative result is used as the index of the matched generic-name
                     ' record.
-                    Dim Makerhead As Object = pool.Get(iii)
+                    Dim genRec As Object = pool.Get(genIndex)
                     Dim strline2 As String = _
                         String.Format( _
                             "0x{0:X2},{1},0x{2:X2},{3},{4},0x{5:X2},{6},0x{7:X2},{8}", _
                             jgn(m), zjcode(m), nrekNo(m), ipncodes(m), denno(m), _
-                            Makerhead.Id3, _
-                            Makerhead.Ncode, _
-                            Makerhead.Seq, _
-                            IppanmeiYJ(Makerhead.Kcode))
+                            genRec.Id3, _
+                            genRec.Ncode, _
+                            genRec.Seq, _
+                            IppanmeiYJ(genRec.Kcode))
                     file1.WriteLine(strline2)
 
                 End If
