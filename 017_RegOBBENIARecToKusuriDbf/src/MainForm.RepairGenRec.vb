@@ -138,14 +138,14 @@ Partial Public Class MainForm
         pu2.AttachIndex(oldFields)
 
 
-        Dim d250DoEvent As String() = {"0x96", "0x97", "0x99", "0xa0", "0xa1", "0xa5"}
+        Dim idPrefixes As String() = {"0x96", "0x97", "0x99", "0xa0", "0xa1", "0xa5"}
 
         Dim m_id As String
 
 
         Dim i As Integer
-        For i = 0 To d250DoEvent.Length - 1
-            m_id = d250DoEvent(i)
+        For i = 0 To idPrefixes.Length - 1
+            m_id = idPrefixes(i)
             ' Uses a key length of 1, so the select matches every old record whose ID starts with
             ' this value.
             openFlag = pu2.SetKeyValueAndKeyLength(m_id, 1)
@@ -195,9 +195,9 @@ Partial Public Class MainForm
                             ' The key is the ID, then NCODE as four hex digits, then "00".
                             ' Example: NCODE 300 gives "012c". Integer.Parse throws if NCODE is
                             ' not numeric.
-                            Dim aa As Object = m_ID9 & String.Format("{0:x4}", Integer.Parse(m_NCODE9)) & "00"
+                            Dim masteKey As Object = m_ID9 & String.Format("{0:x4}", Integer.Parse(m_NCODE9)) & "00"
 
-                            pu3.SetKeyValueAndKeyLength(aa, 4)
+                            pu3.SetKeyValueAndKeyLength(masteKey, 4)
                             openFlag = pu3.Select(1)
                             If openFlag > 0 Then
                                 Dim g_fields As String = pu3.GetFields
@@ -230,9 +230,9 @@ Partial Public Class MainForm
 
                         ' Same key as above, but the suffix is "33" to match generic-name records
                         ' (KU_SEQ 0x33) in kusuri.dbf.
-                        Dim bb As Object = m_ID9 & String.Format("{0:x4}", Integer.Parse(m_NCODE9)) & "33"
+                        Dim kusuriKey As Object = m_ID9 & String.Format("{0:x4}", Integer.Parse(m_NCODE9)) & "33"
 
-                        pu.SetKeyValueAndKeyLength(bb, 4)
+                        pu.SetKeyValueAndKeyLength(kusuriKey, 4)
                         Dim sel7 As Integer = pu.Select(1)
                         If sel7 = 0 Then
                             '無いのなら追加する
@@ -273,7 +273,7 @@ Partial Public Class MainForm
                             ' Reinterprets the unsigned value as a signed Int32 with the same
                             ' bits. Example: 4294967295 becomes -1.
                             m_Kigen9S = BitConverter.ToInt32(BitConverter.GetBytes(Convert.ToUInt32(m_Kigen9S)), 0).ToString
-                            Dim twin9 As String = MakeSetStr(fields, m_Kigen9S, m_Ten9)
+                            Dim newFields As String = MakeSetStr(fields, m_Kigen9S, m_Ten9)
 
                             openFlag = pu.Add
                             If openFlag <> 0 Then
@@ -281,10 +281,10 @@ Partial Public Class MainForm
                                 pu.MoveNext()
                                 Continue For
                             End If
-                            pu.SetFields(twin9)
+                            pu.SetFields(newFields)
 
                             If openFlag <> 0 And openFlag <> 1 Then
-                                LogOut("不正なレコードを追加しようとしました。元のデータ：" & fields & " 間違ったデータ：" & twin9)
+                                LogOut("不正なレコードを追加しようとしました。元のデータ：" & fields & " 間違ったデータ：" & newFields)
                                 pu.MoveNext()
                                 Continue For
                             End If
