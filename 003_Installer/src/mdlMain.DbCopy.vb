@@ -459,11 +459,11 @@ Partial Module mdlMain
                             Dim objShortcut As IWshRuntimeLibrary.WshShortcut
                             objShortcut = CType(New IWshRuntimeLibrary.WshShell().CreateShortcut(ShortcutPath), IWshRuntimeLibrary.WshShortcut)
                             With objShortcut
-                                Dim sofar As String = .TargetPath
+                                Dim oldPath As String = .TargetPath
                                 .TargetPath = Replace(LCase(.TargetPath), "c:\drs", gstrDrsDir)
                                 .WorkingDirectory = Replace(LCase(.WorkingDirectory), "c:\drs", gstrDrsDir)
                                 .Save()
-                                Log.Write("リンク先変更 : " & sofar & " → " & .TargetPath)
+                                Log.Write("リンク先変更 : " & oldPath & " → " & .TargetPath)
                             End With
                         End If
 
@@ -552,11 +552,11 @@ Partial Module mdlMain
                             Dim objShortcut As IWshRuntimeLibrary.WshShortcut
                             objShortcut = CType(New IWshRuntimeLibrary.WshShell().CreateShortcut(ShortcutPath), IWshRuntimeLibrary.WshShortcut)
                             With objShortcut
-                                Dim sofar As String = .TargetPath
+                                Dim oldPath As String = .TargetPath
                                 .TargetPath = Replace(LCase(.TargetPath), "c:\drs", gstrDrsDir)
                                 .WorkingDirectory = Replace(LCase(.WorkingDirectory), "c:\drs", gstrDrsDir)
                                 .Save()
-                                Log.Write("リンク先変更 : " & sofar & " → " & .TargetPath)
+                                Log.Write("リンク先変更 : " & oldPath & " → " & .TargetPath)
                             End With
                         End If
 
