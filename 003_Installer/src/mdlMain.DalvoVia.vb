@@ -428,7 +428,7 @@ Partial Module mdlMain
                     Log.Write("作成 : " & instlrXmlCopyfile & NowDateTime())
 
                     'Oracle稼働chk
-                    Dim fAQDelete As System.Diagnostics.Process
+                    Dim sqlplusProcess As System.Diagnostics.Process
                     Dim strOrasqlexec As String
                     ' The credentials are passed on the cmd.exe command line as
                     ' user/password@database, followed by "@" and the script path. This is why the
@@ -447,11 +447,11 @@ Partial Module mdlMain
                     startInfo.CreateNoWindow = True
                     startInfo.Arguments = strOrasqlexec
 
-                    fAQDelete = System.Diagnostics.Process.Start(startInfo)
+                    sqlplusProcess = System.Diagnostics.Process.Start(startInfo)
                     Application.DoEvents()
                     ' This blocks until the process closes its output. The output is written to
                     ' the log in one piece after sqlplus exits.
-                    Log.Write(fAQDelete.StandardOutput.ReadToEnd())
+                    Log.Write(sqlplusProcess.StandardOutput.ReadToEnd())
                     Log.Write("---------------------------------------------------------")
 
 
