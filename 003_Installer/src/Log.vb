@@ -27,7 +27,7 @@ Public Class Log
             If version.Trim = "" Then
                 version = InstallerXml.ReadInstallerXml("INSTALLER_VERSION")
             End If
-            If SystemIO.Exists(gstrInstallerLogFileName, 0) Then
+            If SystemIO.Exists(gstrInstallerLogFileName, FolderOrFile.File) Then
                 ' Read-only is cleared only when the attributes are exactly ReadOnly plus Archive;
                 ' Xor is used because ReadOnly is known to be set there.
                 If File.GetAttributes(gstrInstallerLogFileName) = (FileAttributes.ReadOnly Or FileAttributes.Archive) Then
@@ -118,7 +118,7 @@ Public Class Log
 
                 'INSTALLER_VERSION.logファイルが既に存在するならば、削除してから移動
                 dstr = CommonModule.gstrDrsDir + "\Installer" + version + ".log"
-                If SystemIO.Exists(dstr, 0) Then
+                If SystemIO.Exists(dstr, FolderOrFile.File) Then
                     If (File.GetAttributes(dstr) = (FileAttributes.ReadOnly Or FileAttributes.Archive)) Or (File.GetAttributes(dstr) = FileAttributes.ReadOnly) Then
                         File.SetAttributes(dstr, File.GetAttributes(dstr) Xor FileAttributes.ReadOnly)
                     End If

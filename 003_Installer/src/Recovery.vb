@@ -445,7 +445,7 @@ Public Class Recovery
                             ' dbg.txt is removed so that the wait below only sees output from the
                             ' new DBMAN32 run. A failed delete is ignored.
                             System.Threading.Thread.Sleep(5000)
-                            If SystemIO.Exists(gstrDrsDir & "\win3\dbg.txt", 0) = True Then
+                            If SystemIO.Exists(gstrDrsDir & "\win3\dbg.txt", FolderOrFile.File) = True Then
                                 Try
                                     System.IO.File.Delete(gstrDrsDir & "\win3\dbg.txt")
                                 Catch ex As Exception
@@ -461,7 +461,7 @@ Public Class Recovery
                         ' The counter is reused, so it must be reset before the second wait.
                         wno = 0
                         Do
-                            If SystemIO.Exists(gstrDrsDir & "\win3\dbg.txt", 0) = True Then
+                            If SystemIO.Exists(gstrDrsDir & "\win3\dbg.txt", FolderOrFile.File) = True Then
                                 ' The file is read as Shift-JIS. The restart is taken as confirmed
                                 ' once the text contains "dbman32.exe:".
                                 Using hFile As New System.IO.StreamReader(gstrDrsDir & "\win3\dbg.txt", System.Text.Encoding.GetEncoding("Shift-JIS"))

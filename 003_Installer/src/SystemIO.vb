@@ -536,7 +536,7 @@ L_ERROR:
             If strDestDir = "" Then
                 ' Without an explicit destination, the existing sbp2 folder is removed first
                 ' (failures are ignored), so old files in it are not carried over.
-                If Exists(gstrDrsDir & "\sbp2", 1) Then DeleteDirectory(gstrDrsDir & "\sbp2")
+                If Exists(gstrDrsDir & "\sbp2", FolderOrFile.Folder) Then DeleteDirectory(gstrDrsDir & "\sbp2")
                 CopyDirectory(strCdDir, gstrDrsDir, strFileAry)
             Else
                 CopyDirectory(strCdDir, strDestDir, strFileAry)
@@ -668,13 +668,13 @@ L_ERROR:
                         If ToNumber(InstallerXml.ReadInstallerXml("EXEC_BACKUP")) = 1 Then
                             'win3,win98共通ディレクトリ以外
                             If InStr(destDirName, gstrDrsDir) <> 0 Or InStr(UCase(sourceDirName), "COMMON") <> 0 Then
-                                If Exists(destDirName & System.IO.Path.GetFileName(strFile), 0) Then
+                                If Exists(destDirName & System.IO.Path.GetFileName(strFile), FolderOrFile.File) Then
                                     ' The backup mirrors the destination below gstrDrsDir. With
                                     ' gstrDrsDir "C:\drs" and destination "C:\drs\exe\", Mid from
                                     ' position 7 gives "\exe\", so the file goes to gstrBackupDir
                                     ' & "\exe\".
                                     If InStr(UCase(sourceDirName), "COMMON") = 0 Or InStr(destDirName, ":") <> 0 Then
-                                        If Not Exists(gstrBackupDir & Mid(destDirName, Len(gstrDrsDir)), 1) Then
+                                        If Not Exists(gstrBackupDir & Mid(destDirName, Len(gstrDrsDir)), FolderOrFile.Folder) Then
                                             Directory.CreateDirectory(gstrBackupDir & Mid(destDirName, Len(gstrDrsDir) + 1))
                                             File.SetAttributes(gstrBackupDir & Mid(destDirName, Len(gstrDrsDir) + 1), File.GetAttributes(destDirName))
                                         End If
@@ -696,7 +696,7 @@ L_ERROR:
 
                         ' The target is cleared to Normal first so that a read-only or hidden file
                         ' can be overwritten.
-                        If Exists(destDirName & System.IO.Path.GetFileName(strFile), 0) Then File.SetAttributes(destDirName & System.IO.Path.GetFileName(strFile), System.IO.FileAttributes.Normal)
+                        If Exists(destDirName & System.IO.Path.GetFileName(strFile), FolderOrFile.File) Then File.SetAttributes(destDirName & System.IO.Path.GetFileName(strFile), System.IO.FileAttributes.Normal)
 
                         '第1引数のファイルを第2引数へコピー、上書き true
 
@@ -1014,7 +1014,7 @@ L_ERROR:
             ' The first directory whose name starts with EXEC_UPDATE_MENU_SEARCH_FOLDERNAME is
             ' taken; plain files that match the pattern are passed over.
             For Each strFileName As String In Directory.GetFileSystemEntries(strAllUserFolderName, strSearchFolderName & "*")
-                If Exists(strFileName, 1) Then
+                If Exists(strFileName, FolderOrFile.Folder) Then
                     strBrainsFolderName = strFileName
                     Exit For
                 End If
@@ -1026,7 +1026,7 @@ L_ERROR:
                 If strOS = "7" Then
                     strAllUserFolderName = MidB(strAllUserFolderName, 1, 1) & ":\ProgramData\Microsoft\Windows\Start Menu\Programs"
                     For Each strFileName As String In Directory.GetFileSystemEntries(strAllUserFolderName, strSearchFolderName & "*")
-                        If Exists(strFileName, 1) Then
+                        If Exists(strFileName, FolderOrFile.Folder) Then
                             strBrainsFolderName = strFileName
                             Exit For
                         End If
@@ -1055,7 +1055,7 @@ L_ERROR:
                     ' the new menu folder is looked up again, and every .lnk in it and its
                     ' subfolders is retargeted.
                     For Each strFileName As String In Directory.GetFileSystemEntries(strAllUserFolderName, strSearchFolderName & "*")
-                        If Exists(strFileName, 1) Then
+                        If Exists(strFileName, FolderOrFile.Folder) Then
                             strBrainsFolderName = strFileName
                             Exit For
                         End If
@@ -1083,7 +1083,7 @@ L_ERROR:
 
                         If gstrDrsDir.ToLower <> "c:\drs" Then
                             For Each strFileName As String In Directory.GetFileSystemEntries(strAllUserFolderName, strSearchFolderName & "*")
-                                If Exists(strFileName, 1) Then
+                                If Exists(strFileName, FolderOrFile.Folder) Then
                                     strBrainsFolderName = strFileName
                                     Exit For
                                 End If

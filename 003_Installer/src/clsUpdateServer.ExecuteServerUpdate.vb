@@ -75,7 +75,7 @@ Partial Public Class clsUpdateServer
             End If
 
             ' チェックファイルが存在する場合、すでに実行済みなので、処理は行わない
-            If Trim(InstallerXml.ReadInstallerXml("EXEC_UPDATE_SERVER_CHECK_FILE")) <> "" AndAlso SystemIO.Exists(okDir, 0) Then
+            If Trim(InstallerXml.ReadInstallerXml("EXEC_UPDATE_SERVER_CHECK_FILE")) <> "" AndAlso SystemIO.Exists(okDir, FolderOrFile.File) Then
                 ' 自動実行ならばスキップする
                 If gblnAutoExecute = True Then
                     Log.Write("EXEC_UPDATE_SERVER = AUTO SKIP （更新済みのため）" & NowDateTime())
@@ -159,64 +159,64 @@ Partial Public Class clsUpdateServer
                 End If
                 System.IO.Directory.SetCurrentDirectory(strMDBDIR)
 
-                If SystemIO.Exists(gstrDrsDir & "\win3\$sqlloader.log", 0) Then
+                If SystemIO.Exists(gstrDrsDir & "\win3\$sqlloader.log", FolderOrFile.File) Then
                     File.Delete(gstrDrsDir & "\win3\$sqlloader.log")
                 End If
 
                 If SqlLoaderPath = "" Then
-                    If SystemIO.Exists("c:\oracle\ora92\bin\sqlldr.exe", 0) Then
+                    If SystemIO.Exists("c:\oracle\ora92\bin\sqlldr.exe", FolderOrFile.File) Then
                         SqlLoaderPath = "c:\oracle\ora92\bin\sqlldr.exe"
-                    ElseIf SystemIO.Exists("d:\oracle\ora92\bin\sqlldr.exe", 0) Then
+                    ElseIf SystemIO.Exists("d:\oracle\ora92\bin\sqlldr.exe", FolderOrFile.File) Then
                         SqlLoaderPath = "d:\oracle\ora92\bin\sqlldr.exe"
-                    ElseIf SystemIO.Exists("e:\oracle\ora92\bin\sqlldr.exe", 0) Then
+                    ElseIf SystemIO.Exists("e:\oracle\ora92\bin\sqlldr.exe", FolderOrFile.File) Then
                         SqlLoaderPath = "e:\oracle\ora92\bin\sqlldr.exe"
-                    ElseIf SystemIO.Exists("c:\orant\bin\sqlldr80.exe", 0) Then
+                    ElseIf SystemIO.Exists("c:\orant\bin\sqlldr80.exe", FolderOrFile.File) Then
                         SqlLoaderPath = "c:\orant\bin\sqlldr80.exe"
-                    ElseIf SystemIO.Exists("d:\orant\bin\sqlldr80.exe", 0) Then
+                    ElseIf SystemIO.Exists("d:\orant\bin\sqlldr80.exe", FolderOrFile.File) Then
                         SqlLoaderPath = "d:\orant\bin\sqlldr80.exe"
-                    ElseIf SystemIO.Exists("e:\orant\bin\sqlldr80.exe", 0) Then
+                    ElseIf SystemIO.Exists("e:\orant\bin\sqlldr80.exe", FolderOrFile.File) Then
                         SqlLoaderPath = "e:\orant\bin\sqlldr80.exe"
-                    ElseIf SystemIO.Exists("c:\oracle\ora81\bin\sqlldr.exe", 0) Then
+                    ElseIf SystemIO.Exists("c:\oracle\ora81\bin\sqlldr.exe", FolderOrFile.File) Then
                         SqlLoaderPath = "c:\oracle\ora81\bin\sqlldr.exe"
-                    ElseIf SystemIO.Exists("d:\oracle\ora81\bin\sqlldr.exe", 0) Then
+                    ElseIf SystemIO.Exists("d:\oracle\ora81\bin\sqlldr.exe", FolderOrFile.File) Then
                         SqlLoaderPath = "d:\oracle\ora81\bin\sqlldr.exe"
-                    ElseIf SystemIO.Exists("e:\oracle\ora81\bin\sqlldr.exe", 0) Then
+                    ElseIf SystemIO.Exists("e:\oracle\ora81\bin\sqlldr.exe", FolderOrFile.File) Then
                         SqlLoaderPath = "e:\oracle\ora81\bin\sqlldr.exe"
-                    ElseIf SystemIO.Exists("f:\oracle\ora81\bin\sqlldr.exe", 0) Then
+                    ElseIf SystemIO.Exists("f:\oracle\ora81\bin\sqlldr.exe", FolderOrFile.File) Then
                         SqlLoaderPath = "f:\oracle\ora81\bin\sqlldr.exe"
-                    ElseIf SystemIO.Exists("g:\oracle\ora81\bin\sqlldr.exe", 0) Then
+                    ElseIf SystemIO.Exists("g:\oracle\ora81\bin\sqlldr.exe", FolderOrFile.File) Then
                         SqlLoaderPath = "g:\oracle\ora81\bin\sqlldr.exe"
-                    ElseIf SystemIO.Exists("c:\app\Administrator\product\11.2.0\client_1\bin\sqlldr.exe", 0) Then
+                    ElseIf SystemIO.Exists("c:\app\Administrator\product\11.2.0\client_1\bin\sqlldr.exe", FolderOrFile.File) Then
                         SqlLoaderPath = "c:\app\Administrator\product\11.2.0\client_1\bin\sqlldr.exe"
-                    ElseIf SystemIO.Exists("d:\app\Administrator\product\11.2.0\client_1\bin\sqlldr.exe", 0) Then
+                    ElseIf SystemIO.Exists("d:\app\Administrator\product\11.2.0\client_1\bin\sqlldr.exe", FolderOrFile.File) Then
                         SqlLoaderPath = "d:\app\Administrator\product\11.2.0\client_1\bin\sqlldr.exe"
-                    ElseIf SystemIO.Exists("e:\app\Administrator\product\11.2.0\client_1\bin\sqlldr.exe", 0) Then
+                    ElseIf SystemIO.Exists("e:\app\Administrator\product\11.2.0\client_1\bin\sqlldr.exe", FolderOrFile.File) Then
                         SqlLoaderPath = "e:\app\Administrator\product\11.2.0\client_1\bin\sqlldr.exe"
-                    ElseIf SystemIO.Exists("c:\app\Administrator\product\11.2.0\dbhome_1\bin\sqlldr.exe", 0) Then
+                    ElseIf SystemIO.Exists("c:\app\Administrator\product\11.2.0\dbhome_1\bin\sqlldr.exe", FolderOrFile.File) Then
                         SqlLoaderPath = "c:\app\Administrator\product\11.2.0\dbhome_1\bin\sqlldr.exe"
-                    ElseIf SystemIO.Exists("d:\app\Administrator\product\11.2.0\dbhome_1\bin\sqlldr.exe", 0) Then
+                    ElseIf SystemIO.Exists("d:\app\Administrator\product\11.2.0\dbhome_1\bin\sqlldr.exe", FolderOrFile.File) Then
                         SqlLoaderPath = "d:\app\Administrator\product\11.2.0\dbhome_1\bin\sqlldr.exe"
-                    ElseIf SystemIO.Exists("e:\app\Administrator\product\11.2.0\dbhome_1\bin\sqlldr.exe", 0) Then
+                    ElseIf SystemIO.Exists("e:\app\Administrator\product\11.2.0\dbhome_1\bin\sqlldr.exe", FolderOrFile.File) Then
                         SqlLoaderPath = "e:\app\Administrator\product\11.2.0\dbhome_1\bin\sqlldr.exe"
-                    ElseIf SystemIO.Exists("c:\oracle\product\11.2.0\client_1\bin\sqlldr.exe", 0) Then
+                    ElseIf SystemIO.Exists("c:\oracle\product\11.2.0\client_1\bin\sqlldr.exe", FolderOrFile.File) Then
                         SqlLoaderPath = "c:\oracle\product\11.2.0\client_1\bin\sqlldr.exe"
-                    ElseIf SystemIO.Exists("d:\oracle\product\11.2.0\client_1\bin\sqlldr.exe", 0) Then
+                    ElseIf SystemIO.Exists("d:\oracle\product\11.2.0\client_1\bin\sqlldr.exe", FolderOrFile.File) Then
                         SqlLoaderPath = "d:\oracle\product\11.2.0\client_1\bin\sqlldr.exe"
-                    ElseIf SystemIO.Exists("e:\oracle\product\11.2.0\client_1\bin\sqlldr.exe", 0) Then
+                    ElseIf SystemIO.Exists("e:\oracle\product\11.2.0\client_1\bin\sqlldr.exe", FolderOrFile.File) Then
                         SqlLoaderPath = "e:\oracle\product\11.2.0\client_1\bin\sqlldr.exe"
-                    ElseIf SystemIO.Exists("c:\app\Administrator\product\11.2.0\dbhome_1\bin\sqlldr.exe", 0) Then
+                    ElseIf SystemIO.Exists("c:\app\Administrator\product\11.2.0\dbhome_1\bin\sqlldr.exe", FolderOrFile.File) Then
                         SqlLoaderPath = "c:\app\Administrator\product\11.2.0\dbhome_1\bin\sqlldr.exe"
-                    ElseIf SystemIO.Exists("d:\app\Administrator\product\11.2.0\dbhome_1\bin\sqlldr.exe", 0) Then
+                    ElseIf SystemIO.Exists("d:\app\Administrator\product\11.2.0\dbhome_1\bin\sqlldr.exe", FolderOrFile.File) Then
                         SqlLoaderPath = "d:\app\Administrator\product\11.2.0\dbhome_1\bin\sqlldr.exe"
-                    ElseIf SystemIO.Exists("e:\app\Administrator\product\11.2.0\dbhome_1\bin\sqlldr.exe", 0) Then
+                    ElseIf SystemIO.Exists("e:\app\Administrator\product\11.2.0\dbhome_1\bin\sqlldr.exe", FolderOrFile.File) Then
                         SqlLoaderPath = "e:\app\Administrator\product\11.2.0\dbhome_1\bin\sqlldr.exe"
-                    ElseIf SystemIO.Exists("C:\app\belsadex\product\11.2.0\dbhome_1\BIN\sqlldr.exe", 0) Then
+                    ElseIf SystemIO.Exists("C:\app\belsadex\product\11.2.0\dbhome_1\BIN\sqlldr.exe", FolderOrFile.File) Then
                         SqlLoaderPath = "C:\app\belsadex\product\11.2.0\dbhome_1\BIN\sqlldr.exe"
-                    ElseIf SystemIO.Exists("c:\app\QUABERIX\product\11.2.0\client_1\bin\sqlldr.exe", 0) Then
+                    ElseIf SystemIO.Exists("c:\app\QUABERIX\product\11.2.0\client_1\bin\sqlldr.exe", FolderOrFile.File) Then
                         SqlLoaderPath = "c:\app\QUABERIX\product\11.2.0\client_1\bin\sqlldr.exe"
-                    ElseIf SystemIO.Exists("d:\app\QUABERIX\product\11.2.0\client_1\bin\sqlldr.exe", 0) Then
+                    ElseIf SystemIO.Exists("d:\app\QUABERIX\product\11.2.0\client_1\bin\sqlldr.exe", FolderOrFile.File) Then
                         SqlLoaderPath = "d:\app\QUABERIX\product\11.2.0\client_1\bin\sqlldr.exe"
-                    ElseIf SystemIO.Exists("e:\app\QUABERIX\product\11.2.0\client_1\bin\sqlldr.exe", 0) Then
+                    ElseIf SystemIO.Exists("e:\app\QUABERIX\product\11.2.0\client_1\bin\sqlldr.exe", FolderOrFile.File) Then
                         SqlLoaderPath = "e:\app\QUABERIX\product\11.2.0\client_1\bin\sqlldr.exe"
                     Else
                         SqlLoaderPath = SystemIO.SearchFile("sqlldr.exe")
@@ -232,7 +232,7 @@ Partial Public Class clsUpdateServer
                     End If
                 End If
 
-                If SystemIO.Exists(SqlLoaderPath, 0) Then
+                If SystemIO.Exists(SqlLoaderPath, FolderOrFile.File) Then
                     Dim StrLoad As String
                     StrLoad = OdbcUID + "/" + OdbcPass + "@" + OdbcDrv + " CONTROL=" + lldrCtl + ", LOG=$sqlloader.log" + vbCrLf
                     Dim StrLoadLog As String
@@ -240,7 +240,7 @@ Partial Public Class clsUpdateServer
                     Log.Write(">  " & SqlLoaderPath & " " & StrLoadLog & "  -----  " & NowDateTime())
                     System.Diagnostics.Process.Start(SqlLoaderPath, StrLoad).WaitForExit()
 
-                    If SystemIO.Exists(gstrDrsDir & "\win3\$sqlloader.log", 0) Then
+                    If SystemIO.Exists(gstrDrsDir & "\win3\$sqlloader.log", FolderOrFile.File) Then
                         Dim sr2 As System.IO.StreamReader = _
                             New System.IO.StreamReader(gstrDrsDir & "\win3\$sqlloader.log", _
                                 System.Text.Encoding.GetEncoding("Shift-JIS"))

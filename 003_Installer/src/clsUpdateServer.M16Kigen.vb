@@ -277,7 +277,7 @@ Partial Public Class clsUpdateServer
             contiTuClsArgsImgPath = gstrDrsDir & "\win3\" & IO.Path.GetFileName(contiTuClsArgsSrcPath)
 
             ' A missing seed table ends the method with nothing copied or run.
-            If Not SystemIO.Exists(contiTuClsSrcPath, 0) Then Exit Sub
+            If Not SystemIO.Exists(contiTuClsSrcPath, FolderOrFile.File) Then Exit Sub
 
             SystemIO.FileCopy(contiTuClsSrcPath, contiTuClsImgPath, "", True)
 

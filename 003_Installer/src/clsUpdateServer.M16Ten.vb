@@ -17,7 +17,7 @@ Partial Public Class clsUpdateServer
             For i As Integer = 0 To UBound(lstFiles)
                 'リスト順のディレクトリへ、退避(点数更新前_x ←N1 のようにコピりたい)
                 Dim strTargetDir As String = CommonModule.gstrDrsDir + "\dbf\" + InstallerXml.ReadInstallerXml("DBF_BACKUP_DIR") + "\点数更新前" + "_" + CStr(i + 1)
-                If SystemIO.Exists(strTargetDir, 1) = False Then
+                If SystemIO.Exists(strTargetDir, FolderOrFile.Folder) = False Then
                     System.IO.Directory.CreateDirectory(strTargetDir)
                 End If
 
@@ -32,7 +32,7 @@ Partial Public Class clsUpdateServer
 
                 'kusuri.dbf（Backup）
                 strTargetDir = CommonModule.gstrBackupDir + "\dbf\" + InstallerXml.ReadInstallerXml("DBF_BACKUP_DIR") + "\点数更新前" + "_" + CStr(i + 1)
-                If SystemIO.Exists(strTargetDir, 1) = False Then
+                If SystemIO.Exists(strTargetDir, FolderOrFile.Folder) = False Then
                     System.IO.Directory.CreateDirectory(strTargetDir)
                 End If
                 strDDir = strTargetDir + "\" + strFName
@@ -99,7 +99,7 @@ Partial Public Class clsUpdateServer
         Try
             ' $kusuri_old.txt is the dump taken before the update. Without it there is nothing to
             ' compare and the method returns quietly with no report.
-            If SystemIO.Exists(CommonModule.gstrDrsDir + "\dbf\$kusuri_old.txt", 0) = False Then
+            If SystemIO.Exists(CommonModule.gstrDrsDir + "\dbf\$kusuri_old.txt", FolderOrFile.File) = False Then
                 Exit Sub
             End If
 
@@ -306,7 +306,7 @@ Partial Public Class clsUpdateServer
 
             'hokname.dbf
             strTargetDir = CommonModule.gstrBackupDir + "\dbf"
-            If SystemIO.Exists(strTargetDir, 1) = False Then
+            If SystemIO.Exists(strTargetDir, FolderOrFile.Folder) = False Then
                 System.IO.Directory.CreateDirectory(strTargetDir)
             End If
 
@@ -449,7 +449,7 @@ Partial Public Class clsUpdateServer
                 ' single 点数更新前 folder in both locations.
                 strTargetDir = CommonModule.gstrDrsDir + "\dbf\" + InstallerXml.ReadInstallerXml("DBF_BACKUP_DIR") + "\点数更新前"
                 'DBF_BACKUP
-                If SystemIO.Exists(strTargetDir, 1) = False Then
+                If SystemIO.Exists(strTargetDir, FolderOrFile.Folder) = False Then
                     System.IO.Directory.CreateDirectory(strTargetDir)
                 End If
                 strBackupFile = strTargetDir + "\" + strFName
@@ -457,7 +457,7 @@ Partial Public Class clsUpdateServer
                 'バックアップ
                 strBackupDir = CommonModule.gstrBackupDir + "\dbf\" + InstallerXml.ReadInstallerXml("DBF_BACKUP_DIR") + "\点数更新前"
                 'DBF_BACKUP
-                If SystemIO.Exists(strBackupDir, 1) = False Then
+                If SystemIO.Exists(strBackupDir, FolderOrFile.Folder) = False Then
                     System.IO.Directory.CreateDirectory(strBackupDir)
                 End If
                 strBackupFile = strBackupDir + "\" + strFName
@@ -477,7 +477,7 @@ Partial Public Class clsUpdateServer
 
             For Each _tgt As String In lstFiles
                 ' Files missing from the disc are skipped without a log entry.
-                If SystemIO.Exists(CommonModule.gstrCdDrive + "\" + _tgt, 0) = True Then
+                If SystemIO.Exists(CommonModule.gstrCdDrive + "\" + _tgt, FolderOrFile.File) = True Then
                     Dim _dirS As String = CommonModule.gstrDrsDir + "\dbf\" + IO.Path.GetFileName(CommonModule.gstrCdDrive + "\" + _tgt)
                     SystemIO.FileCopy(CommonModule.gstrCdDrive + "\" + _tgt, _dirS, "", True)
                 End If
@@ -496,7 +496,7 @@ Partial Public Class clsUpdateServer
                 ' settings: the first batch runs before kusuri.dbf is removed, the second after.
                 ReDim Preserve lstDrsFiles(lstDrsFilesCnt + 1)
                 lstDrsFiles(lstDrsFilesCnt) = _dirT
-                If SystemIO.Exists(CommonModule.gstrCdDrive + "\" + _tgt, 0) = True Then
+                If SystemIO.Exists(CommonModule.gstrCdDrive + "\" + _tgt, FolderOrFile.File) = True Then
                     SystemIO.FileCopy(CommonModule.gstrCdDrive + "\" + _tgt, _dirT, "", True)
 
                     'YNDXMAKバッチ書き換え
@@ -522,7 +522,7 @@ Partial Public Class clsUpdateServer
             End If
 
             'YNDXMAK_KUSURI
-            If SystemIO.Exists(lstDrsFiles(0), 0) = True Then
+            If SystemIO.Exists(lstDrsFiles(0), FolderOrFile.File) = True Then
                 SystemIO.ExecM16Uti32(System.IO.Path.GetFileName(lstDrsFiles(0)))
             End If
 

@@ -44,7 +44,7 @@ Partial Public Class clsUpdateServer
 
             ' With no marker name configured, the already-done check is skipped.
             If Trim(InstallerXml.ReadInstallerXml("EXEC_UPDATE_SERVER_CHECK_FILE")) <> "" Then
-                If SystemIO.Exists(strFullPathAndFileName, 0) = True Then
+                If SystemIO.Exists(strFullPathAndFileName, FolderOrFile.File) = True Then
                     ' Automatic runs skip without a prompt; interactive runs tell the user that
                     ' the client update follows.
                     If gblnAutoExecute = True Then
@@ -160,7 +160,7 @@ Partial Public Class clsUpdateServer
 
             ' Removed so the wait below reacts only to output from the new start. A failed delete
             ' is ignored.
-            If SystemIO.Exists(gstrDrsDir & "\win3\dbg.txt", 0) = True Then
+            If SystemIO.Exists(gstrDrsDir & "\win3\dbg.txt", FolderOrFile.File) = True Then
                 Try
                     System.IO.File.Delete(gstrDrsDir & "\win3\dbg.txt")
                 Catch ex As Exception
@@ -179,7 +179,7 @@ Partial Public Class clsUpdateServer
             ' Waits up to 100 × 3 seconds for dbg.txt to contain "dbman32.exe:" in any case. Read
             ' errors while the file is still in use are ignored and retried on the next pass.
             While x < 100
-                If SystemIO.Exists(dbgTxtPath, 0) Then
+                If SystemIO.Exists(dbgTxtPath, FolderOrFile.File) Then
                     Dim strDbgTxtBuf As String = ""
 
                     Try

@@ -107,7 +107,7 @@ Partial Public Class clsUpdateServer
 
             ' The old log is deleted first, so a log found after the run can only come from this
             ' run.
-            If SystemIO.Exists(gstrDrsDir & "\win3\$sqlloader.log", 0) = True Then
+            If SystemIO.Exists(gstrDrsDir & "\win3\$sqlloader.log", FolderOrFile.File) = True Then
                 File.Delete(gstrDrsDir & "\win3\$sqlloader.log")
             End If
 
@@ -116,63 +116,63 @@ Partial Public Class clsUpdateServer
             ' Fixed install locations are probed in this order and the first hit wins. Only then
             ' is sqlldr.exe, and after it sqlldr80.exe, searched for by name.
             If SqlLoaderPath = "" Then
-                If SystemIO.Exists("c:\oracle\ora92\bin\sqlldr.exe", 0) = True Then
+                If SystemIO.Exists("c:\oracle\ora92\bin\sqlldr.exe", FolderOrFile.File) = True Then
                     SqlLoaderPath = "c:\oracle\ora92\bin\sqlldr.exe"
-                ElseIf SystemIO.Exists("d:\oracle\ora92\bin\sqlldr.exe", 0) = True Then
+                ElseIf SystemIO.Exists("d:\oracle\ora92\bin\sqlldr.exe", FolderOrFile.File) = True Then
                     SqlLoaderPath = "d:\oracle\ora92\bin\sqlldr.exe"
-                ElseIf SystemIO.Exists("e:\oracle\ora92\bin\sqlldr.exe", 0) = True Then
+                ElseIf SystemIO.Exists("e:\oracle\ora92\bin\sqlldr.exe", FolderOrFile.File) = True Then
                     SqlLoaderPath = "e:\oracle\ora92\bin\sqlldr.exe"
-                ElseIf SystemIO.Exists("c:\orant\bin\sqlldr80.exe", 0) = True Then
+                ElseIf SystemIO.Exists("c:\orant\bin\sqlldr80.exe", FolderOrFile.File) = True Then
                     SqlLoaderPath = "c:\orant\bin\sqlldr80.exe"
-                ElseIf SystemIO.Exists("d:\orant\bin\sqlldr80.exe", 0) = True Then
+                ElseIf SystemIO.Exists("d:\orant\bin\sqlldr80.exe", FolderOrFile.File) = True Then
                     SqlLoaderPath = "d:\orant\bin\sqlldr80.exe"
-                ElseIf SystemIO.Exists("e:\orant\bin\sqlldr80.exe", 0) = True Then
+                ElseIf SystemIO.Exists("e:\orant\bin\sqlldr80.exe", FolderOrFile.File) = True Then
                     SqlLoaderPath = "e:\orant\bin\sqlldr80.exe"
-                ElseIf SystemIO.Exists("c:\oracle\ora81\bin\sqlldr.exe", 0) = True Then
+                ElseIf SystemIO.Exists("c:\oracle\ora81\bin\sqlldr.exe", FolderOrFile.File) = True Then
                     SqlLoaderPath = "c:\oracle\ora81\bin\sqlldr.exe"
-                ElseIf SystemIO.Exists("d:\oracle\ora81\bin\sqlldr.exe", 0) = True Then
+                ElseIf SystemIO.Exists("d:\oracle\ora81\bin\sqlldr.exe", FolderOrFile.File) = True Then
                     SqlLoaderPath = "d:\oracle\ora81\bin\sqlldr.exe"
-                ElseIf SystemIO.Exists("e:\oracle\ora81\bin\sqlldr.exe", 0) = True Then
+                ElseIf SystemIO.Exists("e:\oracle\ora81\bin\sqlldr.exe", FolderOrFile.File) = True Then
                     SqlLoaderPath = "e:\oracle\ora81\bin\sqlldr.exe"
-                ElseIf SystemIO.Exists("f:\oracle\ora81\bin\sqlldr.exe", 0) = True Then
+                ElseIf SystemIO.Exists("f:\oracle\ora81\bin\sqlldr.exe", FolderOrFile.File) = True Then
                     SqlLoaderPath = "f:\oracle\ora81\bin\sqlldr.exe"
-                ElseIf SystemIO.Exists("g:\oracle\ora81\bin\sqlldr.exe", 0) = True Then
+                ElseIf SystemIO.Exists("g:\oracle\ora81\bin\sqlldr.exe", FolderOrFile.File) = True Then
                     SqlLoaderPath = "g:\oracle\ora81\bin\sqlldr.exe"
-                ElseIf SystemIO.Exists("c:\app\Administrator\product\11.2.0\client_1\bin\sqlldr.exe", 0) = True Then
+                ElseIf SystemIO.Exists("c:\app\Administrator\product\11.2.0\client_1\bin\sqlldr.exe", FolderOrFile.File) = True Then
                     SqlLoaderPath = "c:\app\Administrator\product\11.2.0\client_1\bin\sqlldr.exe"
-                ElseIf SystemIO.Exists("d:\app\Administrator\product\11.2.0\client_1\bin\sqlldr.exe", 0) = True Then
+                ElseIf SystemIO.Exists("d:\app\Administrator\product\11.2.0\client_1\bin\sqlldr.exe", FolderOrFile.File) = True Then
                     SqlLoaderPath = "d:\app\Administrator\product\11.2.0\client_1\bin\sqlldr.exe"
-                ElseIf SystemIO.Exists("e:\app\Administrator\product\11.2.0\client_1\bin\sqlldr.exe", 0) = True Then
+                ElseIf SystemIO.Exists("e:\app\Administrator\product\11.2.0\client_1\bin\sqlldr.exe", FolderOrFile.File) = True Then
                     SqlLoaderPath = "e:\app\Administrator\product\11.2.0\client_1\bin\sqlldr.exe"
-                ElseIf SystemIO.Exists("c:\app\Administrator\product\11.2.0\dbhome_1\bin\sqlldr.exe", 0) = True Then
+                ElseIf SystemIO.Exists("c:\app\Administrator\product\11.2.0\dbhome_1\bin\sqlldr.exe", FolderOrFile.File) = True Then
                     SqlLoaderPath = "c:\app\Administrator\product\11.2.0\dbhome_1\bin\sqlldr.exe"
-                ElseIf SystemIO.Exists("d:\app\Administrator\product\11.2.0\dbhome_1\bin\sqlldr.exe", 0) = True Then
+                ElseIf SystemIO.Exists("d:\app\Administrator\product\11.2.0\dbhome_1\bin\sqlldr.exe", FolderOrFile.File) = True Then
                     SqlLoaderPath = "d:\app\Administrator\product\11.2.0\dbhome_1\bin\sqlldr.exe"
-                ElseIf SystemIO.Exists("e:\app\Administrator\product\11.2.0\dbhome_1\bin\sqlldr.exe", 0) = True Then
+                ElseIf SystemIO.Exists("e:\app\Administrator\product\11.2.0\dbhome_1\bin\sqlldr.exe", FolderOrFile.File) = True Then
                     SqlLoaderPath = "e:\app\Administrator\product\11.2.0\dbhome_1\bin\sqlldr.exe"
 
-                ElseIf SystemIO.Exists("c:\oracle\product\11.2.0\client_1\bin\sqlldr.exe", 0) = True Then
+                ElseIf SystemIO.Exists("c:\oracle\product\11.2.0\client_1\bin\sqlldr.exe", FolderOrFile.File) = True Then
                     SqlLoaderPath = "c:\oracle\product\11.2.0\client_1\bin\sqlldr.exe"
-                ElseIf SystemIO.Exists("d:\oracle\product\11.2.0\client_1\bin\sqlldr.exe", 0) = True Then
+                ElseIf SystemIO.Exists("d:\oracle\product\11.2.0\client_1\bin\sqlldr.exe", FolderOrFile.File) = True Then
                     SqlLoaderPath = "d:\oracle\product\11.2.0\client_1\bin\sqlldr.exe"
-                ElseIf SystemIO.Exists("e:\oracle\product\11.2.0\client_1\bin\sqlldr.exe", 0) = True Then
+                ElseIf SystemIO.Exists("e:\oracle\product\11.2.0\client_1\bin\sqlldr.exe", FolderOrFile.File) = True Then
                     SqlLoaderPath = "e:\oracle\product\11.2.0\client_1\bin\sqlldr.exe"
 
-                ElseIf SystemIO.Exists("c:\app\Administrator\product\11.2.0\dbhome_1\bin\sqlldr.exe", 0) = True Then
+                ElseIf SystemIO.Exists("c:\app\Administrator\product\11.2.0\dbhome_1\bin\sqlldr.exe", FolderOrFile.File) = True Then
                     SqlLoaderPath = "c:\app\Administrator\product\11.2.0\dbhome_1\bin\sqlldr.exe"
-                ElseIf SystemIO.Exists("d:\app\Administrator\product\11.2.0\dbhome_1\bin\sqlldr.exe", 0) = True Then
+                ElseIf SystemIO.Exists("d:\app\Administrator\product\11.2.0\dbhome_1\bin\sqlldr.exe", FolderOrFile.File) = True Then
                     SqlLoaderPath = "d:\app\Administrator\product\11.2.0\dbhome_1\bin\sqlldr.exe"
-                ElseIf SystemIO.Exists("e:\app\Administrator\product\11.2.0\dbhome_1\bin\sqlldr.exe", 0) = True Then
+                ElseIf SystemIO.Exists("e:\app\Administrator\product\11.2.0\dbhome_1\bin\sqlldr.exe", FolderOrFile.File) = True Then
                     SqlLoaderPath = "e:\app\Administrator\product\11.2.0\dbhome_1\bin\sqlldr.exe"
 
-                ElseIf SystemIO.Exists("C:\app\dbadmin\product\11.2.0\dbhome_1\BIN\sqlldr.exe", 0) = True Then
+                ElseIf SystemIO.Exists("C:\app\dbadmin\product\11.2.0\dbhome_1\BIN\sqlldr.exe", FolderOrFile.File) = True Then
                     SqlLoaderPath = "C:\app\dbadmin\product\11.2.0\dbhome_1\BIN\sqlldr.exe"
 
-                ElseIf SystemIO.Exists("c:\app\pharmuser\product\11.2.0\client_1\bin\sqlldr.exe", 0) = True Then
+                ElseIf SystemIO.Exists("c:\app\pharmuser\product\11.2.0\client_1\bin\sqlldr.exe", FolderOrFile.File) = True Then
                     SqlLoaderPath = "c:\app\pharmuser\product\11.2.0\client_1\bin\sqlldr.exe"
-                ElseIf SystemIO.Exists("d:\app\pharmuser\product\11.2.0\client_1\bin\sqlldr.exe", 0) = True Then
+                ElseIf SystemIO.Exists("d:\app\pharmuser\product\11.2.0\client_1\bin\sqlldr.exe", FolderOrFile.File) = True Then
                     SqlLoaderPath = "d:\app\pharmuser\product\11.2.0\client_1\bin\sqlldr.exe"
-                ElseIf SystemIO.Exists("e:\app\pharmuser\product\11.2.0\client_1\bin\sqlldr.exe", 0) = True Then
+                ElseIf SystemIO.Exists("e:\app\pharmuser\product\11.2.0\client_1\bin\sqlldr.exe", FolderOrFile.File) = True Then
                     SqlLoaderPath = "e:\app\pharmuser\product\11.2.0\client_1\bin\sqlldr.exe"
 
                 Else
@@ -188,7 +188,7 @@ Partial Public Class clsUpdateServer
             End If
             ' A kept path is checked again on every call. If it has disappeared it is cleared and
             ' "" is returned, so the next call searches again.
-            If SystemIO.Exists(SqlLoaderPath, 0) = True Then
+            If SystemIO.Exists(SqlLoaderPath, FolderOrFile.File) = True Then
                 strComm += strOdbcUID + "/" + strOdbcPass + "@" + strOdbcDrv + " CONTROL=" + strNewCtlFileName + ", LOG=$sqlloader.log" + vbCrLf
 
                 ' The password is written as ******** here; only strComm carries the real value.
@@ -200,7 +200,7 @@ Partial Public Class clsUpdateServer
                 ' loader was found and run; load errors appear only in the log.
                 cmd.WaitForExit()
 
-                If SystemIO.Exists(gstrDrsDir & "\win3\$sqlloader.log", 0) = True Then
+                If SystemIO.Exists(gstrDrsDir & "\win3\$sqlloader.log", FolderOrFile.File) = True Then
                     objRead = New StreamReader(gstrDrsDir & "\win3\$sqlloader.log", System.Text.Encoding.GetEncoding("Shift-JIS"))
                     strResult = objRead.ReadToEnd()
                     objRead.Close()

@@ -153,7 +153,7 @@ Partial Public Class clsUpdateServer
         Try
             ' Without the dump taken before the update there is nothing to compare, so no report
             ' is written.
-            If SystemIO.Exists(CommonModule.gstrDrsDir & "\win3\$kusuri_old.txt", 0) = False Then Exit Sub
+            If SystemIO.Exists(CommonModule.gstrDrsDir & "\win3\$kusuri_old.txt", FolderOrFile.File) = False Then Exit Sub
 
             Dim lngOldRecCount As Long
             Dim lngNewRecCount As Long

@@ -62,7 +62,7 @@ Partial Module mdlMain
                     If gstrDrsDir.ToLower <> "c:\drs" Then
                         Dim dirs() = System.IO.Directory.GetFileSystemEntries(AllUserFolderName, "BRAINS20*")
                         For Each d As String In dirs
-                            If SystemIO.Exists(d, 1) = True Then
+                            If SystemIO.Exists(d, FolderOrFile.Folder) = True Then
                                 BrainsFolderName = d
                                 Exit For
                             End If

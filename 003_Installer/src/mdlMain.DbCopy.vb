@@ -174,7 +174,7 @@ Partial Module mdlMain
             proc.WaitForExit()
 
             ' Log出力
-            If SystemIO.Exists(strLog, 0) Then
+            If SystemIO.Exists(strLog, FolderOrFile.File) Then
                 Dim strRead As String = ""
 
                 ' The tool's log is read as Shift-JIS and copied verbatim into the installer log.

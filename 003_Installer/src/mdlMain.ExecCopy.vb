@@ -35,7 +35,7 @@ Partial Module mdlMain
             ' The process is waited on so its log in win3 is complete before it is read. The log
             ' is decoded as Shift-JIS.
             proc.WaitForExit()
-            If SystemIO.Exists(gstrDrsDir & "\win3\ExecUpdateLogic0.log", 0) Then
+            If SystemIO.Exists(gstrDrsDir & "\win3\ExecUpdateLogic0.log", FolderOrFile.File) Then
                 Dim sr As New StreamReader(gstrDrsDir & "\win3\ExecUpdateLogic0.log", Encoding.GetEncoding("Shift-JIS"))
                 Log.Write(sr.ReadToEnd)
             End If
@@ -346,7 +346,7 @@ Partial Module mdlMain
 
                 If CmmonFolder <> "" Then
 
-                    If SystemIO.Exists(CmmonFolder, 1) Then
+                    If SystemIO.Exists(CmmonFolder, FolderOrFile.Folder) Then
 
                         '共有にコピー
                         Select Case n
@@ -389,7 +389,7 @@ Partial Module mdlMain
                 If CmmonFolder <> "" Then
 
                     '共有にコピー
-                    If SystemIO.Exists(CmmonFolder, 1) Then
+                    If SystemIO.Exists(CmmonFolder, FolderOrFile.Folder) Then
                         '共有にコピー
                         If Directory.Exists(ComDir) Then
                             SystemIO.CopyDirectory(ComDir, CmmonFolder, AryComFiles)
@@ -519,7 +519,7 @@ Partial Module mdlMain
                     ' Each entry is a script path under the CD drive. Missing scripts are logged
                     ' and skipped without stopping the others.
                     Arg1 = gstrCdDrive & "\" & Arg1
-                    If SystemIO.Exists(Arg1, 0) Then
+                    If SystemIO.Exists(Arg1, FolderOrFile.File) Then
                         Dim proc As Process
                         ' Mono splits the arguments as a shell does, dropping backslashes: there the
                         ' script's path goes with slashes.

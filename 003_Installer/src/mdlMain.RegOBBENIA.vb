@@ -177,7 +177,7 @@ Partial Module mdlMain
                 If Not dataNotExists Then
                     Log.Write("ALGOPXY.DBF追加 = OK" & NowDateTime())
                 Else
-                    If SystemIO.Exists(strAlgopxyErrFile, 0) Then
+                    If SystemIO.Exists(strAlgopxyErrFile, FolderOrFile.File) Then
                         Try
                             File.Delete(strAlgopxyErrFile)
                         Catch ex As Exception
@@ -191,7 +191,7 @@ Partial Module mdlMain
             Log.Write("-------------------------------------------------------------------------------")
             ShowMsg("")
         Catch ex As Exception
-            If SystemIO.Exists(strAlgopxyErrFile, 0) Then
+            If SystemIO.Exists(strAlgopxyErrFile, FolderOrFile.File) Then
                 File.Delete(strAlgopxyErrFile)
             End If
             comfn.MessageBoxShow(ex.Message, "Main.ExecAlgopxy()", MessageBoxButtons.OK, MessageBoxIcon.Exclamation, "", 0, False)
@@ -631,7 +631,7 @@ Partial Module mdlMain
                 ' The previous RunMaspatch.log is moved aside first, so the error check after the
                 ' run reads only this run's output.
                 Dim strRunmaspatchLog As String = strRunmaspatchExecDir & "\RunMaspatch.log"
-                If SystemIO.Exists(strRunmaspatchLog, 0) Then
+                If SystemIO.Exists(strRunmaspatchLog, FolderOrFile.File) Then
                     '20170615
                     If Not Directory.Exists(gstrBackupDir & "\win3") Then
                         Directory.CreateDirectory(gstrBackupDir & "\win3")
@@ -654,7 +654,7 @@ Partial Module mdlMain
                 Threading.Thread.Sleep(10000)
                 p.WaitForExit()
 
-                If SystemIO.Exists(strRunmaspatchLog, 0) Then
+                If SystemIO.Exists(strRunmaspatchLog, FolderOrFile.File) Then
                     Dim stRd = New StreamReader(strRunmaspatchLog, Encoding.GetEncoding("Shift-JIS"))
                     Dim strContents As String = stRd.ReadToEnd()
                     stRd.Close()

@@ -355,7 +355,7 @@ Partial Module mdlMain
             Call ShowMsg("設定ファイルを取得中...")
             ' After each failed check, OpenLogFile(1) is called with the log open so the result
             ' can be seen.
-            If SystemIO.Exists(gstrInstallerIniPath, 0) = False Then
+            If SystemIO.Exists(gstrInstallerIniPath, FolderOrFile.File) = False Then
                 Call comfn.MessageBoxShow("Installer.xmlが存在しません。", gstrAppTitle, MessageBoxButtons.OK, MessageBoxIcon.Exclamation, "EXIST_INSTALLER_XML = NG ", 0, True)
                 Call SystemIO.OpenLogFile(1)
             End If
@@ -441,7 +441,7 @@ Partial Module mdlMain
 
             Dim strVer As Object = InstallerXml.ReadInstallerXml("INSTALLER_VERSION")
 
-            If SystemIO.Exists(gstrDrsDir + "\Installer" + strVer + ".log", 0) Then
+            If SystemIO.Exists(gstrDrsDir + "\Installer" + strVer + ".log", FolderOrFile.File) Then
                 Call comfn.MessageBoxShow("このＰＣは更新が完了しています。", gstrAppTitle, MessageBoxButtons.OK, MessageBoxIcon.Information, "", 0, True)
                 Call SystemIO.OpenLogFile(1)
             End If
@@ -673,8 +673,8 @@ Partial Module mdlMain
                 ' folder name is the backup path plus DRS plus yyyyMMdd. Taken names get _01 up to
                 ' _99 appended.
                 Dim i As Integer
-                If SystemIO.Exists(strBackupDrsDir, 1) Then
-                    Do While SystemIO.Exists(strBackupDrsDir, 1)
+                If SystemIO.Exists(strBackupDrsDir, FolderOrFile.Folder) Then
+                    Do While SystemIO.Exists(strBackupDrsDir, FolderOrFile.Folder)
                         i = i + 1
                         ' The loop stops once the count passes 99, leaving the _99 name even if
                         ' that folder exists.
@@ -688,7 +688,7 @@ Partial Module mdlMain
 
                 ' This only finds an existing folder when every suffix up to _99 was taken; that
                 ' folder is then deleted and reused.
-                If SystemIO.Exists(strBackupDrsDir, 1) Then
+                If SystemIO.Exists(strBackupDrsDir, FolderOrFile.Folder) Then
                     SystemIO.DeleteDirectory(strBackupDrsDir)
                 Else
                     If ToNumber(InstallerXml.ReadInstallerXml("EXEC_BACKUP")) = 1 Then
