@@ -49,7 +49,7 @@ namespace BRAINSファイル更新
         {
             try
             {
-                switch ((Keys)e.KeyCode)
+                switch (e.KeyCode)
                 {
                     case Keys.Return:
                         // KeyPreview is on, so this handler sees keys pressed in any child
