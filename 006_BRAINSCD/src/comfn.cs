@@ -224,7 +224,7 @@ namespace BRAINSファイル更新CDコピー
                 // hold day * 8. Example: 280 gives 1985/02/03.
                 int wYear = (int)((double)vi / 256 / 12 + 1985);
                 int wMonth = (vi / 256 % 12) + 1;
-                int wDay = (int)(vi & 255) / 8;
+                int wDay = (vi & 255) / 8;
                 // The number is shaped as yyyy/MM/dd only so DateTime.Parse can check it; an
                 // invalid date throws, and the method then returns "".
                 Ret = DateTime.Parse(((double)wYear * 10000 + wMonth * 100 + wDay).ToString("0000/00/00")).ToString("yyyy/MM/dd");
