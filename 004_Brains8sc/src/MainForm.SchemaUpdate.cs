@@ -1033,21 +1033,19 @@ namespace Brains8sc移行ツール
 
                 //-- 共通フォルダからコピー
                 var src = _AppPath + @"\drs\drs";
-                var backup = _BackupDir;
                 if (Directory.Exists(src))
                 {
                     // Common files are copied first and program-specific files after, so for the
                     // same path the nb folder's copy overwrites the common one.
-                    CopyDirectory(src, _DrsDir, _Logger, backup);
+                    CopyDirectory(src, _DrsDir, _Logger, _BackupDir);
                 }
 
                 //-- プログラムIDのフォルダからコピー
                 //-- nbフォルダがある場合のみ
                 var nbFolderPath = _AppPath + @"\drs\" + nb;
-                var backup2 = _BackupDir;
                 if (Directory.Exists(nbFolderPath))
                 {
-                    CopyDirectory(nbFolderPath, _DrsDir, _Logger, backup2);
+                    CopyDirectory(nbFolderPath, _DrsDir, _Logger, _BackupDir);
                 }
 
                 //-- belsadex_all_reg.bat
