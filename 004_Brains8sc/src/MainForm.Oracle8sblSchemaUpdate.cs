@@ -476,12 +476,11 @@ namespace Brains8sc移行ツール
                         {
                             Directory.CreateDirectory(strScTemp + @"\mdeal拡張前");
                         }
-                        string backupFolder = strScTemp;
                         // mdeal.dbf, mdeal.ndx and mdeal.csv are copied aside before chgmdcont, so
                         // the pre-expansion files survive in the "mdeal拡張前" folder.
                         foreach (string s in new string[]{@"mdeal.dbf",@"mdeal.ndx", @"mdeal.csv"})
                         {
-                            string moto = backupFolder + @"\" + s;
+                            string moto = strScTemp + @"\" + s;
                             string saki = strScTemp + @"\mdeal拡張前\" + s;
                             if (File.Exists(moto))
                             {
