@@ -644,22 +644,22 @@ namespace Brains8sc移行ツール
                             _Logger.Info($@"【{tblname.ToUpper()}】");
 
                             // 更新済み除外
-                            bool exec = false;
+                            bool skip = false;
                             // Tables that are already updated are skipped. Unknown file names
                             // always run.
                             switch (tblname.ToLower())
                             {
                                 case "comeh_dbf":
-                                    exec = comehIsAlreadyExists;
+                                    skip = comehIsAlreadyExists;
                                     break;
                                 case "person_dbf":
-                                    exec = personIsAlreadyExists;
+                                    skip = personIsAlreadyExists;
                                     break;
                                 case "mdeal_dbf":
-                                    exec = mdealIsAlreadyExists && m9_shu_is_kubun;
+                                    skip = mdealIsAlreadyExists && m9_shu_is_kubun;
                                     break;
                             }
-                            if (exec)
+                            if (skip)
                             {
                                 _Logger.Info($@"更新済みのためスキップします。");
                                 continue;
