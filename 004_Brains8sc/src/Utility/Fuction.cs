@@ -778,17 +778,17 @@ namespace Utility
     {
         public static string GetIpAddress()
         {
-            string broadcast = "";
+            string ipAddress = "";
             // First IPv4 address of this host, or "" when it has none.
             foreach (IPAddress addr in Dns.GetHostEntry(Dns.GetHostName()).AddressList)
             {
                 if (addr.AddressFamily == System.Net.Sockets.AddressFamily.InterNetwork)
                 {
-                    broadcast = addr.ToString();
+                    ipAddress = addr.ToString();
                     break;
                 }
             }
-            return broadcast;
+            return ipAddress;
         }
         /// <summary>ネットワーク情報取得</summary>
         /// <param name="pIpAddress">指定IPアドレス</param>
