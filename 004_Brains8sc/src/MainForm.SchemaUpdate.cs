@@ -284,7 +284,6 @@ namespace Brains8sc移行ツール
                     return ret;
                 }
 
-                Utility.drsiniWrite.DrsiniWriteSetting settings = new Utility.drsiniWrite.DrsiniWriteSetting();
                 // Every entry in drsini.xml is written unconditionally, in file order. A later
                 // entry for the same section and key wins. The Action field is read but has no
                 // effect on the write.

@@ -767,7 +767,6 @@ namespace Utility
         /// <param name="value">指定キーに設定させる値</param>
         public bool WriteValue(string section, string key, string value)
         {
-            System.Text.StringBuilder temp = new System.Text.StringBuilder(1024);
             return WritePrivateProfileString(section, key, value, filePath);
         }
     }
