@@ -70,12 +70,12 @@ namespace Brains8sc移行ツール
                 }
                 this._Logger.Info(new string('-', 100), "", "", "");
                 this._Logger.Info("START!!", "", "", "");
-                string[] strArray2 = new string[] { "file.tbl", "position.ini", "drs.ini" };
-                for (int i = 0; i < strArray2.Length; i++)
+                string[] win3Files = new string[] { "file.tbl", "position.ini", "drs.ini" };
+                for (int i = 0; i < win3Files.Length; i++)
                 {
                     // file.tbl, position.ini and drs.ini are backed up before any step edits them.
                     // A missing file throws here and stops the run before any change is made.
-                    string fileName = this._DrsDir + @"\win3\" + strArray2[i];
+                    string fileName = this._DrsDir + @"\win3\" + win3Files[i];
                     // Same path mapping as in the Oracle flow. Here the PC name is already part of
                     // _BackupDir.
                     string backupName = this._BackupDir + @"\" + fileName.Replace(":", "");
@@ -441,10 +441,10 @@ namespace Brains8sc移行ツール
                     this._Logger.Info("サーバDRSフォルダ: " + this._ServerDrsDir, "", "", "");
                     this._Logger.Info("接続情報: " + string.Format("Provider=OraOLEDB.Oracle;Data Source={0};User ID={1}", this.txtOraDrv.Text.Trim(), this.txtOraUid.Text.Trim()), "", "", "");
                     this._Logger.Info(new string('-', 100), "", "", "");
-                    string[] strArray2 = new string[] { "file.tbl", "position.ini", "drs.ini" };
-                    for (int j = 0; j < strArray2.Length; j++)
+                    string[] win3Files = new string[] { "file.tbl", "position.ini", "drs.ini" };
+                    for (int j = 0; j < win3Files.Length; j++)
                     {
-                        string fileNam = this._DrsDir + @"\win3\" + strArray2[j];
+                        string fileNam = this._DrsDir + @"\win3\" + win3Files[j];
                         // Removing ":" lets a full source path sit under the backup folder. For
                         // example, "C:\drs\win3\file.tbl" becomes
                         // "<backup>\<PC名>\C\drs\win3\file.tbl".
@@ -546,10 +546,10 @@ namespace Brains8sc移行ツール
                     base.Dispose();
                 }
             }
-            catch (Exception exception2)
+            catch (Exception exception)
             {
-                this._Logger.Error(exception2);
-                MessageBox.Show(exception2.Message, base.Text, MessageBoxButtons.OK, MessageBoxIcon.Exclamation);
+                this._Logger.Error(exception);
+                MessageBox.Show(exception.Message, base.Text, MessageBoxButtons.OK, MessageBoxIcon.Exclamation);
             }
             finally
             {
