@@ -1302,15 +1302,15 @@ namespace gardalio
                 bool blnKH = false;
                 bool blnRT = false;
 
-                string s1 = txtKHSourceDir.Text.Trim();
-                string s2 = txtKHDestDir.Text.Trim();
+                string khSourceDir = txtKHSourceDir.Text.Trim();
+                string khDestDir = txtKHDestDir.Text.Trim();
                 string fsp = @"\";
 
                 // KH
 
                 #region > KH
 
-                string strTranDir = s2 + fsp + DateTime.Now.ToString("yyyyMMdd");
+                string strTranDir = khDestDir + fsp + DateTime.Now.ToString("yyyyMMdd");
                 if (!Directory.Exists(strTranDir))
                 {
                     Directory.CreateDirectory(strTranDir);
@@ -1328,12 +1328,12 @@ namespace gardalio
                     }
                 }
 
-                Log.Write(@"[移動元] " + s1, "KH削除", "", false);
+                Log.Write(@"[移動元] " + khSourceDir, "KH削除", "", false);
                 Log.Write(@"[移動先] " + strTranDir, "KH削除", "", false);
 
                 string[] sourceFiles;
                 // Windows matching ignores case, so KH*.DBF files are also matched.
-                sourceFiles = Directory.GetFiles(s1, @"kh*.*");
+                sourceFiles = Directory.GetFiles(khSourceDir, @"kh*.*");
                 if (sourceFiles.Length != 0)
                 {
                     foreach (string fileOld in sourceFiles)
@@ -1365,7 +1365,7 @@ namespace gardalio
                 #region > rdtyou40
 
                 string[] sourceFiles2;
-                sourceFiles2 = Directory.GetFiles(s1, @"rdtyou40.*");
+                sourceFiles2 = Directory.GetFiles(khSourceDir, @"rdtyou40.*");
                 if (sourceFiles2.Length != 0)
                 {
                     foreach (string fileOld in sourceFiles2)
@@ -1396,22 +1396,22 @@ namespace gardalio
                 // default_kh
                 #region > default_kh
 
-                string s3 = appPath + @"\default_kh";
+                string defaultKhDir = appPath + @"\default_kh";
 
                 Log.Write(@"> ダミーDBFをコピー", "KH削除", "", false);
-                Log.Write(@"[移動元] " + s3, "KH削除", "", false);
-                Log.Write(@"[移動先] " + s1, "KH削除", "", false);
+                Log.Write(@"[移動元] " + defaultKhDir, "KH削除", "", false);
+                Log.Write(@"[移動先] " + khSourceDir, "KH削除", "", false);
 
 
                 string[] sourceFiles3;
                 // Directory.GetFiles throws if default_kh is missing. By then the moves have
                 // already happened, and the catch below reports the error.
-                sourceFiles3 = Directory.GetFiles(s3, @"*.*");
+                sourceFiles3 = Directory.GetFiles(defaultKhDir, @"*.*");
                 if (sourceFiles3.Length != 0)
                 {
                     foreach (string fileOld in sourceFiles3)
                     {
-                        string fileNew = s1 + @"\" + Path.GetFileName(fileOld);
+                        string fileNew = khSourceDir + @"\" + Path.GetFileName(fileOld);
                         lblMsg.Text = @"[移動] " + fileOld + @" → " + fileNew;
                         Application.DoEvents();
                         Log.Write(fileOld + @" → " + fileNew, "KH削除", "コピー", false);
