@@ -41,7 +41,7 @@ namespace Utility {
         /// <returns></returns>
         public static string[] getShinryoKbnLists(string ymd) {
             // Stays null when no row matches, so callers get null rather than an empty array.
-            string[] A = null;
+            string[] lists = null;
             int i = 0;
             try {
                 using (OleDbConnection cn = new OleDbConnection()) {
@@ -71,10 +71,10 @@ namespace Utility {
                     while (dr.Read()) {
                         // The array grows by one per row, so a long result costs a copy for each
                         // row read.
-                        Array.Resize(ref A, i + 1);
+                        Array.Resize(ref lists, i + 1);
                         // Each entry is the first character of the category code, a colon and the
                         // category name, e.g. "1: name".
-                        A[i] = dr["記号"] + ": " + dr["診療区分分類名"];
+                        lists[i] = dr["記号"] + ": " + dr["診療区分分類名"];
                         i++;
                     }
                     dr.Close(); cm.Dispose(); cn.Close();
@@ -82,7 +82,7 @@ namespace Utility {
             } catch (Exception ex) {
                 throw;
             }
-            return A;
+            return lists;
         }
 
         /// <summary>
@@ -92,7 +92,7 @@ namespace Utility {
         /// <param name="shinryoKbn"></param>
         /// <returns></returns>
         public static string[] getShinryoKouiLists(string ymd, string shinryoKbn = "") {
-            string[] A = null;
+            string[] lists = null;
             int i = 0;
             try {
                 using (OleDbConnection cn = new OleDbConnection()) {
@@ -121,8 +121,8 @@ namespace Utility {
 
                     OleDbDataReader dr = cm.ExecuteReader();
                     while (dr.Read()) {
-                        Array.Resize(ref A, i + 1);
-                        A[i] = dr["診療行為"].ToString();
+                        Array.Resize(ref lists, i + 1);
+                        lists[i] = dr["診療行為"].ToString();
                         i++;
                     }
                     dr.Close(); cm.Dispose(); cn.Close();
@@ -130,7 +130,7 @@ namespace Utility {
             } catch (Exception ex) {
                 throw;
             }
-            return A;
+            return lists;
         }
 
         /// <summary>
@@ -141,7 +141,7 @@ namespace Utility {
         /// <param name="shinryoKbn"></param>
         /// <returns></returns>
         public static CommentLists[] getCommentLists(string ymd, string shinryoKoui, string shinryoKbn = "") {
-            CommentLists[] A = null;
+            CommentLists[] lists = null;
             int i = 0;
             try {
                 using (OleDbConnection cn = new OleDbConnection()) {
@@ -175,10 +175,10 @@ namespace Utility {
                     OleDbDataReader dr = cm.ExecuteReader();
                     while (dr.Read()) {
                         comfn.Logger.Debug(dr["コメント"].ToString().Trim(), "コメント", "", "");
-                        Array.Resize(ref A, i + 1);
-                        A[i] = new CommentLists();
-                        A[i].Comment = dr["コメント"].ToString().Trim();
-                        A[i].shinryoKbn = dr["診療区分"].ToString().Trim();
+                        Array.Resize(ref lists, i + 1);
+                        lists[i] = new CommentLists();
+                        lists[i].Comment = dr["コメント"].ToString().Trim();
+                        lists[i].shinryoKbn = dr["診療区分"].ToString().Trim();
                         i++;
                     }
                     dr.Close(); cm.Dispose(); cn.Close();
@@ -186,7 +186,7 @@ namespace Utility {
             } catch (Exception ex) {
                 throw;
             }
-            return A;
+            return lists;
         }
 
         /// <summary>
@@ -197,7 +197,7 @@ namespace Utility {
         public static CommentLists getCommentShiryoKbn(string Comment) {
             // Takes the first matching row only; if the same comment appears under several
             // categories, which one wins depends on the database's row order.
-            CommentLists A = null;
+            CommentLists row = null;
             try {
                 using (OleDbConnection cn = new OleDbConnection()) {
                     cn.ConnectionString = _connMaster;
@@ -215,19 +215,19 @@ namespace Utility {
 
                     OleDbDataReader dr = cm.ExecuteReader();
                     if (dr.Read()) {
-                        A = new CommentLists();
+                        row = new CommentLists();
                         // StartYmd and EndYmd keep the raw column text, and addUsedCommentLists
                         // pastes them straight into SQL as numbers.
-                        A.shinryoKbn = dr["診療区分"].ToString();
-                        A.StartYmd = dr["開始日"].ToString();
-                        A.EndYmd = dr["終了日"].ToString();
+                        row.shinryoKbn = dr["診療区分"].ToString();
+                        row.StartYmd = dr["開始日"].ToString();
+                        row.EndYmd = dr["終了日"].ToString();
                     }
                     dr.Close(); cm.Dispose(); cn.Close();
                 }
             } catch (Exception ex) {
                 throw;
             }
-            return A;
+            return row;
         }
 
         /// <summary>
@@ -314,7 +314,7 @@ namespace Utility {
         public static CommentLists[] getUsedCommentLists(string shinryokbn = "", string ymd = "") {
             // Updates every matching used comment from the master before reading the list, so the
             // returned category and dates match the master.
-            CommentLists[] A = null;
+            CommentLists[] lists = null;
             int i = 0;
             try {
                 if (ymd == "") {
@@ -381,12 +381,12 @@ namespace Utility {
 
                     OleDbDataReader dr = cm.ExecuteReader();
                     while (dr.Read()) {
-                        Array.Resize(ref A, i + 1);
-                        A[i] = new CommentLists();
-                        A[i].Comment = dr["コメント"].ToString().Trim();
-                        A[i].shinryoKbn = dr["診療区分"].ToString().Trim();
-                        A[i].StartYmd = dr["開始日"].ToString().Trim();
-                        A[i].EndYmd = dr["終了日"].ToString().Trim();
+                        Array.Resize(ref lists, i + 1);
+                        lists[i] = new CommentLists();
+                        lists[i].Comment = dr["コメント"].ToString().Trim();
+                        lists[i].shinryoKbn = dr["診療区分"].ToString().Trim();
+                        lists[i].StartYmd = dr["開始日"].ToString().Trim();
+                        lists[i].EndYmd = dr["終了日"].ToString().Trim();
                         i++;
                     }
                     dr.Close(); cm.Dispose(); cn.Close();
@@ -394,7 +394,7 @@ namespace Utility {
             } catch (Exception ex) {
                 throw;
             }
-            return A;
+            return lists;
         }
 
         /// <summary>

@@ -19,19 +19,19 @@ namespace Utility {
         /// </summary>
         /// <returns></returns>
         public static ADODB.Connection StartDbman() {
-            ADODB.Connection A = null;
+            ADODB.Connection cn = null;
             try {
                 // The DBMAN provider depends on the process working directory, and changing it
                 // affects the whole process.
                 System.Environment.CurrentDirectory = _drsWin3;
-                A = new ADODB.Connection();
-                A.CursorLocation = CursorLocationEnum.adUseServer;
-                A.Open("Provider=OledbprovForDBMAN.OledbprovForDBMAN.1;");
+                cn = new ADODB.Connection();
+                cn.CursorLocation = CursorLocationEnum.adUseServer;
+                cn.Open("Provider=OledbprovForDBMAN.OledbprovForDBMAN.1;");
             } catch (Exception ex) {
                 throw;
             }
 
-            return A;
+            return cn;
         }
 
         /// <summary>
@@ -65,7 +65,7 @@ namespace Utility {
             // The search text and each name are widened to full-width in the Japanese locale
             // (1041), so half-width and full-width spellings match.
             name = Strings.StrConv(name, Microsoft.VisualBasic.VbStrConv.Wide, 1041);
-            dbman.kusuri A = null;
+            dbman.kusuri found = null;
             StringBuilder strSql = new StringBuilder();
 
             // Every lookup opens and closes its own connection; the static _cnDbman is not used
@@ -91,10 +91,10 @@ namespace Utility {
                     // Returns the first name containing the search text, in KU_ID then KU_NCODE
                     // order; null if none matches. An empty search text matches the first row.
                     if (result.Contains(name)) {
-                        A =  new kusuri();
+                        found =  new kusuri();
                         // ku_id is read as hex text and converted to decimal.
-                        A.id = comfn.HexToDec(rs.Fields["ku_id"].Value.ToString());
-                        A.ncode = (int)comfn.ToNumber(rs.Fields["ku_ncode"].Value.ToString());
+                        found.id = comfn.HexToDec(rs.Fields["ku_id"].Value.ToString());
+                        found.ncode = (int)comfn.ToNumber(rs.Fields["ku_ncode"].Value.ToString());
                         break;
                     }
                     rs.MoveNext();
@@ -106,7 +106,7 @@ namespace Utility {
             } finally {
                 EndDbman(cn);
             }
-            return A;
+            return found;
         }
 
         public static ADODB.Connection _cnDbman;
