@@ -716,10 +716,10 @@ namespace Utility
                 {
                     if (f.ToUpper() == "PROCESSOR_ARCHITECTURE")
                     {
-                        string ProductName = rk.GetValue(f).ToString().Trim().ToLower();
+                        string Architecture = rk.GetValue(f).ToString().Trim().ToLower();
 
                         // Any architecture other than x86, such as AMD64, is reported as "64bit".
-                        if (ProductName != "" && ProductName != "x86")
+                        if (Architecture != "" && Architecture != "x86")
                         {
                             retVal = "64bit";
                         }
