@@ -438,9 +438,9 @@ namespace Utility
         {
             //=== 宣言 ===
             string rtn = "";
-            string wk1 = "";
-            string wk2 = "";
-            string wk3 = "";
+            string year = "";
+            string month = "";
+            string day = "";
             double year2 = 0;
 
             //***********************************************************************
@@ -475,30 +475,30 @@ namespace Utility
 
             // Expects at least six hex digits once "0x" is removed (year offset, month, day); a
             // shorter string makes Substring throw before the try block.
-            wk1 = avBrthStr.Substring(0, 2);
-            wk2 = avBrthStr.Substring(2, 2);
-            wk3 = avBrthStr.Substring(4, 2);
+            year = avBrthStr.Substring(0, 2);
+            month = avBrthStr.Substring(2, 2);
+            day = avBrthStr.Substring(4, 2);
 
-            year2 = HexToDec(wk1);
+            year2 = HexToDec(year);
 
             // The first byte is a signed offset from 1900; values above 127 count as negative,
             // e.g. 0xFF gives 1900 + (255 - 256) = 1899.
             if (year2 > 127)
             {
-                wk1 = (1900 + (year2 - 256)).ToString("0000");
+                year = (1900 + (year2 - 256)).ToString("0000");
             }
             else
             {
-                wk1 = (1900 + (year2)).ToString("0000");
+                year = (1900 + (year2)).ToString("0000");
             }
 
-            wk2 = HexToDec(wk2).ToString("00");
-            wk3 = HexToDec(wk3).ToString("00");
+            month = HexToDec(month).ToString("00");
+            day = HexToDec(day).ToString("00");
 
             try
             {
                 // If the date cannot be parsed, the preset "1900/1/1" is returned.
-                rtn = DateTime.Parse(wk1 + "/" + wk2 + "/" + wk3).ToString("yyyy/MM/dd");
+                rtn = DateTime.Parse(year + "/" + month + "/" + day).ToString("yyyy/MM/dd");
             }
             catch (Exception ex)
             {
