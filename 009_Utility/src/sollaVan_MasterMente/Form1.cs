@@ -504,14 +504,14 @@ namespace sollaVan_MasterMente
                     Application.DoEvents();
 
                     //Excel → コメントテーブル挿入
-                    int ii = 0;
+                    int firstRow = 0;
                     if (chkCommentImportExcelOpttion1stFlds.Checked)
                     {
                         // With the heading option on, grid row 0 holds the headings and is not
                         // imported.
-                        ii = 1;
+                        firstRow = 1;
                     }
-                    for (int i = ii; i < fgCommentImportExcel.Rows.Count; i++)
+                    for (int i = firstRow; i < fgCommentImportExcel.Rows.Count; i++)
                     {
                         cmd = conn.CreateCommand();
                         sb.Length = 0;
