@@ -259,16 +259,16 @@ namespace Utility
 
                             string[] TD = sr.ReadLine().Split(',');
 
-                            switch (TD[0].ToUpper())
+                            switch (TD[Const.UKE_RecType].ToUpper())
                             {
                                 case "IR":
                                     // An IR record with an empty or zero year-month is skipped, so
                                     // the previous target date stays in force.
-                                    if (comfn.ToNumber(TD[7]) == 0)
+                                    if (comfn.ToNumber(TD[Const.UKE_IR_SeiYM]) == 0)
                                     {
                                         continue;
                                     }
-                                    targetStartYmd = (int)comfn.ToNumber(TD[7] + "01");
+                                    targetStartYmd = (int)comfn.ToNumber(TD[Const.UKE_IR_SeiYM] + "01");
                                     break;
 
                                 // RE starts a new receipt. The modifier code state is reset, but
@@ -282,36 +282,36 @@ namespace Utility
                                     // Detail records use PI.Id, so an RE record must come before
                                     // any SI/IY/TO/CO line. Until then PI is null.
                                     PI = new PatientInfo();
-                                    PI.ReceiptNo = comfn.ToNumber(TD[1]);
-                                    PI.Id = comfn.ToNumber(TD[13]);
-                                    PI.Name = TD[4];
+                                    PI.ReceiptNo = comfn.ToNumber(TD[Const.UKE_RE_ReceiptNo]);
+                                    PI.Id = comfn.ToNumber(TD[Const.UKE_RE_Id]);
+                                    PI.Name = TD[Const.UKE_RE_Name];
                                     // TD[5] indexes SexLists: 1 is 男, 2 is 女, and 0 or empty gives
                                     // "". Other values throw.
-                                    PI.Sex = SexLists[(int)comfn.ToNumber(TD[5])];
-                                    string birthday = comfn.ChangeWareki(comfn.ToNumber(TD[6]).ToString("0000/00/00"), false);
+                                    PI.Sex = SexLists[(int)comfn.ToNumber(TD[Const.UKE_RE_Sex])];
+                                    string birthday = comfn.ChangeWareki(comfn.ToNumber(TD[Const.UKE_RE_Birthday]).ToString("0000/00/00"), false);
                                     // A birthday that is not 8 digits is read as an era digit plus
                                     // YYMMDD. The era digit is a 1-based index into gengoList.
                                     // Example: "4010203" gives gengoList[3] + "1年2月3日", because
                                     // ToNumber drops leading zeros. Any failure keeps the raw
                                     // text.
-                                    if (TD[6].Length != 8)
+                                    if (TD[Const.UKE_RE_Birthday].Length != 8)
                                     {
                                         try
                                         {
-                                            int ea = (int)comfn.ToNumber(TD[6].Substring(0, 1));
+                                            int ea = (int)comfn.ToNumber(TD[Const.UKE_RE_Birthday].Substring(0, 1));
                                             string neng = gengoList[ea - 1];
-                                            string yy = comfn.ToNumber(TD[6].Substring(1, 2)).ToString();
-                                            string mm = comfn.ToNumber(TD[6].Substring(3, 2)).ToString();
-                                            string dd = comfn.ToNumber(TD[6].Substring(5, 2)).ToString();
+                                            string yy = comfn.ToNumber(TD[Const.UKE_RE_Birthday].Substring(1, 2)).ToString();
+                                            string mm = comfn.ToNumber(TD[Const.UKE_RE_Birthday].Substring(3, 2)).ToString();
+                                            string dd = comfn.ToNumber(TD[Const.UKE_RE_Birthday].Substring(5, 2)).ToString();
                                             birthday = neng + yy + "年" + mm + "月" + dd + "日";
                                         }
                                         catch
                                         {
-                                            birthday = TD[6];
+                                            birthday = TD[Const.UKE_RE_Birthday];
                                         }
                                     }
                                     PI.Birthday = birthday;
-                                    PI.Kana = TD[36];
+                                    PI.Kana = TD[Const.UKE_RE_Kana];
 
                                     cmd = conn.CreateCommand();
                                     sbSql.Length = 0;
@@ -353,18 +353,18 @@ namespace Utility
                                         saveShinType = TD[1];
                                     }
 
-                                    if (TD[0].ToUpper() == "SI") 
+                                    if (TD[Const.UKE_RecType].ToUpper() == "SI") 
                                     {
                                         // SI codes found in the comment master are remembered as a
                                         // fallback modifier code for later CO lines in group 70.
-                                        saveShinryokoui = TD[3];
+                                        saveShinryokoui = TD[Const.UKE_Code];
                                         //データが有る場合は、直近のコードとして保持
                                         if (isExistShinryoCode(saveShinryokoui, targetStartYmd))
                                         {
                                             saveCommentCode = saveShinryokoui;
                                         }
                                     }
-                                    if (TD[0].ToUpper() == "CO" && saveShinType == "70")
+                                    if (TD[Const.UKE_RecType].ToUpper() == "CO" && saveShinType == "70")
                                     {
                                         //修飾コードを探しに行く
                                         saveShinryokoui = getShinryokouiCodeCo70(uke, gyo + 1);
@@ -379,26 +379,26 @@ namespace Utility
                                     u.Id = PI.Id;
                                     u.Recno = gyo;
                                     u.Status = "";
-                                    u.RecType = TD[0];
-                                    switch (TD[0].ToUpper())
+                                    u.RecType = TD[Const.UKE_RecType];
+                                    switch (TD[Const.UKE_RecType].ToUpper())
                                     {
                                         case "SI":
                                             u.ShinType = saveShinType;
-                                            u.Code = TD[3];
-                                            u.CommentCode1 = TD[7];
-                                            u.CommentString1 = TD[8];
+                                            u.Code = TD[Const.UKE_Code];
+                                            u.CommentCode1 = TD[Const.UKE_SI_CommentCode1];
+                                            u.CommentString1 = TD[Const.UKE_SI_CommentString1];
                                             break;
                                         case "IY":
                                             u.ShinType = saveShinType;
-                                            u.Code = TD[3];
-                                            u.CommentCode1 = TD[7];
-                                            u.CommentString1 = TD[8];
+                                            u.Code = TD[Const.UKE_Code];
+                                            u.CommentCode1 = TD[Const.UKE_IY_CommentCode1];
+                                            u.CommentString1 = TD[Const.UKE_IY_CommentString1];
                                             break;
                                         case "TO":
                                             u.ShinType = saveShinType;
-                                            u.Code = TD[3];
-                                            u.CommentCode1 = TD[11];
-                                            u.CommentString1 = TD[12];
+                                            u.Code = TD[Const.UKE_Code];
+                                            u.CommentCode1 = TD[Const.UKE_TO_CommentCode1];
+                                            u.CommentString1 = TD[Const.UKE_TO_CommentString1];
                                             break;
                                         case "CO":
                                             u.ShinType = saveShinType;
@@ -406,12 +406,12 @@ namespace Utility
                                             // resolved modifier code and the comment sits in
                                             // columns 3 and 4.
                                             u.Code = saveShinryokoui;
-                                            u.CommentCode1 = TD[3];
-                                            u.CommentString1 = TD[4];
+                                            u.CommentCode1 = TD[Const.UKE_CO_CommentCode1];
+                                            u.CommentString1 = TD[Const.UKE_CO_CommentString1];
                                             break;
                                     }
 
-                                    switch (TD[0].ToUpper())
+                                    switch (TD[Const.UKE_RecType].ToUpper())
                                     {
                                         case "SI":
                                             //修飾コードが存在する場合
