@@ -129,9 +129,9 @@ namespace gardalio
                         //     0: M16
                         //     1: Oracle
                         //   OdbcDrv / OdbcUID / OdbcPass : Oracle connection info
-                        IniFile API = new IniFile(txtDrsDir.Text.Trim() + @"\win3\Drs.ini");
+                        IniFile drsIni = new IniFile(txtDrsDir.Text.Trim() + @"\win3\Drs.ini");
 
-                        string srtUseODBC = API.GetValue("dbman", "UseODBC", "");
+                        string srtUseODBC = drsIni.GetValue("dbman", "UseODBC", "");
 
                         // M16 is set first and overridden when UseODBC is 1. Both buttons share
                         // one container, so checking Oracle clears M16.
@@ -139,9 +139,9 @@ namespace gardalio
                         if (comfn.ToNumber(srtUseODBC) == 1)
                         {
                             optBrainsDB_Oracle.Checked = true;
-                            txtBrainsDBinfoOracleDns.Text = API.GetValue("dbman", "OdbcDrv", "");
-                            txtBrainsDBinfoOracleUid.Text = API.GetValue("dbman", "OdbcUID", "");
-                            txtBrainsDBinfoOraclePwd.Text = API.GetValue("dbman", "OdbcPass", "");
+                            txtBrainsDBinfoOracleDns.Text = drsIni.GetValue("dbman", "OdbcDrv", "");
+                            txtBrainsDBinfoOracleUid.Text = drsIni.GetValue("dbman", "OdbcUID", "");
+                            txtBrainsDBinfoOraclePwd.Text = drsIni.GetValue("dbman", "OdbcPass", "");
                         }
                     }
 
