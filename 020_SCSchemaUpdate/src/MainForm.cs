@@ -965,7 +965,8 @@ namespace SCSchemaUpdate
             {
                 // The missing fields are appended to the target layout but are not in the source
                 // record. The negative starting value of otherFieldsSize cancels their sizes when
-                // 1174 adds them back, so otherFieldsSize matches the source record length.
+                // the field loop below adds them back, so otherFieldsSize matches the
+                // source record length.
                 strFldInfs += ",MDATAFMT B 1";
                 otherFieldsSize--;
             }
@@ -1276,8 +1277,8 @@ namespace SCSchemaUpdate
                 return false;
             }
 
-            // This is forced to the total so that the progress bar and the end detection at 2391
-            // complete even though deleted rows were skipped.
+            // This is forced to the total so that the progress bar and UpdateRestTime's end
+            // detection complete even though deleted rows were skipped.
             this.currentNumMdeal = this.recordNumMdeal;
             this.pantb.CloseDB();
             this.pantbDst.CloseDB();
@@ -1547,7 +1548,7 @@ namespace SCSchemaUpdate
         private void SetHeader(ref byte[][] writeBuffer, ref int writeBufferCursor)
         {
             // The slot header is the marker 253 followed by OBJSEQ as a little-endian UInt16, the
-            // same layout the reader checks for at 1577 and 1581.
+            // same layout UpdateMdealSize checks for when it reads a source slot.
             writeBuffer[writeBufferCursor][MDCONTSIZE_AFTER * currentMdcontNum + 0] = 253;
             writeBuffer[writeBufferCursor][MDCONTSIZE_AFTER * currentMdcontNum + 1] = (byte)(currentObjSeq & 0x00ff);
             writeBuffer[writeBufferCursor][MDCONTSIZE_AFTER * currentMdcontNum + 2] = (byte)(currentObjSeq >> 8);
@@ -1578,7 +1579,7 @@ namespace SCSchemaUpdate
              for (int i = 0; i < this.otherFieldsSize; i++)
             {
                 // This reads from offset mdcontSizeBefore*mdcontNum, which is the source layout.
-                // The offsets computed at 1165 are relative to this start.
+                // The offsets computed in UpdateMdeal's field loop are relative to this start.
                 otherFieldsBuffer[i] = readBuffer[(mdcontSizeBefore * mdcontNum) + i];
             }
         }
