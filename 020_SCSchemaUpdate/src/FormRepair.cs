@@ -863,14 +863,14 @@ namespace SCSchemaUpdate
 						MessageBox.Show("指定したテキストファイルの形式が正しくありません。");
 						return false;
 					}
-					int mvisit;
 					int midnum;
-					if(!int.TryParse(strTmp[0], out mvisit) || !int.TryParse(strTmp[1], out midnum))
+					int mvisit;
+					if(!int.TryParse(strTmp[0], out midnum) || !int.TryParse(strTmp[1], out mvisit))
 					{
 						MessageBox.Show("指定したテキストファイルの形式が正しくありません。");
 						return false;
 					}
-					rList.Add(new RaiinPair(mvisit, midnum));
+					rList.Add(new RaiinPair(midnum, mvisit));
 					l = sr.ReadLine();
 				}
 			}
