@@ -237,10 +237,10 @@ namespace SCSchemaUpdate
 									
 									string displayString = string.Format("患者番号：{0} 来院：{1}年{2}月{3}日{4}回目(来院番号 {5})",
 									                                     midnum,year + 1900, month, day, mvisit % 8 + 1, mvisit);
-									string tmpStr = string.Format("{0}\t{1}", midnum, mvisit);
+									string pairLine = string.Format("{0}\t{1}", midnum, mvisit);
 									
 									kanjaList.Add(displayString);
-									rpairList.Add(tmpStr);
+									rpairList.Add(pairLine);
 									
 									if(tbResult.Text == null || tbResult.Text == "")
 									{
@@ -310,13 +310,13 @@ namespace SCSchemaUpdate
 
 									string displayString = string.Format("患者番号：{0} 来院：{1}年{2}月{3}日{4}回目(来院番号 {5})",
 									                                     midnum,year + 1900, month, day, mvisit % 8 + 1, mvisit);
-									string tmpStr = string.Format("{0}\t{1}", midnum, mvisit);
+									string pairLine = string.Format("{0}\t{1}", midnum, mvisit);
 									
 									// もし重複する場合はスキップする
-									if(!rpairList.Contains(tmpStr))
+									if(!rpairList.Contains(pairLine))
 									{
 										kanjaList.Add(displayString);
-										rpairList.Add(tmpStr);
+										rpairList.Add(pairLine);
 
 										if(tbResult.Text == null || tbResult.Text == "")
 										{
@@ -857,15 +857,15 @@ namespace SCSchemaUpdate
 				// 一行読み込む
 				string l = sr.ReadLine();
 				while(l != null) {
-					string[] strTmp = l.Split(new char[]{'\t'});
-					if(strTmp.Length != 2)
+					string[] columns = l.Split(new char[]{'\t'});
+					if(columns.Length != 2)
 					{
 						MessageBox.Show("指定したテキストファイルの形式が正しくありません。");
 						return false;
 					}
 					int midnum;
 					int mvisit;
-					if(!int.TryParse(strTmp[0], out midnum) || !int.TryParse(strTmp[1], out mvisit))
+					if(!int.TryParse(columns[0], out midnum) || !int.TryParse(columns[1], out mvisit))
 					{
 						MessageBox.Show("指定したテキストファイルの形式が正しくありません。");
 						return false;
@@ -915,7 +915,7 @@ namespace SCSchemaUpdate
 				}
 			}while(idx != -1);
 			
-			string[] tmpStr = fInfo.Split(',');
+			string[] fStrs = fInfo.Split(',');
 			
 			bool bFoundMidnum = false;
 			bool bFoundMvisit = false;
@@ -925,8 +925,8 @@ namespace SCSchemaUpdate
 			otherFieldsSize = 0;
 			midnumOffset = mvisitOffset = mseqOffset = mdatafmtOffset = 0;
 			
-			for(int i = 0; i < tmpStr.Length; i++){
-				string fStr = tmpStr[i];
+			for(int i = 0; i < fStrs.Length; i++){
+				string fStr = fStrs[i];
 				// Offsets count only non-MDCONT fields, because in readBuffer those fields follow
 				// all the MDCONT fields.
 				if(!fStr.StartsWith("MDCONT"))
