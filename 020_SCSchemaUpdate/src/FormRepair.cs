@@ -165,7 +165,7 @@ namespace SCSchemaUpdate
 			
 			// バックアップのMDCONTのOBJ_SEQが取りうる最大値
 			// この値の次に0が来たとき、壊れていると判断する。
-			ushort maxMdcontSize = (ushort)((mdcontSizeBefore - 3) * 65535 / 252);
+			ushort maxObjSeq = (ushort)((mdcontSizeBefore - 3) * 65535 / 252);
 			
 			// バックアップを閉じる
 			pantbSrc.CloseDB();
@@ -228,7 +228,7 @@ namespace SCSchemaUpdate
 							ushort objSeq = BitConverter.ToUInt16(mdcontBuff, 1);
 							if(objSeq == 0)
 							{
-								if(mdcont_before == maxMdcontSize)
+								if(mdcont_before == maxObjSeq)
 								{
 									int midnum = pantbSrc.GetFldDataInt3("MIDNUM");
 									int mvisit = pantbSrc.GetFldDataInt3("MVISIT");
