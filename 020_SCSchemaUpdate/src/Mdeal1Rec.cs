@@ -110,10 +110,10 @@ namespace SCSchemaUpdate
         /// </summary>
         public void ChangeMseq(int mseq)
         {
-            int spacePos = otherFields.IndexOf("MSEQ");
-            int spacePos2 = otherFields.IndexOf(" ", spacePos);
-            int spacePos3 = otherFields.IndexOf(",", spacePos2);
-            otherFields = otherFields.Substring(0, spacePos2+1) + mseq.ToString() + otherFields.Substring(spacePos3);
+            int mseqPos = otherFields.IndexOf("MSEQ");
+            int spacePos = otherFields.IndexOf(" ", mseqPos);
+            int commaPos = otherFields.IndexOf(",", spacePos);
+            otherFields = otherFields.Substring(0, spacePos+1) + mseq.ToString() + otherFields.Substring(commaPos);
         }
 
         public List<MdcontItem> MDCont
