@@ -1111,7 +1111,7 @@ namespace SCSchemaUpdate
 			/* use fixed keyword to disable the memory movebage by managed heap
 				 we can use the pointer in this region*/
 				fixed (byte* buff = buffer){
-				byte *pbTarget = (byte*)((IntPtr)ptr).ToPointer();
+				byte *pbTarget = (byte*)ptr.ToPointer();
 				
 				for(int i = 0; i < size; i++)
 				{
