@@ -169,21 +169,21 @@ namespace telvevio {
                 return "";
             }
 
-            int num = 0;
-            int num2 = 0;
-            int num3 = 0;
+            int year = 0;
+            int month = 0;
+            int day = 0;
             string text = "";
             try
             {
-                num = checked((int)Math.Ceiling((double)(cvisit / 256L / 12L + 1985L)));
-                num2 = checked((int)Math.Ceiling((double)(cvisit / 256L % 12L + 1L)));
-                num3 = checked((int)Math.Ceiling((double)((cvisit & 255L) / 8L)));
+                year = checked((int)Math.Ceiling((double)(cvisit / 256L / 12L + 1985L)));
+                month = checked((int)Math.Ceiling((double)(cvisit / 256L % 12L + 1L)));
+                day = checked((int)Math.Ceiling((double)((cvisit & 255L) / 8L)));
                 // Builds the date as a number in yyyymmdd form, such as 20250415, so the
                 // "0000/00/00" format can insert the slashes.
-                double expression = checked(num * 10000 + num2 * 100 + num3);
+                double ymd = checked(year * 10000 + month * 100 + day);
                 // The final string follows the current culture's date format, not always
                 // yyyy/MM/dd.
-                text = Conversions.ToString(DateTime.Parse(DateTime.Parse(expression.ToString("0000/00/00")).ToString("yyyy/MM/dd")));
+                text = Conversions.ToString(DateTime.Parse(DateTime.Parse(ymd.ToString("0000/00/00")).ToString("yyyy/MM/dd")));
             } catch (Exception ex) {
                 ProjectData.SetProjectError(ex);
                 Exception ex2 = ex;
@@ -194,9 +194,9 @@ namespace telvevio {
                 {
                     // The first day of the month plus one month minus one day gives the month's
                     // last day.
-                    num3 = Conversions.ToInteger(Strings.Format(DateAndTime.DateAdd("d", -1.0, DateAndTime.DateAdd("m", 1.0, DateAndTime.DateSerial(num, num2, 1))), "dd"));
-                    double expression = checked(num * 10000 + num2 * 100 + num3);
-                    text = Conversions.ToString(DateTime.Parse(DateTime.Parse(expression.ToString("0000/00/00")).ToString("yyyy/MM/dd")));
+                    day = Conversions.ToInteger(Strings.Format(DateAndTime.DateAdd("d", -1.0, DateAndTime.DateAdd("m", 1.0, DateAndTime.DateSerial(year, month, 1))), "dd"));
+                    double ymd = checked(year * 10000 + month * 100 + day);
+                    text = Conversions.ToString(DateTime.Parse(DateTime.Parse(ymd.ToString("0000/00/00")).ToString("yyyy/MM/dd")));
                 }
                 ProjectData.ClearProjectError();
             }
