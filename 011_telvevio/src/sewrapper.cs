@@ -15,14 +15,14 @@ namespace telvevio {
         /// Returns the current visit's date from the helper component. Any failure returns "".
         /// </summary>
         public string getRaiYmd(string monica) {
-            object obj = null;
-            object obj2 = null;
+            object seHlp = null;
+            object comeh = null;
             string result = "";
             try {
-                obj = RuntimeHelpers.GetObjectValue(Interaction.CreateObject("SEHlp.SEHlp", ""));
+                seHlp = RuntimeHelpers.GetObjectValue(Interaction.CreateObject("SEHlp.SEHlp", ""));
                 object[] array;
                 bool[] array2;
-                object lateGet = NewLateBinding.LateGet(obj, null, "InitSEHlp", array = new object[]
+                object lateGet = NewLateBinding.LateGet(seHlp, null, "InitSEHlp", array = new object[]
                 {
                     "",
                     monica
@@ -37,16 +37,16 @@ namespace telvevio {
                     monica = Conversions.ToString(RuntimeHelpers.GetObjectValue(array[1]));
                 }
                 RuntimeHelpers.GetObjectValue(lateGet);
-                obj2 = RuntimeHelpers.GetObjectValue(NewLateBinding.LateGet(RuntimeHelpers.GetObjectValue(NewLateBinding.LateGet(RuntimeHelpers.GetObjectValue(NewLateBinding.LateGet(obj, null, "GetRaiinCollection", new object[0], null, null, null)), null, "GetCurrentRaiin", new object[0], null, null, null)), null, "GetComeh", new object[0], null, null, null));
-                RuntimeHelpers.GetObjectValue(NewLateBinding.LateGet(obj2, null, "GetInfo", new object[0], null, null, null));
-                result = ChangeCvisitDate(Conversions.ToLong(NewLateBinding.LateGet(obj2, null, "CCvisit", new object[0], null, null, null)));
+                comeh = RuntimeHelpers.GetObjectValue(NewLateBinding.LateGet(RuntimeHelpers.GetObjectValue(NewLateBinding.LateGet(RuntimeHelpers.GetObjectValue(NewLateBinding.LateGet(seHlp, null, "GetRaiinCollection", new object[0], null, null, null)), null, "GetCurrentRaiin", new object[0], null, null, null)), null, "GetComeh", new object[0], null, null, null));
+                RuntimeHelpers.GetObjectValue(NewLateBinding.LateGet(comeh, null, "GetInfo", new object[0], null, null, null));
+                result = ChangeCvisitDate(Conversions.ToLong(NewLateBinding.LateGet(comeh, null, "CCvisit", new object[0], null, null, null)));
             } catch (Exception ex) {
                 ProjectData.SetProjectError(ex);
                 Exception ex2 = ex;
                 ProjectData.ClearProjectError();
             } finally {
-                obj2 = null;
-                obj = null;
+                comeh = null;
+                seHlp = null;
             }
             return result;
         }
@@ -57,23 +57,23 @@ namespace telvevio {
         /// </summary>
         public void openWindow(string monica, int id) {
             try {
-                string text = "C:\\drs";
+                string drsDir = "C:\\drs";
                 // If the registry key is missing, C:\drs is used. A missing DrsDir value gives an
                 // empty base path.
                 RegistryKey registryKey = Registry.LocalMachine.OpenSubKey("Software\\jaltebex\\BRAINSファイル更新");
                 if (registryKey != null) {
-                    text = Conversions.ToString(registryKey.GetValue("DrsDir"));
+                    drsDir = Conversions.ToString(registryKey.GetValue("DrsDir"));
                 }
                 // The drive and working directory are switched to the win3 folder before the COM
                 // objects are created.
-                FileSystem.ChDrive(text + "\\win3");
-                FileSystem.ChDir(text + "\\win3");
+                FileSystem.ChDrive(drsDir + "\\win3");
+                FileSystem.ChDir(drsDir + "\\win3");
                 RuntimeHelpers.GetObjectValue(Interaction.CreateObject("WScript.Shell", ""));
-                object objectValue = RuntimeHelpers.GetObjectValue(Interaction.CreateObject("CSEMNK.CSEMnkDoc", ""));
-                int num;
+                object mnkDoc = RuntimeHelpers.GetObjectValue(Interaction.CreateObject("CSEMNK.CSEMnkDoc", ""));
+                int menu;
                 object[] array;
                 bool[] array2;
-                object lateGet = NewLateBinding.LateGet(objectValue, null, "GetReadOnlyCSE", array = new object[]
+                object lateGet = NewLateBinding.LateGet(mnkDoc, null, "GetReadOnlyCSE", array = new object[]
                 {
                     monica
                 }, null, null, array2 = new bool[]
@@ -83,17 +83,17 @@ namespace telvevio {
                 if (array2[0]) {
                     monica = Conversions.ToString(RuntimeHelpers.GetObjectValue(array[0]));
                 }
-                object objectValue2 = RuntimeHelpers.GetObjectValue(lateGet);
-                num = 1001;
+                object cse = RuntimeHelpers.GetObjectValue(lateGet);
+                menu = 1001;
                 // The name compare is case-sensitive. Menu 1002 is used only for that exact name
                 // and when id is not 540; every other case uses 1001.
                 if (id != 540 && Operators.CompareString(monica, "NB832_SE_1", false) == 0) {
-                    num = 1002;
+                    menu = 1002;
                 }
 
-                NewLateBinding.LateCall(objectValue2, null, "SelectMenu", array = new object[]
+                NewLateBinding.LateCall(cse, null, "SelectMenu", array = new object[]
                 {
-                    num,
+                    menu,
                     id
                 }, null, null, array2 = new bool[]
                 {
@@ -101,7 +101,7 @@ namespace telvevio {
                     true
                 }, true);
                 if (array2[0]) {
-                    num = Conversions.ToInteger(RuntimeHelpers.GetObjectValue(array[0]));
+                    menu = Conversions.ToInteger(RuntimeHelpers.GetObjectValue(array[0]));
                 }
                 if (array2[1]) {
                     id = Conversions.ToInteger(RuntimeHelpers.GetObjectValue(array[1]));
@@ -123,18 +123,18 @@ namespace telvevio {
         public bool checkSE(string monica) {
             bool result = false;
             try {
-                string text = "C:\\drs";
+                string drsDir = "C:\\drs";
                 RegistryKey registryKey = Registry.LocalMachine.OpenSubKey("Software\\jaltebex\\BRAINSファイル更新");
                 if (registryKey != null) {
-                    text = Conversions.ToString(registryKey.GetValue("DrsDir"));
+                    drsDir = Conversions.ToString(registryKey.GetValue("DrsDir"));
                 }
-                FileSystem.ChDrive(text + "\\win3");
-                FileSystem.ChDir(text + "\\win3");
+                FileSystem.ChDrive(drsDir + "\\win3");
+                FileSystem.ChDir(drsDir + "\\win3");
                 RuntimeHelpers.GetObjectValue(Interaction.CreateObject("WScript.Shell", ""));
-                object objectValue = RuntimeHelpers.GetObjectValue(Interaction.CreateObject("CSEMNK.CSEMnkDoc", ""));
+                object mnkDoc = RuntimeHelpers.GetObjectValue(Interaction.CreateObject("CSEMNK.CSEMnkDoc", ""));
                 object[] array;
                 bool[] array2;
-                object obj = NewLateBinding.LateGet(objectValue, null, "GetReadOnlyCSE", array = new object[]
+                object cse = NewLateBinding.LateGet(mnkDoc, null, "GetReadOnlyCSE", array = new object[]
                 {
                     monica
                 }, null, null, array2 = new bool[]
@@ -144,7 +144,7 @@ namespace telvevio {
                 if (array2[0]) {
                     monica = Conversions.ToString(RuntimeHelpers.GetObjectValue(array[0]));
                 }
-                if (RuntimeHelpers.GetObjectValue(obj) != null) {
+                if (RuntimeHelpers.GetObjectValue(cse) != null) {
                     result = true;
                 }
             } catch (Exception ex) {
