@@ -42,7 +42,6 @@ namespace telvevio {
                 result = ChangeCvisitDate(Conversions.ToLong(NewLateBinding.LateGet(comeh, null, "CCvisit", new object[0], null, null, null)));
             } catch (Exception ex) {
                 ProjectData.SetProjectError(ex);
-                Exception ex2 = ex;
                 ProjectData.ClearProjectError();
             } finally {
                 comeh = null;
@@ -110,8 +109,7 @@ namespace telvevio {
                 Thread.Sleep(100);
             } catch (Exception ex) {
                 ProjectData.SetProjectError(ex);
-                Exception ex2 = ex;
-                Console.Write(ex2.Message);
+                Console.Write(ex.Message);
                 ProjectData.ClearProjectError();
             }
         }
@@ -149,8 +147,7 @@ namespace telvevio {
                 }
             } catch (Exception ex) {
                 ProjectData.SetProjectError(ex);
-                Exception ex2 = ex;
-                Console.Write(ex2.Message);
+                Console.Write(ex.Message);
                 ProjectData.ClearProjectError();
             }
 
@@ -186,7 +183,6 @@ namespace telvevio {
                 text = Conversions.ToString(DateTime.Parse(DateTime.Parse(ymd.ToString("0000/00/00")).ToString("yyyy/MM/dd")));
             } catch (Exception ex) {
                 ProjectData.SetProjectError(ex);
-                Exception ex2 = ex;
                 // Error 13 is the runtime's type-mismatch code, which a bad date parse produces.
                 // In that case the day is clamped to the month's last day, so April 31 becomes
                 // April 30. Any other error returns "".
