@@ -237,8 +237,8 @@ namespace openShirobon
                 {
                     if (seq.Length > 1)
                     {
-                        var unK = seq.Substring(0, seq.Length - 1);
-                        result += Microsoft.VisualBasic.Strings.StrConv(unK, Microsoft.VisualBasic.VbStrConv.Wide);
+                        var hanKana = seq.Substring(0, seq.Length - 1);
+                        result += Microsoft.VisualBasic.Strings.StrConv(hanKana, Microsoft.VisualBasic.VbStrConv.Wide);
                     }
                     result += seq.Substring(seq.Length - 1, 1);
                     seq = "";
