@@ -192,8 +192,7 @@ namespace openShirobon
 				// The drug search sends only the name, and only when a code is also set.
 				if(m_strKubun != "" && m_strName != "")
 				{
-					string source = HanKanaToZenKana(m_strName);
-					openurl += source;
+					openurl += HanKanaToZenKana(m_strName);
 				}
 			}
 
@@ -246,8 +245,7 @@ namespace openShirobon
             }
             if (seq.Length > 0)
             {
-                var unk = seq.Substring(0, seq.Length);
-                result += Microsoft.VisualBasic.Strings.StrConv(unk, Microsoft.VisualBasic.VbStrConv.Wide);
+                result += Microsoft.VisualBasic.Strings.StrConv(seq, Microsoft.VisualBasic.VbStrConv.Wide);
             }
             return result;
         }
