@@ -25,7 +25,7 @@ namespace Utility
                 string desktop_dir = System.Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory).ToLower();
                 int user_pos = desktop_dir.LastIndexOf(Path.DirectorySeparatorChar + user_name + Path.DirectorySeparatorChar, StringComparison.Ordinal);
 
-                int iのＦＴＳ = 0;
+                int userCount = 0;
                 // The WinNT provider enumerates this machine's accounts, groups and services; only
                 // entries of schema class User are kept.
                 DirectoryEntry ent = new DirectoryEntry("WinNT://" + System.Environment.MachineName);
@@ -40,16 +40,16 @@ namespace Utility
                             {
                                 // The array grows by one per match, so n users cost n copies; fine
                                 // for the few accounts on a workstation.
-                                System.Array.Resize(ref ret, iのＦＴＳ + 1);
-                                ret[iのＦＴＳ] = child.Name;
-                                iのＦＴＳ++;
+                                System.Array.Resize(ref ret, userCount + 1);
+                                ret[userCount] = child.Name;
+                                userCount++;
                             }
                         }
                         else
                         {
-                            System.Array.Resize(ref ret, iのＦＴＳ + 1);
-                            ret[iのＦＴＳ] = child.Name;
-                            iのＦＴＳ++;
+                            System.Array.Resize(ref ret, userCount + 1);
+                            ret[userCount] = child.Name;
+                            userCount++;
                         }
                     }
                 }
