@@ -308,11 +308,11 @@ namespace bellaTec
                                         shortcut.Save();
                                         Logger.Info("リンク先変更: " + f + "(nb8sbl.exe→nb8sc.exe)");
 
-                                        string fPath = Path.GetFileName(f);
-                                        if (fPath.ToLower().Contains("nb8sbl"))
+                                        string fName = Path.GetFileName(f);
+                                        if (fName.ToLower().Contains("nb8sbl"))
                                         {
                                             // Within the shortcut's own folder: the folder's path keeps its case.
-                                            File.Move(f, Path.Combine(Path.GetDirectoryName(f), fPath.ToLower().Replace("nb8sbl", "nb8sc")));
+                                            File.Move(f, Path.Combine(Path.GetDirectoryName(f), fName.ToLower().Replace("nb8sbl", "nb8sc")));
                                             Logger.Info("ファイル名変更: " + f + "(nb8sbl.exe→nb8sc.exe)");
                                         }
 
