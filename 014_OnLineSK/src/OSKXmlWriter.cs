@@ -885,16 +885,16 @@ namespace OnLineSK
 
             foreach (string orgPath in convDic.Keys)
             {
-                XmlNode eleArtist = node.SelectSingleNode(orgPath);
-                if (eleArtist != null)
+                XmlNode orgEle = node.SelectSingleNode(orgPath);
+                if (orgEle != null)
                 {
-                    string values = eleArtist.InnerText;
+                    string values = orgEle.InnerText;
 
                     XmlElement convedEle = doc.CreateElement(convDic[orgPath]);
                     convedEle.InnerText = values;
 
                     // The renamed element moves to the end of the node, so element order changes.
-                    node.RemoveChild(eleArtist);
+                    node.RemoveChild(orgEle);
                     node.AppendChild(convedEle);
                 }
             }
