@@ -46,16 +46,16 @@ namespace OnLineSK
         /// <returns></returns>
         public string OutString()
         {
-            string etr = "";
+            string ret = "";
             for (int i = 0; i < elements.Count; i++)
             {
                 if (i > 0)
                 {
-                    etr += ",";
+                    ret += ",";
                 }
-                etr += elements[i].OutString();
+                ret += elements[i].OutString();
             }
-            return etr;
+            return ret;
         }
 
         /// <summary>
