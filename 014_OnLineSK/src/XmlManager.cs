@@ -459,18 +459,18 @@ namespace OnLineSK
                 }
                 bThreadEnd = true;
 
-                int wl = XML_RESULTOK;
+                int lParam = XML_RESULTOK;
                 if (ret == 0)
                 {
-                    wl = XML_NOTEXIST_MYNUMBER;
+                    lParam = XML_NOTEXIST_MYNUMBER;
                 }
                 if (CSEvent != null)
                 {
-                    CSEvent.BeginInvoke(this.MakeWParam(), wl, null, null, "XML返送あり");
+                    CSEvent.BeginInvoke(this.MakeWParam(), lParam, null, null, "XML返送あり");
                 }
                 if (SChWnd != System.IntPtr.Zero)
                 {
-                    PostMessage(this.SChWnd, (int)this.message, this.MakeWParam(), wl);
+                    PostMessage(this.SChWnd, (int)this.message, this.MakeWParam(), lParam);
                 }
                 Logger.ResetError();
                 return 0;
