@@ -286,7 +286,7 @@ namespace OnLineSK
                 bool bAcquired = this.semReference.WaitOne(msec);
                 if (!bAcquired)
                 {
-                    xm.SendMsgToClient(0, "タイムアウト");
+                    xm.SendMsgToClient(XmlManager.XML_TIMEOUT, "タイムアウト");
                 }
             }
 
@@ -298,7 +298,7 @@ namespace OnLineSK
             // Only lparam values 0, 1 and 2 release the waiter. Other notifications from the
             // import thread are ignored here. A second release on the same semaphore, beyond its
             // maximum of 1, throws SemaphoreFullException.
-            if ((lparam == 0) || (lparam == 1) || (lparam == 2))
+            if ((lparam == XmlManager.XML_TIMEOUT) || (lparam == XmlManager.XML_RESULTOK) || (lparam == XmlManager.XML_RESULTNG))
             {
                 this.semReference.Release();
             }
@@ -534,7 +534,7 @@ namespace OnLineSK
 
             if (!bAcquired)
             {
-                xm.SendMsgToClient(0, "タイムアウト");
+                xm.SendMsgToClient(XmlManager.XML_TIMEOUT, "タイムアウト");
             }
 
 
@@ -605,7 +605,7 @@ namespace OnLineSK
 
             if (!bAcquired)
             {
-                xm.SendMsgToClient(0, "タイムアウト");
+                xm.SendMsgToClient(XmlManager.XML_TIMEOUT, "タイムアウト");
             }
 
 
