@@ -1588,11 +1588,10 @@ namespace OnLineSK
         {
             int n = 0;
             n = this.nClientID;
-            int n2 = this.currentWparam;
             // The client ID fills the low 16 bits and the request kind the bits above them. For
             // example, client 7 with kind WPARAM_IKKATSUHOKENKAKUNIN (3) gives 3 * 65536 + 7 =
             // 196615. A client ID above 65535 cannot occur here because nClientID is a ushort.
-            n |= 65536 * n2;
+            n |= 65536 * this.currentWparam;
             return n;
         }
 
