@@ -815,19 +815,19 @@ namespace RecednChecker
 
                 if (ri.recmaster_s.MasterRec.ContainsKey(this.Dencd.ToString()))
                 {
-                    string[] maa = ri.recmaster_s.MasterRec[this.Dencd.ToString()];
+                    string[] mas = ri.recmaster_s.MasterRec[this.Dencd.ToString()];
                     if (nyuuin)
                     {
                         // Column 12 equal to "2" conflicts with an inpatient receipt, and "1"
                         // conflicts with an outpatient one.
-                        if (maa[12] == "2")
+                        if (mas[12] == "2")
                         {
                             ret = false;
                         }
                     }
                     else
                     {
-                        if (maa[12] == "1")
+                        if (mas[12] == "1")
                         {
                             ret = false;
                         }
