@@ -1069,10 +1069,10 @@ namespace RecednChecker {
             }
             int yyyymmdd = MasterManager.Get(ShinryoTsuki).HaishiIyakuhin[Dencd].YYYYMMDD;
             DateTime endDay = ShinryobiToDateTime(ShinryoTsuki * 100 + 1).AddMonths(1).AddDays(-1);
-            int xenrei_yyyymmdd = endDay.Year * 10000 + endDay.Month * 100 + endDay.Day;
+            int endDay_yyyymmdd = endDay.Year * 10000 + endDay.Month * 100 + endDay.Day;
             // This is true when the converted end of the treatment month falls after the abolition
             // date, with both dates compared as YYYYMMDD integers.
-            if (xenrei_yyyymmdd > yyyymmdd){
+            if (endDay_yyyymmdd > yyyymmdd){
                 return true;
             }
             return false;
