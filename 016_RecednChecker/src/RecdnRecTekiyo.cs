@@ -2253,56 +2253,56 @@ namespace RecednChecker
         }
         private string getIchirenCode(RecdnRecTekiyo[] TJRecords)
         {
-            string retsss = "";
+            string ret = "";
             long pi = this.LocalNo;
             // This walks backward from this line until it reaches the line that carries a
             // classification code, which heads the series. The string lists this code first and
             // the head's code last. Without a heading line above, the index runs below zero.
             for (; (TJRecords[pi].recShinryoShikibetsu == null); pi--)
             {
-                retsss = retsss + TJRecords[pi].Dencd + ",";
+                ret = ret + TJRecords[pi].Dencd + ",";
             }
-            retsss = retsss + TJRecords[pi].Dencd;
-            return retsss;
+            ret = ret + TJRecords[pi].Dencd;
+            return ret;
         }
         private string getIchirenAll(RecdnRecTekiyo[] TJRecords)
         {
-            string retsss = "";
+            string ret = "";
             long pi = this.LocalNo;
             // The backward walk reaches the head, then the forward walk continues until the next
             // head or the array end. The result lists every code in the series, in that order.
             for (; (TJRecords[pi].recShinryoShikibetsu == null); pi--)
             {
-                retsss = retsss + TJRecords[pi].Dencd + ",";
+                ret = ret + TJRecords[pi].Dencd + ",";
             }
-            retsss = retsss + TJRecords[pi].Dencd + ",";
+            ret = ret + TJRecords[pi].Dencd + ",";
             pi = this.LocalNo + 1;
             for (; (pi < TJRecords.Length) && (TJRecords[pi].recShinryoShikibetsu == null); pi++)
             {
-                retsss = retsss + TJRecords[pi].Dencd + ",";
+                ret = ret + TJRecords[pi].Dencd + ",";
             }
-            return retsss.TrimEnd(new char[] { ',' });
+            return ret.TrimEnd(new char[] { ',' });
         }
         private string getReceptAll(RecdnRecTekiyo[] TJRecords)
         {
-            string retsss = "";
+            string ret = "";
             long pr = this.LocalNo;
             // This line's code is added first and again when the backward walk stops at the first
             // line of the receipt. The list can therefore hold duplicates, which the "any match"
             // checks tolerate.
-            retsss = retsss + TJRecords[pr].Dencd + ",";
+            ret = ret + TJRecords[pr].Dencd + ",";
             // The receipt is the contiguous run of lines sharing ReceptNum with this one.
             for (; (pr > 0) && (TJRecords[pr].ReceptNum == TJRecords[pr - 1].ReceptNum); pr--)
             {
-                retsss = retsss + TJRecords[pr - 1].Dencd + ",";
+                ret = ret + TJRecords[pr - 1].Dencd + ",";
             }
-            retsss = retsss + TJRecords[pr].Dencd + ",";
+            ret = ret + TJRecords[pr].Dencd + ",";
             pr = this.LocalNo;
             for (; (pr < TJRecords.Length - 1) && (TJRecords[pr].ReceptNum == TJRecords[pr + 1].ReceptNum); pr++)
             {
-                retsss = retsss + TJRecords[pr + 1].Dencd + ",";
+                ret = ret + TJRecords[pr + 1].Dencd + ",";
             }
-            return retsss.TrimEnd(new char[] { ',' });
+            return ret.TrimEnd(new char[] { ',' });
 
         }
         private int? getIchirenTen(RecdnRecTekiyo[] TJRecords)
@@ -2675,7 +2675,7 @@ namespace RecednChecker
 
         public string CheckNenreiKasan(RecDnInfo ri, int i)
         {
-            string retsss = "";
+            string ret = "";
             if (this.Dencd.ToString().StartsWith("1"))
             {
                 for (int j = 0; j < 4; j++)
@@ -2726,8 +2726,8 @@ namespace RecednChecker
                                 }
                                 if (int.Parse(tgtCode) == ri.TJRecords[k].Dencd)
                                 {
-                                    retsss = retsss + ri.recmaster_s.getFieldValue(this.Dencd, 102 + j * 3) + ",";
-                                    retsss = retsss.TrimEnd(new char[] { ',' });
+                                    ret = ret + ri.recmaster_s.getFieldValue(this.Dencd, 102 + j * 3) + ",";
+                                    ret = ret.TrimEnd(new char[] { ',' });
                                     break;
                                 }
                             }
@@ -2736,12 +2736,12 @@ namespace RecednChecker
                     }
                 }
             }
-            if (retsss != "")
+            if (ret != "")
             {
-                retsss = "患者年齢は注加算診療行為コード[" + retsss + "]の上下限範囲対象外です。";
-                ri.RecdnErrMSG.setcurrentMSG(RecdnInfoMSG.recdnInfo_CheckNenreiKasan_0, retsss);
+                ret = "患者年齢は注加算診療行為コード[" + ret + "]の上下限範囲対象外です。";
+                ri.RecdnErrMSG.setcurrentMSG(RecdnInfoMSG.recdnInfo_CheckNenreiKasan_0, ret);
             }
-            return retsss;
+            return ret;
         }
     }
 }
