@@ -2244,7 +2244,7 @@ namespace RecednChecker
         }
         private string getTenTime(RecdnRecTekiyo[] TJRecords)
         {
-            long pi = (long)this.LocalNo;
+            long pi = this.LocalNo;
             for (; (TJRecords[pi].Ten == null) && (TJRecords[pi].Times == null); pi++)
             {
             }
