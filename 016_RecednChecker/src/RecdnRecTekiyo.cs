@@ -2248,8 +2248,7 @@ namespace RecednChecker
             for (; (TJRecords[pi].Ten == null) && (TJRecords[pi].Times == null); pi++)
             {
             }
-            string strss = TJRecords[pi].Ten + "," + TJRecords[pi].Times;
-            return strss;
+            return TJRecords[pi].Ten + "," + TJRecords[pi].Times;
         }
         private string getIchirenCode(RecdnRecTekiyo[] TJRecords)
         {

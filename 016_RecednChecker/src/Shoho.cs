@@ -1452,8 +1452,7 @@ namespace RecednChecker
                 int sanRatioSum = 0;
                 foreach (double ratio in sanRatio)
                 {
-                    int ceilN = (int)ratio;
-                    sanRatioSum += ceilN;
+                    sanRatioSum += (int)ratio;
                 }
                 // Percentage add-ons are summed as whole numbers and applied once to the total,
                 // with the result truncated. For example, 1000 points with ratios 20 and 10 gives
