@@ -120,13 +120,13 @@ namespace SBAddCmt {
             }
 
             // Points the algorithm record at the last record of the current range.
-            SET_ALGO_REC(((ISBLFunction)HokenDefined.SBLF).MI_SBL_GET_RANGE(PHALGO_STRUCT()) - 1);
+            SET_ALGO_REC(HokenDefined.SBLF.MI_SBL_GET_RANGE(PHALGO_STRUCT()) - 1);
 
             // レセプト計算日チェック
             if (!CHECK_KEISAN_HANNI(GET_KEISAN_DATE(), 20221001, HokenDefined.KEISAN_END_DATE))
                 return;
 
-            int currentPhase = ((IMCINF07)HokenDefined.HC07).CurrentPhase;
+            int currentPhase = HokenDefined.HC07.CurrentPhase;
 
             ResDicWrapper rd;
 
@@ -148,7 +148,7 @@ namespace SBAddCmt {
             // The range is re-read on every pass because AddComment and the "checked" marker
             // insert records into the same structure. Inserted comment records are visited later
             // too, and they are filtered by the checks below.
-            for (int roopLoc = 0; roopLoc < ((ISBLFunction)HokenDefined.SBLF).MI_SBL_GET_RANGE(PHALGO_STRUCT()); roopLoc++) {
+            for (int roopLoc = 0; roopLoc < HokenDefined.SBLF.MI_SBL_GET_RANGE(PHALGO_STRUCT()); roopLoc++) {
                 DbgInfo dt = new DbgInfo("rec=" + roopLoc);
 
                 // LOCと、表示管理の不一致：削除できないらしいので
@@ -164,7 +164,7 @@ namespace SBAddCmt {
 
                 // delete_sareta は 詳細から登録したときだけフラグ立つので
                 // 毎回処理を走らせても問題ない
-                if (((IMCINF07)HokenDefined.HC07).FI_GET_NUM_HOKEN_STATUS(PHALGO_STRUCT(), roopLoc, 25u) == 0 && bExist)
+                if (HokenDefined.HC07.FI_GET_NUM_HOKEN_STATUS(PHALGO_STRUCT(), roopLoc, 25u) == 0 && bExist)
                     continue;
 
                 if (HOKEN_EXIST(SBL_SEARCH_1_BY_LC(roopLoc, 0x4008u, 8, 0, 0, 0, 0, HokenDefined.R_MUKOU_MUSHI_REC, 0, 0, 0, 0)))
@@ -225,10 +225,10 @@ namespace SBAddCmt {
                 };
                 act(idxs);
 
-                int logiccot = ((IMCINF07)HokenDefined.HC07).MI_GetLogicCt(PHALGO_STRUCT(), roopLoc);
+                int logiccot = HokenDefined.HC07.MI_GetLogicCt(PHALGO_STRUCT(), roopLoc);
                 int[] lcList = new int[logiccot];
                 for (int cot = 0; cot < logiccot; cot++) {
-                    int lc = ((IMCINF07)HokenDefined.HC07).MI_GetLogicByLoc(PHALGO_STRUCT(), roopLoc, cot);
+                    int lc = HokenDefined.HC07.MI_GetLogicByLoc(PHALGO_STRUCT(), roopLoc, cot);
                     lcList[cot] = lc;
                     pool.InvokeMethod("SetCLogic", lc);
                     idxs = (ushort[])pool.InvokeMethod("Select");
@@ -242,7 +242,7 @@ namespace SBAddCmt {
                     int insLoc = roopLoc + 1;
 
                     // 自動点数区分特表等パターンチェック
-                    uint dispComment = ((IMCINF07)HokenDefined.HC07).FI_GET_NUM_HOKEN_STATUS(PHALGO_STRUCT(), roopLoc, 25u);
+                    uint dispComment = HokenDefined.HC07.FI_GET_NUM_HOKEN_STATUS(PHALGO_STRUCT(), roopLoc, 25u);
 
                     // ロジックが無い入力したままだったら選択肢だす
                     List<int> insertedLocs = new List<int>();
@@ -435,7 +435,7 @@ namespace SBAddCmt {
                         if (fs.IsNoComment) {
                             string cmt = string.Format("{{364}}{0}-{1} チェック済み", oid3, oncode);
                             int rec_prt = OYA_REC(roopLoc);
-                            ((IMCINF07)HokenDefined.HC07).InsertKo2(
+                            HokenDefined.HC07.InsertKo2(
                                 PHALGO_STRUCT(),
                                 ref rec_prt,
                                 ref insLoc,
@@ -444,8 +444,8 @@ namespace SBAddCmt {
                                 0,
                                 0);
 
-                            ((IMCINF07)HokenDefined.HC07).FI_SET_NUM_HOKEN(PHALGO_STRUCT(), 1, insLoc, 71, cmt);
-                            ((IMCINF07)HokenDefined.HC07).FI_SET_NUM_HOKEN_STATUS(PHALGO_STRUCT(), 1, insLoc, 24, 1);
+                            HokenDefined.HC07.FI_SET_NUM_HOKEN(PHALGO_STRUCT(), 1, insLoc, 71, cmt);
+                            HokenDefined.HC07.FI_SET_NUM_HOKEN_STATUS(PHALGO_STRUCT(), 1, insLoc, 24, 1);
                             hoken[insLoc].status.make_de_tukurareta = 0;
                             hoken[insLoc].status.query_make = 1;
                             hoken[insLoc].status.tensuu_ga_keisansareta = 1;
@@ -467,7 +467,7 @@ namespace SBAddCmt {
 
             all.End();
 
-            if (((IGBINF01)HokenDefined.GB01).GB_HOKENDISKOUT_SWITCH == 1) {
+            if (HokenDefined.GB01.GB_HOKENDISKOUT_SWITCH == 1) {
                 // Appends to hoken.txt in the working directory, using the system ANSI code page.
                 // The file is written only when the disk-out switch is 1.
                 using (StreamWriter sw = new StreamWriter("hoken.txt", true, System.Text.Encoding.Default)) {
@@ -491,7 +491,7 @@ namespace SBAddCmt {
         protected int FindItem_NonComment(int loc) { return FindItem_NEId3(loc, new int[] { 194, 197 }); }
 
         protected int FindItem_NEId3(int loc, int[] id3s) {
-            while (loc < ((ISBLFunction)HokenDefined.SBLF).MI_SBL_GET_RANGE(PHALGO_STRUCT())) {
+            while (loc < HokenDefined.SBLF.MI_SBL_GET_RANGE(PHALGO_STRUCT())) {
                 int id3 = SHOCHI_ID3(loc);
                 if (Array.IndexOf(id3s, id3) >= 0) {
                     loc++;
@@ -605,7 +605,7 @@ namespace SBAddCmt {
                     cv.Read((int)hoken[loc].person_no, (int)hoken[loc].comeh_no);
             }
 
-            uint disp_comments = ((IMCINF07)HokenDefined.HC07).FI_GET_NUM_HOKEN_STATUS(PHALGO_STRUCT(), loc, 25u);
+            uint disp_comments = HokenDefined.HC07.FI_GET_NUM_HOKEN_STATUS(PHALGO_STRUCT(), loc, 25u);
             if (ExistComment(loc, cmc.CommentId3s, cmc.CommentNcodes, cmc.bAfterLoc, ret_locs, ret_recs, ret_comments, insertedLocs)) {
                 // 発表前削除フラグが立っていたら選択肢復活
                 if (disp_comments == 1) {
@@ -680,7 +680,7 @@ namespace SBAddCmt {
                                 // A matching record in the window is revived by setting status 24
                                 // and clearing delete_sareta, instead of inserting a duplicate.
                                 flag = true;
-                                ((IMCINF07)HokenDefined.HC07).FI_SET_NUM_HOKEN_STATUS(PHALGO_STRUCT(), 1, loc3, 24, 1);
+                                HokenDefined.HC07.FI_SET_NUM_HOKEN_STATUS(PHALGO_STRUCT(), 1, loc3, 24, 1);
                                 hoken[loc3].status.delete_sareta = 0;
                                 break;
                             }
@@ -690,8 +690,8 @@ namespace SBAddCmt {
                         continue;
                     }
                     int oya = OYA_REC(loc);
-                    ((IMCINF07)HokenDefined.HC07).InsertKo2(PHALGO_STRUCT(), ref oya, ref to, 0x3e0, cId3[i], cNcode[i], 0);
-                    ((IMCINF07)HokenDefined.HC07).FI_SET_NUM_HOKEN_STATUS(PHALGO_STRUCT(), 1, to, 24, 1);
+                    HokenDefined.HC07.InsertKo2(PHALGO_STRUCT(), ref oya, ref to, 0x3e0, cId3[i], cNcode[i], 0);
+                    HokenDefined.HC07.FI_SET_NUM_HOKEN_STATUS(PHALGO_STRUCT(), 1, to, 24, 1);
                     hoken[to].status.make_de_tukurareta = 0;
                     hoken[to].status.query_make = 1;
                     hoken[to].status.tensuu_ga_keisansareta = 1;
@@ -725,7 +725,7 @@ namespace SBAddCmt {
                                 // inserted.
                                 if (int.TryParse(nc, out v) && v == cNcode[i] && recadd.IsNull()) {
                                     flag2 = true;
-                                    ((IMCINF07)HokenDefined.HC07).FI_SET_NUM_HOKEN_STATUS(PHALGO_STRUCT(), 1, loc3, 24, 1);
+                                    HokenDefined.HC07.FI_SET_NUM_HOKEN_STATUS(PHALGO_STRUCT(), 1, loc3, 24, 1);
                                     hoken[loc3].status.delete_sareta = 0;
                                     break;
                                 }
@@ -736,9 +736,9 @@ namespace SBAddCmt {
                         continue;
                     }
                     int oya = OYA_REC(loc);
-                    ((IMCINF07)HokenDefined.HC07).InsertKo2(PHALGO_STRUCT(), ref oya, ref to, 0x3e0, 0xc5, 0, 0);
-                    ((IMCINF07)HokenDefined.HC07).FI_SET_NUM_HOKEN(PHALGO_STRUCT(), 1, to, 0x47, str);
-                    ((IMCINF07)HokenDefined.HC07).FI_SET_NUM_HOKEN_STATUS(PHALGO_STRUCT(), 1, to, 24, 1);
+                    HokenDefined.HC07.InsertKo2(PHALGO_STRUCT(), ref oya, ref to, 0x3e0, 0xc5, 0, 0);
+                    HokenDefined.HC07.FI_SET_NUM_HOKEN(PHALGO_STRUCT(), 1, to, 0x47, str);
+                    HokenDefined.HC07.FI_SET_NUM_HOKEN_STATUS(PHALGO_STRUCT(), 1, to, 24, 1);
                     hoken[to].status.make_de_tukurareta = 0;
                     hoken[to].status.query_make = 1;
                     hoken[to].status.tensuu_ga_keisansareta = 1;
@@ -767,7 +767,7 @@ namespace SBAddCmt {
             int HOKEN_LOC = this.HOKEN_LOC();
             int crec = LOC;
 
-            ((IMCINF07)HokenDefined.HC07).MI_KASAN_AND_SETLOC_STR(PHALGO_STRUCT, ref rec, 0x3e0, RET_HO_FLAG, HOKEN_LOC, (byte)ID3, (uint)NCODE, (int)TEN, ref crec, STR);
+            HokenDefined.HC07.MI_KASAN_AND_SETLOC_STR(PHALGO_STRUCT, ref rec, 0x3e0, RET_HO_FLAG, HOKEN_LOC, (byte)ID3, (uint)NCODE, (int)TEN, ref crec, STR);
             LOC = crec;
 
             this.SET_ALGO_REC(rec);
@@ -786,11 +786,11 @@ namespace SBAddCmt {
             Dictionary<int, int> logics = new Dictionary<int, int>();
             if (actionLogic != 0) {
                 Array locSearched = new int[5];
-                ((ISBLFunction)HokenDefined.SBLF).MI_SBL_SEARCH_BY_LC(PHALGO_STRUCT(), loc, actionLogic, 5, 0, 0, 0, 0, 0, 0, 0, 0, 0, ref locSearched);
+                HokenDefined.SBLF.MI_SBL_SEARCH_BY_LC(PHALGO_STRUCT(), loc, actionLogic, 5, 0, 0, 0, 0, 0, 0, 0, 0, 0, ref locSearched);
                 for (int i = 0; i < locSearched.Length; i++) {
                     int logic = GetGroupLogic((int)locSearched.GetValue(i), actionLogic);
                     if (logic != 0) {
-                        yakuzai += " - " + ((IMCINF07)HokenDefined.HC07).GetKU_NAME(PHALGO_STRUCT(), (int)locSearched.GetValue(i)) + "\r\n";
+                        yakuzai += " - " + HokenDefined.HC07.GetKU_NAME(PHALGO_STRUCT(), (int)locSearched.GetValue(i)) + "\r\n";
 
                         if (!logics.ContainsKey(logic)) {
                             logics.Add(logic, logic);
@@ -806,10 +806,10 @@ namespace SBAddCmt {
         }
 
         public bool ContainLogic(int logic, int loc) {
-            int logiccot = ((IMCINF07)HokenDefined.HC07).MI_GetLogicCt(PHALGO_STRUCT(), loc);
+            int logiccot = HokenDefined.HC07.MI_GetLogicCt(PHALGO_STRUCT(), loc);
             int[] lcList = new int[logiccot];
             for (int cot = 0; cot < logiccot; cot++) {
-                int lc = ((IMCINF07)HokenDefined.HC07).MI_GetLogicByLoc(PHALGO_STRUCT(), loc, cot);
+                int lc = HokenDefined.HC07.MI_GetLogicByLoc(PHALGO_STRUCT(), loc, cot);
                 lcList[cot] = lc;
                 if (logic == lc)
                     return true;
