@@ -101,11 +101,11 @@ namespace SBLogic
             {
                 // When HO_FLAG is false the first test is always true, so the item is billed
                 // without reading the 1912 result.
-                if ((HO_FLAG() ? ((ISBLFunction)HokenDefined.SBLF).MI_SBL_GET_RONRI_KEKKA(PHALGO_STRUCT(), result, 1912) : 0) == 0)
+                if ((HO_FLAG() ? HokenDefined.SBLF.MI_SBL_GET_RONRI_KEKKA(PHALGO_STRUCT(), result, 1912) : 0) == 0)
                 {
                     SBL_SANTEI(rec, rec, logic, hoken[rec].MASTER_TEN(), 1);
                 }
-                else if (((ISBLFunction)HokenDefined.SBLF).MI_SBL_GET_RONRI_KEKKA(PHALGO_STRUCT(), rec, logic) == 0)
+                else if (HokenDefined.SBLF.MI_SBL_GET_RONRI_KEKKA(PHALGO_STRUCT(), rec, logic) == 0)
                 {
                     SBL_SANTEI(rec, rec, logic, hoken[rec].MASTER_TEN(), 1);
                 }

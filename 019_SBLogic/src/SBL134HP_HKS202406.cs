@@ -127,7 +127,7 @@ namespace SBLogic
 
             HOKEN_ELSE_IF((HOKEN_EXIST(SBL_SEARCH_1_BY_LC(rec, 7002, 6)) && HOKEN_EXIST(SBL_SEARCH_1_BY_LC(rec, 6049, 6))
                          || HOKEN_EXIST(SBL_SEARCH_1_BY_LC(rec, 7003, 6)))
-                        && (((ISBLFunction)HokenDefined.SBLF).MI_SBL_HAS_HOKENSHURUI(PHALGO_STRUCT(), 4) || SEIHO_AGE70OVER(rec)) && !(hoken[rec].NYUIN_GETU() < 12));
+                        && (HokenDefined.SBLF.MI_SBL_HAS_HOKENSHURUI(PHALGO_STRUCT(), 4) || SEIHO_AGE70OVER(rec)) && !(hoken[rec].NYUIN_GETU() < 12));
             SET_NUM(ref TEN, 102);
             HOKEN_END_IF();
 
@@ -203,7 +203,7 @@ namespace SBLogic
             HOKEN_END_IF();
 
             HOKEN_ELSE_IF(HokenDefined.NAIHUKUMIN <= hoken[rec].OYA_ID3() && !(hoken[rec].OYA_ID3() > HokenDefined.GAIYOUMAX));
-            HOKEN_IF(((ISBLFunction)HokenDefined.SBLF).MI_SBL_IS_VALID(PHALGO_STRUCT(), rec));
+            HOKEN_IF(HokenDefined.SBLF.MI_SBL_IS_VALID(PHALGO_STRUCT(), rec));
             // When the record is invalid, it is searched with invalid records included, so that
             // the surcharge checks still find the code.
             SET_NUM(ref SIsuCode, SBL_SEARCH_1_BY_LC(rec, 1510, 5));
@@ -221,7 +221,7 @@ namespace SBLogic
                     && HOKEN_NOT_EXIST(SBL_SEARCH_1_BY_LC(rec, 4623, 5))
                     && HOKEN_NOT_EXIST(SBL_SEARCH_1_BY_LC(rec, 4624, 5)))
                    || (HOKEN_EXIST(SBL_SEARCH_1_BY_LC(rec, 5947, 5))
-                    || ((IGBINF01)HokenDefined.GB01).GB_G_DPCDataMode == 2
+                    || HokenDefined.GB01.GB_G_DPCDataMode == 2
                     || HOKEN_EXIST(SBL_SEARCH_1_BY_LC(rec, 14820, 6))))
                 && HOKEN_NOT_EXIST(LOCATE_LC_ID3NCODE_ARREY(HokenDefined.R_1RAIIN, new UInt32[] { 1812, 1813, 1814, 1892, 1924, 1927, 4064, 4081, 4089, 4097, 4712, 4716, 4722, 4724, 4729, 0 }, null, null))
                 && HOKEN_EXIST(SIsuCode))
@@ -493,7 +493,7 @@ namespace SBLogic
                 var dbgInfo = GetKouseishinDbgInfo(rec, 1510);
                 // Debug details are written only when disk output is on and a psychotropic part
                 // exists.
-                if (((IGBINF01)HokenDefined.GB01).GB_HOKENDISKOUT_SWITCH == 1 && dbgInfo != null && KouseishinTen != 0)
+                if (HokenDefined.GB01.GB_HOKENDISKOUT_SWITCH == 1 && dbgInfo != null && KouseishinTen != 0)
                 {
                     var dbgItem = dbgInfo.GetItem(rec);
                     dbgItem.kouseishinTenBefore = KouseishinTen;

@@ -167,7 +167,7 @@ namespace SBLogic
 			HOKEN_ELSE_IF((HOKEN_EXIST(SBL_SEARCH_1_BY_LC(rec, 7002, 6, 0, 0, 0, 0, 0, 0, 0, 0, 0))
 					&& HOKEN_EXIST(SBL_SEARCH_1_BY_LC(rec, 6049, 6, 0, 0, 0, 0, 0, 0, 0, 0, 0))
 					|| HOKEN_EXIST(SBL_SEARCH_1_BY_LC(rec, 7003, 6, 0, 0, 0, 0, 0, 0, 0, 0, 0)))
-					&& (((ISBLFunction)HokenDefined.SBLF).MI_SBL_HAS_HOKENSHURUI(PHALGO_STRUCT(), 4) || SEIHO_AGE70OVER(rec))
+					&& (HokenDefined.SBLF.MI_SBL_HAS_HOKENSHURUI(PHALGO_STRUCT(), 4) || SEIHO_AGE70OVER(rec))
 					&& !(hoken[rec].NYUIN_GETU() < 12));
 			SET_NUM(ref iMaxTen, 102);
 			HOKEN_END_IF();
@@ -247,7 +247,7 @@ namespace SBLogic
 
 			#region 内服・外用
 			HOKEN_ELSE_IF((HokenDefined.NAIHUKUMIN <= hoken[rec].OYA_ID3()) && (hoken[rec].OYA_ID3() <= HokenDefined.GAIYOUMAX));
-			HOKEN_IF(((ISBLFunction)HokenDefined.SBLF).MI_SBL_IS_VALID(PHALGO_STRUCT(), rec));
+			HOKEN_IF(HokenDefined.SBLF.MI_SBL_IS_VALID(PHALGO_STRUCT(), rec));
 			// When the record is invalid, the search also includes invalid records, so the 1510
 			// item can still be found.
 			SET_NUM(ref lcKasan, SBL_SEARCH_1_BY_LC(rec, 1510, 5, 0, 0, 0, 0, 0, 0, 0, 0, 0));
@@ -268,7 +268,7 @@ namespace SBLogic
 					&& (HOKEN_NOT_EXIST(SBL_SEARCH_1_BY_LC(rec, 4623, 5, 0, 0, 0, 0, 0, 0, 0, 0, 0)))
 					&& (HOKEN_NOT_EXIST(SBL_SEARCH_1_BY_LC(rec, 4624, 5, 0, 0, 0, 0, 0, 0, 0, 0, 0)))
 					|| (HOKEN_EXIST(SBL_SEARCH_1_BY_LC(rec, 5947, 5, 0, 0, 0, 0, 0, 0, 0, 0, 0))
-						|| (((IGBINF01)HokenDefined.GB01).GB_G_DPCDataMode == 2)
+						|| (HokenDefined.GB01.GB_G_DPCDataMode == 2)
 						|| HOKEN_EXIST(SBL_SEARCH_1_BY_LC(rec, 14820, 6, 0, 0, 0, 0, 0, 0, 0, 0, 0))))
 				{
 					if (HOKEN_NOT_EXIST(LOCATE_LC_ID3NCODE_ARREY(HokenDefined.R_1RAIIN, new uint[] { 1812, 1813, 1814, 1892, 1924, 1927, 4064, 4081,
@@ -572,7 +572,7 @@ namespace SBLogic
 				SBLBaseHP_HKS201804.KouseishinDbgInfo2018 dbgInfo = GetKouseishinDbgInfo(rec, 1510);
 				// Debug detail is filled only when output is switched on and a psychotropic part
 				// exists. otherTenBefore stays 0 unless that part changed.
-				if (((IGBINF01)HokenDefined.GB01).GB_HOKENDISKOUT_SWITCH == 1 && dbgInfo != null && kouTen != 0)
+				if (HokenDefined.GB01.GB_HOKENDISKOUT_SWITCH == 1 && dbgInfo != null && kouTen != 0)
 				{
 					HokenDefined.KouseishinTenItem dbgItem = dbgInfo.GetItem(rec);
 					dbgItem.kouseishinTenBefore = kouTen;

@@ -72,7 +72,7 @@ namespace SBLogic
             uint lc_tougai = 0;
             int r_shohou;
 
-            SET_NUM(ref r_tensu, (HO_FLAG() ? ((ISBLFunction)HokenDefined.SBLF).MI_SBL_GET_RONRI_KEKKA(PHALGO_STRUCT(), this.rec, this.logic) : 0));
+            SET_NUM(ref r_tensu, (HO_FLAG() ? HokenDefined.SBLF.MI_SBL_GET_RONRI_KEKKA(PHALGO_STRUCT(), this.rec, this.logic) : 0));
 
             bool hoken_kanri_flg = (HokenDefined.GS.SBL_CYOUZAIKIHON_KANRI_HOKEN_CHECK == 1 && CheckHokenChigai(this.rec) != 0);
 
@@ -185,7 +185,7 @@ namespace SBLogic
             // Santei requires three things. The first is an unevaluated result, an invalid record,
             // or a 4112 record. The second is that any existing prescription add-on belongs to the
             // same doctor or has an id_sum of 0 or less. The third is that no 5907 record exists.
-            HOKEN_IF(((r_tensu & HokenDefined.HO_HYOUKA) == 0 || !((ISBLFunction)HokenDefined.SBLF).MI_SBL_IS_VALID(PHALGO_STRUCT(), this.rec) || HOKEN_EXIST(r)) && (!HOKEN_EXIST(r2) || hoken[this.rec].doctor == hoken[r2].doctor || hoken[r2].id_sum <= 0) && HOKEN_NOT_EXIST(r_kekkou_rikou));
+            HOKEN_IF(((r_tensu & HokenDefined.HO_HYOUKA) == 0 || !HokenDefined.SBLF.MI_SBL_IS_VALID(PHALGO_STRUCT(), this.rec) || HOKEN_EXIST(r)) && (!HOKEN_EXIST(r2) || hoken[this.rec].doctor == hoken[r2].doctor || hoken[r2].id_sum <= 0) && HOKEN_NOT_EXIST(r_kekkou_rikou));
             KASAN_CK_AND_SETLOC((int)(HokenDefined.R_1RAIIN | HokenDefined.R_SAME_DOCTOR | HokenDefined.R_SAME_SHINRYOUKA), 1,
                                             HokenDefined.CM_KASAN, HokenDefined.CM_SHOHOU, (long)r_if, ref r2);
 

@@ -82,7 +82,7 @@ namespace SBLogic
 			if (HokenDefined.Hoken7Mode)
 			{
 				//回答を記憶
-				SET_NUM(ref counter, HO_FLAG() ? ((ISBLFunction)HokenDefined.SBLF).MI_SBL_GET_RONRI_KEKKA(PHALGO_STRUCT(), rec, logic) : 0);
+				SET_NUM(ref counter, HO_FLAG() ? HokenDefined.SBLF.MI_SBL_GET_RONRI_KEKKA(PHALGO_STRUCT(), rec, logic) : 0);
 
 				//仮設定
 				Keisan_Wari = 1;

@@ -79,7 +79,7 @@ namespace SBLogic
                 if (HokenDefined.Hoken7Mode)
                 {
                     //６超過時
-                    HOKEN_IF(hoken[rec].HOKEN_GAI() == 0 && (HO_FLAG() ? ((ISBLFunction)HokenDefined.SBLF).MI_SBL_GET_RONRI_KEKKA(PHALGO_STRUCT(), rec, logic) : 0) == 0 && GET_NUM_hoken_mode(0) == 1);
+                    HOKEN_IF(hoken[rec].HOKEN_GAI() == 0 && (HO_FLAG() ? HokenDefined.SBLF.MI_SBL_GET_RONRI_KEKKA(PHALGO_STRUCT(), rec, logic) : 0) == 0 && GET_NUM_hoken_mode(0) == 1);
                     // These service logic codes get a specific message about the time requirement;
                     // all others use the shared text.
                     HOKEN_IF(pair.ActionLC == 18820 || pair.ActionLC == 18264 || pair.ActionLC == 18271 || pair.ActionLC == 18288);

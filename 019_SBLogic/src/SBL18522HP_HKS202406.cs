@@ -52,7 +52,7 @@ namespace SBLogic
             int recLast = pr + 1;
             // The next record exists and is a numeric date entry; without one the surcharge is
             // charged unconditionally.
-            if (recLast < ((ISBLFunction)HokenDefined.SBLF).MI_SBL_GET_RANGE(PHALGO_STRUCT())
+            if (recLast < HokenDefined.SBLF.MI_SBL_GET_RANGE(PHALGO_STRUCT())
                     && SHOCHI_ID3 ( recLast ) == HokenDefined.ID_SUUJI_SHUSHOKU)
             {
                 if (CHECK_KIKANNAI(HokenDefined.R_1WEEK, recLast) != 0)

@@ -96,7 +96,7 @@ namespace SBLogic
             Byte hogaiID = hoken[h_rec].id_hogai;
             // On paper codes 107 and 108 the line's id_hogai is cleared while the total is built
             // and put back afterwards, so MAKE_TOTAL sees the cleared value.
-            Boolean OutPtTesqRyou_KASAN = ((IGBINF01)HokenDefined.GB01).GB_PAPER_CODE == 107 || ((IGBINF01)HokenDefined.GB01).GB_PAPER_CODE == 108;
+            Boolean OutPtTesqRyou_KASAN = HokenDefined.GB01.GB_PAPER_CODE == 107 || HokenDefined.GB01.GB_PAPER_CODE == 108;
             if (OutPtTesqRyou_KASAN)
             {
                 hoken[h_rec].id_hogai = 0;
@@ -168,7 +168,7 @@ namespace SBLogic
             // call falls back to CHANGE_JIHI on the same record.
             try
             {
-                IMCINF04 _IMCINF04 = (IMCINF04)HokenDefined.HC04;
+                IMCINF04 _IMCINF04 = HokenDefined.HC04;
                 _IMCINF04.MI_CHANGE_JIHI2(PHALGO_STRUCT(), h_rec, RET_HO_FLAG(), TotalSenteiRyouyouRec);
             }
             catch
@@ -180,11 +180,11 @@ namespace SBLogic
             ADD_LOGIC_TO_HOKEN_STRUCT(TotalSenteiRyouyouRec, 16464);
             // Paper codes 107 and 108 clear id_hogai on the total, codes 0 and 101 leave it as
             // set, and every other code sets it to 1.
-            if (((IGBINF01)HokenDefined.GB01).GB_PAPER_CODE == 107 || ((IGBINF01)HokenDefined.GB01).GB_PAPER_CODE == 108)
+            if (HokenDefined.GB01.GB_PAPER_CODE == 107 || HokenDefined.GB01.GB_PAPER_CODE == 108)
             {
                 hoken[TotalSenteiRyouyouRec].id_hogai = 0;
             }
-            else if (((IGBINF01)HokenDefined.GB01).GB_PAPER_CODE != 0 && ((IGBINF01)HokenDefined.GB01).GB_PAPER_CODE != 101)
+            else if (HokenDefined.GB01.GB_PAPER_CODE != 0 && HokenDefined.GB01.GB_PAPER_CODE != 101)
             {
                 hoken[TotalSenteiRyouyouRec].id_hogai = 1;
             }

@@ -51,7 +51,7 @@ namespace SBLogic
 		{
 			int HokenRec = REC();
 
-			for (int i = 0; i < ((ISBLFunction)HokenDefined.SBLF).MI_SBL_GET_RANGE(PHALGO_STRUCT()); i++)
+			for (int i = 0; i < HokenDefined.SBLF.MI_SBL_GET_RANGE(PHALGO_STRUCT()); i++)
 			{
 				//通常の保険の場合のみ
 				if(hoken[i].id_hogai == 0 && hoken[i].seq>0 && (CK_HOKEN_REC_STATUS(i) & HokenDefined.HO_MUKOU) == 0)

@@ -96,13 +96,13 @@ namespace SBLogic
 				}
 				if (errList.Count > 0)
 				{
-					string currentKE = ((IMCINF07)HokenDefined.HC07).GetKU_NAME(PHALGO_STRUCT(),rec); //現在算定している区分
+					string currentKE = HokenDefined.HC07.GetKU_NAME(PHALGO_STRUCT(),rec); //現在算定している区分
 					// The doubled braces print as literal {2}{0} in the message staff must type.
 					string msg = string.Format("本日算定した {0} により、過去に算定した項目が無効になりました。以下の項目に子コメント{{2}}{{0}}を入力して0点で強制算定し、会計処理をやり直してください。", currentKE);
 					for (int i = 0; i < errList.Count; ++i)
 					{
 						int n = (int)errList[i];
-						string KE = ((IMCINF07)HokenDefined.HC07).GetKU_NAME(PHALGO_STRUCT(),n); //本日以外で算定した区分
+						string KE = HokenDefined.HC07.GetKU_NAME(PHALGO_STRUCT(),n); //本日以外で算定した区分
 						// year is stored as an offset from 1900, so 124 prints as 2024.
 						msg += string.Format("\n{0}年{1}月{2}日 {3}", hoken[n].year + 1900, hoken[n].month, hoken[n].day, KE);
 					}

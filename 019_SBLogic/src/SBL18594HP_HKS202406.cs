@@ -116,7 +116,7 @@ namespace SBLogic
                 //外来感染向上加算
                 if (IsSanteiKanou(0))
                 {
-                    ((ISBLFunction)HokenDefined.SBLF).MI_SBL_INSERT_NOREDO(PHALGO_STRUCT(), ref rec, childLogic, ref santeiRec, OYA_ID3(rec), OYA_NCODE(rec), shochiId, exCnodes[0], 0);
+                    HokenDefined.SBLF.MI_SBL_INSERT_NOREDO(PHALGO_STRUCT(), ref rec, childLogic, ref santeiRec, OYA_ID3(rec), OYA_NCODE(rec), shochiId, exCnodes[0], 0);
                     ADD_LOGIC_TO_HOKEN_STRUCT(santeiRec, 6495);
                 }
 
@@ -125,7 +125,7 @@ namespace SBLogic
                 {
                     santeiRec++;
 
-                    ((ISBLFunction)HokenDefined.SBLF).MI_SBL_INSERT_NOREDO(PHALGO_STRUCT(), ref rec, childLogic, ref santeiRec, OYA_ID3(rec), OYA_NCODE(rec), shochiId, exCnodes[1], 0);
+                    HokenDefined.SBLF.MI_SBL_INSERT_NOREDO(PHALGO_STRUCT(), ref rec, childLogic, ref santeiRec, OYA_ID3(rec), OYA_NCODE(rec), shochiId, exCnodes[1], 0);
                     ADD_LOGIC_TO_HOKEN_STRUCT(santeiRec, 6496);
 
                     //７単位の端数になった場合
@@ -140,7 +140,7 @@ namespace SBLogic
                 {
                     santeiRec++;
 
-                    ((ISBLFunction)HokenDefined.SBLF).MI_SBL_INSERT_NOREDO(PHALGO_STRUCT(), ref rec, childLogic, ref santeiRec, OYA_ID3(rec), OYA_NCODE(rec), shochiId, exCnodes[2],  0);
+                    HokenDefined.SBLF.MI_SBL_INSERT_NOREDO(PHALGO_STRUCT(), ref rec, childLogic, ref santeiRec, OYA_ID3(rec), OYA_NCODE(rec), shochiId, exCnodes[2],  0);
                     ADD_LOGIC_TO_HOKEN_STRUCT(santeiRec, 6497);
 
                     //７単位の端数になった場合
@@ -163,7 +163,7 @@ namespace SBLogic
                     {
                         santeiRec = rec + 1;
 
-                        ((ISBLFunction)HokenDefined.SBLF).MI_SBL_INSERT_NOREDO(PHALGO_STRUCT(), ref rec, childLogic, ref santeiRec, OYA_ID3(rec), OYA_NCODE(rec), shochiId, exCnodes[4], 0);
+                        HokenDefined.SBLF.MI_SBL_INSERT_NOREDO(PHALGO_STRUCT(), ref rec, childLogic, ref santeiRec, OYA_ID3(rec), OYA_NCODE(rec), shochiId, exCnodes[4], 0);
 
                         //7単位の端数になった場合
                         if (HOKEN_EXIST(SBL_SEARCH_1_BY_LC(santeiRec, 5783, 8, 0, 0, 0, 0, 0, 0, 0, 0, 0)))
@@ -184,7 +184,7 @@ namespace SBLogic
                     {
                         santeiRec = rec + 1;
 
-                        ((ISBLFunction)HokenDefined.SBLF).MI_SBL_INSERT_NOREDO(PHALGO_STRUCT(), ref rec, childLogic, ref santeiRec, OYA_ID3(rec), OYA_NCODE(rec), shochiId, exCnodes[3], 0);
+                        HokenDefined.SBLF.MI_SBL_INSERT_NOREDO(PHALGO_STRUCT(), ref rec, childLogic, ref santeiRec, OYA_ID3(rec), OYA_NCODE(rec), shochiId, exCnodes[3], 0);
 
                         //7単位の端数になった場合
                         if (HOKEN_EXIST(SBL_SEARCH_1_BY_LC(santeiRec, 5783, 8, 0, 0, 0, 0, 0, 0, 0, 0, 0)))
@@ -227,7 +227,7 @@ namespace SBLogic
 
                         if (shochiId == 1 || CHECK_USER(KUName) != 0)
                         {
-                            ((ISBLFunction)HokenDefined.SBLF).MI_SBL_INSERT_NOREDO(PHALGO_STRUCT(), ref rec, childLogic, ref santeiRec, OYA_ID3(rec), OYA_NCODE(rec), shochiId, nCode, 0);
+                            HokenDefined.SBLF.MI_SBL_INSERT_NOREDO(PHALGO_STRUCT(), ref rec, childLogic, ref santeiRec, OYA_ID3(rec), OYA_NCODE(rec), shochiId, nCode, 0);
                             ADD_LOGIC_TO_HOKEN_STRUCT(santeiRec, 6507);
 
                             //7単位の端数になった場合

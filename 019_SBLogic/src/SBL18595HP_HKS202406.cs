@@ -358,7 +358,7 @@ namespace SBLogic
                         hokenRec = SBL_SEARCH_1_BY_CODE(rec, idStr, ncode, 0, 2, -2, 80, 0, 96, 0, 0, 0, 0, 0);
                         if (HOKEN_EXIST(hokenRec))
                         {
-                            long workdate = ((IMCINF01)HC01).MI_GET_KEISAN_DATE(PHALGO_STRUCT(), hokenRec);
+                            long workdate = HC01.MI_GET_KEISAN_DATE(PHALGO_STRUCT(), hokenRec);
                             if (workdate < 20240601) continue;
                             return false;
                         }
@@ -367,7 +367,7 @@ namespace SBLogic
                     hokenRec = SBL_SEARCH_1_BY_CODE(rec, idStr, ncode, 0, 2, 0, 80, 0, 96, 0, 0, 0, 0, 0);
                     if (HOKEN_EXIST(hokenRec))
                     {
-                        long workdate = ((IMCINF01)HC01).MI_GET_KEISAN_DATE(PHALGO_STRUCT(), hokenRec);
+                        long workdate = HC01.MI_GET_KEISAN_DATE(PHALGO_STRUCT(), hokenRec);
                         if (workdate >= 20240601) return false;
                     }
                 }
@@ -384,7 +384,7 @@ namespace SBLogic
                         hokenRec = SBL_SEARCH_1_BY_CODE(rec, idStr, ncode, 0, 2, 0, 80, 0, 96, 0, 0, 0, 0, 0);
                         if (HOKEN_EXIST(hokenRec))
                         {
-                            long workdate = ((IMCINF01)HC01).MI_GET_KEISAN_DATE(PHALGO_STRUCT(), hokenRec);
+                            long workdate = HC01.MI_GET_KEISAN_DATE(PHALGO_STRUCT(), hokenRec);
                             if (workdate >= 20240601) return false;
                         }
                     }

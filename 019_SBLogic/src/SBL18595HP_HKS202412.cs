@@ -333,7 +333,7 @@ namespace SBLogic
                         hokenRec = SBL_SEARCH_1_BY_CODE(rec, idStr, ncode, 0, 2, -2, 80, 0, 96, 0, 0, 0, 0, 0);
                         if (HOKEN_EXIST(hokenRec))
                         {
-                            long workdate = ((IMCINF01)HC01).MI_GET_KEISAN_DATE(PHALGO_STRUCT(), hokenRec);
+                            long workdate = HC01.MI_GET_KEISAN_DATE(PHALGO_STRUCT(), hokenRec);
                             // With YYYYMMDD dates, for example 20240531 < 20240601, so that item
                             // is ignored and the next NCODE is tried.
                             if (workdate < 20240601) continue;
@@ -344,7 +344,7 @@ namespace SBLogic
                     hokenRec = SBL_SEARCH_1_BY_CODE(rec, idStr, ncode, 0, 2, 0, 80, 0, 96, 0, 0, 0, 0, 0);
                     if (HOKEN_EXIST(hokenRec))
                     {
-                        long workdate = ((IMCINF01)HC01).MI_GET_KEISAN_DATE(PHALGO_STRUCT(), hokenRec);
+                        long workdate = HC01.MI_GET_KEISAN_DATE(PHALGO_STRUCT(), hokenRec);
                         if (workdate >= 20240601) return false;
                     }
                 }
@@ -363,7 +363,7 @@ namespace SBLogic
                         hokenRec = SBL_SEARCH_1_BY_CODE(rec, idStr, ncode, 0, 2, 0, 80, 0, 96, 0, 0, 0, 0, 0);
                         if (HOKEN_EXIST(hokenRec))
                         {
-                            long workdate = ((IMCINF01)HC01).MI_GET_KEISAN_DATE(PHALGO_STRUCT(), hokenRec);
+                            long workdate = HC01.MI_GET_KEISAN_DATE(PHALGO_STRUCT(), hokenRec);
                             if (workdate >= 20240601) return false;
                         }
                     }

@@ -79,16 +79,16 @@ namespace SBLogic
             SET_NUM(ref strbuf, "新生児加算");
             // Code 366 is used only when a name for it exists. Otherwise the surcharge is added
             // under CM_SHOCHI_SHOU with the code set separately.
-            if(HO_FLAG() && !String.IsNullOrEmpty(((IMCINF07)HokenDefined.HC07).GetKUName((short)HokenDefined.CM_KASAN, 366)))
+            if(HO_FLAG() && !String.IsNullOrEmpty(HokenDefined.HC07.GetKUName((short)HokenDefined.CM_KASAN, 366)))
             {
-                KASAN_AND_SETLOC_STR(HokenDefined.CM_KASAN, 366, ((IMCINF03)HokenDefined.HC03).FI_cm_sum_shoteitenwrate(PHALGO_STRUCT(), rec, 1, num_kasan), ref shinseiji_rec, strbuf);
+                KASAN_AND_SETLOC_STR(HokenDefined.CM_KASAN, 366, HokenDefined.HC03.FI_cm_sum_shoteitenwrate(PHALGO_STRUCT(), rec, 1, num_kasan), ref shinseiji_rec, strbuf);
                 //ポストマスタ未検索で入力コードの場合、コード停止加算で算定ってできないのでこんな感じ
                 rec = REC();
                 SET_PRITY(new uint[]{logic, 0}, 2, shinseiji_rec);
             }
             else
             {
-                KASAN_AND_SETLOC_STR(HokenDefined.CM_KASAN, HokenDefined.CM_SHOCHI_SHOU, ((IMCINF03)HokenDefined.HC03).FI_cm_sum_shoteitenwrate(PHALGO_STRUCT(), rec, 1, num_kasan), ref shinseiji_rec, strbuf);
+                KASAN_AND_SETLOC_STR(HokenDefined.CM_KASAN, HokenDefined.CM_SHOCHI_SHOU, HokenDefined.HC03.FI_cm_sum_shoteitenwrate(PHALGO_STRUCT(), rec, 1, num_kasan), ref shinseiji_rec, strbuf);
                 //ポストマスタ未検索で入力コードの場合、コード停止加算で算定ってできないのでこんな感じ
                 if(HO_FLAG()) { rec = REC(); }
                 this.SETDENCD_LOC(shinseiji_rec, 1);
@@ -101,7 +101,7 @@ namespace SBLogic
                 // 100 at rate 1, the infant figure is computed with 0.7 in its place.
                 SET_NUM(ref num_kasan, 0.7);
                 SET_NUM(ref strbuf, "乳幼児加算");
-                SET_NUM(ref nissu, ((IMCINF03)HokenDefined.HC03).FI_cm_sum_shoteitenwrate(PHALGO_STRUCT(), rec, 1, num_kasan));
+                SET_NUM(ref nissu, HokenDefined.HC03.FI_cm_sum_shoteitenwrate(PHALGO_STRUCT(), rec, 1, num_kasan));
             
                 HOKEN_IF(HOKEN_EXIST(shinseiji_kasan_rec) && HOKEN_EXIST(sekkai_total_rec_2));
                     if (HO_FLAG())

@@ -59,7 +59,7 @@ namespace SBLogic
 
 
             // プログラム始
-            if (((IGBINF01)HokenDefined.GB01).GB_G_DPCDataMode == 2)
+            if (HokenDefined.GB01.GB_G_DPCDataMode == 2)
             {
                 KountwnLogic = 992;
             }

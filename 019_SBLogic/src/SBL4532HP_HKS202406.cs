@@ -81,7 +81,7 @@ namespace SBLogic
 
             // In DPC data mode, an existing psychiatric care ward record means this fee is billed
             // there, so nothing is calculated here.
-            if (((IGBINF01)GB01).GB_G_DPCDataMode == 2)
+            if (GB01.GB_G_DPCDataMode == 2)
             {
                 ret_id = SBL_SEARCH_1_BY_LC(rec, 4081, 5, 0, 0, 0, 0, R_MUKOU_MUSHI_REC); // 診療行為コード 803020012：精神療養病棟
                 if (HOKEN_EXIST(ret_id)) 

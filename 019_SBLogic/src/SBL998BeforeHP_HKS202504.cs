@@ -157,7 +157,7 @@ namespace SBLogic
 
                 // The range is read again on each pass, so the loop bound follows any change in
                 // the record count.
-                for (int index = 0; index < ((ISBLFunction)HokenDefined.SBLF).MI_SBL_GET_RANGE(PHALGO_STRUCT()); ++index)
+                for (int index = 0; index < HokenDefined.SBLF.MI_SBL_GET_RANGE(PHALGO_STRUCT()); ++index)
                 {
                     bool deleteReseComment = false;
                     int oyaRec = OYA_REC(index);
@@ -198,7 +198,7 @@ namespace SBLogic
                         // keeps the comment. This overrides both deletion conditions above.
                         if (hoken[index].id_1 >= HokenDefined.NAIHUKU && hoken[index].id_1 <= 13)
                         {
-                            var kukcode = ((IMCINF07)HokenDefined.HC07).GetKuKcode((short)hoken[index].SHOCHI_ID3(), hoken[index].SHOCHI_NCODE(),
+                            var kukcode = HokenDefined.HC07.GetKuKcode((short)hoken[index].SHOCHI_ID3(), hoken[index].SHOCHI_NCODE(),
                                 (int)hoken[index].SHOCHI_SEQ());
 
                             foreach (var yjcode in YJList)
@@ -243,7 +243,7 @@ namespace SBLogic
 
             if (kaishibiToSenteiComment)
             {
-                for (int i = 0; i < ((ISBLFunction)HokenDefined.SBLF).MI_SBL_GET_RANGE(PHALGO_STRUCT()); ++i)
+                for (int i = 0; i < HokenDefined.SBLF.MI_SBL_GET_RANGE(PHALGO_STRUCT()); ++i)
                 {
                     int index_sc, index_ku;
                     if (hoken[i].id_hogai != 1
@@ -268,7 +268,7 @@ namespace SBLogic
             // id3 194 comment.
             if (!HokenDefined.Hoken7Mode)
             {
-                for (int i = 0; i < ((ISBLFunction)HokenDefined.SBLF).MI_SBL_GET_RANGE(PHALGO_STRUCT()); ++i)
+                for (int i = 0; i < HokenDefined.SBLF.MI_SBL_GET_RANGE(PHALGO_STRUCT()); ++i)
                 {
                     if (HOKEN_EXIST(SBL_SEARCH_1_BY_LC(i, 19151u,
                         8, 0, 0, 0, 0, HokenDefined.R_MUKOU_MUSHI_REC, 0, 0, 0, 0)))
@@ -345,7 +345,7 @@ namespace SBLogic
                                                                 // again, the next pass visits the inserted row.
                                                                 int index = i + 1;
 
-                                                                ((ISBLFunction)HokenDefined.SBLF).MI_SBL_INSERT_NOREDO(PHALGO_STRUCT(), ref Orec, 992u,
+                                                                HokenDefined.SBLF.MI_SBL_INSERT_NOREDO(PHALGO_STRUCT(), ref Orec, 992u,
                                                                     ref index, SHOCHI_ID3(Orec), SHOCHI_NCODE(Orec), 194, 0, 0);
 
                                                                 hoken[index].status.make_de_tukurareta = 0; // 自動生成データでない
@@ -354,7 +354,7 @@ namespace SBLogic
                                                                 // The unit is set to the time-of-day unit before
                                                                 // SetDate writes the restored start date.
                                                                 hoken[index].id_10_seikyu = (byte)HokenDefined.TANNI_JIKOKU;
-                                                                ((IMCINF07)HokenDefined.HC07).SetDate(PHALGO_STRUCT(), index, startDate.Year, startDate.Month, startDate.Day, 1);
+                                                                HokenDefined.HC07.SetDate(PHALGO_STRUCT(), index, startDate.Year, startDate.Month, startDate.Day, 1);
                                                             }
                                                         }
                                                     }
@@ -379,7 +379,7 @@ namespace SBLogic
         /// </summary>
         private void Corona628728()
         {
-            for (int i = 0; i < ((ISBLFunction)HokenDefined.SBLF).MI_SBL_GET_RANGE(PHALGO_STRUCT()); ++i)
+            for (int i = 0; i < HokenDefined.SBLF.MI_SBL_GET_RANGE(PHALGO_STRUCT()); ++i)
             {
                 if (GET_HOBETU(i) == 628)
                 {
@@ -388,7 +388,7 @@ namespace SBLogic
                 else if (GET_HOBETU(i) == 728)
                 {
                     var comehNo = hoken[i].comeh_no;
-                    for (int h = 0; h < ((ISBLFunction)HokenDefined.SBLF).MI_SBL_GET_RANGE(PHALGO_STRUCT()); ++h)
+                    for (int h = 0; h < HokenDefined.SBLF.MI_SBL_GET_RANGE(PHALGO_STRUCT()); ++h)
                     {
                         if (hoken[h].comeh_no == comehNo
                             && SHOCHI_ID3(h) != 120
@@ -408,7 +408,7 @@ namespace SBLogic
         /// </summary>
         private void BaseupKasan()
         {
-            for (int i = 0; i < ((ISBLFunction)HokenDefined.SBLF).MI_SBL_GET_RANGE(PHALGO_STRUCT()); ++i)
+            for (int i = 0; i < HokenDefined.SBLF.MI_SBL_GET_RANGE(PHALGO_STRUCT()); ++i)
             {
                 if (HOKEN_EXIST(SBL_SEARCH_1_BY_LC(i,
                     16458u, 8, 0, 0, 0, 0, HokenDefined.R_MUKOU_MUSHI_REC, 0, 0, 0, 0)))
@@ -451,7 +451,7 @@ namespace SBLogic
             Array arr = new uint[10];
             for (int i = 0; i < person.ho_ct; ++i)
             {
-                ((IMCINF07)HokenDefined.HC07).FI_GET_NUM_PERSON_HONAME_HOLOGIC(PHALGO_STRUCT(), i, ref arr);
+                HokenDefined.HC07.FI_GET_NUM_PERSON_HONAME_HOLOGIC(PHALGO_STRUCT(), i, ref arr);
 
                 for (int loop = 0; loop < 10; ++loop)
                 {
@@ -471,7 +471,7 @@ namespace SBLogic
             Array arr = new uint[10];
             for (int i = 0; i < person.ho_ct; ++i)
             {
-                ((IMCINF07)HokenDefined.HC07).FI_GET_NUM_PERSON_HONAME_HOLOGIC(PHALGO_STRUCT(), i, ref arr);
+                HokenDefined.HC07.FI_GET_NUM_PERSON_HONAME_HOLOGIC(PHALGO_STRUCT(), i, ref arr);
 
                 for (int loop = 0; loop < 10; ++loop)
                 {
@@ -503,7 +503,7 @@ namespace SBLogic
                 return;
             }
 
-            for (int i = 0; i < ((ISBLFunction)HokenDefined.SBLF).MI_SBL_GET_RANGE(PHALGO_STRUCT()); i++)
+            for (int i = 0; i < HokenDefined.SBLF.MI_SBL_GET_RANGE(PHALGO_STRUCT()); i++)
             {
                 int id3 = 0;
                 int ncode = 0;
@@ -514,7 +514,7 @@ namespace SBLogic
                     // Logic 992 is set before ReplaceItem2 so the replaced item carries the
                     // marker. ReplaceItem2 takes i by ref and may move it.
                     ADD_LOGIC_TO_HOKEN_STRUCT(i, 992);
-                    ((IMCINF07)HokenDefined.HC07).ReplaceItem2(PHALGO_STRUCT(), ref i, 992,
+                    HokenDefined.HC07.ReplaceItem2(PHALGO_STRUCT(), ref i, 992,
                         RET_HO_FLAG(), id3, ncode, 0);
                 }
             }
@@ -526,7 +526,7 @@ namespace SBLogic
         /// </summary>
         public void ReplaceIryoDX()
         {
-            for (int i = 0; i < ((ISBLFunction)HokenDefined.SBLF).MI_SBL_GET_RANGE(PHALGO_STRUCT()); i++)
+            for (int i = 0; i < HokenDefined.SBLF.MI_SBL_GET_RANGE(PHALGO_STRUCT()); i++)
             {
                 if (hoken[i].id_hogai == 0)
                 {
@@ -594,7 +594,7 @@ namespace SBLogic
                             if (replace)
                             {
                                 ADD_LOGIC_TO_HOKEN_STRUCT(i, 992);
-                                ((IMCINF07)HokenDefined.HC07).ReplaceItem2(PHALGO_STRUCT(), ref i,
+                                HokenDefined.HC07.ReplaceItem2(PHALGO_STRUCT(), ref i,
                                     992,
                                     RET_HO_FLAG(), toID3, toNcode, 0);
                             }
@@ -610,7 +610,7 @@ namespace SBLogic
         /// </summary>
         public void ReplaceIryoDXIgakukanri()
         {
-            for (int i = 0; i < ((ISBLFunction)HokenDefined.SBLF).MI_SBL_GET_RANGE(PHALGO_STRUCT()); i++)
+            for (int i = 0; i < HokenDefined.SBLF.MI_SBL_GET_RANGE(PHALGO_STRUCT()); i++)
             {
                 if (hoken[i].id_hogai == 0)
                 {
@@ -674,7 +674,7 @@ namespace SBLogic
                             if (replace)
                             {
                                 ADD_LOGIC_TO_HOKEN_STRUCT(i, 992);
-                                ((IMCINF07)HokenDefined.HC07).ReplaceItem2(PHALGO_STRUCT(), ref i,
+                                HokenDefined.HC07.ReplaceItem2(PHALGO_STRUCT(), ref i,
                                     992,
                                     RET_HO_FLAG(), toID3, toNcode, 0);
                             }
@@ -690,7 +690,7 @@ namespace SBLogic
         /// </summary>
         public void ReplaceIryoDXZaitaku()
         {
-            for (int i = 0; i < ((ISBLFunction)HokenDefined.SBLF).MI_SBL_GET_RANGE(PHALGO_STRUCT()); i++)
+            for (int i = 0; i < HokenDefined.SBLF.MI_SBL_GET_RANGE(PHALGO_STRUCT()); i++)
             {
                 if (hoken[i].id_hogai == 0)
                 {
@@ -738,7 +738,7 @@ namespace SBLogic
                             if (replace)
                             {
                                 ADD_LOGIC_TO_HOKEN_STRUCT(i, 992);
-                                ((IMCINF07)HokenDefined.HC07).ReplaceItem2(PHALGO_STRUCT(), ref i,
+                                HokenDefined.HC07.ReplaceItem2(PHALGO_STRUCT(), ref i,
                                     992,
                                     RET_HO_FLAG(), toID3, toNcode, 0);
                             }
@@ -788,7 +788,7 @@ namespace SBLogic
                             if (replace)
                             {
                                 ADD_LOGIC_TO_HOKEN_STRUCT(i, 992);
-                                ((IMCINF07)HokenDefined.HC07).ReplaceItem2(PHALGO_STRUCT(), ref i,
+                                HokenDefined.HC07.ReplaceItem2(PHALGO_STRUCT(), ref i,
                                     992,
                                     RET_HO_FLAG(), toID3, toNcode, 0);
                             }

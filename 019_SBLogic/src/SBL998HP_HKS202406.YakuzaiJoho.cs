@@ -118,11 +118,11 @@ namespace SBLogic
                      HOKEN_NOT_EXIST(ShounikaGairai_loc));
             // The caller's sick_flag is ORed into the disease mask, which widens the match beyond
             // SICK_HIFUKA_1 alone.
-            HOKEN_IF(((ISBLFunction)HokenDefined.SBLF).MI_SBL_HAS_DISEASE(PHALGO_STRUCT(), hoken[rec].HOK_COMEH_NO(), HokenDefined.SICK_HIFUKA_1 | sick_flag));
+            HOKEN_IF(HokenDefined.SBLF.MI_SBL_HAS_DISEASE(PHALGO_STRUCT(), hoken[rec].HOK_COMEH_NO(), HokenDefined.SICK_HIFUKA_1 | sick_flag));
             QUERYMAKE2(HokenDefined.R_1RAIIN, HokenDefined.HIHUKATOKU, 0, HokenDefined.halgo15_tmpstr11, GETTEN_CODE(HokenDefined.HIHUKATOKU, 0, 0, HokenDefined.TEN_HIFUKA_TOKUTEI1()));
             HOKEN_END_IF();
 
-            HOKEN_IF(((ISBLFunction)HokenDefined.SBLF).MI_SBL_HAS_DISEASE(PHALGO_STRUCT(), hoken[rec].HOK_COMEH_NO(), HokenDefined.SICK_HIFUKA_2 | sick_flag));
+            HOKEN_IF(HokenDefined.SBLF.MI_SBL_HAS_DISEASE(PHALGO_STRUCT(), hoken[rec].HOK_COMEH_NO(), HokenDefined.SICK_HIFUKA_2 | sick_flag));
             // cnt1 counts all SICK_HIFUKA_2 diseases, and cnt2 counts those that also match 8011.
             int cnt1 = COUNT_SICK_KIND(HokenDefined.SICK_HIFUKA_2, 0, 0, (int)hoken[rec].HOK_COMEH_NO());
             int cnt2 = COUNT_SICK_KIND(HokenDefined.SICK_HIFUKA_2, 8011, 0, (int)hoken[rec].HOK_COMEH_NO());
@@ -262,7 +262,7 @@ namespace SBLogic
                 HOKEN_IF(dlgcknum == HokenDefined.IDYES);
                 // A yes answer only sets the flag through GB01 here. The insertion itself happens
                 // in the ELSE branch further down.
-                if (HO_FLAG()) ((IGBINF01)HokenDefined.GB01).MI_set_GB_G_YakujoRoujinKenkou(1);
+                if (HO_FLAG()) HokenDefined.GB01.MI_set_GB_G_YakujoRoujinKenkou(1);
                 HOKEN_END_IF();
 
                 // A retry answer means the switch button was pressed. It inserts tmparray1[1]
@@ -274,7 +274,7 @@ namespace SBLogic
                     // The scan covers only the entries right after the anchor that share its
                     // comeh_no and id_4. It stops at the first entry that differs, so a matching
                     // entry further away is not seen.
-                    for (int i = last4_off + 1; i < ((ISBLFunction)HokenDefined.SBLF).MI_SBL_GET_RANGE(PHALGO_STRUCT()); i++)
+                    for (int i = last4_off + 1; i < HokenDefined.SBLF.MI_SBL_GET_RANGE(PHALGO_STRUCT()); i++)
                     {
                         if (hoken[i].comeh_no != hoken[last4_off].comeh_no ||
                             hoken[i].id_4 != hoken[last4_off].id_4)
@@ -295,7 +295,7 @@ namespace SBLogic
                     if (last3_off == -1 && hoken[last4_off].id_hogai == 0)
                     {
                         int dmy = 0;
-                        last3_off = ((IMCINF01)HokenDefined.HC01).MI_cm_search_abs(PHALGO_STRUCT(), last4_off, ((ISBLFunction)HokenDefined.SBLF).MI_SBL_GET_RANGE(PHALGO_STRUCT()),
+                        last3_off = HokenDefined.HC01.MI_cm_search_abs(PHALGO_STRUCT(), last4_off, HokenDefined.SBLF.MI_SBL_GET_RANGE(PHALGO_STRUCT()),
                                                                 ref dmy,
                                                                 HokenDefined.SHIDOU_SONOTA,
                                                                 tmparray1[1],
@@ -307,7 +307,7 @@ namespace SBLogic
                         // InsertOya takes last4_off and last3_off by ref, so both may change.
                         if (dmy == 0)
                         {
-                            ((IMCINF07)HokenDefined.HC07).InsertOya(PHALGO_STRUCT(), ref last4_off, ref last3_off, logic, HokenDefined.SHIDOU_SONOTA, tmparray1[1], 0);
+                            HokenDefined.HC07.InsertOya(PHALGO_STRUCT(), ref last4_off, ref last3_off, logic, HokenDefined.SHIDOU_SONOTA, tmparray1[1], 0);
                         }
                     }
                 }
@@ -317,7 +317,7 @@ namespace SBLogic
                 if (HO_FLAG())
                 {
                     last3_off = -1;
-                    for (int i = last4_off + 1; i < ((ISBLFunction)HokenDefined.SBLF).MI_SBL_GET_RANGE(PHALGO_STRUCT()); i++)
+                    for (int i = last4_off + 1; i < HokenDefined.SBLF.MI_SBL_GET_RANGE(PHALGO_STRUCT()); i++)
                     {
                         if (hoken[i].comeh_no != hoken[last4_off].comeh_no ||
                             hoken[i].id_4 != hoken[last4_off].id_4)
@@ -338,7 +338,7 @@ namespace SBLogic
                     if (last3_off == -1 && hoken[last4_off].id_hogai == 0)
                     {
                         int dmy = 0;
-                        last3_off = ((IMCINF01)HokenDefined.HC01).MI_cm_search_abs(PHALGO_STRUCT(), last4_off, ((ISBLFunction)HokenDefined.SBLF).MI_SBL_GET_RANGE(PHALGO_STRUCT()),
+                        last3_off = HokenDefined.HC01.MI_cm_search_abs(PHALGO_STRUCT(), last4_off, HokenDefined.SBLF.MI_SBL_GET_RANGE(PHALGO_STRUCT()),
                                                                 ref dmy,
                                                                 HokenDefined.SHIDOU_SONOTA,
                                                                 tmparray1[0],
@@ -348,7 +348,7 @@ namespace SBLogic
                                                                 hoken[last4_off].id_ko);
                         if (dmy == 0)
                         {
-                            ((IMCINF07)HokenDefined.HC07).InsertOya(PHALGO_STRUCT(), ref last4_off, ref last3_off, logic, HokenDefined.SHIDOU_SONOTA, tmparray1[0], 0);
+                            HokenDefined.HC07.InsertOya(PHALGO_STRUCT(), ref last4_off, ref last3_off, logic, HokenDefined.SHIDOU_SONOTA, tmparray1[0], 0);
                         }
                     }
                 }
@@ -376,7 +376,7 @@ namespace SBLogic
                 if (HO_FLAG())
                 {
                     last3_off = -1;
-                    for (int i = last4_off + 1; i < ((ISBLFunction)HokenDefined.SBLF).MI_SBL_GET_RANGE(PHALGO_STRUCT()); i++)
+                    for (int i = last4_off + 1; i < HokenDefined.SBLF.MI_SBL_GET_RANGE(PHALGO_STRUCT()); i++)
                     {
                         if (hoken[i].comeh_no != hoken[last4_off].comeh_no ||
                             hoken[i].id_4 != hoken[last4_off].id_4)
@@ -395,7 +395,7 @@ namespace SBLogic
                     if (last3_off == -1 && hoken[last4_off].id_hogai == 0)
                     {
                         int dmy = 0;
-                        last3_off = ((IMCINF01)HokenDefined.HC01).MI_cm_search_abs(PHALGO_STRUCT(), last4_off, ((ISBLFunction)HokenDefined.SBLF).MI_SBL_GET_RANGE(PHALGO_STRUCT()),
+                        last3_off = HokenDefined.HC01.MI_cm_search_abs(PHALGO_STRUCT(), last4_off, HokenDefined.SBLF.MI_SBL_GET_RANGE(PHALGO_STRUCT()),
                                                                 ref dmy,
                                                                 HokenDefined.SHIDOU_SONOTA,
                                                                 1071,
@@ -407,7 +407,7 @@ namespace SBLogic
                         // the same anchor the search used.
                         if (dmy == 0)
                         {
-                            ((IMCINF07)HokenDefined.HC07).InsertOya(PHALGO_STRUCT(), ref last4_off, ref last3_off, logic, HokenDefined.SHIDOU_SONOTA, 1071, 0);
+                            HokenDefined.HC07.InsertOya(PHALGO_STRUCT(), ref last4_off, ref last3_off, logic, HokenDefined.SHIDOU_SONOTA, 1071, 0);
                         }
                     }
                 }

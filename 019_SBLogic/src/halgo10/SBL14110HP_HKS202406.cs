@@ -108,7 +108,7 @@ namespace SBLogic.halgo10
                     // set to HO_MUKOU.
                     HOKEN_IF(hoken[rec].IS_NYUIN() && HOKEN_EXIST(kusetrec) && jyu_mon_flag);
                     // 有効フラグ
-                    HOKEN_IF(!((((ISBLFunction)HokenDefined.SBLF).MI_SBL_GET_RONRI_KEKKA(PHALGO_STRUCT(), MURLC, logic) & HokenDefined.HO_YUMU_MA) == HokenDefined.HO_MUKOU));
+                    HOKEN_IF(!((HokenDefined.SBLF.MI_SBL_GET_RONRI_KEKKA(PHALGO_STRUCT(), MURLC, logic) & HokenDefined.HO_YUMU_MA) == HokenDefined.HO_MUKOU));
                     {
                         SBL_SANTEI(kusetrec, MURLC, 5451, MASTER_TEN(kusetrec), 1);
                         // コード保持
@@ -133,7 +133,7 @@ namespace SBLogic.halgo10
                     shushoku_rec = SBL_SEARCH_1_BY_CODE(MURLC, HokenDefined.ID_SUUJI_SHUSHOKU, 0, -1, 6, 0, 0, 0, 0, HokenDefined.R_MUKOU_MUSHI_REC, 0, 0, 0, 0);
                     HOKEN_IF(HOKEN_EXIST(kusetrec) &&
                              HOKEN_EXIST(shushoku_rec) && CHECK_KIKANNAI_GETKIKAN(HokenDefined.R_30DAYS, shushoku_rec, ref huyukikan) == 1);
-                    HOKEN_IF(!((((ISBLFunction)HokenDefined.SBLF).MI_SBL_GET_RONRI_KEKKA(PHALGO_STRUCT(), MURLC, logic) & HokenDefined.HO_YUMU_MA) == HokenDefined.HO_MUKOU));
+                    HOKEN_IF(!((HokenDefined.SBLF.MI_SBL_GET_RONRI_KEKKA(PHALGO_STRUCT(), MURLC, logic) & HokenDefined.HO_YUMU_MA) == HokenDefined.HO_MUKOU));
                     {
                         SBL_SANTEI(kusetrec, MURLC, 14950, MASTER_TEN(kusetrec), 1);
                     }
@@ -157,7 +157,7 @@ namespace SBLogic.halgo10
                     shushoku_rec = SBL_SEARCH_1_BY_CODE(MURLC, HokenDefined.ID_SUUJI_SHUSHOKU, 0, -1, 6, 0, 0, 0, 0, HokenDefined.R_MUKOU_MUSHI_REC, 0, 0, 0, 0);
                     HOKEN_IF(hoken[rec].IS_NYUIN() && HOKEN_EXIST(kusetrec) &&
                              HOKEN_EXIST(shushoku_rec) && CHECK_KIKANNAI_GETKIKAN(HokenDefined.R_30DAYS, shushoku_rec, ref huyukikan) == 1);
-                    HOKEN_IF(!((((ISBLFunction)HokenDefined.SBLF).MI_SBL_GET_RONRI_KEKKA(PHALGO_STRUCT(), MURLC, logic) & HokenDefined.HO_YUMU_MA) == HokenDefined.HO_MUKOU));
+                    HOKEN_IF(!((HokenDefined.SBLF.MI_SBL_GET_RONRI_KEKKA(PHALGO_STRUCT(), MURLC, logic) & HokenDefined.HO_YUMU_MA) == HokenDefined.HO_MUKOU));
                     {
                         SBL_SANTEI(kusetrec, MURLC, 14950, MASTER_TEN(kusetrec), 1);
                     }
@@ -178,7 +178,7 @@ namespace SBLogic.halgo10
                     shushoku_rec = SBL_SEARCH_1_BY_CODE(MURLC, HokenDefined.ID_SUUJI_SHUSHOKU, 0, -1, 6, 0, 0, 0, 0, HokenDefined.R_MUKOU_MUSHI_REC, 0, 0, 0, 0);
                     HOKEN_IF(hoken[rec].IS_NYUIN() && HOKEN_EXIST(kusetrec) &&
                              HOKEN_EXIST(shushoku_rec) && CHECK_KIKANNAI_GETKIKAN(HokenDefined.R_2WEEK, shushoku_rec, ref huyukikan) == 1);
-                    HOKEN_IF(!((((ISBLFunction)HokenDefined.SBLF).MI_SBL_GET_RONRI_KEKKA(PHALGO_STRUCT(), MURLC, logic) & HokenDefined.HO_YUMU_MA) == HokenDefined.HO_MUKOU));
+                    HOKEN_IF(!((HokenDefined.SBLF.MI_SBL_GET_RONRI_KEKKA(PHALGO_STRUCT(), MURLC, logic) & HokenDefined.HO_YUMU_MA) == HokenDefined.HO_MUKOU));
                     {
                         SBL_SANTEI(kusetrec, MURLC, 16401, MASTER_TEN(kusetrec), 1);
                     }
@@ -197,7 +197,7 @@ namespace SBLogic.halgo10
                     shushoku_rec = SBL_SEARCH_1_BY_CODE(MURLC, HokenDefined.ID_SUUJI_SHUSHOKU, 0, -1, 6, 0, 0, 0, 0, HokenDefined.R_MUKOU_MUSHI_REC, 0, 0, 0, 0);
                     HOKEN_IF(hoken[rec].IS_NYUIN() && HOKEN_EXIST(kusetrec) &&
                              HOKEN_EXIST(shushoku_rec) && CHECK_KIKANNAI_GETKIKAN(HokenDefined.R_2WEEK, shushoku_rec, ref huyukikan) == 1);
-                    HOKEN_IF(!((((ISBLFunction)HokenDefined.SBLF).MI_SBL_GET_RONRI_KEKKA(PHALGO_STRUCT(), MURLC, logic) & HokenDefined.HO_YUMU_MA) == HokenDefined.HO_MUKOU));
+                    HOKEN_IF(!((HokenDefined.SBLF.MI_SBL_GET_RONRI_KEKKA(PHALGO_STRUCT(), MURLC, logic) & HokenDefined.HO_YUMU_MA) == HokenDefined.HO_MUKOU));
                     {
                         SBL_SANTEI(kusetrec, MURLC, 16630, MASTER_TEN(kusetrec), 1);
                     }
@@ -250,7 +250,7 @@ namespace SBLogic.halgo10
                     kusetrec = SBL_SEARCH_1_BY_LC(MURLC, 5451, 6, 0, 0, 0, 0, 0, 0, 0, 0, 0);
                     HOKEN_IF(hoken[rec].IS_NYUIN() && HOKEN_EXIST(kusetrec) && jyu_mon_flag);
                     // 有効フラグ
-                    HOKEN_IF(!((((ISBLFunction)HokenDefined.SBLF).MI_SBL_GET_RONRI_KEKKA(PHALGO_STRUCT(), MURLC, logic) & HokenDefined.HO_YUMU_MA) == HokenDefined.HO_MUKOU));
+                    HOKEN_IF(!((HokenDefined.SBLF.MI_SBL_GET_RONRI_KEKKA(PHALGO_STRUCT(), MURLC, logic) & HokenDefined.HO_YUMU_MA) == HokenDefined.HO_MUKOU));
                     {
                         SBL_SANTEI(kusetrec, MURLC, 5451, MASTER_TEN(kusetrec), 1);
                         // コード保持
@@ -271,7 +271,7 @@ namespace SBLogic.halgo10
                     shushoku_rec = SBL_SEARCH_1_BY_CODE(MURLC, HokenDefined.ID_SUUJI_SHUSHOKU, 0, -1, 6, 0, 0, 0, 0, HokenDefined.R_MUKOU_MUSHI_REC, 0, 0, 0, 0);
                     HOKEN_IF(HOKEN_EXIST(kusetrec) &&
                              HOKEN_EXIST(shushoku_rec) && CHECK_KIKANNAI_GETKIKAN(HokenDefined.R_30DAYS, shushoku_rec, ref huyukikan) == 1);
-                    HOKEN_IF(!((((ISBLFunction)HokenDefined.SBLF).MI_SBL_GET_RONRI_KEKKA(PHALGO_STRUCT(), MURLC, logic) & HokenDefined.HO_YUMU_MA) == HokenDefined.HO_MUKOU));
+                    HOKEN_IF(!((HokenDefined.SBLF.MI_SBL_GET_RONRI_KEKKA(PHALGO_STRUCT(), MURLC, logic) & HokenDefined.HO_YUMU_MA) == HokenDefined.HO_MUKOU));
                     {
                         SBL_SANTEI(kusetrec, MURLC, 14950, MASTER_TEN(kusetrec), 1);
                     }
@@ -294,7 +294,7 @@ namespace SBLogic.halgo10
                     // date lies between H2604_START_DATE and KEISAN_END_DATE.
                     HOKEN_IF((hoken[rec].IS_NYUIN() || CHECK_KEISAN_HANNI(GET_KEISAN_DATE(), HokenDefined.H2604_START_DATE, HokenDefined.KEISAN_END_DATE)) && HOKEN_EXIST(kusetrec) &&
                              HOKEN_EXIST(shushoku_rec) && CHECK_KIKANNAI_GETKIKAN(HokenDefined.R_30DAYS, shushoku_rec, ref huyukikan) == 1);
-                    HOKEN_IF(!((((ISBLFunction)HokenDefined.SBLF).MI_SBL_GET_RONRI_KEKKA(PHALGO_STRUCT(), MURLC, logic) & HokenDefined.HO_YUMU_MA) == HokenDefined.HO_MUKOU));
+                    HOKEN_IF(!((HokenDefined.SBLF.MI_SBL_GET_RONRI_KEKKA(PHALGO_STRUCT(), MURLC, logic) & HokenDefined.HO_YUMU_MA) == HokenDefined.HO_MUKOU));
                     {
                         SBL_SANTEI(kusetrec, MURLC, 14950, MASTER_TEN(kusetrec), 1);
                     }
@@ -314,7 +314,7 @@ namespace SBLogic.halgo10
                     // Unlike the other branch, 16401 here has no inpatient condition.
                     HOKEN_IF(HOKEN_EXIST(kusetrec) &&
                              HOKEN_EXIST(shushoku_rec) && CHECK_KIKANNAI_GETKIKAN(HokenDefined.R_2WEEK, shushoku_rec, ref huyukikan) == 1);
-                    HOKEN_IF(!((((ISBLFunction)HokenDefined.SBLF).MI_SBL_GET_RONRI_KEKKA(PHALGO_STRUCT(), MURLC, logic) & HokenDefined.HO_YUMU_MA) == HokenDefined.HO_MUKOU));
+                    HOKEN_IF(!((HokenDefined.SBLF.MI_SBL_GET_RONRI_KEKKA(PHALGO_STRUCT(), MURLC, logic) & HokenDefined.HO_YUMU_MA) == HokenDefined.HO_MUKOU));
                     {
                         SBL_SANTEI(kusetrec, MURLC, 16401, MASTER_TEN(kusetrec), 1);
                     }
@@ -333,7 +333,7 @@ namespace SBLogic.halgo10
                     shushoku_rec = SBL_SEARCH_1_BY_CODE(MURLC, HokenDefined.ID_SUUJI_SHUSHOKU, 0, -1, 6, 0, 0, 0, 0, HokenDefined.R_MUKOU_MUSHI_REC, 0, 0, 0, 0);
                     HOKEN_IF(hoken[rec].IS_NYUIN() && HOKEN_EXIST(kusetrec) &&
                              HOKEN_EXIST(shushoku_rec) && CHECK_KIKANNAI_GETKIKAN(HokenDefined.R_2WEEK, shushoku_rec, ref huyukikan) == 1);
-                    HOKEN_IF(!((((ISBLFunction)HokenDefined.SBLF).MI_SBL_GET_RONRI_KEKKA(PHALGO_STRUCT(), MURLC, logic) & HokenDefined.HO_YUMU_MA) == HokenDefined.HO_MUKOU));
+                    HOKEN_IF(!((HokenDefined.SBLF.MI_SBL_GET_RONRI_KEKKA(PHALGO_STRUCT(), MURLC, logic) & HokenDefined.HO_YUMU_MA) == HokenDefined.HO_MUKOU));
                     {
                         SBL_SANTEI(kusetrec, MURLC, 16630, MASTER_TEN(kusetrec), 1);
                     }
