@@ -75,8 +75,8 @@ namespace SBLogic
 
             // Support-level cases (YOUSHIEN_1/2) shift add-on service codes by 340000, all other
             // care levels by 310000; the offset is added to each add-on's own code below.
-            HOKEN_IF(youkaigo_kubun == (int)SBLBase.HokenDefined.YOUSHIEN_1 ||
-                youkaigo_kubun == (int)SBLBase.HokenDefined.YOUSHIEN_2);
+            HOKEN_IF(youkaigo_kubun == SBLBase.HokenDefined.YOUSHIEN_1 ||
+                youkaigo_kubun == SBLBase.HokenDefined.YOUSHIEN_2);
             SET_NUM(ref hosei_dencd, 340000);
             HOKEN_ELSE();
             SET_NUM(ref hosei_dencd, 310000);
@@ -118,8 +118,8 @@ namespace SBLogic
             HOKEN_ELSE();
             SET_NUM(ref kasan_ten, MASTER_TEN_KAIGO(i));
             SBL_SANTEI(i, rec, 16438, kasan_ten, 1);
-            HOKEN_IF(youkaigo_kubun == (int)SBLBase.HokenDefined.YOUSHIEN_1 ||
-                youkaigo_kubun == (int)SBLBase.HokenDefined.YOUSHIEN_2);
+            HOKEN_IF(youkaigo_kubun == SBLBase.HokenDefined.YOUSHIEN_1 ||
+                youkaigo_kubun == SBLBase.HokenDefined.YOUSHIEN_2);
             SET_HOKEN_KU_DENCD(i, 348121);
             HOKEN_ELSE();
             SET_HOKEN_KU_DENCD(i, 318121);
@@ -132,8 +132,8 @@ namespace SBLogic
             HOKEN_IF(HOKEN_EXIST(i));
             SET_NUM(ref kasan_ten, MASTER_TEN_KAIGO(i));
             SBL_SANTEI(i, rec, 16439, kasan_ten, 1);
-            HOKEN_IF(youkaigo_kubun == (int)SBLBase.HokenDefined.YOUSHIEN_1 ||
-                youkaigo_kubun == (int)SBLBase.HokenDefined.YOUSHIEN_2);
+            HOKEN_IF(youkaigo_kubun == SBLBase.HokenDefined.YOUSHIEN_1 ||
+                youkaigo_kubun == SBLBase.HokenDefined.YOUSHIEN_2);
             SET_HOKEN_KU_DENCD(i, 348122);
             HOKEN_ELSE();
             SET_HOKEN_KU_DENCD(i, 318122);

@@ -90,7 +90,7 @@ namespace SBLogic
                 // COUNT_SUM_LC_YAKUZAI with the same arguments. Both fill tougai_days,
                 // t_tougai_day and kensabui, which are needed further down.
                 COUNT_SUM_LC_YAKUZAI2(HokenDefined.R_1RAIIN, new uint[] { 134, 0 }, new uint[] { 5806, 990, 0 },
-                                      32, out tougai_days, out t_tougai_day, (int)HokenDefined.SANZAI_KONGOU,
+                                      32, out tougai_days, out t_tougai_day, HokenDefined.SANZAI_KONGOU,
                                       new uint[] { 2, 4, 5, 0 },
                                       new uint[] { 5809, 0 },
                                       new uint[] { 5836, 5837, 0 },
@@ -99,7 +99,7 @@ namespace SBLogic
             catch
             {
                 COUNT_SUM_LC_YAKUZAI(HokenDefined.R_1RAIIN, new uint[] { 134, 0 }, new uint[] { 5806, 990, 0 },
-                                      32, out tougai_days, out t_tougai_day, (int)HokenDefined.SANZAI_KONGOU,
+                                      32, out tougai_days, out t_tougai_day, HokenDefined.SANZAI_KONGOU,
                                       new uint[] { 2, 4, 5, 0 },
                                       new uint[] { 5809, 0 },
                                       new uint[] { 5836, 5837, 0 },
@@ -175,11 +175,11 @@ namespace SBLogic
             HOKEN_END_IF();
 
             r2 = SBL_SEARCH_1_BY_CODE(this.rec, HokenDefined.CM_KASAN, HokenDefined.CM_SHOHOU, -1,
-                5, 0, 0, 0, 0, (int)HokenDefined.R_SAME_SHINRYOUKA, 0, 0, 0, 0);
+                5, 0, 0, 0, 0, HokenDefined.R_SAME_SHINRYOUKA, 0, 0, 0, 0);
             r = SBL_SEARCH_1_BY_LC(this.rec, 4112, 5,
-                0, 0, 0, 0, (int)HokenDefined.R_SAME_SHINRYOUKA | (int)HokenDefined.R_MUKOU_MUSHI_REC, 0, 0, 0, 0);
+                0, 0, 0, 0, HokenDefined.R_SAME_SHINRYOUKA | HokenDefined.R_MUKOU_MUSHI_REC, 0, 0, 0, 0);
             r_kekkou_rikou = SBL_SEARCH_1_BY_LC(this.rec, 5907, 6,
-                0, 0, 0, 0, (int)HokenDefined.R_MUKOU_MUSHI_REC, 0, 0, 102, 102);
+                0, 0, 0, 0, HokenDefined.R_MUKOU_MUSHI_REC, 0, 0, 102, 102);
 
             santei_flg = false;
             // Santei requires three things. The first is an unevaluated result, an invalid record,
@@ -248,7 +248,7 @@ namespace SBLogic
             HOKEN_IF(G_CHOUKIKASAN());
             HOKEN_IF(
                 HOKEN_NOT_EXIST(SBL_SEARCH_1_BY_LC(this.rec, lc_tougai, 2, 0, 80, 0, 96, 0, 0, 0, 0, 0)) &&
-                HOKEN_NOT_EXIST(SBL_SEARCH_1_BY_LC(this.rec, 1058, 2, 0, 80, 0, 96, (int)HokenDefined.R_SAME_HOKEN3, 0, 0, 0, 0)) &&
+                HOKEN_NOT_EXIST(SBL_SEARCH_1_BY_LC(this.rec, 1058, 2, 0, 80, 0, 96, HokenDefined.R_SAME_HOKEN3, 0, 0, 0, 0)) &&
                 HOKEN_NOT_EXIST(SBL_SEARCH_1_BY_LC(this.rec, 5883, 5, 0, 0, 0, 0, 0, 0, 0, 0, 0)) &&
                 HOKEN_NOT_EXIST(SBL_SEARCH_1_BY_LC(this.rec, 1814, 2, 0, 80, 0, 96, 0, 0, 0, 0, 0)) &&
                 HOKEN_NOT_EXIST(SBL_SEARCH_1_BY_LC(this.rec, 14793, 5, 0, 0, 0, 0, 0, 0, 0, 0, 0))
@@ -285,13 +285,13 @@ namespace SBLogic
             HOKEN_END_IF();
 
             r = SBL_SEARCH_1_BY_LC(this.rec, 4112, 5,
-                0, 0, 0, 0, (int)HokenDefined.R_SAME_SHINRYOUKA | (int)HokenDefined.R_MUKOU_MUSHI_REC, 0, 0, 0, 0);
+                0, 0, 0, 0, HokenDefined.R_SAME_SHINRYOUKA | HokenDefined.R_MUKOU_MUSHI_REC, 0, 0, 0, 0);
             r_tyoki = SBL_SEARCH_1_BY_LC(this.rec, 2600, 4,
-                0, 0, 0, 0, (int)HokenDefined.R_MUKOU_MUSHI_REC, 0, 0, 0, 0);
+                0, 0, 0, 0, HokenDefined.R_MUKOU_MUSHI_REC, 0, 0, 0, 0);
             r_tougai = SBL_SEARCH_1_BY_LC(this.rec, 1875, 5,
-                0, 0, 0, 0, (int)HokenDefined.R_SAME_SHINRYOUKA | (int)HokenDefined.R_MUKOU_MUSHI_REC, 0, 0, 0, 0);
+                0, 0, 0, 0, HokenDefined.R_SAME_SHINRYOUKA | HokenDefined.R_MUKOU_MUSHI_REC, 0, 0, 0, 0);
             r_high_cost = SBL_SEARCH_1_BY_LC(this.rec, 14793, 5,
-                0, 0, 0, 0, (int)HokenDefined.R_SAME_SHINRYOUKA | (int)HokenDefined.R_MUKOU_MUSHI_REC, 0, 0, 0, 0);
+                0, 0, 0, 0, HokenDefined.R_SAME_SHINRYOUKA | HokenDefined.R_MUKOU_MUSHI_REC, 0, 0, 0, 0);
             kaikeihi_keijyou = SBL_SEARCH_1_BY_LC(this.rec, 6414, 5, 0, 0, 0, 0, 0, 0, 0, 0, 0);
             gairai_kyukyu_flg = SBL_SEARCH_1_BY_LC(this.rec, 5900, 5, 0, 0, 0, 0, 0, 0, 0, 0, 0);
             r_kousin_kasan = SBL_SEARCH_1_BY_LC(this.rec, 6504, 5, 0, 0, 0, 0, 0, 0, 0, 0, 0);
@@ -363,9 +363,9 @@ namespace SBLogic
 
             HOKEN_IF(G_CHOUKIKASAN());
 
-            HOKEN_IF(HOKEN_NOT_EXIST(SBL_SEARCH_1_BY_LC(this.rec, 1948, 2, 0, 80, 0, 96, hoken_kanri_flg ? (int)HokenDefined.R_SAME_HOKEN3 : 0, 0, 0, 0, 0)) &&
+            HOKEN_IF(HOKEN_NOT_EXIST(SBL_SEARCH_1_BY_LC(this.rec, 1948, 2, 0, 80, 0, 96, hoken_kanri_flg ? HokenDefined.R_SAME_HOKEN3 : 0, 0, 0, 0, 0)) &&
                               HOKEN_NOT_EXIST(SBL_SEARCH_1_BY_LC(this.rec, 5883, 5, 0, 0, 0, 0, 0, 0, 0, 0, 0)) &&
-                              HOKEN_NOT_EXIST(SBL_SEARCH_1_BY_LC(this.rec, 1058, 2, 0, 80, 0, 96, (int)HokenDefined.R_SAME_HOKEN3, 0, 0, 0, 0)));
+                              HOKEN_NOT_EXIST(SBL_SEARCH_1_BY_LC(this.rec, 1058, 2, 0, 80, 0, 96, HokenDefined.R_SAME_HOKEN3, 0, 0, 0, 0)));
 
             HOKEN_IF(HOKEN_NOT_EXIST(SBL_SEARCH_1_BY_CODE_AND_LC(this.rec,
                                                     HokenDefined.CM_KASAN, HokenDefined.CM_CHOUKI,
@@ -397,7 +397,7 @@ namespace SBLogic
             // record, or when the date is on or after the H1604 start date.
             HOKEN_IF(KIJUN_CHOUKI() != 0 ||
                      (HokenDefined.BYOUIN_OR_SHINRYOU == HokenDefined.HALGO_BYOUIN &&
-                      HOKEN_NOT_EXIST(SBL_SEARCH_1_BY_LC(this.rec, 6001, 6, 0, 0, 0, 0, (int)HokenDefined.R_MUKOU_MUSHI_REC, 0, 0, 0, 0))) ||
+                      HOKEN_NOT_EXIST(SBL_SEARCH_1_BY_LC(this.rec, 6001, 6, 0, 0, 0, 0, HokenDefined.R_MUKOU_MUSHI_REC, 0, 0, 0, 0))) ||
                       CHECK_KEISAN_HANNI(GET_KEISAN_DATE(), HokenDefined.H1604_START_DATE, HokenDefined.KEISAN_END_DATE));
 
             r2 = SBL_SEARCH_1_BY_LC(this.rec, 5236, 6, 0, 0, 0, 0, 0, 0, 0, 0, 0);

@@ -79,7 +79,7 @@ namespace SBLogic
 
             // The search passes R_MUKOU_MUSHI_REC in one of its arguments.
             i = SBL_SEARCH_1_BY_LC(rec, 16450, 6, 0, 0, 0, 0,
-                (int)SBLBase.HokenDefined.R_MUKOU_MUSHI_REC, 0, 0, 0, 0);
+                SBLBase.HokenDefined.R_MUKOU_MUSHI_REC, 0, 0, 0, 0);
             if (HOKEN_EXIST(i))
             {
                 // When 16450 exists, the points drop by 5% rounded half up, e.g. 1000 becomes 950;

@@ -97,7 +97,7 @@ namespace SBLogic
             // SEQ3 is set to 21 only between the H2404 and H2604 start dates and only when 6327
             // exists.
             HOKEN_IF(CHECK_KEISAN_HANNI(GET_KEISAN_DATE(), (int)SBLBase.HokenDefined.H2404_START_DATE,
-                                               (int)SBLBase.HokenDefined.H2604_START_DATE));
+                                               SBLBase.HokenDefined.H2604_START_DATE));
                 HOKEN_IF(HOKEN_EXIST(i));
                     SET_HOKEN_SEQ3(rec, 21);
                 HOKEN_END_IF();

@@ -73,7 +73,7 @@ namespace SBLogic
             SET_ALGO_HOKEN_LOC(GET_HOKEN_REC(rec));
 
             // erflg here holds the outpatient management surcharge record, or a not-found value.
-            erflg = SBL_SEARCH_1_BY_LC(rec, 16845, 8, 0, 0, 0, 0, (int)HokenDefined.R_MUKOU_MUSHI_REC, 0, 0, 0, 0);
+            erflg = SBL_SEARCH_1_BY_LC(rec, 16845, 8, 0, 0, 0, 0, HokenDefined.R_MUKOU_MUSHI_REC, 0, 0, 0, 0);
 
             //「外来管理加算」が存在している場合
             HOKEN_IF(HOKEN_EXIST(erflg));
@@ -85,7 +85,7 @@ namespace SBLogic
                                           16319, 14087, 16387, 16388, 18973, 16845, 0
                              },
                              new uint[] { (uint)HokenDefined.SHIDOU, 0
-                             }, 2, 0, 80, 0, 96, (int)HokenDefined.R_GAIRAI_REC);
+                             }, 2, 0, 80, 0, 96, HokenDefined.R_GAIRAI_REC);
                 // The call above can move the current insurance position. Re-point rec before the
                 // monthly check that follows.
                 if (HOKEN_LOC() != GET_HOKEN_REC(rec))
@@ -108,7 +108,7 @@ namespace SBLogic
                                           (uint)HokenDefined.KENSA,
                                           (uint)HokenDefined.CHUSHA,
                                           0
-                             }, 2, 0, 80, 0, 96, (int)HokenDefined.R_GAIRAI_REC);
+                             }, 2, 0, 80, 0, 96, HokenDefined.R_GAIRAI_REC);
                 if (HOKEN_LOC() != GET_HOKEN_REC(rec))
                 {
                     SET_ALGO_REC(SRCH_HOKEN_LOC(rec));

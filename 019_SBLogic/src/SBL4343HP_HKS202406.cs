@@ -72,7 +72,7 @@ namespace SBLogic
             // when 5907 is absent and 6083 is present.
             HOKEN_IF(CHECK_KEISAN_HANNI(GET_KEISAN_DATE(), HokenDefined.H8_START_DATE, HokenDefined.KEISAN_END_DATE)
                   && HOKEN_NOT_EXIST(SBL_SEARCH_1_BY_LC(rec, 5907, 6, 0, 0, 0, 0, 0, 0, 0, 24, 24))
-                  && HOKEN_EXIST(SBL_SEARCH_1_BY_LC(rec, 6083, 6, 0, 0, 0, 0, (int)HokenDefined.R_MUKOU_MUSHI_REC, 0, 0, 0, 0))
+                  && HOKEN_EXIST(SBL_SEARCH_1_BY_LC(rec, 6083, 6, 0, 0, 0, 0, HokenDefined.R_MUKOU_MUSHI_REC, 0, 0, 0, 0))
                   && hoken[rec].IS_GAIRAI());
 
             // When the parent is not SHOHOUSENMIN, or the record was already evaluated or is
