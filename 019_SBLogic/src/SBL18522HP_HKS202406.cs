@@ -48,7 +48,7 @@ namespace SBLogic
         {
             int pr = REC();
 
-            uint coRe_LoGiC1 = GetChildLogic();
+            uint childLogic = GetChildLogic();
             int recLast = pr + 1;
             // The next record exists and is a numeric date entry; without one the surcharge is
             // charged unconditionally.
@@ -57,16 +57,16 @@ namespace SBLogic
             {
                 if (CHECK_KIKANNAI(HokenDefined.R_1WEEK, recLast) != 0)
                 {
-                    SBL_SANTEI_CK(pr, 4, -6, 0, 0, 0, 1, coRe_LoGiC1, MASTER_TEN(pr));
+                    SBL_SANTEI_CK(pr, 4, -6, 0, 0, 0, 1, childLogic, MASTER_TEN(pr));
                 }
                 else
                 {
-                    SBL_JYOUTAI_KETUSTEI(pr, coRe_LoGiC1, HokenDefined.HO_MUKOU);
+                    SBL_JYOUTAI_KETUSTEI(pr, childLogic, HokenDefined.HO_MUKOU);
                 }
             }
             else
             {
-                SBL_SANTEI_CK(pr, 4, -6, 0, 0, 0, 1, coRe_LoGiC1, MASTER_TEN(pr));
+                SBL_SANTEI_CK(pr, 4, -6, 0, 0, 0, 1, childLogic, MASTER_TEN(pr));
             }
         }
 
