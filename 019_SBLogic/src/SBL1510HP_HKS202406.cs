@@ -78,7 +78,7 @@ namespace SBLogic
             float iryou_bsf_ten = 0;
             int iryou_bsf_rec = 0;
             int jonyu = 0;
-            int verbose = 0;
+            int ronriKekka = 0;
             int bflg = 0;
             bool Daikin = false;
             bool bKouseishin = false;
@@ -93,7 +93,7 @@ namespace SBLogic
             '***   1510:特定疾患治療管理料　　　　　　　　　　　　　　　　　　　***
             '++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++
             */
-            SET_NUM(ref verbose, (HO_FLAG() ? HokenDefined.SBLF.MI_SBL_GET_RONRI_KEKKA(PHALGO_STRUCT(), rec, logic) : 0));
+            SET_NUM(ref ronriKekka, (HO_FLAG() ? HokenDefined.SBLF.MI_SBL_GET_RONRI_KEKKA(PHALGO_STRUCT(), rec, logic) : 0));
 
             // bflg is 1 only when the dispensing-basic check flag is on and CheckHokenChigai
             // reports a difference for this record. It then limits the logic 1948 search below to
@@ -176,7 +176,7 @@ namespace SBLogic
             // invalid, or the logic 4112 record exists. An existing add-on blocks it when it
             // belongs to a different doctor and has points; a same-doctor or zero-point add-on
             // does not block it.
-            HOKEN_IF((((uint)verbose & HokenDefined.HO_HYOUKA) == 0 || !HokenDefined.SBLF.MI_SBL_IS_VALID(PHALGO_STRUCT(), rec) || HOKEN_EXIST(find_rec_1)) && (!HOKEN_EXIST(find_rec1) || hoken[rec].doctor == hoken[find_rec1].doctor || !(hoken[find_rec1].id_sum > 0)));
+            HOKEN_IF((((uint)ronriKekka & HokenDefined.HO_HYOUKA) == 0 || !HokenDefined.SBLF.MI_SBL_IS_VALID(PHALGO_STRUCT(), rec) || HOKEN_EXIST(find_rec_1)) && (!HOKEN_EXIST(find_rec1) || hoken[rec].doctor == hoken[find_rec1].doctor || !(hoken[find_rec1].id_sum > 0)));
             KASAN_CK_AND_SETLOC(HokenDefined.R_1RAIIN | HokenDefined.R_SAME_DOCTOR | HokenDefined.R_SAME_SHINRYOUKA, 1, HokenDefined.CM_KASAN, HokenDefined.CM_SHOHOU, (long)(nMasterTen), ref find_rec1);
             // bBreakNG marks that the add-on was placed, so the receipt code below is set only on
             // the record KASAN_CK_AND_SETLOC returned.
