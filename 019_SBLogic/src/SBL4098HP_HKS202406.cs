@@ -60,18 +60,18 @@ namespace SBLogic
 			int tmpLOC;
 
 			// Age cap is 15, raised to 20 when item 19071 exists on or after the H2804 start date.
-			int Lock1 = 15;     //年齢上限15歳
+			int ageLimit = 15;     //年齢上限15歳
 
 			if (CHECK_KEISAN_HANNI(GET_KEISAN_DATE(), HokenDefined.H2804_START_DATE, HokenDefined.KEISAN_END_DATE))
 			{
 				//年齢上限20歳フラグチェック
 				h2804StartDateLoc = SBL_SEARCH_1_BY_LC(rec, 19071, 6, 0, 0, 0, 0, HokenDefined.R_MUKOU_MUSHI_REC);
 				HOKEN_IF(HOKEN_EXIST(h2804StartDateLoc));
-				SET_NUM(ref Lock1 , 20);    //年齢上限20歳
+				SET_NUM(ref ageLimit , 20);    //年齢上限20歳
 				HOKEN_END_IF();
 			}
 
-			HOKEN_IF(hoken[rec].NENREI() < Lock1); //上限年齢未満なら
+			HOKEN_IF(hoken[rec].NENREI() < ageLimit); //上限年齢未満なら
 
 			//入院時医学管理料　＋　入院時食事療養費　＋　入院時生活療養費　の項目から入院基本料を分離した
       //入院基本料（元）
