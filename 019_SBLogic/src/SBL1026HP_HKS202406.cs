@@ -53,17 +53,17 @@ namespace SBLogic
 
         protected override void CalcHP_Core()
         {
-            Int32 tb1i;
+            Int32 firstRec;
             Int32 loc;
 
             // The first matching record of this logic is compared with the current one, so only
             // the first occurrence is priced.
-            tb1i = SBL_SEARCH_1_BY_LC(rec, logic, 4, 0, 0, 0, 0, 0, 0, 0, 0, 0);
+            firstRec = SBL_SEARCH_1_BY_LC(rec, logic, 4, 0, 0, 0, 0, 0, 0, 0, 0, 0);
             loc = SBL_SEARCH_1_BY_LC(rec, 5907u, 6, 0, 0, 0, 0, 0, 0, 0, 75, 75);
 
             // A later duplicate with no code-75 record of logic 5907 is marked invalid and gets no
             // points.
-            if (tb1i != rec && HOKEN_NOT_EXIST(loc))
+            if (firstRec != rec && HOKEN_NOT_EXIST(loc))
             {
                 SBL_JYOUTAI_KETUSTEI(rec, logic, SBLBase.HokenDefined.HO_MUKOU);
             }
