@@ -122,8 +122,8 @@ namespace SBLogic
                 {
                     // With 4932, 4933 or 18112 present, this logic and 1912 get a priority set,
                     // ended by the trailing zero.
-                    uint[] soect_rep = { (uint)logic, 1912, 0 };
-                    SET_PRITY(soect_rep, 1, rec);
+                    uint[] lcs = { (uint)logic, 1912, 0 };
+                    SET_PRITY(lcs, 1, rec);
                 }
             }
         }
