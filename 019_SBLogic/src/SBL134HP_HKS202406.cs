@@ -678,12 +678,12 @@ namespace SBLogic
             HOKEN_IF(!((CK_HOKEN_REC_STATUS(rec) & HokenDefined.HO_MUKOU) == 0));
             if (HO_FLAG())
             {
-                Array Algo_Nekst_if_buf = new int[10];
-                uint[] NCode = { 134, 135, 137, 139, 140, 144, 145, 0 };
+                Array foundRecs = new int[10];
+                uint[] lcs = { 134, 135, 137, 139, 140, 144, 145, 0 };
 
-                for (int SbG = SBL_SEARCH_BY_LC_ARRAY(rec, NCode, 5, 0, 0, 0, 0, 0, 0, 0, 0, 0, ref Algo_Nekst_if_buf), SbI = 0; SbI < SbG; SbI++)
+                for (int foundCount = SBL_SEARCH_BY_LC_ARRAY(rec, lcs, 5, 0, 0, 0, 0, 0, 0, 0, 0, 0, ref foundRecs), SbI = 0; SbI < foundCount; SbI++)
                 {
-                    SIsuCode = Convert.ToInt32(Algo_Nekst_if_buf.GetValue(SbI));
+                    SIsuCode = Convert.ToInt32(foundRecs.GetValue(SbI));
                     // Only records after rec are re-run. Records that are already surcharges are
                     // skipped.
                     if (SIsuCode > rec
@@ -691,9 +691,9 @@ namespace SBLogic
                             && SHOCHI_ID3(SIsuCode) != HokenDefined.CM_KASAN)
                     {
                         // The length minus one skips the 0 terminator.
-                        for (int SbK = 0; SbK < NCode.GetLength(0) - 1; SbK++)
+                        for (int SbK = 0; SbK < lcs.GetLength(0) - 1; SbK++)
                         {
-                            uint SbJ = (uint)NCode.GetValue(SbK);
+                            uint SbJ = (uint)lcs.GetValue(SbK);
                             if (HOKEN_EXIST(SBL_SEARCH_1_BY_LC(SIsuCode, SbJ, 8)) && (GETRONRIKEKKA(SIsuCode, SbJ) & HokenDefined.HO_HYOUKA) != 0)
                             {
                                 RedirectLogicHP(PHALGO_STRUCT(), SIsuCode, (int)logic, (int)SbJ);

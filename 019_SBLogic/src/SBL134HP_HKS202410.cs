@@ -782,18 +782,18 @@ namespace SBLogic
 			HOKEN_IF((CK_HOKEN_REC_STATUS(rec) & HokenDefined.HO_MUKOU) != 0);
 			if (HO_FLAG())
 			{
-				System.Array kokuho = new Int32[10];
-				uint[] hokenarr = new uint[] { 134, 135, 137, 139, 140, 144, 145, 0 };
-				Int32 start2 = SBL_SEARCH_BY_LC_ARRAY(rec, hokenarr, 5, 0, 0, 0, 0, 0, 0, 0, 0, 0, ref kokuho);
-				for (Int32 i3 = 0; i3 < start2; i3++)
+				System.Array foundRecs = new Int32[10];
+				uint[] lcs = new uint[] { 134, 135, 137, 139, 140, 144, 145, 0 };
+				Int32 foundCount = SBL_SEARCH_BY_LC_ARRAY(rec, lcs, 5, 0, 0, 0, 0, 0, 0, 0, 0, 0, ref foundRecs);
+				for (Int32 i3 = 0; i3 < foundCount; i3++)
 				{
-					lcKasan = (Int32)kokuho.GetValue(i3);
+					lcKasan = (Int32)foundRecs.GetValue(i3);
 					if (lcKasan > rec && HokenDefined.CHUSHAMIN <= hoken[lcKasan].OYA_ID3() && hoken[lcKasan].OYA_ID3() <= HokenDefined.CHUSHAMAX && SHOCHI_ID3(lcKasan) != HokenDefined.CM_KASAN)
 					{
 						// The - 1 skips the terminating 0 of the list.
-						for (int a = 0; a < hokenarr.GetLength(0) - 1; a++)
+						for (int a = 0; a < lcs.GetLength(0) - 1; a++)
 						{
-							uint swTmpLogic2 = (uint)hokenarr.GetValue(a);
+							uint swTmpLogic2 = (uint)lcs.GetValue(a);
 							if (HOKEN_EXIST(SBL_SEARCH_1_BY_LC(lcKasan, swTmpLogic2, 8, 0, 0, 0, 0, 0, 0, 0, 0, 0))
 								&& (GETRONRIKEKKA(lcKasan, swTmpLogic2) & HokenDefined.HO_HYOUKA) != 0)
 							{
