@@ -63,9 +63,9 @@ namespace SBLogic
 
         protected override void CalcHP_Core()
         {
-            int refpn = REC() ;
+            int rec = REC() ;
             uint childLogic = GetChildLogic();
-            int suserlogic = -1;
+            int santeiRec = -1;
             // Nothing is inserted unless Hoken7Mode is on and hoken mode 0 is non-zero.
             if(!HokenDefined.Hoken7Mode)
                 return;
@@ -74,21 +74,21 @@ namespace SBLogic
             if(iMode == 0)
                 return;
 
-            if (hoken[refpn].id_hogai != 0)
+            if (hoken[rec].id_hogai != 0)
                 return;
 
-            int refpos = SBL_SEARCH_1_BY_LC(refpn, 4112, 4, 0, 0, 0, 0, 0, 0, 0, 0, 0);   
+            int refpos = SBL_SEARCH_1_BY_LC(rec, 4112, 4, 0, 0, 0, 0, 0, 0, 0, 0, 0);   
 
             // Skip records flagged invalid, and skip id3 1 or 2 when item 4112 is present.
-            if (((CK_HOKEN_REC_STATUS(refpn) & HokenDefined.HO_MUKOU) != 0 ) ||
+            if (((CK_HOKEN_REC_STATUS(rec) & HokenDefined.HO_MUKOU) != 0 ) ||
                 (HOKEN_EXIST(refpos) &&
-                 (SHOCHI_ID3(refpn) == 1 || SHOCHI_ID3(refpn) == 2))
+                 (SHOCHI_ID3(rec) == 1 || SHOCHI_ID3(rec) == 2))
                )
             {
                 return;
             }
 
-            int id3 = SHOCHI_ID3(refpn);
+            int id3 = SHOCHI_ID3(rec);
             int iID3 = id3;
             // id3 28 reuses the 35 row. The original value is kept in iID3 because it changes the
             // index chosen below.
@@ -101,8 +101,8 @@ namespace SBLogic
             int[] work;
             id3NcodeTbl.TryGetValue(id3, out work);
 
-            bool bExistNinsin = HOKEN_EXIST(SBL_SEARCH_1_BY_LC(refpn, 1000,6,0,0,0,0,0,0,0,0,0));  //加算１
-            bool bExistKansen = HOKEN_EXIST(SBL_SEARCH_1_BY_LC(refpn, 3025,6,0,0,0,0,0,0,0,0,0));  //加算３
+            bool bExistNinsin = HOKEN_EXIST(SBL_SEARCH_1_BY_LC(rec, 1000,6,0,0,0,0,0,0,0,0,0));  //加算１
+            bool bExistKansen = HOKEN_EXIST(SBL_SEARCH_1_BY_LC(rec, 3025,6,0,0,0,0,0,0,0,0,0));  //加算３
 
             // When item 1000 is present, bExistKansen is forced to false, so the two guards below
             // that test !bExistKansen no longer block.
@@ -111,55 +111,55 @@ namespace SBLogic
                 bExistKansen = false;
             }
             
-            if (SBL_JIDOU_GAIRAIKANSEN == 1 && id3NcodeTbl.ContainsKey(id3) && HOKEN_NOT_EXIST(SBL_SEARCH_1_BY_LC(refpn, 5924, 6, 0, 0, 0, 0, 0, 0, 0, 0, 0)))
+            if (SBL_JIDOU_GAIRAIKANSEN == 1 && id3NcodeTbl.ContainsKey(id3) && HOKEN_NOT_EXIST(SBL_SEARCH_1_BY_LC(rec, 5924, 6, 0, 0, 0, 0, 0, 0, 0, 0, 0)))
             {
-                // Inserted items take positions after refpn. Each later insert in this block moves
-                // suserlogic one position further on.
-                suserlogic = refpn + 1;
+                // Inserted items take positions after rec. Each later insert in this block moves
+                // santeiRec one position further on.
+                santeiRec = rec + 1;
 
                 // IsSanteiKanou(n) checks every table row, not just the current id3. If the
                 // column-n code already exists under any id3, no insert is made.
                 if (IsSanteiKanou(0))
                 {
-                    HokenDefined.SBLF.MI_SBL_INSERT_NOREDO(PHALGO_STRUCT(), ref refpn, childLogic, ref suserlogic, OYA_ID3(refpn), OYA_NCODE(refpn), id3, work[0], 0);
-                    ADD_LOGIC_TO_HOKEN_STRUCT(suserlogic, 6495);
+                    HokenDefined.SBLF.MI_SBL_INSERT_NOREDO(PHALGO_STRUCT(), ref rec, childLogic, ref santeiRec, OYA_ID3(rec), OYA_NCODE(rec), id3, work[0], 0);
+                    ADD_LOGIC_TO_HOKEN_STRUCT(santeiRec, 6495);
                 }
 
                 if (SBL_JIDOU_RENKEIKYOUKA == 1 && id3NcodeTbl.ContainsKey(id3) && IsSanteiKanou(1))
                 {
-                    suserlogic++;
-                    HokenDefined.SBLF.MI_SBL_INSERT_NOREDO(PHALGO_STRUCT(), ref refpn, childLogic, ref suserlogic, OYA_ID3(refpn), OYA_NCODE(refpn), id3, work[1], 0);
-                    ADD_LOGIC_TO_HOKEN_STRUCT(suserlogic, 6496);
-                    if (HOKEN_EXIST(SBL_SEARCH_1_BY_LC(suserlogic, 5999, 8, 0, 0, 0, 0, 0, 0, 0, 0, 0)))
+                    santeiRec++;
+                    HokenDefined.SBLF.MI_SBL_INSERT_NOREDO(PHALGO_STRUCT(), ref rec, childLogic, ref santeiRec, OYA_ID3(rec), OYA_NCODE(rec), id3, work[1], 0);
+                    ADD_LOGIC_TO_HOKEN_STRUCT(santeiRec, 6496);
+                    if (HOKEN_EXIST(SBL_SEARCH_1_BY_LC(santeiRec, 5999, 8, 0, 0, 0, 0, 0, 0, 0, 0, 0)))
                     {
-                        SBL_SANTEI(suserlogic,suserlogic,5999,MASTER_TEN(suserlogic),1);
+                        SBL_SANTEI(santeiRec,santeiRec,5999,MASTER_TEN(santeiRec),1);
                     }
                 }
 
                 if (SBL_JIDOU_SURVEYRANCE == 1 && id3NcodeTbl.ContainsKey(id3) && IsSanteiKanou(2))
                 {
-                    suserlogic++;
-                    HokenDefined.SBLF.MI_SBL_INSERT_NOREDO(PHALGO_STRUCT(), ref refpn, childLogic, ref suserlogic, OYA_ID3(refpn), OYA_NCODE(refpn), id3, work[2], 0);
-                    ADD_LOGIC_TO_HOKEN_STRUCT(suserlogic, 6497);
-                    if (HOKEN_EXIST(SBL_SEARCH_1_BY_LC(suserlogic, 5999, 8, 0, 0, 0, 0, 0, 0, 0, 0, 0)))
+                    santeiRec++;
+                    HokenDefined.SBLF.MI_SBL_INSERT_NOREDO(PHALGO_STRUCT(), ref rec, childLogic, ref santeiRec, OYA_ID3(rec), OYA_NCODE(rec), id3, work[2], 0);
+                    ADD_LOGIC_TO_HOKEN_STRUCT(santeiRec, 6497);
+                    if (HOKEN_EXIST(SBL_SEARCH_1_BY_LC(santeiRec, 5999, 8, 0, 0, 0, 0, 0, 0, 0, 0, 0)))
                     {
-                        SBL_SANTEI(suserlogic, suserlogic, 5999, MASTER_TEN(suserlogic), 1);
+                        SBL_SANTEI(santeiRec, santeiRec, 5999, MASTER_TEN(santeiRec), 1);
                     }
                 }
             }
 
             if (GS202406.SBL_JIDOU_KOUKIN == 1 && id3NcodeTbl.ContainsKey(id3) &&
                 !bExistKansen &&
-                HOKEN_EXIST(SBL_SEARCH_1_BY_LC(refpn, 6508, 6, 0, 0, 0, 0, R_MUKOU_MUSHI_REC, 0, 0, 0, 0)) &&
+                HOKEN_EXIST(SBL_SEARCH_1_BY_LC(rec, 6508, 6, 0, 0, 0, 0, R_MUKOU_MUSHI_REC, 0, 0, 0, 0)) &&
                 IsSanteiKanou(4) && work.GetLength(0) > 4 && work[4] != 0)
             {
-                // The blocks below each set suserlogic back to refpn + 1, so every one inserts
+                // The blocks below each set santeiRec back to rec + 1, so every one inserts
                 // next to the parent record rather than after earlier inserts.
-                suserlogic = refpn + 1;
-                HokenDefined.SBLF.MI_SBL_INSERT_NOREDO(PHALGO_STRUCT(), ref refpn, childLogic, ref suserlogic, OYA_ID3(refpn), OYA_NCODE(refpn), id3, work[4], 0);
-                if (HOKEN_EXIST(SBL_SEARCH_1_BY_LC(suserlogic, 5783, 8, 0, 0, 0, 0, 0, 0, 0, 0, 0)))
+                santeiRec = rec + 1;
+                HokenDefined.SBLF.MI_SBL_INSERT_NOREDO(PHALGO_STRUCT(), ref rec, childLogic, ref santeiRec, OYA_ID3(rec), OYA_NCODE(rec), id3, work[4], 0);
+                if (HOKEN_EXIST(SBL_SEARCH_1_BY_LC(santeiRec, 5783, 8, 0, 0, 0, 0, 0, 0, 0, 0, 0)))
                 {
-                    SBL_SANTEI(suserlogic, suserlogic, 5783, MASTER_TEN(suserlogic), 1);
+                    SBL_SANTEI(santeiRec, santeiRec, 5783, MASTER_TEN(santeiRec), 1);
                 }
             }
 
@@ -169,29 +169,29 @@ namespace SBLogic
                 IsSanteiKanouHatsunetsu(3) && work.GetLength(0) > 3 && work[3] != 0 &&
                 CHECK_USER("発熱患者等対応加算")!=0) 
             {
-                suserlogic = refpn + 1;
-                HokenDefined.SBLF.MI_SBL_INSERT_NOREDO(PHALGO_STRUCT(), ref refpn, childLogic, ref suserlogic, OYA_ID3(refpn), OYA_NCODE(refpn), id3, work[3], 0);
-                if (HOKEN_EXIST(SBL_SEARCH_1_BY_LC(suserlogic, 5783, 8, 0, 0, 0, 0, 0, 0, 0, 0, 0)))
+                santeiRec = rec + 1;
+                HokenDefined.SBLF.MI_SBL_INSERT_NOREDO(PHALGO_STRUCT(), ref rec, childLogic, ref santeiRec, OYA_ID3(rec), OYA_NCODE(rec), id3, work[3], 0);
+                if (HOKEN_EXIST(SBL_SEARCH_1_BY_LC(santeiRec, 5783, 8, 0, 0, 0, 0, 0, 0, 0, 0, 0)))
                 {
-                    SBL_SANTEI(suserlogic, suserlogic, 5783, MASTER_TEN(suserlogic), 1);
+                    SBL_SANTEI(santeiRec, santeiRec, 5783, MASTER_TEN(santeiRec), 1);
                 }
             }
 
-            int refPosPK = SBL_SEARCH_1_BY_LC(refpn, LogicPair.GetLogic(2226, 14956), 2, 0, 80, 0, 96, R_MUKOU_MUSHI_REC, 0, 0, 0, 0);
-            int refPosDrug = SBL_SEARCH_1_BY_LC(refpn, 16794, 5, 0, 0, 0, 0, R_MUKOU_MUSHI_REC, 0, 0, 0, 0);
-            int refPosFee = SBL_SEARCH_1_BY_LC(refpn, 1001, 5, 0, 0, 0, 0, R_MUKOU_MUSHI_REC, 0, 0, 0, 0);
+            int refPosPK = SBL_SEARCH_1_BY_LC(rec, LogicPair.GetLogic(2226, 14956), 2, 0, 80, 0, 96, R_MUKOU_MUSHI_REC, 0, 0, 0, 0);
+            int refPosDrug = SBL_SEARCH_1_BY_LC(rec, 16794, 5, 0, 0, 0, 0, R_MUKOU_MUSHI_REC, 0, 0, 0, 0);
+            int refPosFee = SBL_SEARCH_1_BY_LC(rec, 1001, 5, 0, 0, 0, 0, R_MUKOU_MUSHI_REC, 0, 0, 0, 0);
 
-            if ((GS202406.SBL_JIDOU_IRYO_DX == 1 && (id3 == 1 || id3 == 4) && HOKEN_NOT_EXIST(SBL_SEARCH_1_BY_LC(refpn, 5924, 6, 0, 0, 0, 0, R_MUKOU_MUSHI_REC, 0, 0, 0, 0))) ||
+            if ((GS202406.SBL_JIDOU_IRYO_DX == 1 && (id3 == 1 || id3 == 4) && HOKEN_NOT_EXIST(SBL_SEARCH_1_BY_LC(rec, 5924, 6, 0, 0, 0, 0, R_MUKOU_MUSHI_REC, 0, 0, 0, 0))) ||
                (GS202406.SBL_JIDOU_IRYO_DX_ZAITAKU == 1 && id3 == 35 && HOKEN_NOT_EXIST(refPosPK)) ||
                (GS202406.SBL_JIDOU_IRYO_DX_SEISHIN == 1 && id3 == 55 && HOKEN_NOT_EXIST(refPosPK))
                 )
             {
                 // The DX add-on needs one of the 6507/6555-6559 markers present, and neither item
                 // 16794 nor item 1001.
-                if (id3NcodeTbl.ContainsKey(id3) && IsSanteiKanouDX(refpn) && 
+                if (id3NcodeTbl.ContainsKey(id3) && IsSanteiKanouDX(rec) && 
                     HOKEN_NOT_EXIST(refPosDrug) && HOKEN_NOT_EXIST(refPosFee))
                 {
-                    suserlogic = refpn + 1;
+                    santeiRec = rec + 1;
                     if (IsSanteiKanou(5) && IsSanteiKanou(6) && IsSanteiKanou(7) && IsSanteiKanou(8) && IsSanteiKanou(9) && IsSanteiKanou(10) &&
                         work.GetLength(0) > 5 && work[5] != 0)
                     {
@@ -202,27 +202,27 @@ namespace SBLogic
                             // 6556, 6507, 6557, 6558, 6559. If none is found it defaults to 10.
                             // Example: when only 6507 is present, work[5] is chosen.
                             int recIdHoken = 10;
-                            if (HOKEN_EXIST(SBL_SEARCH_1_BY_LC(refpn, 6555, 6, 0, 0, 0, 0, R_MUKOU_MUSHI_REC, 0, 0, 0, 0)))
+                            if (HOKEN_EXIST(SBL_SEARCH_1_BY_LC(rec, 6555, 6, 0, 0, 0, 0, R_MUKOU_MUSHI_REC, 0, 0, 0, 0)))
                             {
                                 recIdHoken = 6;
                             }
-                            else if (HOKEN_EXIST(SBL_SEARCH_1_BY_LC(refpn, 6556, 6, 0, 0, 0, 0, R_MUKOU_MUSHI_REC, 0, 0, 0, 0)))
+                            else if (HOKEN_EXIST(SBL_SEARCH_1_BY_LC(rec, 6556, 6, 0, 0, 0, 0, R_MUKOU_MUSHI_REC, 0, 0, 0, 0)))
                             {
                                 recIdHoken = 7;
                             }
-                            else if (HOKEN_EXIST(SBL_SEARCH_1_BY_LC(refpn, 6507, 6, 0, 0, 0, 0, R_MUKOU_MUSHI_REC, 0, 0, 0, 0)))
+                            else if (HOKEN_EXIST(SBL_SEARCH_1_BY_LC(rec, 6507, 6, 0, 0, 0, 0, R_MUKOU_MUSHI_REC, 0, 0, 0, 0)))
                             {
                                 recIdHoken = 5;
                             }
-                            else if (HOKEN_EXIST(SBL_SEARCH_1_BY_LC(refpn, 6557, 6, 0, 0, 0, 0, R_MUKOU_MUSHI_REC, 0, 0, 0, 0)))
+                            else if (HOKEN_EXIST(SBL_SEARCH_1_BY_LC(rec, 6557, 6, 0, 0, 0, 0, R_MUKOU_MUSHI_REC, 0, 0, 0, 0)))
                             {
                                 recIdHoken = 8;
                             }
-                            else if (HOKEN_EXIST(SBL_SEARCH_1_BY_LC(refpn, 6558, 6, 0, 0, 0, 0, R_MUKOU_MUSHI_REC, 0, 0, 0, 0)))
+                            else if (HOKEN_EXIST(SBL_SEARCH_1_BY_LC(rec, 6558, 6, 0, 0, 0, 0, R_MUKOU_MUSHI_REC, 0, 0, 0, 0)))
                             {
                                 recIdHoken = 9;
                             }
-                            else if (HOKEN_EXIST(SBL_SEARCH_1_BY_LC(refpn, 6559, 6, 0, 0, 0, 0, R_MUKOU_MUSHI_REC, 0, 0, 0, 0)))
+                            else if (HOKEN_EXIST(SBL_SEARCH_1_BY_LC(rec, 6559, 6, 0, 0, 0, 0, R_MUKOU_MUSHI_REC, 0, 0, 0, 0)))
                             {
                                 recIdHoken = 10;
                             }
@@ -234,11 +234,11 @@ namespace SBLogic
                             // is present. Then add 1 when 1877 is present, or 2 when the original
                             // id3 was 28. Example: with 6558 and 1877, work[9] is chosen.
                             int item = 5;
-                            if (HOKEN_EXIST(SBL_SEARCH_1_BY_LC_ARRAY(refpn, new uint[] { 6557, 6558, 6559, 0 }, 6, 0, 0, 0, 0, R_MUKOU_MUSHI_REC, 0, 0, 0, 0)))
+                            if (HOKEN_EXIST(SBL_SEARCH_1_BY_LC_ARRAY(rec, new uint[] { 6557, 6558, 6559, 0 }, 6, 0, 0, 0, 0, R_MUKOU_MUSHI_REC, 0, 0, 0, 0)))
                             {
                                 item += 3;
                             }
-                            if (HOKEN_EXIST(SBL_SEARCH_1_BY_LC(refpn, 1877, 8, 0, 0, 0, 0, R_MUKOU_MUSHI_REC, 0, 0, 0, 0)))
+                            if (HOKEN_EXIST(SBL_SEARCH_1_BY_LC(rec, 1877, 8, 0, 0, 0, 0, R_MUKOU_MUSHI_REC, 0, 0, 0, 0)))
                             {
                                 item++;
                             }
@@ -254,15 +254,15 @@ namespace SBLogic
                         // inserted only when the user check on its name is non-zero.
                         if (id3 == 1 || CHECK_USER(name) != 0) 
                         {
-                            HokenDefined.SBLF.MI_SBL_INSERT_NOREDO(PHALGO_STRUCT(), ref refpn, childLogic, ref suserlogic, OYA_ID3(refpn), OYA_NCODE(refpn), id3, recWorkNcode, 0);
-                            ADD_LOGIC_TO_HOKEN_STRUCT(suserlogic, 6507);
-                            if (HOKEN_EXIST(SBL_SEARCH_1_BY_LC(suserlogic, 5783, 8, 0, 0, 0, 0, 0, 0, 0, 0, 0)))
+                            HokenDefined.SBLF.MI_SBL_INSERT_NOREDO(PHALGO_STRUCT(), ref rec, childLogic, ref santeiRec, OYA_ID3(rec), OYA_NCODE(rec), id3, recWorkNcode, 0);
+                            ADD_LOGIC_TO_HOKEN_STRUCT(santeiRec, 6507);
+                            if (HOKEN_EXIST(SBL_SEARCH_1_BY_LC(santeiRec, 5783, 8, 0, 0, 0, 0, 0, 0, 0, 0, 0)))
                             {
-                                SBL_SANTEI(suserlogic, suserlogic, 5783, MASTER_TEN(suserlogic), 1);
+                                SBL_SANTEI(santeiRec, santeiRec, 5783, MASTER_TEN(santeiRec), 1);
                             }
-                            if (HOKEN_EXIST(SBL_SEARCH_1_BY_LC(suserlogic, 5999, 8, 0, 0, 0, 0, 0, 0, 0, 0, 0)))
+                            if (HOKEN_EXIST(SBL_SEARCH_1_BY_LC(santeiRec, 5999, 8, 0, 0, 0, 0, 0, 0, 0, 0, 0)))
                             {
-                                SBL_SANTEI(suserlogic, suserlogic, 5999, MASTER_TEN(suserlogic), 1);
+                                SBL_SANTEI(santeiRec, santeiRec, 5999, MASTER_TEN(santeiRec), 1);
                             }
                         }
                     }
