@@ -55,13 +55,13 @@ namespace SBLogic
             int kusetrec = 0;
             // 7110 is the default second logic passed to the exclusion call, and it becomes 992
             // only when GB_G_DPCDataMode is 2.
-            uint KountwnLogic = 7110;
+            uint resultLogic = 7110;
 
 
             // プログラム始
             if (HokenDefined.GB01.GB_G_DPCDataMode == 2)
             {
-                KountwnLogic = 992;
+                resultLogic = 992;
             }
 
             kusetrec = -1;
@@ -71,7 +71,7 @@ namespace SBLogic
             HOKEN_IF(HOKEN_EXIST(kusetrec));
             // Both uint lists end with 0 and also contain this module's own logic. R_NYUIN_REC
             // limits the check to inpatient records.
-            SBL_MUKOU_KO_LC_ID1_REI_REIS(rec, logic, KountwnLogic,
+            SBL_MUKOU_KO_LC_ID1_REI_REIS(rec, logic, resultLogic,
                 new uint[]
                 {
                     logic, 5469, 5400, 981, 989, 997, 5507, 1925, 4702, 4704, 4705, 4708, 4881, 5503, 5508, 5509, 5510,
@@ -81,7 +81,7 @@ namespace SBLogic
                 new uint[] { 5895, 1925, 4702, 4704, 4705, 4708, logic, 0 },
                 null, 4, 0, 0, 0, 0, HokenDefined.R_NYUIN_REC | HokenDefined.R_REIS_KO_YUKOU);
             HOKEN_ELSE();
-            SBL_MUKOU_KO_LC_ID1_REI_REIS(rec, logic, KountwnLogic,
+            SBL_MUKOU_KO_LC_ID1_REI_REIS(rec, logic, resultLogic,
                 new uint[]
                 {
                     logic, 5469, 5400, 981, 989, 997, 5507, 1925, 4702, 4704, 4705, 4708, 4881, 5503, 5508, 5509, 5510,
