@@ -67,7 +67,7 @@ namespace SBLogic
             int ten = 0;
             int tot_tanisuu = 0;
             int dencd = 0;
-            float ryser = 0;
+            float sum = 0;
             int i = 0;
             int youkaigo_kubun = GET_YOUKAIGO_KUBUN(rec);
             int hosei_dencd = 0;
@@ -89,7 +89,7 @@ namespace SBLogic
 
             // Counts this logic's claim items over the period selected by the 7 and 80 arguments;
             // more than two makes the whole item invalid in the final branch.
-            SBL_COUNT_SUM_LC(curRec, logics, 7, 2, 0, 80, 0, 0, 0, out count, out ryser);
+            SBL_COUNT_SUM_LC(curRec, logics, 7, 2, 0, 80, 0, 0, 0, out count, out sum);
 
             SET_NUM(ref ten, hoken[rec].MASTER_TEN());
             SET_NUM(ref dencd, (double)hoken[rec].HOKEN_KU_DENCD());
