@@ -69,10 +69,10 @@ namespace SBLogic
 			SET_NUM(ref b , a);
 		HOKEN_END_IF();
 
-			cm_H14TokuteiNyuinGensan(rec,ref a);    //#3148 入院基本料減算対応(当月14日以内にＸ線透視診断料,冠動脈造影法等の項目を算定したケースがあるか?)
+			cm_H14TokuteiNyuinGensan(rec,ref a);    //入院基本料減算対応(当月14日以内にＸ線透視診断料,冠動脈造影法等の項目を算定したケースがあるか?)
 			// The fourth argument is the already reduced a, where 4098 passes the original master
 			// value.
-			cm_H14TokuteiNyuinRyouTouGensan(rec,HO_FLAG(),ref a, a); //#4181 退院月14日特定項目等の減算処理
+			cm_H14TokuteiNyuinRyouTouGensan(rec,HO_FLAG(),ref a, a); //退院月14日特定項目等の減算処理
 			H30_NYUUIN_GENSAN(rec , HO_FLAG() , ref a , b);
 			// Records the insurance location so it can be compared after the surcharges below.
 			SET_ALGO_HOKEN_LOC(GET_HOKEN_REC(rec));

@@ -86,9 +86,9 @@ namespace SBLogic
 			  SET_NUM(ref b , a);
 			HOKEN_END_IF();
 
-		  cm_H14TokuteiNyuinGensan(rec,ref a);    //#3148 入院基本料減算対応(当月14日以内にＸ線透視診断料,冠動脈造影法等の項目を算定したケースがあるか?)
+		  cm_H14TokuteiNyuinGensan(rec,ref a);    //入院基本料減算対応(当月14日以内にＸ線透視診断料,冠動脈造影法等の項目を算定したケースがあるか?)
       // Both 14-day reductions act on a before it is sent as the charge.
-      cm_H14TokuteiNyuinRyouTouGensan(rec,HO_FLAG(),ref a, hoken[rec].MASTER_TEN()); //#4181 退院月14日特定項目等の減算処理
+      cm_H14TokuteiNyuinRyouTouGensan(rec,HO_FLAG(),ref a, hoken[rec].MASTER_TEN()); //退院月14日特定項目等の減算処理
 
 			//ROSAPI側の送点項目を健保側に移行した
 			SBL_SANTEI_CK(rec, 4, 0, 0, 0, 0, 1, logic, (float)a); //普通の点数項目だと引っ張っていくので･･工夫していかないといけない

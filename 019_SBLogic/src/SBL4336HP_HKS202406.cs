@@ -89,7 +89,7 @@ namespace SBLogic
 					if (HOKEN_NOT_EXIST(iWk))
 					{
             //小児科点数　なし、日数　なし
-						int shochi = SBL_SEARCH_1_BY_LC(HokenRec, 6301, 6, 0, 0, 0, 0, HokenDefined.R_MUKOU_MUSHI_REC); // #6215 対応：患者処置管理指導(小児科) 点数項目を読むのは子供に行くとため･･
+						int shochi = SBL_SEARCH_1_BY_LC(HokenRec, 6301, 6, 0, 0, 0, 0, HokenDefined.R_MUKOU_MUSHI_REC); // 患者処置管理指導(小児科) 点数項目を読むのは子供に行くとため･･
 						// Both the treatment item and the start date must be present for the
 						// 3-month surcharge test below.
 						int hizuke = SBL_SEARCH_1_BY_CODE(HokenRec, HokenDefined.ID_SUUJI_SHUSHOKU, 0, -1, 6, 0, 0, 0, 0, HokenDefined.R_MUKOU_MUSHI_REC);
