@@ -22,9 +22,9 @@ Module BModule4
 		
 		'DATA\ファイル名のを探す
 		Pos = InStr(FileName, ".")
-		' The extension runs from the first dot, so a.b.dbf gives .b.dbf; without a dot, Mid gets
-		' start 0 and throws.
-		TargetFileExtension = Mid(FileName, Pos)
+		' The extension runs from the first dot, so a.b.dbf gives .b.dbf; without a dot, the
+		' extension stays empty.
+		If Pos > 0 Then TargetFileExtension = Mid(FileName, Pos)
 		
         FileNumber = FreeFile()
 		FileOpen(FileNumber, TBLPath, OpenMode.Input)
@@ -51,7 +51,7 @@ Module BModule4
 			Do Until EOF(FileNumber)
 				lp_str = LineInput(FileNumber)
 				If InStr(lp_str, "#define") <> 0 Then
-					If InStr(lp_str, TargetFileExtension) <> 0 Then
+					If Len(TargetFileExtension) > 0 AndAlso InStr(lp_str, TargetFileExtension) <> 0 Then
 						Pos = InStr(lp_str, TargetFileExtension)
 						'ファイル拡張子の一文字手前が*でなければファイルは見つかっていない
 						If Mid(lp_str, Pos - 1, 1) = "*" Then
