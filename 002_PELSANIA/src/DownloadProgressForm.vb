@@ -170,6 +170,10 @@ Public Class DownloadProgressForm
             Me.Close()
         ElseIf Not (e.Error Is Nothing) Then
             DownloadProgressLabel.Text = "エラー:" & e.Error.Message & "が発生しました。"
+            DeleteTempFiles()
+            WriteLog(DownloadProgressLabel.Text)
+            MessageBox.Show(DownloadProgressLabel.Text)
+            Me.Close()
         Else
             ' Log before SetFileNext, as the message is read at the current cursor.
             WriteLog(manager.FileDLEndMessage)
