@@ -1643,8 +1643,8 @@ NAMECOL_FOUND_3:
                                         stadr = Len(henkanfunction.Lng2Hex(CLng("&H" & Mid(Init.ku_flag, 3, 4)) Or CLng("&H0100")))
                                         Init.ku_flag = "0x" & henkanfunction.Lng2Hex(CLng("&H" & Mid(Init.ku_flag, 3, 4)) Or CLng("&H0100")).PadLeft(4, CChar("0"))
                                     Else
-                                        stadr = Len(henkanfunction.Lng2Hex(CLng("&H" & Mid(Init.ku_flag, 3, 4)) And CLng("&HEFF")))
-                                        Init.ku_flag = "0x" & henkanfunction.Lng2Hex(CLng("&H" & Mid(Init.ku_flag, 3, 4)) And CLng("&HEFF")).PadLeft(4, CChar("0"))
+                                        stadr = Len(henkanfunction.Lng2Hex(CLng("&H" & Mid(Init.ku_flag, 3, 4)) And CLng("&HFEFF")))
+                                        Init.ku_flag = "0x" & henkanfunction.Lng2Hex(CLng("&H" & Mid(Init.ku_flag, 3, 4)) And CLng("&HFEFF")).PadLeft(4, CChar("0"))
                                     End If
                                 End If
 
@@ -1667,8 +1667,8 @@ NAMECOL_FOUND_3:
                                         stadr = Len(henkanfunction.Lng2Hex(CLng("&H" & Mid(Init.ku_flag, 3, 4)) Or CLng("&H0200")))
                                         Init.ku_flag = "0x" & henkanfunction.Lng2Hex(CLng("&H" & Mid(Init.ku_flag, 3, 4)) Or CLng("&H0200")).PadLeft(4, CChar("0"))
                                     Else
-                                        stadr = Len(henkanfunction.Lng2Hex(CLng("&H" & Mid(Init.ku_flag, 3, 4)) And CLng("&HDFF")))
-                                        Init.ku_flag = "0x" & henkanfunction.Lng2Hex(CLng("&H" & Mid(Init.ku_flag, 3, 4)) And CLng("&HDFF")).PadLeft(4, CChar("0"))
+                                        stadr = Len(henkanfunction.Lng2Hex(CLng("&H" & Mid(Init.ku_flag, 3, 4)) And CLng("&HFDFF")))
+                                        Init.ku_flag = "0x" & henkanfunction.Lng2Hex(CLng("&H" & Mid(Init.ku_flag, 3, 4)) And CLng("&HFDFF")).PadLeft(4, CChar("0"))
                                     End If
                                 End If
 

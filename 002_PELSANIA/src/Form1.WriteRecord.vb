@@ -344,7 +344,7 @@ Partial Public Class Form1
                                     MakeLogFile(LOG_FILENAME, "[write_record] APP SEQ:" & Seq_kigen(p - 1))
                                 End If
                                 If ret_set = -2 Then GoTo DBError
-                                MakeDebugFile(LOG_FILENAME, "[MAST:" & M_I & "][STRAN:" & APP_or_UPD & "][PTRAN:0]" & Insert_str, 2)
+                                MakeDebugFile(LOG_FILENAME, "[MAST:" & M_I & "][STRAN:" & APP_or_UPD & "][PTRAN:0]" & Seq_kigen(p - 1), 2)
                                 ret_store = obj.StoreToDB(0)
                                 If ret_store = -2 Then GoTo DBError
                                 If ret_key = 0 And ret_move = 0 And ret_set = 0 And ret_store = 0 Then
@@ -455,7 +455,7 @@ Partial Public Class Form1
                                 If (henkanfunction.Hex2Lng(new_flag) And henkanfunction.Hex2Lng("0x0100")) <> 0 Then
                                     new_flag = "0x" & henkanfunction.Lng2Hex0Pad(CLng("&H" & Mid(old_flag, 3, 4)) Or CLng("&H0100"), 4)
                                 Else
-                                    new_flag = "0x" & henkanfunction.Lng2Hex0Pad(CLng("&H" & Mid(old_flag, 3, 4)) And CLng("&HEFF"), 4)
+                                    new_flag = "0x" & henkanfunction.Lng2Hex0Pad(CLng("&H" & Mid(old_flag, 3, 4)) And CLng("&HFEFF"), 4)
                                 End If
                                 If InStr(1, TMP_setstr, "KU_FLAG") > 0 Then
                                     SetMasterTagData("setstr", TMP_setstr, "KU_FLAG", new_flag)
@@ -474,7 +474,7 @@ Partial Public Class Form1
                                 If (henkanfunction.Hex2Lng(new_flag) And henkanfunction.Hex2Lng("0x0200")) <> 0 Then
                                     new_flag = "0x" & henkanfunction.Lng2Hex0Pad(CLng("&H" & Mid(old_flag, 3, 4)) Or CLng("&H0200"), 4)
                                 Else
-                                    new_flag = "0x" & henkanfunction.Lng2Hex0Pad(CLng("&H" & Mid(old_flag, 3, 4)) And CLng("&HDFF"), 4)
+                                    new_flag = "0x" & henkanfunction.Lng2Hex0Pad(CLng("&H" & Mid(old_flag, 3, 4)) And CLng("&HFDFF"), 4)
                                 End If
                                 If InStr(1, TMP_setstr, "KU_FLAG") > 0 Then
                                     SetMasterTagData("setstr", TMP_setstr, "KU_FLAG", new_flag)
@@ -696,7 +696,8 @@ Partial Public Class Form1
                 Else
                     iret = 3
                 End If
-                obj.MoveNext()
+                ret_next = obj.MoveNext()
+                If ret_next = -2 Then GoTo DBError
                 i = i + 1
             Loop
             ' This overrides the loop result. M_I 1 always reports 3 and M_I 2 reports 0, so a -3
