@@ -106,9 +106,9 @@ Partial Public Class Form1
                         ret = CInt(obj.SetFields(StrBuf))
                         bufOff = CInt(obj.StoreToDB(1))
 
-                        ' The result turns False only when both SetFields and StoreToDB return
+                        ' The result turns False when either SetFields or StoreToDB returns
                         ' nonzero.
-                        If ret <> 0 And bufOff <> 0 Then
+                        If ret <> 0 Or bufOff <> 0 Then
                             ReadWrite_UDLog = False
                         End If
                     End If
