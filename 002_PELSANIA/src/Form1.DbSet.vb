@@ -222,7 +222,7 @@ EndE2ok:
     Public Overloads Shared Sub MakeLogFile(ByVal logFileName As String, ByVal LineString As TextWriterTraceListener)
 
         '処理の始め
-        LineString.WriteLine("LineString")
+        LineString.WriteLine(logFileName)
 
         LineString.Flush()  'ログファイルの書き込みが行われる
     End Sub
@@ -231,7 +231,7 @@ EndE2ok:
 
     End Function
     Public Overloads Shared Sub MakeDebugFile(ByVal logFileName As String, ByVal LineString As TextWriterTraceListener, ByVal InfoLevel As TextWriterTraceListener)
-        LineString.WriteLine("Now & "" & LineString")
+        LineString.WriteLine(Now & " " & logFileName)
         LineString.Flush()  'ログファイルの書き込みが行われる
     End Sub
 
