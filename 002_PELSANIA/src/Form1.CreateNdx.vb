@@ -33,6 +33,8 @@ Partial Public Class Form1
         Dim strIdco() As String
         '<----- #### 2011.03.15 UPD E N D FOR VER.7 #######################################
         Dim dummy As Object
+        Dim stsNdx As Integer
+        Dim CpOpen As Object
 
         Call MakeLogFile(LOG_FILENAME, Now + " START CREATE_NDX_KU")
 
@@ -63,6 +65,7 @@ Partial Public Class Form1
         End If
 
         If sts1 = 0 Then
+            CpOpen = CpObj1
             sts1 = sts1 + Me.create_ndx_core(CpObj1, "KUMIDCOD.NDX", "KU_ID KU_NCODE KU_SEQ", 1)
             sts1 = sts1 + Me.create_ndx_core(CpObj1, "KUMKCODE.NDX", "KU_KCODE KU_NCODE", 1)
             If bOnlyKeyndx <> True Then
@@ -70,6 +73,8 @@ Partial Public Class Form1
                 sts1 = sts1 + Me.create_ndx_core(CpObj1, "KUMYOMI.NDX", "KU_YOMI KU_NCODE", 1)
                 sts1 = sts1 + Me.create_ndx_core(CpObj1, "KUMMKUBU.NDX", "KU_MKUBUN KU_NCODE", 1)
             End If
+            stsNdx = stsNdx + sts1
+            CpOpen = Nothing
             sts1 = CpObj1.CloseDB()
             If sts1 = -2 Then
                 GoTo L0
@@ -105,6 +110,7 @@ Partial Public Class Form1
 
             If sts1 = 0 Then
 
+                CpOpen = CpObj1
                 sts1 = sts1 + Me.create_ndx_core(CpObj1, strMidco(0), "KU_ID KU_NCODE KU_SEQ", 1)        'V7
                 sts1 = sts1 + Me.create_ndx_core(CpObj1, strMidco(3), "KU_KCODE KU_NCODE", 1)        'V7
                 If bOnlyKeyndx <> True Then
@@ -112,6 +118,8 @@ Partial Public Class Form1
                     sts1 = sts1 + Me.create_ndx_core(CpObj1, strMidco(2), "KU_YOMI KU_NCODE", 1)
                     sts1 = sts1 + Me.create_ndx_core(CpObj1, strMidco(4), "KU_MKUBUN KU_NCODE", 1)
                 End If
+                stsNdx = stsNdx + sts1
+                CpOpen = Nothing
                 sts1 = CpObj1.CloseDB()
                 If sts1 = -2 Then
                     GoTo L0
@@ -144,6 +152,7 @@ Partial Public Class Form1
 
         If sts2 = 0 Then
 
+            CpOpen = CpObj2
             sts2 = sts2 + Me.create_ndx_core(CpObj2, "KU_IDCOD.NDX", "KU_ID KU_NCODE KU_SEQ", 2)
             sts2 = sts2 + Me.create_ndx_core(CpObj2, "KU_KCODE.NDX", "KU_KCODE KU_NCODE", 2)
             If bOnlyKeyndx <> True Then
@@ -154,6 +163,8 @@ Partial Public Class Form1
                 sts2 = sts2 + Me.create_ndx_core(CpObj2, "KU_DCODE.NDX", "KU_DCODE KU_NCODE", 2)
                 sts2 = sts2 + Me.create_ndx_core(CpObj2, "KU_MKUBU.NDX", "KU_MKUBUN KU_NCODE", 2)
             End If
+            stsNdx = stsNdx + sts2
+            CpOpen = Nothing
             sts2 = CpObj2.CloseDB()
             If sts2 = -2 Then
                 GoTo L0
@@ -192,6 +203,7 @@ Partial Public Class Form1
             If sts1 = 0 Then
 
                 '----> MOD START V7
+                CpOpen = CpObj2
                 sts2 = sts2 + Me.create_ndx_core(CpObj2, strIdco(0), "KU_ID KU_NCODE KU_SEQ", 2)
                 sts2 = sts2 + Me.create_ndx_core(CpObj2, strIdco(4), "KU_KCODE KU_NCODE", 2)
 
@@ -204,6 +216,7 @@ Partial Public Class Form1
                 End If
                 '<---- MOD E N D V7
 
+                CpOpen = Nothing
                 sts1 = CpObj2.CloseDB()
                 If sts1 = -2 Then
                     GoTo L0
@@ -215,9 +228,9 @@ Partial Public Class Form1
         CpObj2 = Nothing
 
 
-        ' The result is the last open or close status in sts1 plus sts2. A timeout has already
-        ' left through L0.
-        create_ndx_ku = sts1 + sts2
+        ' The result is the last open or close status in sts1 plus sts2 plus the index results kept
+        ' in stsNdx. A timeout has already left through L0.
+        create_ndx_ku = sts1 + sts2 + stsNdx
 
         ' Skip the error labels on the normal path.
         GoTo L2
@@ -229,6 +242,11 @@ L0:
 ' Reached from any runtime error after On Error GoTo L1.
 L1:
         create_ndx_ku = -1
+        If CpOpen IsNot Nothing Then
+            On Error GoTo -1
+            On Error Resume Next
+            CpOpen.CloseDB()
+        End If
         Call MakeLogFile(LOG_FILENAME, Now + " END CREATE_NDX_KU　ERR_OTHERS")
         Exit Function
 L2:
@@ -265,8 +283,8 @@ L2:
         If sts = 0 Then
             sts = sts + Me.create_ndx_core(CpObj, "LOGIC.NDX", "LOGIC", 3)
             sts = sts + Me.create_ndx_core(CpObj, "TABANE.NDX", "TABANELC", 3)
-            ' The status returned is the status of closeDB.
-            sts = CpObj.closeDB()
+            ' The status returned is the index results plus the status of closeDB.
+            sts = sts + CpObj.closeDB()
         End If
 
         CpObj = Nothing
