@@ -441,12 +441,12 @@ Partial Public Class Form1
 
     Public Function NeedUpdateByExcelFile() As Boolean
         ' The text from the UPDAGENT_BYMAS_ marker to the end of the name, extension included, is
-        ' compared with the remote name as plain text. A non-empty name must contain the marker,
-        ' since Mid$ rejects a start position of 0. Example: ...\UPDAGENT_BYMAS_A.xls against
+        ' compared with the remote name as plain text. A name without the marker never asks for
+        ' an update. Example: ...\UPDAGENT_BYMAS_A.xls against
         ' UPDAGENT_BYMAS_B.xls gives -1, so an update is reported. Text order matches age only
         ' when both suffixes have the same length and format.
         Dim kuDate As String
-        If ByExcelName = "" Then
+        If ByExcelName = "" OrElse InStr(ByExcelName, "UPDAGENT_BYMAS_") = 0 Then
             Return False
         End If
         kuDate = Mid$(ByExcelName, InStr(ByExcelName, "UPDAGENT_BYMAS_"))
@@ -459,10 +459,10 @@ Partial Public Class Form1
     End Function
 
     Public Function NeedUpdateKuExcelFile() As Boolean
-        ' Same rule as NeedUpdateByExcelFile, using the UPDAGENT_KUMAS_ marker. An empty name
-        ' never asks for an update.
+        ' Same rule as NeedUpdateByExcelFile, using the UPDAGENT_KUMAS_ marker. An empty name or
+        ' one without the marker never asks for an update.
         Dim byDate As String
-        If KuExcelName = "" Then
+        If KuExcelName = "" OrElse InStr(KuExcelName, "UPDAGENT_KUMAS_") = 0 Then
             Return False
         End If
         byDate = Mid$(KuExcelName, InStr(KuExcelName, "UPDAGENT_KUMAS_"))
