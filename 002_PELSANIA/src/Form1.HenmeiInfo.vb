@@ -165,7 +165,7 @@ L0:
                     If Not (HideMessage) Then
                         MsgBox(splitndxname(i) & "の作成に失敗しました")
                     End If
-                    MakeLogFile(targetfile & "の" & splitndxname(i) & "の作成に失敗しました", "")
+                    MakeLogFile(LOG_FILENAME, targetfile & "の" & splitndxname(i) & "の作成に失敗しました")
                 End If
                 MakeLogFile(LOG_FILENAME, Now() & ostr & " " & splitndxname(i) & ".NDX " & kd_con & " 作成終了")
                 rtn = rtn + itmp
@@ -173,7 +173,7 @@ L0:
 
             End If
         Next
-        rtn = dbobj.CloseDB()
+        rtn = rtn + dbobj.CloseDB()
         dbobj = Nothing
         MakeLogFile(LOG_FILENAME, Now() & " create_ndx_ku_new_kcode薬処置マスタ　KU_KCODEのインデックス作成 終了")
         create_ndx_ku_new_kcode = rtn

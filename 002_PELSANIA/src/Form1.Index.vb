@@ -215,7 +215,7 @@ NextSlot:
                 MakeDebugFile(LOG_FILENAME, "CREATEINDEX END", 2)
                 If brand_no <> 0 Then
                     If HideMessage = False Then MsgBox(nn(ii) & "の作成に失敗しました")
-                    Call Me.MakeLogFile(table_name & "の" & nn(ii) & "の作成に失敗しました", "")
+                    Call Me.MakeLogFile(LOG_FILENAME, table_name & "の" & nn(ii) & "の作成に失敗しました")
                 End If
                 MakeLogFile(LOG_FILENAME, Now & all_str & " " & nn(ii) & ".NDX " & KEY_NAME & " 作成終了")
                 total = total + brand_no
@@ -273,7 +273,7 @@ NextSlot:
                 MakeDebugFile(LOG_FILENAME, "CREATEINDEX END", 2)
                 If brand_no <> 0 Then
                     If HideMessage = False Then MsgBox(nn(ii) & "の作成に失敗しました")
-                    Call Me.MakeLogFile(table_name & "の" & nn(ii) & "の作成に失敗しました", "")
+                    Call Me.MakeLogFile(LOG_FILENAME, table_name & "の" & nn(ii) & "の作成に失敗しました")
                 End If
                 MakeLogFile(LOG_FILENAME, Now & all_str & " " & nn(ii) & ".NDX " & KEY_NAME & " 作成終了")
                 total = total + brand_no
