@@ -557,9 +557,10 @@ SPACE_CHK:
             bgWorker.RunWorkerAsync()
         Else
             MsgBox(PELSANIAMAIN.ByExcelName & "が存在しません。最新版をダウンロードする」または「ファイル選択」ボタンから実行する薬処置マスタ更新エージェントを選択してください。", MsgBoxStyle.OkOnly)
-            ' When the file is missing, the worker is never started and only Button3 is re-enabled
-            ' here.
+            ' When the file is missing, the worker is never started, so Button3 and the skip-sheet
+            ' box are enabled again here.
             Button3.Enabled = True
+            IsSkipSheetBy.Enabled = True
         End If
     End Sub
     '------------------------------------------------------------------

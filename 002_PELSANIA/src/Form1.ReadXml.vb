@@ -160,7 +160,11 @@ Partial Public Class Form1
             bgWorker.RunWorkerAsync()
         Else
             MsgBox(KuExcelName & "が存在しません。最新版をダウンロードする」または「ファイル選択」ボタンから実行する薬処置マスタ更新エージェントを選択してください。")
-            Button1.Enabled = True
+            Button1.Enabled = Me.bButton1Org
+            Button3.Enabled = Me.bButton3Org
+            btnFileSelect.Enabled = True
+            IsSkipSheetKu.Enabled = True
+            CheckBoxNODRS.Enabled = True
         End If
     End Sub
     '名前付きタイマー
