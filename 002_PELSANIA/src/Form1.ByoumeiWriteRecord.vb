@@ -63,8 +63,8 @@ Partial Public Class Form1
                         '住所末尾の数字比較サポートに伴い、キーが複数件ヒットした場合でも一つのレコードのみを更新する対応
                         'データのKEY比較
                         bOKKAARAYARE = False
-                        ' Each stored record with the same validity period is passed to the update
-                        ' helper; if none matches, a new record is added below.
+                        ' Once a stored record has the same validity period, the update helper runs
+                        ' once and rewrites all n records; if none matches, a new record is added below.
                         For j = 1 To n
                             str_tmp = Obj.getFields()
                             sHan_sc = Trim(GetMasterTagData("getstr", str_tmp, "BY_KIGEN", 0))
@@ -75,6 +75,11 @@ Partial Public Class Form1
                                 If OK = MODULE_SYSTEM_ERROR Then
                                     GoTo err_system
                                 End If
+                                Exit For
+                            End If
+                            i = Obj.MoveNext
+                            If i = MODULE_ERROR Then
+                                GoTo err_system
                             End If
                         Next
                         If bOKKAARAYARE = False Then
