@@ -326,8 +326,8 @@ NoLOGDATA:
     End Function
     '------------------------------------------------------------------
     Private Function make_index(ByVal OLMASindex() As String, _
-                                 ByVal index_str As String, _
-                                    ByVal AI_str As String) As Object
+                                 ByRef index_str As String, _
+                                    ByRef AI_str As String) As Object
         Dim index_No As Integer
         Dim idx_w As String = ""
         Dim para_w As String = ""
@@ -425,7 +425,7 @@ NoLOGDATA:
 
         ' Code 128 converts to system code page bytes and 64 converts back, so Start counts bytes,
         ' not characters.
-        outstr = StrConv(MidB(StrConv(str, CType(128, VbStrConv)), CInt(Start)), CType(64, VbStrConv))
+        outstr = StrConv(BModule5.LeftB(MidB(StrConv(str, CType(128, VbStrConv)), CInt(Start)), CInt(length)), CType(64, VbStrConv))
 
         Return outstr
     End Function
@@ -703,6 +703,7 @@ SPACE_CHK:
             Exit Sub
         End Try
         orgText = Text
+        Try
         excel = New ExcelData(ExcelPath)
         lastIndex = excel.SheetNames().Count - 1
         writer.Write("""シート名"",""作成日時"",""ログ""" & Environment.NewLine)
@@ -738,7 +739,9 @@ SPACE_CHK:
             End If
             writer.Write("""" & sheetName & """,""" & dateStr & """,""" & logStr & """" & Environment.NewLine)
         Next
+        Finally
         writer.Close()
+        End Try
         ' The CSV name has no folder, so the file is written to and opened from the current
         ' directory.
         Process.Start("excel", WriteCSVName)
