@@ -213,7 +213,7 @@ Partial Public Class Form1
             sTablenames(7) = "rdnmaste_h"
             sTablenames(8) = "rdnmaste_i"
             sTablenames(9) = "rdnmaste_r"
-            sTablenames(10) = "rrdnmaste_rt"
+            sTablenames(10) = "rdnmaste_rt"
             sTablenames(11) = "rdnmaste_sc"
 
             iHomeJyusyoCol(0) = 3
@@ -441,7 +441,8 @@ Partial Public Class Form1
                                             insCount = .Add()
                                             insCount = .setFields(register) ''//レコード設定
                                             insCount = .StoreToDB(0)  ''//レコード格納()
-                                            sItemString = ""
+                                            register = ""
+                                            sItemString = sItemChar
                                             idx += 1
                                             count = 1
                                         Else
@@ -451,7 +452,7 @@ Partial Public Class Form1
                                                 & sItemString _
                                                 & sSingleQuote
                                             count += 1
-                                            sItemString = ""
+                                            sItemString = sItemChar
                                         End If
                                     Else
                                         sItemString += sItemChar
