@@ -224,14 +224,14 @@ Partial Public Class Form1
             '9コードを持たないIDとNCODEの時。
 
         Else
-            ' This branch is also reached when objSYOU has no matching record. Every path in this
-            ' second block assigns OK, so the value set from ObjZEN is always replaced.
-            OK = UPDATE_KANGEN_YAKUZAI
+            ' This branch is also reached when objSYOU has no matching record. A failure in
+            ' ObjZEN is reported as -1; otherwise the result is 1.
+            If OK < 0 Then OK = -UPDATE_KANGEN_YAKUZAI Else OK = UPDATE_KANGEN_YAKUZAI
         End If
 
 
-        ' The result is 1 or -1 from objSYOU. The ObjZEN outcome is seen only through the appended
-        ' lists.
+        ' The result is 1 or -1 from objSYOU when it has matching records. Otherwise it is -1 when
+        ' ObjZEN failed and 1 when it succeeded or had no matching record.
         Write_Record_KULFLAGYA = OK
 
 	End Function
