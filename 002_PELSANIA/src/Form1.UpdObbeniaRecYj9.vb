@@ -53,6 +53,7 @@ Partial Public Class Form1
         If rs_YJ9 Is Nothing Then
             drsOleMasVerKusuri = Nothing
             drsOleDbMain = Nothing
+            UPD_OBBENIA_REC_YJ9 = -1
             Exit Function
         End If
 
@@ -129,6 +130,9 @@ Partial Public Class Form1
                         If b = False Then
                             On Error Resume Next
                             lngRet = rs_YJ9.UpdateOBBENIARec2(0, 0, TARGET_YJ9(i))
+                            If Err().Number = 438 Then
+                                b = True
+                            End If
                             Hrec1 = rs_YJ9.get(lngRet)
 
                             Call MakeLogFile(LOG_FILENAME, Now & " UPD_OBBENIA_REC_YJ9 UpdateOBBENIARec2 YJ9=" & TARGET_YJ9(i) & ",Ret=" & lngRet & ",ID3=" & Hrec1.id3 & ",NC=" & Hrec1.ncode & ",CVT=" & rs_YJ9.GetCvisit)
@@ -150,7 +154,11 @@ Partial Public Class Form1
                             Hrec1 = Nothing
                         End If
                         If a = False And b = True Then
+                            On Error Resume Next
                             lngRet = rs_YJ9.UpdateOBBENIARec(0, 0, TARGET_YJ9(i))
+                            If Err().Number = 438 Then
+                                a = True
+                            End If
                             Hrec1 = rs_YJ9.get(lngRet)
                             Call MakeLogFile(LOG_FILENAME, Now & " UPD_OBBENIA_REC_YJ9 UpdateOBBENIARec YJ9=" & TARGET_YJ9(i) & ",Ret=" & lngRet & ",ID3=" & Hrec1.id3 & ",NC=" & Hrec1.ncode & ",CVT=" & rs_YJ9.GetCvisit)
                             If Err().Number = 438 Then
@@ -280,6 +288,12 @@ Partial Public Class Form1
 
 ErrCls:
         Call MakeLogFile(LOG_FILENAME, Now & " " & ErrStr & " " & Err().Description)
+        If Hrec Is Nothing = False Then
+            lngRet = Hrec.CloseDB
+        End If
+        If rs_YJ9_Yakka Is Nothing = False Then
+            lngRet = rs_YJ9_Yakka.CloseDB
+        End If
         If Hrec1 Is Nothing = False Then
             Hrec1 = Nothing
         End If
