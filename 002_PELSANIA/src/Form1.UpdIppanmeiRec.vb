@@ -193,6 +193,16 @@ ErrHandler:
         recDB = Nothing
         PantbDrv = Nothing
         p_drsolemasdrv = Nothing
+        If pantb Is Nothing Then
+        Else
+            dummy_int = pantb.CloseDB()
+            pantb = Nothing
+        End If
+        If pantb_ipn Is Nothing Then
+        Else
+            dummy_int = pantb_ipn.CloseDB()
+            pantb_ipn = Nothing
+        End If
         UPD_OBBENIA_REC_YJ9_2 = -1
         Exit Function
     End Function
@@ -285,6 +295,7 @@ ErrHandler:
         Call MakeLogFile(LOG_FILENAME, Now & " " & ErrStr & " " & Err.Description)
         If pantb Is Nothing Then
         Else
+            dummy_int = pantb.CloseDB()
             pantb = Nothing
         End If
         recDB = Nothing
