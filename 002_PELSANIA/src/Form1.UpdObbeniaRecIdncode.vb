@@ -27,6 +27,8 @@ Partial Public Class Form1
 
         Dim Ret As Integer
         Dim newOBBENIA As Object
+        Dim SearchID3 As Object
+        Dim SearchKindFile As Object
 
         ' With no pool for the latest version, the function exits with its default return value of
         ' 0.
@@ -70,8 +72,6 @@ Partial Public Class Form1
         ' Only masters whose start date is at least 83720 are processed. Otherwise no record is
         ' touched and the function returns 0.
         If TmpMasterStartDate >= 83720 Then
-            Dim SearchID3 As Object
-            Dim SearchKindFile As Object
             SearchID3 = CreateObject("pantb32.CPantbCtrl")
             SearchKindFile = CreateObject("pantb32.CPantbCtrl")
             RetCode = SearchID3.OpenDB(MASTER_TABLENAME, "KU_IDCOD.NDX,KU_IDYOM.NDX,KU_YOMI.NDX,KUTABA.NDX,KU_KCODE.NDX,KU_DCODE.NDX,KU_MKUBU.NDX")
@@ -139,6 +139,7 @@ Partial Public Class Form1
                             ' afterwards.
                             On Error Resume Next
                             RetCode = MASTER.UpdateOBBENIARec2(TmpID3, TmpNCD, "")  'ID3,STARTDATE,ENDDATEで一般名レコードを更新
+                            If Err.Number <> 0 And Err.Number <> 438 Then RetCode = -1
                             newOBBENIA = MASTER.get(RetCode)
                             MakeLogFile(LOG_FILENAME, (Now & " UPD_OBBENIA_REC_IDNCODE UpdateOBBENIARec2 CurID3=" & TmpID3 & ",CurNC=" & TmpNCD & ",Ret=" & RetCode & ",ID3=" & CStr(newOBBENIA.id3) & ",NC=" & CStr(newOBBENIA.ncode) & ",CVT=" & CStr(MASTER.GetCvisit())))
                             If Err.Number = 438 Then
@@ -157,6 +158,7 @@ Partial Public Class Form1
                         If DupIDNCODE = False And KuChk = True Then
                             On Error Resume Next
                             RetCode = MASTER.UpdateOBBENIARec(TmpID3, TmpNCD, "")  'ID3,STARTDATE,ENDDATEで一般名レコードを更新
+                            If Err.Number <> 0 And Err.Number <> 438 Then RetCode = -1
                             newOBBENIA = MASTER.get(RetCode)
                             MakeLogFile(LOG_FILENAME, (Now & " UPD_OBBENIA_REC_IDNCODE UpdateOBBENIARec CurID3=" & TmpID3 & ",CurNC=" & TmpNCD & ",Ret=" & RetCode & ",ID3=" & CStr(newOBBENIA.id3) & ",NC=" & CStr(newOBBENIA.ncode) & ",CVT=" & CStr(MASTER.GetCvisit())))
                             If Err.Number = 438 Then
@@ -178,9 +180,10 @@ Partial Public Class Form1
                                 SubIDNCODE = Len(TmpPosChar)
                                 TmpPosChar = TmpPosChar.PadLeft(4, "0")
 
-                                ' The kind key pads only NCODE. ID3=10, NCODE=300, SEQ=1 gives
-                                ' "0xA012C1", which is searched with key length 4.
-                                Sqlstr = "0x" & Trim(Hex(MASTER.id3)) & TmpPosChar & Trim(Hex(MASTER.seq))
+                                ' The kind key pads ID3 and SEQ to two digits and NCODE to four.
+                                ' ID3=10, NCODE=300, SEQ=1 gives "0x0A012C01", which is searched
+                                ' with key length 4.
+                                Sqlstr = "0x" & Trim(Hex(MASTER.id3)).PadLeft(2, "0") & TmpPosChar & Trim(Hex(MASTER.seq)).PadLeft(2, "0")
                                 RetKind = SearchKindFile.setkeyvalueandkeylength(Sqlstr, 4)
                                 ' Select(1) returns the first batch count and Select(2) the next.
                                 ' Each batch of selrc records is copied one by one with
@@ -260,7 +263,7 @@ CountContinue2:
                     RetCode = SearchID3.Select(1)
                     ' The lookup runs before this test, so GetFields here reads the record
                     ' selected for this pair.
-                    If isUpdGenNameIdcod(TmpID3, TmpNCD, CLng(TmpOmoteID3NCYakka(RecIndex))) = True Then
+                    If RetCode > 0 And isUpdGenNameIdcod(TmpID3, TmpNCD, CLng(TmpOmoteID3NCYakka(RecIndex))) = True Then
 
                         Dim strFields As String
                         Dim strKCODE As String
@@ -318,6 +321,12 @@ CountContinue2:
         Exit Function
 SQLError:
         MakeLogFile(LOG_FILENAME, Now & " " & ErrStr & " " & Err.Description)
+        If SearchID3 Is Nothing = False Then
+            RetCode = SearchID3.CloseDB()
+        End If
+        If SearchKindFile Is Nothing = False Then
+            RetCode = SearchKindFile.CloseDB()
+        End If
         If newOBBENIA Is Nothing = False Then '変数解放
             newOBBENIA = Nothing
         End If
