@@ -4,7 +4,7 @@ Module Module4
     ' 
     ' Function   : Check_Users_Values
     '
-    ' Arguments  : ByVal set_str As String, ByVal tmp_fieldstr As String, 
+    ' Arguments  : ByRef set_str As String, ByVal tmp_fieldstr As String, 
     '              ByVal ftype As String, 
     '              set_str - ﾕｰｻﾞｰ登録値
     '              tmp_fieldstr - ﾏｽﾀﾃﾞｰﾀ値
@@ -14,7 +14,7 @@ Module Module4
     '              ユーザー登録値と基本マスタ値を比較し、登録値が0、0.0の場合
     '              
     '------------------------------------------------------------------------------
-    Sub Check_Users_Values(ByVal set_str As String, ByVal tmp_fieldstr As String, _
+    Sub Check_Users_Values(ByRef set_str As String, ByVal tmp_fieldstr As String, _
         ByVal fname As String, ByVal ftype As String)
         Dim tmp_set_str As String
         Dim wypos As Integer
