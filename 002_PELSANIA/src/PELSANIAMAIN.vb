@@ -354,8 +354,8 @@ Module PELSANIAMAIN
             '// 子孫要素をすべて取得する
             Dim xnChild As System.Xml.XmlNode
             For Each xnChild In xn.ChildNodes
-                ' Every child of MASPATCH must be an element; a comment node fails this cast.
-                If CType(xnChild, System.Xml.XmlElement).Name.Equals("FILE") Then
+                ' Only element children of MASPATCH are considered; comment and text nodes are skipped.
+                If TypeOf xnChild Is System.Xml.XmlElement AndAlso CType(xnChild, System.Xml.XmlElement).Name.Equals("FILE") Then
                     excelname = CType(xnChild, System.Xml.XmlElement).InnerText
                     Select Case atr
                         Case "KUMAS"
