@@ -106,8 +106,9 @@ Public Class SearchForm
                 Next
             Catch ex As Exception
                 ' Any failure in the Jet pass, such as a missing provider, reruns every sheet with
-                ' ACE. Rows already added to dt by the Jet pass stay in it.
+                ' ACE. Rows already added to dt by the Jet pass are cleared first.
                 Try
+                    dt.Clear()
                     cn.ConnectionString = "provider=Microsoft.ACE.OLEDB.12.0;Data source=" + ExcelPath + ";Extended Properties=""Excel 12.0;HDR=NO;IMEX=1;"""
 
                     For SheetCount As Long = 1 To SearchListBox.Items.Count - 1
@@ -118,6 +119,7 @@ Public Class SearchForm
                     Next
                 Catch ex2 As Exception
                     WriteLog("検索に失敗しました:" + ex2.Message + ControlChars.NewLine + ex2.StackTrace)
+                    MessageBox.Show("検索に失敗しました:" + ex2.Message)
                 End Try
             End Try
             Text = initial_title
@@ -171,7 +173,7 @@ Public Class SearchForm
         If Exact_or_Pertial = "Exact" Then
             SearchTitle = " = '" + SearchText + "'"
         ElseIf Exact_or_Pertial = "Pertial" Then
-            SearchTitle = " like '%" + SearchText + "%'"
+            SearchTitle = " like '%" + EscapeLikeText(SearchText) + "%'"
         End If
 
         '文字列検索実行（全件DB検索）
@@ -201,12 +203,28 @@ Public Class SearchForm
         Next
     End Sub
 
+    Private Function EscapeLikeText(ByVal Value As String) As String
+        Dim sb As New System.Text.StringBuilder
+        For Each c As Char In Value
+            If c = "*"c OrElse c = "%"c OrElse c = "["c OrElse c = "]"c Then
+                sb.Append("[").Append(c).Append("]")
+            Else
+                sb.Append(c)
+            End If
+        Next
+        Return sb.ToString
+    End Function
+
     Private Sub SearchResultView_CellDoubleClick(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles SearchResultView.CellDoubleClick
         Dim Grid As DataGridView
         Dim DecideSheetName As String
         Dim DecideRowNumber As Long
 
         Grid = DirectCast(sender, DataGridView)
+
+        If e.RowIndex < 0 Then
+            Exit Sub
+        End If
 
         DecideSheetName = Grid.Rows(e.RowIndex).Cells.Item("SheetName").Value.ToString
         DecideRowNumber = Grid.Rows(e.RowIndex).Cells.Item("RowNumber").Value
