@@ -239,6 +239,10 @@ Public Class ExcelData
             ans = ""
             Return ans
         End If
+        If Row < 1 Or Row > dttbl.Rows.Count Then
+            ans = ""
+            Return ans
+        End If
         dataRow = dttbl.Rows(Row - 1)
         If dataRow Is Nothing Then
             ans = ""
