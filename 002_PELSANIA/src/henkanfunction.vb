@@ -331,7 +331,7 @@ Module henkanfunction
 
     ''' <summary>
     ''' Splits a number into its high and low 16-bit parts, so "131077" gives GLC 2 and LC 5. A
-    ''' leading "*" gives -1, and values up to and including 65536 stay whole in LC with GLC 0.
+    ''' leading "*" gives -1, and values below 65536 stay whole in LC with GLC 0.
     ''' </summary>
     Function GLC(ByVal strLogic As String) As Long
         Dim lngLogic As Long
@@ -340,7 +340,7 @@ Module henkanfunction
             GLC = -1
         Else
             lngLogic = CLng(strLogic)
-            If lngLogic <= 65536 Then
+            If lngLogic < 65536 Then
                 GLC = 0
             Else
                 GLC = (lngLogic - LC(strLogic)) / 65536
@@ -355,7 +355,7 @@ Module henkanfunction
             LC = -1
         Else
             lngLogic = CLng(strLogic)
-            If lngLogic <= 65536 Then
+            If lngLogic < 65536 Then
                 LC = lngLogic
             Else
                 LC = lngLogic Mod 65536
@@ -551,9 +551,9 @@ Module henkanfunction
         If kigen = 0 Then
             YP = ""
         Else
-            ' Uses the low 16 bits of the absolute value. The result is "YYYY/M/D" without zero
+            ' Uses the low 16 bits of the value. The result is "YYYY/M/D" without zero
             ' padding, or "" when empty.
-            YPP_YPP = Math.Abs(kigen) Mod 65536
+            YPP_YPP = kigen And 65535
             DD = (YPP_YPP Mod 256) \ 8
             MM = (YPP_YPP \ 256) Mod 12 + 1
             YY = 1995 + YPP_YPP \ 256 \ 12
