@@ -292,14 +292,18 @@ Partial Public Class clsUpdateServer
                     ElseIf InStr(strWork, ";", CompareMethod.Binary) <> 0 Then
 
                         ReDim Preserve s(intCount)
-                        s(intCount) = strWork.Replace(";", "")
+                        s(intCount) = strReadData & strWork.Replace(";", "")
                         strReadData = ""
                         intCount += 1
 
                     Else
 
                         If Left(Trim(Replace(strWork, vbTab, "")), 2) = "/*" Then chkRazyComment = True
-                        If chkRazyComment = False AndAlso Left(Trim(Replace(strWork, vbTab, "")), 2) <> "--" Then
+                        ' A SET or SPOOL line before a statement, such as "set echo on", is an
+                        ' SQL*Plus command and is not gathered into the statement that follows.
+                        Dim strHead As String = UCase(Trim(Replace(strWork, vbTab, " ")))
+                        If chkRazyComment = False AndAlso Left(Trim(Replace(strWork, vbTab, "")), 2) <> "--" _
+                           AndAlso Not (strReadData = "" AndAlso (strHead Like "SET *" Or strHead Like "SPOOL *")) Then
                             ' A trailing "--" comment is cut off unless the line also contains
                             ' "!-" or "->". For example, "select 1 from dual -- x" becomes "select
                             ' 1 from dual ".
@@ -403,7 +407,8 @@ Partial Public Class clsUpdateServer
 
         OraExecSqlLoader2 = ""
         Dim drInsert As OleDbCommand
-        Dim conInsert As OleDbConnection
+        Dim conInsert As OleDbConnection = Nothing
+        Dim objRead3 As StreamReader = Nothing
 
         Try
             If strCtlFileName = "" And strCsvFileName = "" Then
@@ -476,7 +481,6 @@ Partial Public Class clsUpdateServer
             ' One connection serves every insert and the update that follows.
             conInsert = CreateOraOleDbConnection()
 
-            Dim objRead3 As StreamReader
             objRead3 = New StreamReader(strNewCsvFileName, System.Text.Encoding.GetEncoding("Shift-JIS"))
             Do While objRead3.Peek() > -1
                 Dim strCsvData() As String
@@ -561,6 +565,12 @@ Partial Public Class clsUpdateServer
         Catch ex As Exception
             Call comfn.MessageBoxShow(ex.Message, "OraExecSqlLoader2()", _
                          MessageBoxButtons.OK, MessageBoxIcon.Exclamation, "", 0, True)
+        Finally
+            If objRead3 IsNot Nothing Then objRead3.Close()
+            If conInsert IsNot Nothing Then
+                conInsert.Close()
+                conInsert.Dispose()
+            End If
         End Try
     End Function
 
@@ -583,9 +593,9 @@ Partial Public Class clsUpdateServer
 
         Dim strResult As String = ""
 
-        Dim conSelect As OleDbConnection
-        Dim drSelect As OleDbCommand
-        Dim drsSelect As OleDbDataReader
+        Dim conSelect As OleDbConnection = Nothing
+        Dim drSelect As OleDbCommand = Nothing
+        Dim drsSelect As OleDbDataReader = Nothing
         Dim strSQL As String
 
         Try
@@ -620,6 +630,13 @@ Partial Public Class clsUpdateServer
             Call comfn.MessageBoxShow(ex.Message, "OraGetColumnType()", _
                          MessageBoxButtons.OK, MessageBoxIcon.Exclamation, "", 0, True)
 
+        Finally
+            If drsSelect IsNot Nothing Then drsSelect.Close()
+            If drSelect IsNot Nothing Then drSelect.Dispose()
+            If conSelect IsNot Nothing Then
+                conSelect.Close()
+                conSelect.Dispose()
+            End If
         End Try
 
         Return strResult
