@@ -80,6 +80,20 @@ Public Class IniFile
         Return ret
     End Function
 
+    Private Shared Function CommentOutKey(ByVal strBody As String, ByVal strSection As String, ByVal strKey As String) As String
+        Dim lines() As String = strBody.Split(ControlChars.Lf)
+        Dim bInSection As Boolean = False
+        For n As Integer = 0 To lines.Length - 1
+            Dim t As String = lines(n).Trim()
+            If t.StartsWith("[") AndAlso t.Contains("]") Then
+                bInSection = String.Compare(t.Substring(1, t.IndexOf("]"c) - 1).Trim(), strSection, True) = 0
+            ElseIf bInSection AndAlso t.Contains("=") AndAlso String.Compare(t.Substring(0, t.IndexOf("="c)).Trim(), strKey, True) = 0 Then
+                lines(n) = ";" & lines(n)
+            End If
+        Next
+        Return String.Join(vbLf, lines)
+    End Function
+
     ''' <summary>
     ''' Applies the numbered INI_* entries from the installer XML in order, then rewrites
     ''' drs.ini and may raise [MasVer] MAX_VER_NUM. Any exception ends the whole run at the
@@ -219,12 +233,12 @@ Public Class IniFile
                             ' 1-based position just past the end text. For
                             ' "abcSTARTxyzENDtail" with "START|END": iStart = 3, iEnd = 12 + 3
                             ' = 15, and the result is "abc" & CRLF CRLF & "tail". Both markers
-                            ' go along with the text between them. If the start text is absent
-                            ' the file is left alone. An empty end text removes everything
-                            ' from the start text to the end of the file.
+                            ' go along with the text between them. If the start or the end text
+                            ' is absent the file is left alone. An empty end text removes
+                            ' everything from the start text to the end of the file.
                             iStart = InStr(vBody, arrValue(0), CompareMethod.Binary) - 1
-                            If arrValue(1) <> "" Then iEnd = InStr(vBody, arrValue(1), CompareMethod.Binary) + Len(arrValue(1))
-                            If iStart <> -1 Then
+                            If arrValue(1) <> "" AndAlso InStr(vBody, arrValue(1), CompareMethod.Binary) <> 0 Then iEnd = InStr(vBody, arrValue(1), CompareMethod.Binary) + Len(arrValue(1))
+                            If iStart <> -1 AndAlso (arrValue(1) = "" OrElse iEnd <> 0) Then
                                 Dim s1, s2 As String
                                 s2 = "" : s1 = Mid(vBody, 1, iStart)
                                 If iEnd <> 0 Then s2 = Mid(vBody, iEnd)
@@ -276,21 +290,22 @@ Public Class IniFile
                                 Dim s3 As String = ""
                                 Dim arrValueRN() As String
                                 Dim CRLFCount As Integer = 0
-                                arrValueRN = s1.Split(vbCrLf)
+                                arrValueRN = s1.Split(New String() {vbCrLf}, StringSplitOptions.None)
                                 ' At most two consecutive blank pieces of s1 are kept ahead of
                                 ' the inserted file.
                                 For Each str As String In arrValueRN
                                     If str.Trim() <> "" Then
-                                        s3 = s3 & str
+                                        s3 = s3 & vbCrLf & str
                                         CRLFCount = 0
                                     Else
                                         CRLFCount = CRLFCount + 1
                                         If CRLFCount <= 2 Then
-                                            s3 = s3 & str
+                                            s3 = s3 & vbCrLf & str
                                         End If
 
                                     End If
                                 Next
+                                s3 = s3.Substring(vbCrLf.Length)
 
                                 ' The inserted file is read as Shift-JIS.
                                 Dim sr2 As StreamReader = New StreamReader(AddFileName, Encoding.GetEncoding("shift_jis"))
@@ -325,7 +340,7 @@ Public Class IniFile
                                 End Using
                                 Dim strSearch As String = vKey & "="
                                 'キーが存在していたら、キーを削除（行をコメントに変換）
-                                vBody = vBody.Replace(strSearch, ";" & strSearch)
+                                vBody = CommentOutKey(vBody, vSection, vKey)
                                 Using sw As New StreamWriter(vFileName, False, System.Text.Encoding.GetEncoding("shift_jis"))
                                     '書き込み
                                     sw.Write(vBody)
@@ -346,7 +361,7 @@ Public Class IniFile
             ' case, "Kikan", or failing that "KIKAN", becomes "kikan"; only the first of the
             ' two forms found is replaced. WriteLine ends every line with CRLF.
             Using sr As New StreamReader(gstrDrsDir & "\win3\drs.ini", System.Text.Encoding.GetEncoding("Shift-JIS"))
-                Using sw As New StreamWriter(gstrDrsDir & "\win3\$drs.ini", True, System.Text.Encoding.GetEncoding("Shift-JIS"))
+                Using sw As New StreamWriter(gstrDrsDir & "\win3\$drs.ini", False, System.Text.Encoding.GetEncoding("Shift-JIS"))
                     Dim strBefore As String = ""
                     Dim str As String = ""
                     While sr.Peek() > -1
@@ -591,8 +606,8 @@ Public Class IniFile
                         sr.Close()
                         iStart = 0 : iEnd = 0
                         iStart = InStr(vBody, arrValue(0), CompareMethod.Binary) - 1
-                        If arrValue(1) <> "" Then iEnd = InStr(vBody, arrValue(1), CompareMethod.Binary) + Len(arrValue(1))
-                        If iStart <> -1 Then
+                        If arrValue(1) <> "" AndAlso InStr(vBody, arrValue(1), CompareMethod.Binary) <> 0 Then iEnd = InStr(vBody, arrValue(1), CompareMethod.Binary) + Len(arrValue(1))
+                        If iStart <> -1 AndAlso (arrValue(1) = "" OrElse iEnd <> 0) Then
                             Dim s1, s2 As String
                             s2 = "" : s1 = Mid(vBody, 1, iStart)
                             If iEnd <> 0 Then s2 = Mid(vBody, iEnd)
@@ -641,19 +656,20 @@ Public Class IniFile
                             Dim s3 As String = ""
                             Dim arrValueRN() As String
                             Dim CRLFCount As Integer = 0
-                            arrValueRN = s1.Split(vbCrLf)
+                            arrValueRN = s1.Split(New String() {vbCrLf}, StringSplitOptions.None)
                             For Each str As String In arrValueRN
                                 If str.Trim() <> "" Then
-                                    s3 = s3 & str
+                                    s3 = s3 & vbCrLf & str
                                     CRLFCount = 0
                                 Else
                                     CRLFCount = CRLFCount + 1
                                     If CRLFCount <= 2 Then
-                                        s3 = s3 & str
+                                        s3 = s3 & vbCrLf & str
                                     End If
 
                                 End If
                             Next
+                            s3 = s3.Substring(vbCrLf.Length)
 
                             Dim sr2 As StreamReader = New StreamReader(AddFileName, Encoding.GetEncoding("shift_jis"))
                             'すべてのテキストを読み込む
@@ -705,7 +721,7 @@ Public Class IniFile
                             End Using
                             Dim strSearch As String = vKey & "="
                             'キーが存在していたら、キーを削除（行をコメントに変換）
-                            vBody = vBody.Replace(strSearch, ";" & strSearch)
+                            vBody = CommentOutKey(vBody, vSection, vKey)
                             Using sw As New StreamWriter(vFileName, False, System.Text.Encoding.GetEncoding("shift_jis"))
                                 '書き込み
                                 sw.Write(vBody)
