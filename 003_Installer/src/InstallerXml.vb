@@ -112,6 +112,7 @@ Public Class InstallerXml
 
         Catch ex As Exception
             comfn.MessageBoxShow(ex.Message, "xml.writeInstallXml()", MessageBoxButtons.OK, MessageBoxIcon.Exclamation, , , True)
+            Return False
         End Try
 
         Return True
@@ -139,6 +140,7 @@ Public Class InstallerXml
             env.DrsDir = CType(regKey.GetValue("DrsDir"), String)           'DRSディレクトリ(dbf\ tbl\ win3\ fik\)
             env.LogDir = CType(regKey.GetValue("LogDir"), String)           '現在のログディレクトリ
             env.FileDir = CType(regKey.GetValue("FileDir"), String)
+            regKey.Close()
 
             Return env
         Else
@@ -190,18 +192,20 @@ Public Class InstallerXml
 
         'REG32
         Dim regKey As RegistryKey = _
-                Registry.LocalMachine.OpenSubKey("Software\jaltebex\" & regPath)
+                Registry.LocalMachine.OpenSubKey("Software\jaltebex\" & regPath, True)
         If regKey Is Nothing Then
             'REG64
-            regKey = Registry.LocalMachine.OpenSubKey("Software\Wow6432Node\jaltebex\" & regPath, False)
+            regKey = Registry.LocalMachine.OpenSubKey("Software\Wow6432Node\jaltebex\" & regPath, True)
         End If
 
         If regKey IsNot Nothing Then
             Try
-                regKey.DeleteSubKey(version)
+                regKey.DeleteSubKey(version, False)
+                res = True
             Catch ex As Exception
+            Finally
+                regKey.Close()
             End Try
-            res = True
         End If
 
         Return res
