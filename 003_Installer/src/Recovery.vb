@@ -12,8 +12,8 @@ Public Class Recovery
         Dim wDir As String = ""
         Dim wXmlFile As String = ""
 
-        ' The outer Try swallows every exception, including those from the process check and the
-        ' folder scan, and returns False without a message.
+        ' The outer Try catches every exception, including those from the process check and the
+        ' folder scan, shows its message and returns False.
         Try
             '実行中のアプリケーションのプロセスをチェックする
             Dim wProcess() As String = InstallerXml.ReadInstallerXml("CHECK_PROCESS_FILES").Split("|")
@@ -416,6 +416,7 @@ Public Class Recovery
                     ' False means no error is raised when the value is already gone.
                     regkey.DeleteValue(wInstallerName, False)
                     Log.Write("[delete] " & regkey.ToString & "\" & wInstallerName)
+                    regkey.Close()
                 End If
 
                 'INDEX更新
@@ -523,6 +524,7 @@ Public Class Recovery
                 Log.Write("※※error = " & ex.Message)
             End Try
         Catch ex As Exception
+            MessageBox.Show(ex.Message, My.Application.Info.Title, MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
 
         Return wret
