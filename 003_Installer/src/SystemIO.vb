@@ -796,15 +796,21 @@ L_ERROR:
         End If
 
         Dim bolCopyOK As Boolean = False
-        ' The copy is retried until it succeeds, with no attempt limit and no delay.
-        While Not bolCopyOK
+        Dim cnt As Integer = 0
+        Dim lastEx As Exception = Nothing
+        ' At most six attempts are made, as in CopyDirectory, with no delay. Each failure is
+        ' logged, and the last error is raised when every attempt failed.
+        While Not (bolCopyOK Or cnt > 5)
             Try
+                cnt += 1
                 System.IO.File.Copy(strSourceFile, strDestFile, True)
                 bolCopyOK = True
             Catch ex As Exception
-
+                lastEx = ex
+                Log.Write("[ファイルコピー（" & cnt.ToString & "回目中のERR）] " & ex.Message & " : " & strDestFile & " " & NowDateTime())
             End Try
         End While
+        If Not bolCopyOK Then Throw lastEx
         If bolCopyOK Then
             If addCopyFiles Then
                 Dim bolAdd As Boolean = True
@@ -886,6 +892,7 @@ L_ERROR:
                         System.IO.Directory.SetCurrentDirectory(gstrDrsDir & "\dbf")
                     End If
                 Else
+                    If intKbn = 1 Then strTmp = Path.GetDirectoryName(strBatFileName)
                     System.IO.Directory.SetCurrentDirectory(strTmp)
                 End If
 
@@ -923,6 +930,7 @@ L_ERROR:
                         })
                         ' ReadToEnd returns only when the script closes its output, so the 60 s
                         ' limit applies only after that.
+                        p.BeginErrorReadLine()
                         Log.Write(p.StandardOutput.ReadToEnd)
                         p.WaitForExit(60000)
 
@@ -950,8 +958,9 @@ L_ERROR:
                             End If
                         End With
                         Dim pp As Process = Diagnostics.Process.Start(p)
-                        ' Output is read fully before waiting. Standard error is redirected but
-                        ' not logged.
+                        pp.BeginErrorReadLine()
+                        ' Output is read fully before waiting. Standard error is drained in the
+                        ' background but not logged.
                         Log.Write(pp.StandardOutput.ReadToEnd())
 
                         pp.WaitForExit()
@@ -972,7 +981,7 @@ L_ERROR:
             Log.Write("↑-------------------------------------------------------------")
             Log.Write("")
         Catch ex As Exception
-            If intKbn = 0 Then
+            If intKbn = 0 AndAlso Directory.Exists(gstrCurrentDirectory) Then
                 System.IO.Directory.SetCurrentDirectory(gstrCurrentDirectory)          '値もどし
             End If
             comfn.MessageBoxShow(ex.Message, "clsSystemIO.ExecCopyFile()", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
@@ -1684,7 +1693,7 @@ L_ERROR:
                         End If
                     End If
 
-                    ' Copy errors are ignored and the loop goes on with the next file.
+                    ' Copy errors are recorded as failures and the loop goes on with the next file.
                     Try
                         If Exists(strDestFile) Then
                             File.SetAttributes(strDestFile, System.IO.FileAttributes.Normal)
@@ -1714,12 +1723,17 @@ L_ERROR:
                         If (File.GetAttributes(strDestFile) And System.IO.FileAttributes.ReadOnly) = System.IO.FileAttributes.ReadOnly Then
                             File.SetAttributes(strDestFile, File.GetAttributes(strDestFile) Xor System.IO.FileAttributes.ReadOnly)
                         End If
+                        frmMain.lblMsg.Text = "ＣＤよりsystemファイルをコピー中...  " & strFile
+                        Log.Write("copy： " & strFile & " → " & strDestFile & " " & NowDateTime())
+                        Application.DoEvents()
                     Catch ex As Exception
-
+                        If gFailCopyFiles Is Nothing Then
+                            ReDim gFailCopyFiles(0)
+                        Else
+                            ReDim Preserve gFailCopyFiles(UBound(gFailCopyFiles) + 1)
+                        End If
+                        gFailCopyFiles(UBound(gFailCopyFiles)) = strFile & "|" & ex.Message
                     End Try
-                    frmMain.lblMsg.Text = "ＣＤよりsystemファイルをコピー中...  " & strFile
-                    Log.Write("copy： " & strFile & " → " & strDestFile & " " & NowDateTime())
-                    Application.DoEvents()
                 End If
             Next
 
@@ -1894,8 +1908,9 @@ L_ERROR:
             ' 64bit Service Pack 1". Any error yields "".
             Dim root As String = "SOFTWARE\Microsoft\Windows NT\CurrentVersion"
             'ローカルコンピュータのCurrentVersionレジストリキーを開く
+            Using baseKey As RegistryKey = RegistryKey.OpenRemoteBaseKey(RegistryHive.LocalMachine, remoteComputerName)
             Dim regKey As RegistryKey _
-                = RegistryKey.OpenRemoteBaseKey(RegistryHive.LocalMachine, remoteComputerName).OpenSubKey(root)
+                = baseKey.OpenSubKey(root)
             Dim cvList() As String = regKey.GetValueNames
             Dim cv As String = ""
             Dim csd As String = ""
@@ -1915,6 +1930,7 @@ L_ERROR:
                 cv = cv & " " & x86
             End If
             getRegistryProductName = cv & " " & csd
+            End Using
         Catch ex As Exception
         End Try
     End Function
@@ -1922,7 +1938,8 @@ L_ERROR:
         Try
             Dim root As String = "SYSTEM\CurrentControlSet\Control\Session Manager\Environment"
             'ローカルコンピュータのCurrentVersionレジストリキーを開く
-            Dim regKey As RegistryKey = RegistryKey.OpenRemoteBaseKey(RegistryHive.LocalMachine, remoteComputerName).OpenSubKey(root)
+            Using baseKey As RegistryKey = RegistryKey.OpenRemoteBaseKey(RegistryHive.LocalMachine, remoteComputerName)
+            Using regKey As RegistryKey = baseKey.OpenSubKey(root)
             Dim cvList() As String = regKey.GetValueNames
             For Each strKey As String In cvList
                 If strKey.ToUpper = "PROCESSOR_ARCHITECTURE" Then
@@ -1936,6 +1953,8 @@ L_ERROR:
                 End If
             Next
             regKey.Close()
+            End Using
+            End Using
         Catch ex As Exception
         End Try
         getRegistryx86 = ""

@@ -448,6 +448,7 @@ Partial Module mdlMain
                     startInfo.Arguments = strOrasqlexec
 
                     sqlplusProcess = System.Diagnostics.Process.Start(startInfo)
+                    sqlplusProcess.BeginErrorReadLine()
                     Application.DoEvents()
                     ' This blocks until the process closes its output. The output is written to
                     ' the log in one piece after sqlplus exits.
