@@ -68,6 +68,7 @@ Public Class clsSystemDiagnostics
             ' call fails, the message is shown and False is returned.
             uProcess = System.Diagnostics.Process.Start(strFileName)
             uProcess.WaitForExit()
+            uProcess.Dispose()
             ProcessStart = True
         Catch ex As Exception
             comfn.MessageBoxShow(ex.Message, "clsSystemDiagnostics.ProcessStart()", MessageBoxButtons.OK, MessageBoxIcon.Exclamation, "", 0, True)
@@ -93,6 +94,7 @@ Public Class clsSystemDiagnostics
         Try
             ' Unlike ProcessStart, this does not wait for the started program.
             uProcess = System.Diagnostics.Process.Start(hPsInfo)
+            ProcessStartInfo = True
         Catch ex As Exception
             comfn.MessageBoxShow(ex.Message, "clsSystemDiagnostics.ProcessStartInfo()", MessageBoxButtons.OK, MessageBoxIcon.Exclamation, "", 0, True)
         End Try
