@@ -32,7 +32,7 @@ Public Class clsSystemEnvironment
                                 strOsVer = "Windows Me"
                         End Select
                     End If
-                ' Versions not listed, such as 6.2, leave the name empty, so only a space and the
+                ' Versions not listed leave the name empty, so only a space and the
                 ' service pack text are returned.
                 Case PlatformID.Win32NT
                     'WindowsNT4.0/2000/XP/Server2003系
@@ -69,12 +69,21 @@ Public Class clsSystemEnvironment
                                     strOsVer = "Windows Vista"
                                 Case 1
                                     strOsVer = "Windows 7"
+                                Case 2
+                                    strOsVer = "Windows 8"
+                                Case 3
+                                    strOsVer = "Windows 8.1"
                             End Select
                         Case 7
                             'Windows 7系
                             Select Case uOsVer.Version.Minor
                                 Case 0
                                     strOsVer = "Windows 7"
+                            End Select
+                        Case 10
+                            Select Case uOsVer.Version.Minor
+                                Case 0
+                                    strOsVer = "Windows 10"
                             End Select
                     End Select
                 Case PlatformID.Win32S
