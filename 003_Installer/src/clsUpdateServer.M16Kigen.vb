@@ -237,8 +237,8 @@ Partial Public Class clsUpdateServer
                             replaceText = reader.ReadToEnd
                             Dim newText As String = replaceText.Replace(IO.Path.GetFileName(contiTuClsSrcPath), _
                                                                     IO.Path.GetFileNameWithoutExtension(contiTuClsSrcPath) & "_z" & IO.Path.GetExtension(contiTuClsSrcPath))
-                            replaceText = newText
                             Log.Write("置換 : " & replaceText & " → " & newText)
+                            replaceText = newText
                         End Using
                         ' This rewrites the argument file on the install media itself, not a copy,
                         ' so later runs read the renamed table.
@@ -253,8 +253,8 @@ Partial Public Class clsUpdateServer
                                 ' replaced name.
                                 Dim newText As String = replaceText.ToLower.Replace(IO.Path.GetFileName(contiTuClsSrcPath).ToLower, _
                                                                         IO.Path.GetFileNameWithoutExtension(contiTuClsSrcPath).ToLower & "_z" & IO.Path.GetExtension(contiTuClsSrcPath).ToLower)
-                                replaceText = newText
                                 Log.Write("置換 : " & replaceText & " → " & newText)
+                                replaceText = newText
                             End Using
                             Using writer As New IO.StreamWriter(updateDbfText, False, System.Text.Encoding.GetEncoding("shift_jis"))
                                 writer.Write(replaceText)
@@ -264,8 +264,8 @@ Partial Public Class clsUpdateServer
                         ' The switch happens after both argument files are rewritten. If the _z
                         ' table is absent, the existence check below ends the method before
                         ' anything runs.
-                        contiTuClsSrcPath = newTaneDbfPath
                         Log.Write("置換 : " & contiTuClsSrcPath & " → " & newTaneDbfPath)
+                        contiTuClsSrcPath = newTaneDbfPath
                     End If
 
                 End If
