@@ -199,20 +199,25 @@ Partial Public Class clsUpdateServer
             lngCounter = 0
             lngCount = 0
 
+            Dim dicNew As New System.Collections.Generic.Dictionary(Of String, Integer)
+            Dim lngNew As Integer
+            For i As Integer = 0 To UBound(mudtKusuriNew)
+                dicNew(mudtKusuriNew(i).strKey) = i
+            Next
+
             While lngCounter <= lngMax
-                ' Old and new records are paired by array position after sorting, not looked up by
-                ' key. A pair is reported only when the keys at the same index match.
-                ' mudtKusuriNew must have at least as many rows as mudtKusuriOld, or the index
-                ' runs past its end and the catch ends the run.
-                If mudtKusuriOld(CInt(lngCounter)).strKey = mudtKusuriNew(CInt(lngCounter)).strKey Then
-                    If (mudtKusuriOld(CInt(lngCounter)).strNAME <> mudtKusuriNew(CInt(lngCounter)).strNAME _
-                            Or mudtKusuriOld(CInt(lngCounter)).strYOMI <> mudtKusuriNew(CInt(lngCounter)).strYOMI _
-                            Or mudtKusuriOld(CInt(lngCounter)).strTEN <> mudtKusuriNew(CInt(lngCounter)).strTEN _
-                            Or mudtKusuriOld(CInt(lngCounter)).strGENKA <> mudtKusuriNew(CInt(lngCounter)).strGENKA _
-                            Or mudtKusuriOld(CInt(lngCounter)).strLOGIC2 <> mudtKusuriNew(CInt(lngCounter)).strLOGIC2 _
-                            Or mudtKusuriOld(CInt(lngCounter)).strKIGEN <> mudtKusuriNew(CInt(lngCounter)).strKIGEN _
-                            Or mudtKusuriOld(CInt(lngCounter)).strMKUBUN <> mudtKusuriNew(CInt(lngCounter)).strMKUBUN _
-                            Or mudtKusuriOld(CInt(lngCounter)).strDENCD <> mudtKusuriNew(CInt(lngCounter)).strDENCD) Then
+                ' Each old record is paired with the new record of the same key, looked up by key,
+                ' so added or removed records do not shift the pairing. An old record whose key
+                ' is not in the new dump is not reported.
+                If dicNew.TryGetValue(mudtKusuriOld(CInt(lngCounter)).strKey, lngNew) Then
+                    If (mudtKusuriOld(CInt(lngCounter)).strNAME <> mudtKusuriNew(lngNew).strNAME _
+                            Or mudtKusuriOld(CInt(lngCounter)).strYOMI <> mudtKusuriNew(lngNew).strYOMI _
+                            Or mudtKusuriOld(CInt(lngCounter)).strTEN <> mudtKusuriNew(lngNew).strTEN _
+                            Or mudtKusuriOld(CInt(lngCounter)).strGENKA <> mudtKusuriNew(lngNew).strGENKA _
+                            Or mudtKusuriOld(CInt(lngCounter)).strLOGIC2 <> mudtKusuriNew(lngNew).strLOGIC2 _
+                            Or mudtKusuriOld(CInt(lngCounter)).strKIGEN <> mudtKusuriNew(lngNew).strKIGEN _
+                            Or mudtKusuriOld(CInt(lngCounter)).strMKUBUN <> mudtKusuriNew(lngNew).strMKUBUN _
+                            Or mudtKusuriOld(CInt(lngCounter)).strDENCD <> mudtKusuriNew(lngNew).strDENCD) Then
 
                         ReDim Preserve mudtKusuriCom(CInt(lngCount))
                         With mudtKusuriCom(CInt(lngCount))
@@ -221,21 +226,21 @@ Partial Public Class clsUpdateServer
                             .strNCODE = mudtKusuriOld(CInt(lngCounter)).strNCODE
                             .strSEQ = mudtKusuriOld(CInt(lngCounter)).strSEQ
                             .strOldName = mudtKusuriOld(CInt(lngCounter)).strNAME
-                            .strNewName = mudtKusuriNew(CInt(lngCounter)).strNAME
+                            .strNewName = mudtKusuriNew(lngNew).strNAME
                             .strOldYomi = mudtKusuriOld(CInt(lngCounter)).strYOMI
-                            .strNewYomi = mudtKusuriNew(CInt(lngCounter)).strYOMI
+                            .strNewYomi = mudtKusuriNew(lngNew).strYOMI
                             .strOldTen = mudtKusuriOld(CInt(lngCounter)).strTEN
-                            .strNewTen = mudtKusuriNew(CInt(lngCounter)).strTEN
+                            .strNewTen = mudtKusuriNew(lngNew).strTEN
                             .strOldGenka = mudtKusuriOld(CInt(lngCounter)).strGENKA
-                            .strNewGenka = mudtKusuriNew(CInt(lngCounter)).strGENKA
+                            .strNewGenka = mudtKusuriNew(lngNew).strGENKA
                             .strOldLogic2 = mudtKusuriOld(CInt(lngCounter)).strLOGIC2
-                            .strNewLogic2 = mudtKusuriNew(CInt(lngCounter)).strLOGIC2
+                            .strNewLogic2 = mudtKusuriNew(lngNew).strLOGIC2
                             .strOldKigen = mudtKusuriOld(CInt(lngCounter)).strKIGEN
-                            .strNewKigen = mudtKusuriNew(CInt(lngCounter)).strKIGEN
+                            .strNewKigen = mudtKusuriNew(lngNew).strKIGEN
                             .strOldMkubun = mudtKusuriOld(CInt(lngCounter)).strMKUBUN
-                            .strNewMkubun = mudtKusuriNew(CInt(lngCounter)).strMKUBUN
+                            .strNewMkubun = mudtKusuriNew(lngNew).strMKUBUN
                             .strOldDencd = mudtKusuriOld(CInt(lngCounter)).strDENCD
-                            .strNewDencd = mudtKusuriNew(CInt(lngCounter)).strDENCD
+                            .strNewDencd = mudtKusuriNew(lngNew).strDENCD
                         End With
                         lngCount = lngCount + 1
 
