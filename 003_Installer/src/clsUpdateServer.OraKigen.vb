@@ -66,6 +66,7 @@ Partial Public Class clsUpdateServer
 
             ' The marker holds this host's name and is written before any table work. A run that
             ' stops after this point is still treated as done on the next start.
+            If Trim(InstallerXml.ReadInstallerXml("EXEC_UPDATE_SERVER_CHECK_FILE")) <> "" Then
             Using sw As New StreamWriter(strFullPathAndFileName, False, System.Text.Encoding.GetEncoding("shift_jis"))
                 'ファイルへ書き込む
                 sw.WriteLine(System.Net.Dns.GetHostName())
@@ -73,6 +74,7 @@ Partial Public Class clsUpdateServer
             End Using
 
             Log.Write("作成 : " & strFullPathAndFileName & NowDateTime())
+            End If
 
             OraDropBackupTable()
 
@@ -110,6 +112,7 @@ Partial Public Class clsUpdateServer
                 End If
             End If
 
+            Try
             ' Checked once so the old and new kus_ex steps follow the same decision.
             Dim blnKusExExist As Boolean = (System.IO.File.Exists(gServerDrsDir & "\dbf\kus_ex.dbf"))
 
@@ -249,12 +252,14 @@ Partial Public Class clsUpdateServer
             'サーバーのみ
             OraUpdateRecnoNewKusuri()
 
-            ' Restoring needs both the cut and the backup. An exception earlier in this method
-            ' skips it and leaves file.tbl without those lines.
+            Finally
+            ' Restoring needs both the cut and the backup, and also runs when a later step ends
+            ' this method with an exception.
             If blnBXExist AndAlso File.Exists(strFileTblBak) Then
                 Log.Write("元に戻す：" & strFileTblBak & " → " & strFileTbl)
                 File.Copy(strFileTblBak, strFileTbl, True)
             End If
+            End Try
 
             Log.Write("")
             Log.Write("    サーバー更新処理終了  EXEC_UPDATE_SERVER = END  " & NowDateTime())
@@ -278,7 +283,7 @@ Partial Public Class clsUpdateServer
     Public Shared Function OraGetNumber(ByVal strTarget As String) As Integer
         Try
             Dim intReturn As Integer
-            Dim oleDbConnection As OleDbConnection = CreateOraOleDbConnection()
+            Using oleDbConnection As OleDbConnection = CreateOraOleDbConnection()
             Dim strSql As String = ""
 
             Select Case strTarget
@@ -316,17 +321,24 @@ Partial Public Class clsUpdateServer
                     strSql += "AND LENGTH(TABLE_NAME) <= 11 "
             End Select
 
-            Dim oleDbCommand As OleDbCommand = oleDbConnection.CreateCommand()
+            Using oleDbCommand As OleDbCommand = oleDbConnection.CreateCommand()
             oleDbCommand.CommandText = strSql
-            Dim oleDbDataReader As OleDbDataReader = oleDbCommand.ExecuteReader()
+            Using oleDbDataReader As OleDbDataReader = oleDbCommand.ExecuteReader()
             oleDbDataReader.Read()
-            ' With no generation table, MAX gives NULL and CInt throws. The catch shows the
-            ' message, the function returns 0, and the shared number is not set.
-            intReturn = CInt(oleDbDataReader("MAXNO"))
+            ' With no generation table, MAX gives NULL, which counts as 0 so generation 1
+            ' follows.
+            If IsDBNull(oleDbDataReader("MAXNO")) Then
+                intReturn = 0
+            Else
+                intReturn = CInt(oleDbDataReader("MAXNO"))
+            End If
             oleDbDataReader.Close()
+            End Using
             oleDbCommand.Dispose()
+            End Using
             oleDbConnection.Close()
             oleDbConnection.Dispose()
+            End Using
 
             ' Returns the next free generation: if KUSURI12_DBF is the highest, 13 is returned.
             intReturn += 1
