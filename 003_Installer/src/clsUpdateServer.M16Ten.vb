@@ -106,7 +106,7 @@ Partial Public Class clsUpdateServer
             'txtファイル読み込み(更新前)
             lngCounter = 0
 
-            Dim srfOld As New System.IO.StreamReader(CommonModule.gstrDrsDir + "\dbf\$kusuri_old.txt" _
+            Using srfOld As New System.IO.StreamReader(CommonModule.gstrDrsDir + "\dbf\$kusuri_old.txt" _
                                            , System.Text.Encoding.GetEncoding("Shift-JIS"))
 
             While srfOld.Peek() > -1
@@ -134,7 +134,7 @@ Partial Public Class clsUpdateServer
                 lngCounter = lngCounter + 1
             End While
 
-            srfOld.Close()
+            End Using
 
             'スキーマ作成
             Dim _s1 As String = ""
@@ -153,7 +153,7 @@ Partial Public Class clsUpdateServer
             'txtファイル読み込み(更新後)
             lngCounter = 0
 
-            Dim srfNew As New System.IO.StreamReader(CommonModule.gstrDrsDir + "\dbf\$kusuri.txt" _
+            Using srfNew As New System.IO.StreamReader(CommonModule.gstrDrsDir + "\dbf\$kusuri.txt" _
                                            , System.Text.Encoding.GetEncoding("Shift-JIS"))
 
             While srfNew.Peek() > -1
@@ -182,7 +182,7 @@ Partial Public Class clsUpdateServer
                 lngCounter = lngCounter + 1
             End While
 
-            srfNew.Close()
+            End Using
 
             'ソート
             Array.Sort(mudtKusuriOld)

@@ -162,7 +162,7 @@ Partial Public Class clsUpdateServer
             '一番新しい〜＆一番古いバックアップ作成
             '古いほうkusuri_old.txt
             lngOldRecCount = 0
-            Dim sr As New System.IO.StreamReader(CommonModule.gstrDrsDir & "\win3\$kusuri_old.txt", System.Text.Encoding.GetEncoding("Shift-JIS"))
+            Using sr As New System.IO.StreamReader(CommonModule.gstrDrsDir & "\win3\$kusuri_old.txt", System.Text.Encoding.GetEncoding("Shift-JIS"))
             Dim strCsvOldBuf As String = ""
             Do While sr.Peek() > -1
                 strCsvOldBuf = sr.ReadLine()
@@ -203,7 +203,7 @@ Partial Public Class clsUpdateServer
                     End If
                 End If
             Loop
-            sr.Close()
+            End Using
 
             '一番新しいバックアップ
             Dim strSql As String = ""
@@ -219,15 +219,14 @@ Partial Public Class clsUpdateServer
             ' "SQL>", which the reader skips.
             strSql = strSql & "set colsep '|'" & vbCrLf
             strSql = strSql & "spool " & CommonModule.gstrDrsDir & "\win3\$kusuri.txt" & vbCrLf
-            ' The order is by the same three columns that make up strKey, so rows line up with the
-            ' positional comparison below.
+            ' The order is by the same three columns that make up strKey.
             strSql = strSql & "select KU_ID0B1,KU_NCODE0I2,KU_SEQ0B1,KU_NAME0C50,KU_YOMI0Y3,KU_TEN0F4,KU_GENKA0F4,KU_LOGIC20I4,KU_KIGEN0I4,KU_MKUBUN0C15,KU_DENCD0C9 from KUSURI_DBF ORDER BY KU_ID0B1,KU_NCODE0I2,KU_SEQ0B1;"
             ' The spool file is read back right after this call, so the call has to finish writing
             ' $kusuri.txt before returning.
             OraExecSqlPlus2("splist_kusuri.sql", strSql)
 
             lngNewRecCount = 0
-            Dim sr2 As New System.IO.StreamReader(CommonModule.gstrDrsDir & "\win3\$kusuri.txt", System.Text.Encoding.GetEncoding("Shift-JIS"))
+            Using sr2 As New System.IO.StreamReader(CommonModule.gstrDrsDir & "\win3\$kusuri.txt", System.Text.Encoding.GetEncoding("Shift-JIS"))
             Dim strCsvNewBuf As String
             Do While sr2.Peek() > -1
                 strCsvNewBuf = sr2.ReadLine()
@@ -261,23 +260,28 @@ Partial Public Class clsUpdateServer
                     End If
                 End If
             Loop
-            sr2.Close()
+            End Using
 
             '比較
             Dim blnSabun As Boolean
-            For lngOldRecCount = 0 To UBound(mudtKusuriOld)
-                ' Rows are paired by position, not looked up by key, so both dumps must come out
-                ' in the same key order. A pair whose strKey values differ is never reported, even
-                ' if its other fields differ.
-                If (mudtKusuriOld(CInt(lngOldRecCount)).strKey = mudtKusuriNew(CInt(lngOldRecCount)).strKey) AndAlso _
-                     ((mudtKusuriOld(CInt(lngOldRecCount)).strNAME <> mudtKusuriNew(CInt(lngOldRecCount)).strNAME) Or _
-                     (mudtKusuriOld(CInt(lngOldRecCount)).strYOMI <> mudtKusuriNew(CInt(lngOldRecCount)).strYOMI) Or _
-                     (mudtKusuriOld(CInt(lngOldRecCount)).strTEN <> mudtKusuriNew(CInt(lngOldRecCount)).strTEN) Or _
-                     (mudtKusuriOld(CInt(lngOldRecCount)).strGENKA <> mudtKusuriNew(CInt(lngOldRecCount)).strGENKA) Or _
-                     (mudtKusuriOld(CInt(lngOldRecCount)).strLOGIC2 <> mudtKusuriNew(CInt(lngOldRecCount)).strLOGIC2) Or _
-                     (mudtKusuriOld(CInt(lngOldRecCount)).strKIGEN <> mudtKusuriNew(CInt(lngOldRecCount)).strKIGEN) Or _
-                     (mudtKusuriOld(CInt(lngOldRecCount)).strMKUBUN <> mudtKusuriNew(CInt(lngOldRecCount)).strMKUBUN) Or _
-                     (mudtKusuriOld(CInt(lngOldRecCount)).strDENCD <> mudtKusuriNew(CInt(lngOldRecCount)).strDENCD)) Then
+            Dim dicNew As New System.Collections.Generic.Dictionary(Of String, Integer)
+            Dim lngNew As Integer
+            For i As Integer = 0 To UBound(mudtKusuriNew) - 1
+                dicNew(mudtKusuriNew(i).strKey) = i
+            Next
+            For lngOldRecCount = 0 To UBound(mudtKusuriOld) - 1
+                ' Each old row is paired with the new row of the same key, looked up by key, so
+                ' added or removed rows do not shift the pairing. The last slot of each array is
+                ' scratch space, not a kept row, and is left out.
+                If dicNew.TryGetValue(mudtKusuriOld(CInt(lngOldRecCount)).strKey, lngNew) AndAlso _
+                     ((mudtKusuriOld(CInt(lngOldRecCount)).strNAME <> mudtKusuriNew(lngNew).strNAME) Or _
+                     (mudtKusuriOld(CInt(lngOldRecCount)).strYOMI <> mudtKusuriNew(lngNew).strYOMI) Or _
+                     (mudtKusuriOld(CInt(lngOldRecCount)).strTEN <> mudtKusuriNew(lngNew).strTEN) Or _
+                     (mudtKusuriOld(CInt(lngOldRecCount)).strGENKA <> mudtKusuriNew(lngNew).strGENKA) Or _
+                     (mudtKusuriOld(CInt(lngOldRecCount)).strLOGIC2 <> mudtKusuriNew(lngNew).strLOGIC2) Or _
+                     (mudtKusuriOld(CInt(lngOldRecCount)).strKIGEN <> mudtKusuriNew(lngNew).strKIGEN) Or _
+                     (mudtKusuriOld(CInt(lngOldRecCount)).strMKUBUN <> mudtKusuriNew(lngNew).strMKUBUN) Or _
+                     (mudtKusuriOld(CInt(lngOldRecCount)).strDENCD <> mudtKusuriNew(lngNew).strDENCD)) Then
                     ReDim Preserve mudtKusuriCom(CInt(lngKusuriCom))
                     With mudtKusuriCom(CInt(lngKusuriCom))
                         .strKey = mudtKusuriOld(CInt(lngOldRecCount)).strKey
@@ -285,21 +289,21 @@ Partial Public Class clsUpdateServer
                         .strNCODE = mudtKusuriOld(CInt(lngOldRecCount)).strNCODE
                         .strSEQ = mudtKusuriOld(CInt(lngOldRecCount)).strSEQ
                         .strOldName = mudtKusuriOld(CInt(lngOldRecCount)).strNAME
-                        .strNewName = mudtKusuriNew(CInt(lngOldRecCount)).strNAME
+                        .strNewName = mudtKusuriNew(lngNew).strNAME
                         .strOldYomi = mudtKusuriOld(CInt(lngOldRecCount)).strYOMI
-                        .strNewYomi = mudtKusuriNew(CInt(lngOldRecCount)).strYOMI
+                        .strNewYomi = mudtKusuriNew(lngNew).strYOMI
                         .strOldTen = mudtKusuriOld(CInt(lngOldRecCount)).strTEN
-                        .strNewTen = mudtKusuriNew(CInt(lngOldRecCount)).strTEN
+                        .strNewTen = mudtKusuriNew(lngNew).strTEN
                         .strOldGenka = mudtKusuriOld(CInt(lngOldRecCount)).strGENKA
-                        .strNewGenka = mudtKusuriNew(CInt(lngOldRecCount)).strGENKA
+                        .strNewGenka = mudtKusuriNew(lngNew).strGENKA
                         .strOldLogic2 = mudtKusuriOld(CInt(lngOldRecCount)).strLOGIC2
-                        .strNewLogic2 = mudtKusuriNew(CInt(lngOldRecCount)).strLOGIC2
+                        .strNewLogic2 = mudtKusuriNew(lngNew).strLOGIC2
                         .strOldKigen = mudtKusuriOld(CInt(lngOldRecCount)).strKIGEN
-                        .strNewKigen = mudtKusuriNew(CInt(lngOldRecCount)).strKIGEN
+                        .strNewKigen = mudtKusuriNew(lngNew).strKIGEN
                         .strOldMkubun = mudtKusuriOld(CInt(lngOldRecCount)).strMKUBUN
-                        .strNewMkubun = mudtKusuriNew(CInt(lngOldRecCount)).strMKUBUN
+                        .strNewMkubun = mudtKusuriNew(lngNew).strMKUBUN
                         .strOldDencd = mudtKusuriOld(CInt(lngOldRecCount)).strDENCD
-                        .strNewDencd = mudtKusuriNew(CInt(lngOldRecCount)).strDENCD
+                        .strNewDencd = mudtKusuriNew(lngNew).strDENCD
                     End With
                     lngKusuriCom = lngKusuriCom + 1
                     blnSabun = True
