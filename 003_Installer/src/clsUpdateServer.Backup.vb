@@ -118,7 +118,7 @@ Partial Public Class clsUpdateServer
 
         Try
 
-            Dim cn As OleDbConnection = CreateOraOleDbConnection()
+            Using cn As OleDbConnection = CreateOraOleDbConnection()
 
             Dim cm As OleDbCommand = cn.CreateCommand()
             sql = ""
@@ -179,6 +179,7 @@ Partial Public Class clsUpdateServer
 
             cn.Close()
             cn.Dispose()
+            End Using
 
             getMAX_VER_NUM = ret
 
@@ -194,7 +195,7 @@ Partial Public Class clsUpdateServer
     ''' </summary>
     Public Function OraExistUserNdx() As Boolean
         Try
-            Dim cn As OleDbConnection = CreateOraOleDbConnection()
+            Using cn As OleDbConnection = CreateOraOleDbConnection()
 
             Dim selectSql As String = ""
             selectSql += " select count(*) 件数"
@@ -210,6 +211,7 @@ Partial Public Class clsUpdateServer
                 Return True
             End If
             Return False
+            End Using
 
         Catch ex As Exception
             MessageBoxShow(ex.Message, "OraExistUserNdx()", MessageBoxButtons.OK, MessageBoxIcon.Exclamation, "", 0, True)
@@ -290,7 +292,7 @@ Partial Public Class clsUpdateServer
     Public Sub OraExecRecovery()
         Try
             Dim strSQL As String
-            Dim cn As OleDbConnection = CreateOraOleDbConnection()
+            Using cn As OleDbConnection = CreateOraOleDbConnection()
 
             Log.Write("")
             Dim cm As OleDbCommand = cn.CreateCommand()
@@ -415,6 +417,7 @@ Partial Public Class clsUpdateServer
             cm.Dispose()
             cn.Close()
             cn.Dispose()
+            End Using
         Catch ex As Exception
             MessageBoxShow(ex.Message, "OraExecRecovery()", MessageBoxButtons.OK, MessageBoxIcon.Exclamation, "", 0, True)
         End Try
