@@ -51,6 +51,7 @@ Partial Public Class clsUpdateServer
 #Region "Oracle 6"
 
     Public Sub ExecuteServerUpdate()
+        Dim strCheckFile As String = ""
         Try
 
             ' 最初にイメージ作成（UpdateServer）以外実行しないフラグがされているときは処理しない
@@ -94,12 +95,15 @@ Partial Public Class clsUpdateServer
             Log.Write("")
 
             ' チェックファイルを作成する
+            If Trim(InstallerXml.ReadInstallerXml("EXEC_UPDATE_SERVER_CHECK_FILE")) <> "" Then
             Using objFs As StreamWriter = New StreamWriter(okDir, False, System.Text.Encoding.GetEncoding("shift_jis"))
                 objFs.WriteLine(System.Net.Dns.GetHostName())
                 objFs.Close()
             End Using
+            strCheckFile = okDir
 
             Log.Write("作成 : " & okDir & NowDateTime())
+            End If
             OraDropBackupTable()
             Dim strRirekiTable As String = "BACKUP" & InstallerXml.ReadInstallerXml("INSTALLER_VERSION") & "_KU_MASTE_DBF"
             Dim strSql As String = ""
@@ -123,6 +127,7 @@ Partial Public Class clsUpdateServer
             End If
 
             ' loading
+            Dim blnLoaded As Boolean = False
             Try
 
                 Dim strDrsIni As String = gstrDrsDir & "\win3\drs.ini"
@@ -228,6 +233,7 @@ Partial Public Class clsUpdateServer
 
                     If SqlLoaderPath = "" Then
                         Log.Write("sqlldr.exeが見つかりませんでした。")
+                        OraRestoreBackupTable(strRirekiTable)
                         Exit Sub
                     End If
                 End If
@@ -238,7 +244,8 @@ Partial Public Class clsUpdateServer
                     Dim StrLoadLog As String
                     StrLoadLog = OdbcUID + "/****@" + OdbcDrv + " CONTROL=" + lldrCtl + ", LOG=$sqlloader.log" + vbCrLf
                     Log.Write(">  " & SqlLoaderPath & " " & StrLoadLog & "  -----  " & NowDateTime())
-                    System.Diagnostics.Process.Start(SqlLoaderPath, StrLoad).WaitForExit()
+                    Dim objProc As System.Diagnostics.Process = System.Diagnostics.Process.Start(SqlLoaderPath, StrLoad)
+                    objProc.WaitForExit()
 
                     If SystemIO.Exists(gstrDrsDir & "\win3\$sqlloader.log", FolderOrFile.File) Then
                         Dim sr2 As System.IO.StreamReader = _
@@ -248,6 +255,12 @@ Partial Public Class clsUpdateServer
                         sr2.Close()
                         Log.Write(txt2)
                     End If
+
+                    If objProc.ExitCode = 0 Then
+                        blnLoaded = True
+                    Else
+                        Log.Write("sqlldr ExitCode : " & objProc.ExitCode.ToString())
+                    End If
                 Else
                     SqlLoaderPath = ""
                 End If
@@ -256,6 +269,12 @@ Partial Public Class clsUpdateServer
                 comfn.MessageBoxShow(ex.Message, "OraExecSqlLoader()", MessageBoxButtons.OK, MessageBoxIcon.Exclamation, , , True)
             End Try
 
+            If Not blnLoaded Then
+                OraRestoreBackupTable(strRirekiTable)
+                Exit Sub
+            End If
+            strCheckFile = ""
+
             Log.Write("")
             Log.Write("    サーバー更新処理終了  EXEC_UPDATE_SERVER = END  " & NowDateTime())
             Log.Write("")
@@ -263,10 +282,24 @@ Partial Public Class clsUpdateServer
 
         Catch ex As Exception
             comfn.MessageBoxShow(ex.Message, "Ora2()", MessageBoxButtons.OK, MessageBoxIcon.Exclamation, , , True)
+        Finally
+            If strCheckFile <> "" AndAlso File.Exists(strCheckFile) Then
+                File.Delete(strCheckFile)
+            End If
         End Try
     End Sub
 
 #End Region
+    Private Sub OraRestoreBackupTable(ByVal strRirekiTable As String)
+        Dim strSql As String = ""
+        strSql = strSql & " SET ECHO ON;" & vbCrLf
+        strSql = strSql & " delete from KU_MASTE_DBF;" & vbCrLf
+        strSql = strSql & " insert into KU_MASTE_DBF select * from " & strRirekiTable & ";" & vbCrLf
+        strSql = strSql & " SET ECHO OFF;"
+        Log.Write("復元 : " & strRirekiTable & " → KU_MASTE_DBF")
+        OraExecSqlPlus2("Restore_KU_MASTE_DBF.sql", strSql)
+    End Sub
+
     Private Function isExistsTable(ByVal strTableName As String) As Boolean
         Using objOleConn As OleDbConnection = CreateOraOleDbConnection()
             Dim dt As DataTable = objOleConn.GetOleDbSchemaTable(OleDbSchemaGuid.Tables, _

@@ -8,6 +8,7 @@ Partial Public Class clsUpdateServer
     ''' サーバー更新を実行する
     ''' </summary>
     Public Sub RunServerUpdate()
+        Dim strCheckFile As String = ""
         Try
 
             ' A setting below 1 skips the whole server update.
@@ -65,13 +66,14 @@ Partial Public Class clsUpdateServer
             Log.Write("")
 
             ' The marker holds this host's name and is written before any table work. A run that
-            ' stops after this point is still treated as done on the next start.
+            ' stops after this point removes it again, so the next start runs the update.
             If Trim(InstallerXml.ReadInstallerXml("EXEC_UPDATE_SERVER_CHECK_FILE")) <> "" Then
             Using sw As New StreamWriter(strFullPathAndFileName, False, System.Text.Encoding.GetEncoding("shift_jis"))
                 'ファイルへ書き込む
                 sw.WriteLine(System.Net.Dns.GetHostName())
                 sw.Close()
             End Using
+            strCheckFile = strFullPathAndFileName
 
             Log.Write("作成 : " & strFullPathAndFileName & NowDateTime())
             End If
@@ -260,6 +262,7 @@ Partial Public Class clsUpdateServer
                 File.Copy(strFileTblBak, strFileTbl, True)
             End If
             End Try
+            strCheckFile = ""
 
             Log.Write("")
             Log.Write("    サーバー更新処理終了  EXEC_UPDATE_SERVER = END  " & NowDateTime())
@@ -268,9 +271,12 @@ Partial Public Class clsUpdateServer
 
         Catch ex As Exception
             ' The called steps catch and show their own errors. Only failures in this method's own
-            ' file and process handling end the run here, possibly after the marker has been
-            ' written.
+            ' file and process handling end the run here, and the marker is then removed.
             comfn.MessageBoxShow(ex.Message, "Ora()", MessageBoxButtons.OK, MessageBoxIcon.Exclamation, "", 0, True)
+        Finally
+            If strCheckFile <> "" AndAlso File.Exists(strCheckFile) Then
+                File.Delete(strCheckFile)
+            End If
         End Try
     End Sub
 
