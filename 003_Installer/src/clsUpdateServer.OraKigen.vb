@@ -126,12 +126,17 @@ Partial Public Class clsUpdateServer
             Log.Write("**********************************************************")
             ' Old generations go first: each call backs up the current table and fixes the
             ' generation number that OraUpdateKigen substitutes later.
+            mblnOldDbfFailed = False
             OraCreateOldDbf("ku_mast")
             OraCreateOldDbf("kusuri")
             OraCreateOldDbf("logic")
             M16CreateOldDbf("kum_ex", True)
             If blnKusExExist Then
                 M16CreateOldDbf("kus_ex", True)
+            End If
+            If mblnOldDbfFailed Then
+                Log.Write("EXEC_UPDATE_SERVER = STOP （旧世代DBF作成エラー）" & NowDateTime())
+                Exit Sub
             End If
 
             Log.Write("**********************************************************")
@@ -441,6 +446,7 @@ Partial Public Class clsUpdateServer
             OraExecSqlPlus2(strCopyTo, "")
 
         Catch ex As Exception
+            mblnOldDbfFailed = True
             comfn.MessageBoxShow(ex.Message, "OraCreateOldDbf()", MessageBoxButtons.OK, MessageBoxIcon.Exclamation, "", 0, True)
         End Try
     End Sub

@@ -19,6 +19,7 @@ Partial Public Class clsUpdateServer
     '更新用配列(新)
     Private mudtKusuriNew() As CompanyStaff
     Private mudtKusuriCom() As udtKusuriCom
+    Private mblnOldDbfFailed As Boolean
 
     Public Tran As OleDbTransaction  ' Oracle用
     Public blnTran As Boolean        ' Oracle用
@@ -96,11 +97,13 @@ Partial Public Class clsUpdateServer
                     ' With value 2 and no ODBC, only the marker is written, so later runs treat
                     ' the update as done without touching any DBF.
                     Dim strUpdateServerCheckFile As String = gstrDrsDir & "\" & InstallerXml.ReadInstallerXml("EXEC_UPDATE_SERVER_CHECK_FILE")
-                    Using sw As New StreamWriter(strUpdateServerCheckFile, False, Encoding.GetEncoding("shift_jis"))
-                        sw.WriteLine(System.Net.Dns.GetHostName)
-                        sw.Close()
-                    End Using
-                    Log.Write("作成 : " & strUpdateServerCheckFile & NowDateTime())
+                    If Trim(InstallerXml.ReadInstallerXml("EXEC_UPDATE_SERVER_CHECK_FILE")) <> "" Then
+                        Using sw As New StreamWriter(strUpdateServerCheckFile, False, Encoding.GetEncoding("shift_jis"))
+                            sw.WriteLine(System.Net.Dns.GetHostName)
+                            sw.Close()
+                        End Using
+                        Log.Write("作成 : " & strUpdateServerCheckFile & NowDateTime())
+                    End If
                     Log.Write("UPDATE_SERVER = SKIP （M16でKU_MASTE入替え済みなので）" & NowDateTime())
                 End If
             End If
@@ -178,11 +181,16 @@ Partial Public Class clsUpdateServer
             Log.Write("**********************************************************")
             ' Old generations are made first, while the current files are still unchanged. The
             ' backup copies and generation numbers depend on that.
+            mblnOldDbfFailed = False
             M16CreateOldDbf("ku_mast", False)
             M16CreateOldDbf("kusuri", False)
             M16CreateOldDbf("logic", False)
             M16CreateOldDbf("kum_ex", False)
             M16CreateOldDbf("kus_ex", False)
+            If mblnOldDbfFailed Then
+                Log.Write("EXEC_UPDATE_SERVER = STOP （旧世代DBF作成エラー）" & NowDateTime())
+                Exit Sub
+            End If
 
             '新世代DBF作成
             Log.Write("**********************************************************")
@@ -222,12 +230,14 @@ Partial Public Class clsUpdateServer
             UpdateTen(False)
 
             ' M16CreateOldDbf catches and shows its own errors and then returns normally. A
-            ' failure there does not stop the later steps or this marker write.
-            Using sw As New StreamWriter(strUpdateServerCheckFile, False, Encoding.GetEncoding("shift_jis"))
-                sw.WriteLine(System.Net.Dns.GetHostName)
-                sw.Close()
-            End Using
-            Log.Write("作成 : " & strUpdateServerCheckFile & NowDateTime())
+            ' failure there is recorded and ends the update before the later steps and this marker write.
+            If Trim(InstallerXml.ReadInstallerXml("EXEC_UPDATE_SERVER_CHECK_FILE")) <> "" Then
+                Using sw As New StreamWriter(strUpdateServerCheckFile, False, Encoding.GetEncoding("shift_jis"))
+                    sw.WriteLine(System.Net.Dns.GetHostName)
+                    sw.Close()
+                End Using
+                Log.Write("作成 : " & strUpdateServerCheckFile & NowDateTime())
+            End If
 
             Log.Write("")
             Log.Write("    サーバー更新処理終了  EXEC_UPDATE_SERVER = END  " & NowDateTime())
@@ -435,6 +445,7 @@ Partial Public Class clsUpdateServer
             ' The script is run by a path relative to win3, which is where it was copied above.
             SystemIO.ExecBatFile("win3\" & Path.GetFileName(strTargetFile), "", 0)
         Catch ex As Exception
+            mblnOldDbfFailed = True
             comfn.MessageBoxShow(ex.Message, "M16CreateOldDbf()", MessageBoxButtons.OK, MessageBoxIcon.Exclamation, "", 0, True)
         End Try
 
