@@ -76,6 +76,7 @@ Public Class comfn
             End If
 
         Catch ex As Exception
+            Log.Write("comfn.getLocationDBF() " & dbf & " " & NowDateTime() & "  ***** " & ex.Message)
         End Try
 
         Return strFilePath
