@@ -1372,10 +1372,9 @@ L_ERROR:
                 strLine = reader.ReadLine()
                 strLogFileName = ""
                 If InStr(LCase(strLine), "setlog") <> 0 And InStr(LCase(strLine), ".log") <> 0 Then
-                    ' This takes the text after "setlog", trimmed: "SETLOG out.log" gives
-                    ' "out.log", which is then read from drs\win3. Mid stops at the line end when
-                    ' the length runs past it.
-                    strLogFileName = gstrDrsDir & "\win3\" & Trim(Mid(strLine, InStr(LCase(strLine), "setlog") + 6, InStr(LCase(strLine), ".log") + 3))
+                    ' This takes the text after "setlog" up to the end of ".log", trimmed:
+                    ' "SETLOG out.log" gives "out.log", which is then read from drs\win3.
+                    strLogFileName = gstrDrsDir & "\win3\" & Trim(Mid(strLine, InStr(LCase(strLine), "setlog") + 6, InStr(LCase(strLine), ".log") + 3 - (InStr(LCase(strLine), "setlog") + 6) + 1))
                 End If
                 If strLogFileName <> "" Then
                     If File.Exists(strLogFileName) Then

@@ -36,8 +36,9 @@ Partial Module mdlMain
             ' is decoded as Shift-JIS.
             proc.WaitForExit()
             If SystemIO.Exists(gstrDrsDir & "\win3\ExecUpdateLogic0.log", FolderOrFile.File) Then
-                Dim sr As New StreamReader(gstrDrsDir & "\win3\ExecUpdateLogic0.log", Encoding.GetEncoding("Shift-JIS"))
-                Log.Write(sr.ReadToEnd)
+                Using sr As New StreamReader(gstrDrsDir & "\win3\ExecUpdateLogic0.log", Encoding.GetEncoding("Shift-JIS"))
+                    Log.Write(sr.ReadToEnd)
+                End Using
             End If
             Log.Write("UpdateLogic0 = END   " & NowDateTime())
 
@@ -528,23 +529,25 @@ Partial Module mdlMain
 
                         'M16UTIのログファイル取得
                         Dim tLog As String = ""
-                        Dim st As New StreamReader(Arg1, Encoding.GetEncoding("Shift-JIS"))
-                        Dim WkSr As String = ""
-                        Do While st.Peek() > -1
-                            WkSr = st.ReadLine
-                            ' After M16UTI32 exits, the script is scanned for a line naming a .log
-                            ' file after "setlog". That log is read from win3 and copied into the
-                            ' install log.
-                            If InStr(LCase(WkSr), "setlog", CompareMethod.Binary) <> 0 _
-                            And InStr(LCase(WkSr), ".log", CompareMethod.Binary) <> 0 Then
-                                tLog = gstrDrsDir & "\win3\" & Trim(Mid(WkSr, InStr(LCase(WkSr), "setlog", CompareMethod.Binary) + 6, InStr(LCase(WkSr), ".log", CompareMethod.Binary) + 3))
-                                Dim logSr As New StreamReader(tLog, Encoding.GetEncoding("Shift-JIS"))
-                                Dim tmpTxt As String = logSr.ReadToEnd()
-                                logSr.Close()
-                                Log.Write(tmpTxt)
-                            End If
-                        Loop
-                        st.Close()
+                        Using st As New StreamReader(Arg1, Encoding.GetEncoding("Shift-JIS"))
+                            Dim WkSr As String = ""
+                            Do While st.Peek() > -1
+                                WkSr = st.ReadLine
+                                ' After M16UTI32 exits, the script is scanned for a line naming a .log
+                                ' file after "setlog". That log is read from win3 and copied into the
+                                ' install log.
+                                If InStr(LCase(WkSr), "setlog", CompareMethod.Binary) <> 0 _
+                                And InStr(LCase(WkSr), ".log", CompareMethod.Binary) <> 0 Then
+                                    tLog = gstrDrsDir & "\win3\" & Trim(Mid(WkSr, InStr(LCase(WkSr), "setlog", CompareMethod.Binary) + 6, InStr(LCase(WkSr), ".log", CompareMethod.Binary) + 3 - (InStr(LCase(WkSr), "setlog", CompareMethod.Binary) + 6) + 1))
+                                    Using logSr As New StreamReader(tLog, Encoding.GetEncoding("Shift-JIS"))
+                                        Dim tmpTxt As String = logSr.ReadToEnd()
+                                        logSr.Close()
+                                        Log.Write(tmpTxt)
+                                    End Using
+                                End If
+                            Loop
+                            st.Close()
+                        End Using
                     Else
                         Log.Write("EXEC_M16UTI = SKIP (" & Arg1 & " が見つかりませんでした)" & NowDateTime())
                     End If
