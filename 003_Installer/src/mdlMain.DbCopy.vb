@@ -247,8 +247,7 @@ Partial Module mdlMain
 
         Try
             strSQL = ""
-            ' Errors are swallowed here as well. A failed backup leaves no table and no log line,
-            ' and the caller is not told.
+            ' A failed backup leaves no table; the error is logged, but the caller is not told.
             strSQL &= "create table " & BackUpTableName
             strSQL &= " as select * from " & Trim(strTableName)
             Dim OleDbCmd As System.Data.OleDb.OleDbCommand = OleDbCon.CreateCommand
@@ -257,7 +256,7 @@ Partial Module mdlMain
             OleDbCmd.Dispose()
             Log.Write(strSQL)
         Catch ex As Exception
-
+            Log.Write(ex.Message & " " & strSQL)
         End Try
 
         OleDbCon.Close()
@@ -269,6 +268,7 @@ Partial Module mdlMain
 
         'TransHokenB2Aがインストールされているか否か
 
+        Dim oleDbCnn2 As New System.Data.OleDb.OleDbConnection()
         Try
             'Program Files\TransHokenB2A
             Dim strPath As String
@@ -306,7 +306,6 @@ Partial Module mdlMain
             strCnn = "Provider=Microsoft.Jet.OLEDB.4.0;" & _
                         "Data Source=""" & strPath & """;"
 
-            Dim oleDbCnn2 As New System.Data.OleDb.OleDbConnection()
             oleDbCnn2.ConnectionString = strCnn
             oleDbCnn2.Open()
 
@@ -384,6 +383,8 @@ Partial Module mdlMain
 
         Catch ex As Exception
 
+        Finally
+            oleDbCnn2.Dispose()
         End Try
 
     End Sub
