@@ -29,12 +29,14 @@ Partial Module mdlMain
                             '既にdrsフォルダが登録済みか調べて、なければ新規レジストリ作成
                             iLocation = -1
                             Dim strRegKey As String
+                            Dim blnFound As Boolean = False
                             For Each strRegKey In rgKey.GetSubKeyNames()
                                 rgKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software\Microsoft\Office\" & i.ToString("##.0") & "\Excel\Security\Trusted Locations\" & strRegKey, False)
                                 ' A Path containing "\drs" anywhere, in any letter case, counts as
                                 ' already registered.
                                 If CType(rgKey.GetValue("Path"), String).ToLower.IndexOf("\drs") >= 0 Then
                                     '既に登録済み？
+                                    blnFound = True
                                     Exit For
                                 Else
                                     '追加のときは番号を大きくする
@@ -47,7 +49,7 @@ Partial Module mdlMain
                             iLocation = iLocation + 1
                             Dim strKey As String = "Software\Microsoft\Office\" & i.ToString("##.0") & "\Excel\Security\Trusted Locations\Location" & iLocation.ToString
                             rgKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(strKey, False)
-                            If rgKey Is Nothing Then
+                            If rgKey Is Nothing AndAlso Not blnFound Then
 
                                 '新規作成
                                 Dim newKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey(strKey)
@@ -56,10 +58,8 @@ Partial Module mdlMain
                                 ' gstrDrsDir.
                                 newKey.SetValue("Path", gstrDrsDir & "\")
                                 Log.Write("レジストリ作成：[" & strKey & "] AllowSubFolders=1,Path=" & gstrDrsDir & "\")
-                                ' Exit For here leaves the Office version loop, so only the first
-                                ' version from 11.0 upward that has a Trusted Locations key and a
-                                ' free LocationN slot gets the entry.
-                                Exit For
+                                ' The Office version loop goes on, so every version from 11.0 upward
+                                ' that has a Trusted Locations key and a free LocationN slot gets the entry.
                             End If
                         End If
                     End If
@@ -121,10 +121,11 @@ Partial Module mdlMain
                     Log.Write("既にフォルダありのため、終了。")
                 Else
                     Try
-                        ' Copy errors are swallowed; the end marker is still logged by Finally.
+                        ' Copy errors are logged; the end marker is still logged by Finally.
                         My.Computer.FileSystem.CopyDirectory(AppPath, prepareDir, FileIO.UIOption.OnlyErrorDialogs, FileIO.UICancelOption.DoNothing)
                         Log.Write("フォルダコピー : " + AppPath + " → " + prepareDir)
                     Catch ex As Exception
+                        Log.Write(ex.Message)
                     End Try
                 End If
             End If
@@ -132,6 +133,7 @@ Partial Module mdlMain
             Exit Sub
 
         Catch ex As Exception
+            Log.Write(ex.Message)
         Finally
             Log.Write("-----   ↑ GetuGamen移行準備用のファイルをコピーしておく    -----")
         End Try
@@ -281,7 +283,7 @@ Partial Module mdlMain
                     My.Computer.FileSystem.CopyDirectory(AppPath, toolsDir, FileIO.UIOption.OnlyErrorDialogs, FileIO.UICancelOption.DoNothing)
                     Log.Write("フォルダコピー : " + AppPath + " → " + toolsDir)
                 Catch ex As Exception
-
+                    Log.Write(ex.Message)
                 End Try
             End If
             '======================================================================
