@@ -227,7 +227,7 @@ Partial Module mdlMain
                         End Try
                     End If
 
-                    ' Copy errors for a folder are swallowed without logging, and the loop goes on
+                    ' Copy errors for a folder are logged, and the loop goes on
                     ' to the next folder.
                     Try
                         ' Removing the source root leaves the relative part. For example
@@ -238,6 +238,7 @@ Partial Module mdlMain
                             Microsoft.VisualBasic.FileIO.UIOption.OnlyErrorDialogs,
                             Microsoft.VisualBasic.FileIO.UICancelOption.DoNothing)
                     Catch ex As Exception
+                        Log.Write("コピー失敗 : " & ex.Message & " " & d & " → " & gstrServerDrsDir & d.Replace(gstrAppPath, ""))
                     End Try
                 Next
 
