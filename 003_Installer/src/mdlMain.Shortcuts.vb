@@ -236,20 +236,20 @@ Partial Module mdlMain
                 Exit Sub
             End If
 
-            'UTF-8をSHIFT-JISに変換する
+            'UTF-8で読み込む
             Log.Write("[UTF-8 → SHIFT-JIS] " & file_path)
             Dim stm As String = ""
-            ' The file is read as UTF-8 and saved as Shift-JIS so the line scans below read it as
-            ' Shift-JIS. The final save turns it back into UTF-8.
+            ' The file is read and saved as UTF-8 so the line scans below read it as UTF-8 and an
+            ' early exit leaves it in UTF-8. The final save also writes UTF-8.
             Using sr As New System.IO.StreamReader(file_path, System.Text.Encoding.GetEncoding("UTF-8"))
                 stm = sr.ReadToEnd()
                 sr.Close()
             End Using
-            Using sw As New System.IO.StreamWriter(file_path, False, System.Text.Encoding.GetEncoding("shift_jis"))
+            Using sw As New System.IO.StreamWriter(file_path, False, System.Text.Encoding.GetEncoding("UTF-8"))
                 sw.Write(stm)
                 sw.Close()
             End Using
-            Using sr As New System.IO.StreamReader(file_path, System.Text.Encoding.GetEncoding("shift_jis"))
+            Using sr As New System.IO.StreamReader(file_path, System.Text.Encoding.GetEncoding("UTF-8"))
                 stm = sr.ReadToEnd()
                 sr.Close()
             End Using
@@ -262,7 +262,7 @@ Partial Module mdlMain
 
             'iniからRequestFolderを取得
             Dim RequestFolder As String = ""
-            Using sr As New System.IO.StreamReader(file_path, System.Text.Encoding.GetEncoding("shift_jis"))
+            Using sr As New System.IO.StreamReader(file_path, System.Text.Encoding.GetEncoding("UTF-8"))
                 'すべてのデータを読み込むまでループ
                 While sr.Peek() > -1
                     Dim line As String = sr.ReadLine()
@@ -334,7 +334,7 @@ Partial Module mdlMain
             Dim WriteIniText As String = ""
 
             'iniのYakuzaiFolderを書き換える
-            Using sr As New System.IO.StreamReader(file_path, System.Text.Encoding.GetEncoding("shift_jis"))
+            Using sr As New System.IO.StreamReader(file_path, System.Text.Encoding.GetEncoding("UTF-8"))
                 'すべてのデータを読み込むまでループ
                 While sr.Peek() > -1
                     Dim line As String = sr.ReadLine()
@@ -459,8 +459,8 @@ Partial Module mdlMain
 
                 cmdText.Length = 0
                 cmdText.Append("select * from dba_tables where owner='BRAINS' ")
-                cmdText.Append("and table_name like '%_DBF' ")
-                cmdText.Append(" or table_name = 'DRSTBL_INFO' ")
+                cmdText.Append("and (table_name like '%_DBF' ")
+                cmdText.Append(" or table_name = 'DRSTBL_INFO') ")
                 cmdText.Append("order by table_name")
                 Using cmdTable As New OleDb.OleDbCommand(cmdText.ToString, cn)
                     Log.Write("[SQL] " & cmdTable.CommandText)
@@ -546,8 +546,9 @@ Partial Module mdlMain
                                                         cmdText.Append("' '").Append(",")
                                                         cmdText.Append("?").Append(",")
                                                         cmdText.Append("?").Append(",")
-                                                        For Each fld As String In fields
-                                                            cmdText.Append("?").Append(",")
+                                                        For i As Integer = 0 To Math.Min(fields.Length, 10) - 1
+                                                            cmdText.Append("?")
+                                                            If i < 9 Then cmdText.Append(",")
                                                         Next
                                                         ' The row always fills the ten field columns. With 3
                                                         ' index columns there are 3 placeholders, each
@@ -565,8 +566,8 @@ Partial Module mdlMain
                                                         Using cmdInsert As New OleDb.OleDbCommand(cmdText.ToString, cn)
                                                             cmdInsert.Parameters.AddWithValue("?", tableName)
                                                             cmdInsert.Parameters.AddWithValue("?", indexName)
-                                                            For Each fld As String In fields
-                                                                cmdInsert.Parameters.AddWithValue("?", fld)
+                                                            For i As Integer = 0 To Math.Min(fields.Length, 10) - 1
+                                                                cmdInsert.Parameters.AddWithValue("?", fields(i))
                                                             Next
                                                             Log.Write("[SQL] " & cmdInsert.CommandText)
                                                             cmdInsert.ExecuteNonQuery()
