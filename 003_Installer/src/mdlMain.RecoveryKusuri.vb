@@ -264,10 +264,14 @@ Partial Module mdlMain
             ' BRAINSファイル更新ダウンローダフォルダをコピーする
             Try
                 Log.Write("フォルダコピー : " & srcDir & " → " & destDir)
-                ' Copy errors are swallowed, so the steps below also run after a partial copy.
+                ' Copy errors are logged and the partial folder is removed, and the steps below still run.
                 ' OnlyErrorDialogs can still show a dialog to the user.
                 My.Computer.FileSystem.CopyDirectory(srcDir, destDir, Microsoft.VisualBasic.FileIO.UIOption.OnlyErrorDialogs, Microsoft.VisualBasic.FileIO.UICancelOption.DoNothing)
             Catch ex As Exception
+                Log.Write(ex.Message)
+                If System.IO.Directory.Exists(destDir) Then
+                    System.IO.Directory.Delete(destDir, True)
+                End If
             End Try
 
             ' ファイル/フォルダの場所が書いてあるxmlファイルのフォルダ情報を書き換える  - ここから
@@ -284,6 +288,7 @@ Partial Module mdlMain
 
             If regKey IsNot Nothing Then
                 Dim serverFileDir As String = CType(regKey.GetValue("FileDir"), String)
+                regKey.Close()
 
                 ' プログラムのBRAINSファイル更新ダウンローダフォルダからserverのフォルダにコピー
                 Dim serverDir As String = serverFileDir & "\BRAINSファイル更新ダウンローダ"
@@ -502,6 +507,7 @@ Partial Module mdlMain
                     End Using
                 End Using
             End Using
+            Return True
         Catch ex As Exception
             Log.Write(ex.Message)
         Finally
