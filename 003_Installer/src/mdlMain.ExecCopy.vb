@@ -175,13 +175,15 @@ Partial Module mdlMain
             Log.Write("EXEC_FILETBL = START " & NowDateTime())
 
             'File.tbl を退避
-            If Not Directory.Exists(gstrBackupDir & "\win3") Then
-                Directory.CreateDirectory(gstrBackupDir & "\win3")
+            If gstrBackupDir <> "" Then
+                If Not Directory.Exists(gstrBackupDir & "\win3") Then
+                    Directory.CreateDirectory(gstrBackupDir & "\win3")
+                End If
+                ' The backup is overwritten on every run, so it only holds the copy taken just before
+                ' this rewrite.
+                File.Copy(gstrDrsDir & "\win3\File.tbl", gstrBackupDir & "\win3\File.tbl", True)
+                Log.Write("  退避： " & gstrDrsDir & "\win3\File.tbl → " & gstrBackupDir & "\win3\File.tbl " & NowDateTime())
             End If
-            ' The backup is overwritten on every run, so it only holds the copy taken just before
-            ' this rewrite.
-            File.Copy(gstrDrsDir & "\win3\File.tbl", gstrBackupDir & "\win3\File.tbl", True)
-            Log.Write("  退避： " & gstrDrsDir & "\win3\File.tbl → " & gstrBackupDir & "\win3\File.tbl " & NowDateTime())
 
             '書き直す
             ' #define \odbc\*.dbf で一旦あげしたのち、追記してから書き戻す

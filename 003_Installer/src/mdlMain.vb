@@ -79,13 +79,15 @@ Partial Module mdlMain
             Call deleteOldBackupDir()
 
             '一部ファイルのコピーを先に行う
-            SystemIO.FileCopy(gstrDrsDir & "\win3\File.tbl", gstrBackupDir & "\win3\File.tbl", "", True)
-            ' These settings files go into gstrBackupDir before ExecCopy and ExecIni overwrite
-            ' them, so the backup keeps the pre-update versions. gstrBackupDir is only set inside
-            ' ExecBackup, which is why ExecBackup must run first.
-            SystemIO.FileCopy(gstrDrsDir & "\win3\Drs.ini", gstrBackupDir & "\win3\Drs.ini", "", True)
-            SystemIO.FileCopy(gstrDrsDir & "\win3\position.ini", gstrBackupDir & "\win3\position.ini", "", True)
-            SystemIO.FileCopy(gstrDrsDir & "\win3\OnlineSK.ini", gstrBackupDir & "\win3\OnlineSK.ini", "", True)
+            If gstrBackupDir <> "" Then
+                SystemIO.FileCopy(gstrDrsDir & "\win3\File.tbl", gstrBackupDir & "\win3\File.tbl", "", True)
+                ' These settings files go into gstrBackupDir before ExecCopy and ExecIni overwrite
+                ' them, so the backup keeps the pre-update versions. gstrBackupDir is only set inside
+                ' ExecBackup, which is why ExecBackup must run first.
+                SystemIO.FileCopy(gstrDrsDir & "\win3\Drs.ini", gstrBackupDir & "\win3\Drs.ini", "", True)
+                SystemIO.FileCopy(gstrDrsDir & "\win3\position.ini", gstrBackupDir & "\win3\position.ini", "", True)
+                SystemIO.FileCopy(gstrDrsDir & "\win3\OnlineSK.ini", gstrBackupDir & "\win3\OnlineSK.ini", "", True)
+            End If
 
             'ODBC機能を使用するか
             If CInt(ToNumber(IniFile.ReadIni("dbman", "UseODBC", gstrDrsDir & "\win3\drs.ini"))) = 1 Then
@@ -641,6 +643,7 @@ Partial Module mdlMain
                     Next
 
                     Call Log.Write("CHECK_OFFICE = " & objReg.Name & "\" & strOffice & " " & NowDateTime())
+                    objReg.Close()
                 End If
             Else
                 Call Log.Write("CHECK_OFFICE = SKIP " & NowDateTime())
