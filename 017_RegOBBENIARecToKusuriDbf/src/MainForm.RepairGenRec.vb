@@ -39,6 +39,7 @@ Partial Public Class MainForm
 
         Else
             LogOut("kusuri.dbfの有効期限が2012/04/01以降でないので、一般名レコードを削除できません。")
+            ReleaseComObjectsIfSet(KusuriPool, MasVerKusuri, DBMain)
             Exit Sub
         End If
         ReleaseDRSComObject(KusuriPool)
@@ -104,6 +105,7 @@ Partial Public Class MainForm
         openFlag = pu.OpenDB("kusuri.dbf", "KU_IDCOD.NDX,KU_IDYOM.NDX,KU_YOMI.NDX,KUTABA.NDX,KU_KCODE.NDX,KU_DCODE.NDX,KU_MKUBU.NDX")
         If openFlag <> 0 Then
             LogOut("kusuri.dbfのオープンに失敗しました")
+            ReleaseComObjectsIfSet(KusuriPool1, KusuriPool, MasVerKusuri, DBMain, pu)
             Exit Sub
         End If
         pu.AttachIndex("KU_IDCOD.NDX")
@@ -114,6 +116,7 @@ Partial Public Class MainForm
         openFlag = pu3.OpenDB("ku_maste.dbf", "kumidcod")
         If openFlag <> 0 Then
             LogOut("ku_maste.dbfのオープンに失敗しました")
+            ReleaseComObjectsIfSet(KusuriPool1, KusuriPool, MasVerKusuri, DBMain, pu, pu3)
             Exit Sub
         End If
         pu3.AttachIndex("kumidcod")
@@ -133,6 +136,7 @@ Partial Public Class MainForm
         openFlag = pu2.OpenDB(oldMasName, oldFields)
         If openFlag <> 0 Then
             LogOut(oldMasName & "のオープンに失敗しました")
+            ReleaseComObjectsIfSet(KusuriPool1, KusuriPool, MasVerKusuri, DBMain, pu, pu3, pu2)
             Exit Sub
         End If
         pu2.AttachIndex(oldFields)

@@ -49,6 +49,7 @@ Partial Public Class MainForm
         ' 有効期限が2012/4/1以降でない場合
         If startdate < 83720 Then
             LogOut("kusuri.dbfの有効期限が2012/04/01以降でないので、一般名レコードを削除できません。")
+            ReleaseComObjectsIfSet(KusuriPool, MasVerKusuriPool, MasVerKusuri, DrsOleMasVerKusuri, dbmain)
             Exit Sub
         End If
 
@@ -81,6 +82,7 @@ Partial Public Class MainForm
         Dim ret_open As Integer = pantb.OpenDB(ku_dbf_name, ku_idcod_dbf_name)
         If ret_open <> 0 Then
             LogOut("kusuri.dbfのオープンに失敗しました")
+            ReleaseComObjectsIfSet(KusuriPool, MasVerKusuriPool, MasVerKusuri, DrsOleMasVerKusuri, dbmain, pantb)
             Exit Sub
         End If
 
@@ -323,7 +325,10 @@ Partial Public Class MainForm
                     Else
                         ChagedKigen = KusuriRec.Kigen
                     End If
-                    LogOutCsv(0, 0, "", "", 0, 0, KusuriRec.Id3, KusuriRec.Ncode, KusuriRec.Name, KusuriRec.Kcode.ToString().Substring(0, 9), ChagedKigen, KusuriRec.Ten)
+                    Dim kcodeText As String = KusuriRec.Kcode.ToString()
+                    LogOutCsv(0, 0, "", "", 0, 0, KusuriRec.Id3, KusuriRec.Ncode, KusuriRec.Name, kcodeText.Substring(0, Math.Min(9, kcodeText.Length)), ChagedKigen, KusuriRec.Ten)
+                    ReleaseDRSComObject(KusuriRec)
+                    KusuriRec = Nothing
                 End If
             End If
         Next
@@ -360,5 +365,13 @@ Partial Public Class MainForm
 
         LogOut(Date.Now.ToString() & " 一般名レコードの修復が終了しました。")
 
+    End Sub
+
+    Private Sub ReleaseComObjectsIfSet(ByVal ParamArray objs() As Object)
+        For Each o As Object In objs
+            If o IsNot Nothing Then
+                ReleaseDRSComObject(o)
+            End If
+        Next
     End Sub
 End Class

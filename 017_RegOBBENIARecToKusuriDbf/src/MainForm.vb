@@ -27,6 +27,7 @@ Partial Public Class MainForm
         Dim std As Integer = pool.StartDate
         If std < 83720 Then
             MsgBox("kusuri.dbfの有効期限が2012/04/01以降でないので、一般名レコードを削除できません。")
+            ReleaseComObjectsIfSet(pool, comm, obj)
             Exit Sub
         End If
 
@@ -243,6 +244,7 @@ Partial Public Class MainForm
         If j <> 0 Then
             MsgBox("kusuri.dbfのオープンに失敗しました")
             FileClose(1)
+            ReleaseComObjectsIfSet(pool, comm, obj)
             Exit Sub
         End If
         Dim totalcount As Long
@@ -330,6 +332,7 @@ Partial Public Class MainForm
                 file1.Close()
             End If
             FileClose(1)
+            ReleaseComObjectsIfSet(pool, comm, obj)
             Exit Sub
         End If
         While k > m
