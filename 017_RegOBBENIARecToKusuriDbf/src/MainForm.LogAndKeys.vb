@@ -286,7 +286,7 @@ Partial Public Class MainForm
 							Dim cvisit As Integer = make_cvisit(year, month, day)
 							' Only the end date decides; a pair becomes a candidate when its
 							' deleted generic-name record ended on or before masStaCvisit.
-							If cvisit <= masStaCvisit Then
+							If d2kigen <> 0 And cvisit <= masStaCvisit Then
 								' マスタの終了日より前の期限切れ一般名
 								' まだ生きている一般名かどうかを確認する
 								FindFlag = False
