@@ -293,7 +293,7 @@ Partial Public Class MainForm
                         AfterEndKigen = DateToCvisit(KigenYear, KigenMonth, KigenDay)
 
                         If (AfterKigenNcode > 0 And AfterCurrentKigen < Cvisit_YakkaHenkouAfter) _
-                        Or (KigenId3 > 0 And AfterEndKigen > Cvisit_YakkaHenkouAfter) Then
+                        Or (AfterKigenId3 > 0 And AfterEndKigen > Cvisit_YakkaHenkouAfter) Then
                             '治験・IDコマンドの等のレコードを読み込むのでその期間と重複するレコードがあれば処理対象
                             FullProcess = True
                             KusuriPool.ResetCondition()
