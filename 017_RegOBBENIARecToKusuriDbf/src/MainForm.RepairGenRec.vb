@@ -157,7 +157,7 @@ Partial Public Class MainForm
             While selCount > 0
                 openFlag = pu2.MoveTop
                 Dim j As Integer
-                For j = 0 To selCount
+                For j = 0 To selCount - 1
                     Dim fields As String = pu2.GetFields
                     Dim seq As String = GetMasterTagData("getstr", fields, "KU_SEQ", 0)
                     Dim maker As String = GetMasterTagData("getstr", fields, "KU_MAKER", 0)
@@ -247,7 +247,7 @@ Partial Public Class MainForm
                             isNew = True
                             openFlag = pu.MoveTop
                             Dim s As Integer
-                            For s = 0 To sel7
+                            For s = 0 To sel7 - 1
                                 Dim f_field4 As Object = pu.GetFields
                                 Dim f_kigen4 As Object = GetMasterTagData("getstr", f_field4, "KU_KIGEN", 0)
                                 Dim f_hiduke4 As Double = f_kigen4

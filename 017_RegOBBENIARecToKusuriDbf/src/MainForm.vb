@@ -76,7 +76,7 @@ Partial Public Class MainForm
             ' batch comes back empty.
             Do While (j > 0)
                 status = pant.MoveTop
-                For i = 0 To j
+                For i = 0 To j - 1
                     field = pant.GetFields()
                     targdate = GetMasterTagData("getstr", field, "KU_SEQ", 0)
                     ' Records are not removed here: a record whose KU_SEQ is "0x33" gets its
@@ -90,6 +90,7 @@ Partial Public Class MainForm
                 j = pant.Select(2)
             Loop
         Next
+        status = pant.CloseDB
         MsgBox("一般名レコードを削除しました。")
 
     End Sub
@@ -260,11 +261,12 @@ Partial Public Class MainForm
         ReDim denno(totalcount)
         ReDim nrekNo(totalcount)
         ' Records arrive in buffers of 1023; the check below refills the buffer with Select(2)
-        ' once i reaches the next multiple of 1023.
+        ' once the number of records read reaches the next multiple of 1023.
         q = pant.SetMaxRecordInBuf(1023)
         q = pant.Select(1)
         q = pant.MoveTop
 
+        Try
         Do While (i < totalcount)
             f = pant.GetFields()
             ' tmpstr(3) and tmpstr(7) are positional, so they depend on the fixed layout of the
@@ -298,7 +300,7 @@ Partial Public Class MainForm
             End If
             p = pant.MoveNext()
 
-            If i = 1023 * count Then
+            If i + 1 = 1023 * count Then
                 sta = pant.Select(2)
                 q = pant.MoveTop
                 count = count + 1
@@ -307,6 +309,10 @@ Partial Public Class MainForm
             UpdStatus("kusuri.dbfの読み込み中..." & i.ToString & "レコード目")
 
         Loop
+        Catch
+            FileClose(1)
+            Throw
+        End Try
         p = pant.CloseDB
         Print(1, CStr(i) & "件のレコードを読み込んで、" & CStr(k) & "件の更新対象レコードを取得しました" & vbCrLf)
 
@@ -371,6 +377,12 @@ Partial Public Class MainForm
             file1.Close()
             file1.Dispose()
         End If
+        ReleaseDRSComObject(pool)
+        pool = Nothing
+        ReleaseDRSComObject(comm)
+        comm = Nothing
+        ReleaseDRSComObject(obj)
+        obj = Nothing
 
         Print(1, CStr(k) & "件の一般名レコードを処理しました。" & vbCrLf)
         Me.LogOut(Date.Now & " " & CStr(k) & "件の一般名レコードを処理しました。")
