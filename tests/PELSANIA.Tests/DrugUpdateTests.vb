@@ -55,6 +55,26 @@ Public Class DrugUpdateTests
         Assert.Equal(csv, File.ReadAllText(opened).Trim())
     End Sub
 
+    <Fact>
+    Public Sub Update_WithAHighRiskColumn_KeepsTheStoredFlagsOtherBits()
+        form = StartForm(root)
+        ' A master whose KU_FLAG has its full two bytes (the sample masters keep one).
+        Dim e As New PantbLib.PantbEngine()
+        e.CreateTable2("kuflag.dbf", "KU_ID B 1,KU_NCODE I 2,KU_SEQ B 1,KU_FLAG B 2")
+        e.OpenDB("kuflag.dbf", "")
+        e.Add()
+        e.SetFields("KU_ID 0x96,KU_NCODE 101,KU_SEQ 0x00,KU_FLAG 0x1400")
+        e.StoreToDB(0)
+        e.CreateIndex("kuflag.ndx", "KU_ID KU_NCODE KU_SEQ")
+        e.AttachIndex("kuflag.ndx")
+        ' The sheet has a HIGHRISK column, no mark in it and no KU_FLAG column: only bit 0x0100 goes.
+        Dim flags(60) As Boolean
+        flags(34) = True
+        Member(form, "Write_Record", 2, e, "0x960065", "KU_FLAG 0x0000", 11, flags, "", 2, New String() {"", ""}, False)
+        e.CloseDB()
+        Assert.Equal("0x1400", Record(root, "kuflag.dbf", &H96, 101)("KU_FLAG"))
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
         Environment.SetEnvironmentVariable("PATH", keepPath)
         If form IsNot Nothing Then form.Dispose()
