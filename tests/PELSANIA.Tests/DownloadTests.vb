@@ -51,6 +51,23 @@ Public Class DownloadTests
         Assert.False(DirectCast(Member(form, "UpdateExcelFileButton"), Button).Enabled)
     End Sub
 
+    <Fact>
+    Public Sub AFailedDownload_IsReportedAndTheDialogClosesWithoutReplacingAnything()
+        form = StartForm(root, StartServer())
+        File.Delete(Path.Combine(root, "web", "MasterUpdate", "byoumei", "UPDAGENT_BYMAS_20250501.xls"))
+        ' Closes a dialog that stays open, so a failure ends the test instead of holding it.
+        Dim stuck As New Timer With {.Interval = 20000}
+        AddHandler stuck.Tick, Sub() Application.OpenForms.OfType(Of PELSANIA.DownloadProgressForm)().ToList().ForEach(Sub(f) f.Close())
+        stuck.Start()
+        Using d As New Dialogs()
+            DirectCast(Member(form, "UpdateExcelFileButton"), Button).PerformClick()
+            stuck.Stop()
+            Assert.Contains(d.Texts, Function(t) t.StartsWith("エラー:"))
+        End Using
+        Assert.False(File.Exists(Path.Combine(Torvilio(root), "UPDAGENT_KUMAS_20250501.xls")))
+        Assert.Empty(Directory.GetFiles(Torvilio(root), "*.tmp"))
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
         If form IsNot Nothing Then form.Dispose()
         If server IsNot Nothing Then
