@@ -68,6 +68,17 @@ Public Class DownloadTests
         Assert.Empty(Directory.GetFiles(Torvilio(root), "*.tmp"))
     End Sub
 
+    <Fact>
+    Public Sub WorkbooksNamedWithoutTheAgentMarker_StartAndAreNotReportedOld()
+        Dim proxy As String = StartServer()
+        Dim list As String = Path.Combine(Torvilio(root), "RunMaspatchList.xml")
+        File.WriteAllText(list, File.ReadAllText(list).Replace("UPDAGENT_KUMAS_20250401.xls", "kusuri.xls").Replace("UPDAGENT_BYMAS_20250401.xls", "byoumei.xls"))
+        File.Move(Path.Combine(Torvilio(root), "UPDAGENT_KUMAS_20250401.xls"), Path.Combine(Torvilio(root), "kusuri.xls"))
+        File.Move(Path.Combine(Torvilio(root), "UPDAGENT_BYMAS_20250401.xls"), Path.Combine(Torvilio(root), "byoumei.xls"))
+        form = StartForm(root, proxy)
+        Assert.Equal("マスタ更新エージェントは最新です。", DirectCast(Member(form, "NotifyUpdateLabel"), Label).Text)
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
         If form IsNot Nothing Then form.Dispose()
         If server IsNot Nothing Then
