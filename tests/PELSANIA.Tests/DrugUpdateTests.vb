@@ -75,6 +75,19 @@ Public Class DrugUpdateTests
         Assert.Equal("0x1400", Record(root, "kuflag.dbf", &H96, 101)("KU_FLAG"))
     End Sub
 
+    <Fact>
+    Public Sub Run_WithTheWorkbookGone_LeavesTheFileChoiceAndOptionsUsable()
+        form = StartForm(root)
+        File.Delete(CStr(GetMain("KuExcelName")))
+        Using d As New Dialogs()
+            Button("Button1").PerformClick()
+            Assert.Contains("が存在しません。", d.Texts.Single())
+        End Using
+        Assert.True(Button("Button1").Enabled)
+        Assert.True(Button("btnFileSelect").Enabled)
+        Assert.True(DirectCast(Member(form, "IsSkipSheetKu"), CheckBox).Enabled)
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
         Environment.SetEnvironmentVariable("PATH", keepPath)
         If form IsNot Nothing Then form.Dispose()
