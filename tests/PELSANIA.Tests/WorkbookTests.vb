@@ -75,6 +75,21 @@ Public Class WorkbookTests
         search.Close()
     End Sub
 
+    <Fact>
+    Public Sub Search_DoubleClickOnTheColumnHeaderOpensNoSheet()
+        form = StartForm(root)
+        DirectCast(Member(form, "KuSearchButton"), Button).PerformClick()
+        Using search As Form = Application.OpenForms.OfType(Of PELSANIA.SearchForm)().Single()
+            Dim results As DataGridView = DirectCast(Member(search, "SearchResultView"), DataGridView)
+            DirectCast(Member(search, "SearchInputBox"), TextBox).Text = "8.50"
+            DirectCast(Member(search, "ExactMatchSearchButton"), Button).PerformClick()
+            Dim selected As Integer = SheetList.SelectedIndex
+            ' The header's row index is -1.
+            Member(search, "SearchResultView_CellDoubleClick", results, New DataGridViewCellEventArgs(0, -1))
+            Assert.Equal(selected, SheetList.SelectedIndex)
+        End Using
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
         If form IsNot Nothing Then form.Dispose()
         RemoveTree(root)
