@@ -83,4 +83,33 @@ Public Class ModeTests
             Assert.Contains("このＰＣは更新が完了しています。", File.ReadAllText(Path.Combine(m.Root, "c:", "Installer.log"), Encoding.GetEncoding(932)))
         End Using
     End Sub
+
+    <Fact>
+    Public Sub ABatchFileWritingMuchToStandardError_RunsToItsEnd()
+        Using m As New Machine()
+            m.QuickUpdate()
+            m.Settings("EXEC_BAT", "1")
+            ' More on standard error than a pipe holds, then the batch file's note.
+            File.WriteAllText(Path.Combine(m.Cd, "Files", "win3", "update.bat"), "head -c 200000 /dev/zero >&2" & vbLf & "echo done > update.txt" & vbLf)
+
+            m.Run(120, False, "/auto", "/drsdir=" & m.Drs)
+
+            Assert.Equal("done" & vbLf, m.Text("win3", "update.txt"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub TheLicenceBatchMissingFromTheCd_IsReported_AndTheUpdateEnds()
+        Using m As New Machine()
+            m.QuickUpdate()
+            File.Delete(Path.Combine(m.Cd, "keiyoLicense", "licenseChk登録.bat"))
+
+            m.Run(120, True, "/auto", "/drsdir=" & m.Drs)
+
+            Dim log As String = m.LogText()
+            Assert.Contains("clsSystemIO.ExexCopyeKeiyoLicense()", log)
+            Assert.Contains("[E N D]", log)
+        End Using
+    End Sub
+
 End Class
