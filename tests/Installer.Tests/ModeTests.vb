@@ -112,4 +112,17 @@ Public Class ModeTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub IniAction8_CommentsOutTheKeyOnlyInItsSection()
+        Using m As New Machine()
+            m.QuickUpdate()
+            m.Settings("EXEC_INI", "1", "EXEC_UPDATE_SERVER", "0", "INI_LOOP_COUNT", "1", "INI_FILE_NAME_01", "win3\t.ini",
+                       "INI_ACTION_01", "8", "INI_SECTION_01", "a", "INI_KEY_01", "k")
+            File.WriteAllText(Path.Combine(m.Drs, "win3", "t.ini"), "[a]" & vbCrLf & "k=1" & vbCrLf & "kk=2" & vbCrLf & "[b]" & vbCrLf & "k=3" & vbCrLf)
+
+            m.Run(120, False, "/auto", "/drsdir=" & m.Drs)
+
+            Assert.Equal("[a]" & vbCrLf & ";k=1" & vbCrLf & "kk=2" & vbCrLf & "[b]" & vbCrLf & "k=3" & vbCrLf, m.Text("win3", "t.ini"))
+        End Using
+    End Sub
 End Class
