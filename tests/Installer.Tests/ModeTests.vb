@@ -125,4 +125,19 @@ Public Class ModeTests
             Assert.Equal("[a]" & vbCrLf & ";k=1" & vbCrLf & "kk=2" & vbCrLf & "[b]" & vbCrLf & "k=3" & vbCrLf, m.Text("win3", "t.ini"))
         End Using
     End Sub
+
+    <Fact>
+    Public Sub AServerUpdateWhoseOldGenerationFails_IsNotMarkedDone()
+        Using m As New Machine()
+            m.QuickUpdate()
+            m.Settings("CHECK_SERVER", "1")
+            ' The CD lacks the copy script of kus_ex's old generation.
+            File.Delete(Path.Combine(m.Cd, "server", "dbcpy_kus_ex.bat"))
+
+            m.Run(300, True, "/auto", "/dbupdate", "/drsdir=" & m.Drs, "/serverdrsdir=" & m.Drs)
+
+            Assert.Contains("M16CreateOldDbf()", m.LogText())
+            Assert.False(File.Exists(Path.Combine(m.Drs, "UpdateServer" & Machine.Version & ".log")))
+        End Using
+    End Sub
 End Class
