@@ -72,6 +72,20 @@ Public Class ModeTests
     End Sub
 
     <Fact>
+    Public Sub WithoutTheBackup_TheUpdateRunsToTheEnd()
+        Using m As New Machine()
+            m.QuickUpdate()
+            m.Settings("EXEC_BACKUP", "0")
+
+            m.Run(120, True, "/auto", "/drsdir=" & m.Drs)
+
+            Assert.False(Directory.Exists(m.Backup))
+            Assert.Contains("[E N D]", m.LogText())
+            Assert.True(File.Exists(Path.Combine(m.Drs, "exe", "BrainsVersion.txt")))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub APcUpdatedAlready_StopsBeforeAnyChange()
         Using m As New Machine()
             File.WriteAllText(Path.Combine(m.Drs, "Installer" & Machine.Version & ".log"), "")
