@@ -86,6 +86,21 @@ Public Class ModeTests
     End Sub
 
     <Fact>
+    Public Sub ExcelTrustsTheDrsFolder_InEachOfficeOnce()
+        Using m As New Machine()
+            m.QuickUpdate()
+            ' An older Office that has the DRS folder already, as its only location (Location1).
+            Dim old As String = ".mono/registry/CurrentUser/software/microsoft/office/15.0/excel/security/trusted locations/"
+            m.Registry(old & "location1", "Path", "C:\DRS\")
+
+            m.Run(120, False, "/auto", "/drsdir=" & m.Drs)
+
+            Assert.Equal("", m.RegistryValue(old & "location0", "Path"))
+            Assert.Equal(m.Drs & "\", m.RegistryValue(".mono/registry/CurrentUser/software/microsoft/office/16.0/excel/security/trusted locations/location0", "Path"))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub APcUpdatedAlready_StopsBeforeAnyChange()
         Using m As New Machine()
             File.WriteAllText(Path.Combine(m.Drs, "Installer" & Machine.Version & ".log"), "")
