@@ -136,6 +136,21 @@ Public Class MainFormTests
     End Sub
 
     <Fact>
+    Public Sub TheRepairsLeaveDeletedAGenericNameThatHasNoLastDay()
+        ' A deleted generic name of 905 in force from 2024/04/01 (24329 << 16) on, with no last day: not expired.
+        Dim t As DbfTable = DbfTable.Open(SampleDrs.Master(win3, "kusuri.dbf"))
+        t.Index(SampleDrs.Master(win3, "ku_idcod.ndx"))
+        Dim rec As Byte() = t.Blank()
+        t.Apply(rec, "*KU_ID 0x96,KU_NCODE 905,KU_SEQ 0x33,KU_MAKER 30,KU_KIGEN 1594425344,UPDTIME ""20240401000000""")
+        t.Write(0, rec)
+        t.Release()
+
+        Click("Button5")
+
+        Assert.StartsWith("*", Drug("kusuri.dbf", 905, "0x33").Single())
+    End Sub
+
+    <Fact>
     Public Sub Button6_ListsEachBrandWithItsGenericName()
         Click("Button6")
 
