@@ -183,6 +183,29 @@ Public Class MainFormTests
     End Sub
 
     <Fact>
+    Public Sub Button3_ListsEveryBrand_WhenTheTableHoldsMoreThanOneBufferOfRecords()
+        ' 1023 drugs of the kind 0x98 (no generic name is looked for) after the sample's; a brand of the kind 0x99 comes
+        ' last in the order of ku_idcod, in the engine's second buffer of 1023 records.
+        Dim t As DbfTable = DbfTable.Open(SampleDrs.Master(win3, "kusuri.dbf"))
+        t.Index(SampleDrs.Master(win3, "ku_idcod.ndx"))
+        Dim rec As Byte()
+        For ncode As Integer = 1000 To 2022
+            rec = t.Blank()
+            t.Apply(rec, "KU_ID 0x98,KU_NCODE " & ncode & ",KU_SEQ 0x00,KU_MAKER 2,KU_KIGEN 0")
+            t.Write(0, rec)
+        Next
+        rec = t.Blank()
+        t.Apply(rec, "KU_ID 0x99,KU_NCODE 905,KU_SEQ 0x00,KU_NAME ""ムコスタ錠１００ｍｇ"",KU_KCODE ""2329021F1021"",KU_DENCD ""620098901"",KU_TEN 10.1,KU_MAKER 2,KU_KIGEN 0")
+        t.Write(0, rec)
+        t.Release()
+
+        CType(form.Controls.Find("cbOutCsv", True).Single(), CheckBox).Checked = True
+        Click("Button3")
+        Assert.Equal({"0x96,101,", "0x96,102,", "0x99,905,"},
+                     File.ReadAllLines(Path.Combine(win3, "ippanmeilist.csv"), Encoding.GetEncoding(932)).Skip(1).Select(Function(l) l.Substring(0, 9)).ToArray())
+    End Sub
+
+    <Fact>
     Public Sub Button8_SplitsTheApril2024MastersRecordAtThePriceRevision_WithBackupsBeforeAndAfter()
         Click("Button8")
 
