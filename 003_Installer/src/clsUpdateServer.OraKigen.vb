@@ -8,6 +8,7 @@ Partial Public Class clsUpdateServer
     ''' サーバー更新を実行する
     ''' </summary>
     Public Sub RunServerUpdate()
+        Dim strCheckFile As String = ""
         Try
 
             ' A setting below 1 skips the whole server update.
@@ -65,14 +66,17 @@ Partial Public Class clsUpdateServer
             Log.Write("")
 
             ' The marker holds this host's name and is written before any table work. A run that
-            ' stops after this point is still treated as done on the next start.
+            ' stops after this point removes it again, so the next start runs the update.
+            If Trim(InstallerXml.ReadInstallerXml("EXEC_UPDATE_SERVER_CHECK_FILE")) <> "" Then
             Using sw As New StreamWriter(strFullPathAndFileName, False, System.Text.Encoding.GetEncoding("shift_jis"))
                 'ファイルへ書き込む
                 sw.WriteLine(System.Net.Dns.GetHostName())
                 sw.Close()
             End Using
+            strCheckFile = strFullPathAndFileName
 
             Log.Write("作成 : " & strFullPathAndFileName & NowDateTime())
+            End If
 
             OraDropBackupTable()
 
@@ -110,6 +114,7 @@ Partial Public Class clsUpdateServer
                 End If
             End If
 
+            Try
             ' Checked once so the old and new kus_ex steps follow the same decision.
             Dim blnKusExExist As Boolean = (System.IO.File.Exists(gServerDrsDir & "\dbf\kus_ex.dbf"))
 
@@ -121,12 +126,17 @@ Partial Public Class clsUpdateServer
             Log.Write("**********************************************************")
             ' Old generations go first: each call backs up the current table and fixes the
             ' generation number that OraUpdateKigen substitutes later.
+            mblnOldDbfFailed = False
             OraCreateOldDbf("ku_mast")
             OraCreateOldDbf("kusuri")
             OraCreateOldDbf("logic")
             M16CreateOldDbf("kum_ex", True)
             If blnKusExExist Then
                 M16CreateOldDbf("kus_ex", True)
+            End If
+            If mblnOldDbfFailed Then
+                Log.Write("EXEC_UPDATE_SERVER = STOP （旧世代DBF作成エラー）" & NowDateTime())
+                Exit Sub
             End If
 
             Log.Write("**********************************************************")
@@ -249,12 +259,15 @@ Partial Public Class clsUpdateServer
             'サーバーのみ
             OraUpdateRecnoNewKusuri()
 
-            ' Restoring needs both the cut and the backup. An exception earlier in this method
-            ' skips it and leaves file.tbl without those lines.
+            Finally
+            ' Restoring needs both the cut and the backup, and also runs when a later step ends
+            ' this method with an exception.
             If blnBXExist AndAlso File.Exists(strFileTblBak) Then
                 Log.Write("元に戻す：" & strFileTblBak & " → " & strFileTbl)
                 File.Copy(strFileTblBak, strFileTbl, True)
             End If
+            End Try
+            strCheckFile = ""
 
             Log.Write("")
             Log.Write("    サーバー更新処理終了  EXEC_UPDATE_SERVER = END  " & NowDateTime())
@@ -263,9 +276,12 @@ Partial Public Class clsUpdateServer
 
         Catch ex As Exception
             ' The called steps catch and show their own errors. Only failures in this method's own
-            ' file and process handling end the run here, possibly after the marker has been
-            ' written.
+            ' file and process handling end the run here, and the marker is then removed.
             comfn.MessageBoxShow(ex.Message, "Ora()", MessageBoxButtons.OK, MessageBoxIcon.Exclamation, "", 0, True)
+        Finally
+            If strCheckFile <> "" AndAlso File.Exists(strCheckFile) Then
+                File.Delete(strCheckFile)
+            End If
         End Try
     End Sub
 
@@ -278,7 +294,7 @@ Partial Public Class clsUpdateServer
     Public Shared Function OraGetNumber(ByVal strTarget As String) As Integer
         Try
             Dim intReturn As Integer
-            Dim oleDbConnection As OleDbConnection = CreateOraOleDbConnection()
+            Using oleDbConnection As OleDbConnection = CreateOraOleDbConnection()
             Dim strSql As String = ""
 
             Select Case strTarget
@@ -316,17 +332,24 @@ Partial Public Class clsUpdateServer
                     strSql += "AND LENGTH(TABLE_NAME) <= 11 "
             End Select
 
-            Dim oleDbCommand As OleDbCommand = oleDbConnection.CreateCommand()
+            Using oleDbCommand As OleDbCommand = oleDbConnection.CreateCommand()
             oleDbCommand.CommandText = strSql
-            Dim oleDbDataReader As OleDbDataReader = oleDbCommand.ExecuteReader()
+            Using oleDbDataReader As OleDbDataReader = oleDbCommand.ExecuteReader()
             oleDbDataReader.Read()
-            ' With no generation table, MAX gives NULL and CInt throws. The catch shows the
-            ' message, the function returns 0, and the shared number is not set.
-            intReturn = CInt(oleDbDataReader("MAXNO"))
+            ' With no generation table, MAX gives NULL, which counts as 0 so generation 1
+            ' follows.
+            If IsDBNull(oleDbDataReader("MAXNO")) Then
+                intReturn = 0
+            Else
+                intReturn = CInt(oleDbDataReader("MAXNO"))
+            End If
             oleDbDataReader.Close()
+            End Using
             oleDbCommand.Dispose()
+            End Using
             oleDbConnection.Close()
             oleDbConnection.Dispose()
+            End Using
 
             ' Returns the next free generation: if KUSURI12_DBF is the highest, 13 is returned.
             intReturn += 1
@@ -423,6 +446,7 @@ Partial Public Class clsUpdateServer
             OraExecSqlPlus2(strCopyTo, "")
 
         Catch ex As Exception
+            mblnOldDbfFailed = True
             comfn.MessageBoxShow(ex.Message, "OraCreateOldDbf()", MessageBoxButtons.OK, MessageBoxIcon.Exclamation, "", 0, True)
         End Try
     End Sub

@@ -72,6 +72,35 @@ Public Class ModeTests
     End Sub
 
     <Fact>
+    Public Sub WithoutTheBackup_TheUpdateRunsToTheEnd()
+        Using m As New Machine()
+            m.QuickUpdate()
+            m.Settings("EXEC_BACKUP", "0")
+
+            m.Run(120, True, "/auto", "/drsdir=" & m.Drs)
+
+            Assert.False(Directory.Exists(m.Backup))
+            Assert.Contains("[E N D]", m.LogText())
+            Assert.True(File.Exists(Path.Combine(m.Drs, "exe", "BrainsVersion.txt")))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ExcelTrustsTheDrsFolder_InEachOfficeOnce()
+        Using m As New Machine()
+            m.QuickUpdate()
+            ' An older Office that has the DRS folder already, as its only location (Location1).
+            Dim old As String = ".mono/registry/CurrentUser/software/microsoft/office/15.0/excel/security/trusted locations/"
+            m.Registry(old & "location1", "Path", "C:\DRS\")
+
+            m.Run(120, False, "/auto", "/drsdir=" & m.Drs)
+
+            Assert.Equal("", m.RegistryValue(old & "location0", "Path"))
+            Assert.Equal(m.Drs & "\", m.RegistryValue(".mono/registry/CurrentUser/software/microsoft/office/16.0/excel/security/trusted locations/location0", "Path"))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub APcUpdatedAlready_StopsBeforeAnyChange()
         Using m As New Machine()
             File.WriteAllText(Path.Combine(m.Drs, "Installer" & Machine.Version & ".log"), "")
@@ -81,6 +110,63 @@ Public Class ModeTests
             Assert.False(Directory.Exists(m.Backup))
             Assert.False(File.Exists(Path.Combine(m.Drs, "exe", "BrainsVersion.txt")))
             Assert.Contains("このＰＣは更新が完了しています。", File.ReadAllText(Path.Combine(m.Root, "c:", "Installer.log"), Encoding.GetEncoding(932)))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ABatchFileWritingMuchToStandardError_RunsToItsEnd()
+        Using m As New Machine()
+            m.QuickUpdate()
+            m.Settings("EXEC_BAT", "1")
+            ' More on standard error than a pipe holds, then the batch file's note.
+            File.WriteAllText(Path.Combine(m.Cd, "Files", "win3", "update.bat"), "head -c 200000 /dev/zero >&2" & vbLf & "echo done > update.txt" & vbLf)
+
+            m.Run(120, False, "/auto", "/drsdir=" & m.Drs)
+
+            Assert.Equal("done" & vbLf, m.Text("win3", "update.txt"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub TheLicenceBatchMissingFromTheCd_IsReported_AndTheUpdateEnds()
+        Using m As New Machine()
+            m.QuickUpdate()
+            File.Delete(Path.Combine(m.Cd, "keiyoLicense", "licenseChk登録.bat"))
+
+            m.Run(120, True, "/auto", "/drsdir=" & m.Drs)
+
+            Dim log As String = m.LogText()
+            Assert.Contains("clsSystemIO.ExexCopyeKeiyoLicense()", log)
+            Assert.Contains("[E N D]", log)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub IniAction8_CommentsOutTheKeyOnlyInItsSection()
+        Using m As New Machine()
+            m.QuickUpdate()
+            m.Settings("EXEC_INI", "1", "EXEC_UPDATE_SERVER", "0", "INI_LOOP_COUNT", "1", "INI_FILE_NAME_01", "win3\t.ini",
+                       "INI_ACTION_01", "8", "INI_SECTION_01", "a", "INI_KEY_01", "k")
+            File.WriteAllText(Path.Combine(m.Drs, "win3", "t.ini"), "[a]" & vbCrLf & "k=1" & vbCrLf & "kk=2" & vbCrLf & "[b]" & vbCrLf & "k=3" & vbCrLf)
+
+            m.Run(120, False, "/auto", "/drsdir=" & m.Drs)
+
+            Assert.Equal("[a]" & vbCrLf & ";k=1" & vbCrLf & "kk=2" & vbCrLf & "[b]" & vbCrLf & "k=3" & vbCrLf, m.Text("win3", "t.ini"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AServerUpdateWhoseOldGenerationFails_IsNotMarkedDone()
+        Using m As New Machine()
+            m.QuickUpdate()
+            m.Settings("CHECK_SERVER", "1")
+            ' The CD lacks the copy script of kus_ex's old generation.
+            File.Delete(Path.Combine(m.Cd, "server", "dbcpy_kus_ex.bat"))
+
+            m.Run(300, True, "/auto", "/dbupdate", "/drsdir=" & m.Drs, "/serverdrsdir=" & m.Drs)
+
+            Assert.Contains("M16CreateOldDbf()", m.LogText())
+            Assert.False(File.Exists(Path.Combine(m.Drs, "UpdateServer" & Machine.Version & ".log")))
         End Using
     End Sub
 End Class
