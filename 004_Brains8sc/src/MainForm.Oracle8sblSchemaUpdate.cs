@@ -230,14 +230,14 @@ namespace Brains8sc移行ツール
 
                             _Logger.Info(string.Format("【{0}】", strTableName.ToUpper()));
 
-                            bool bln = false;
+                            bool skip = false;
                             switch (strTableName.ToLower())
                             {
-                                case "comeh_dbf": bln = comeh; break;
-                                case "person_dbf": bln = person; break;
-                                case "mdeal_dbf": bln = mdeal; break;
+                                case "comeh_dbf": skip = comeh; break;
+                                case "person_dbf": skip = person; break;
+                                case "mdeal_dbf": skip = mdeal; break;
                             }
-                            if (bln)
+                            if (skip)
                             {
                                 _Logger.Info("更新済みのためスキップします。");
                             }
