@@ -667,10 +667,10 @@ namespace Brains8sc移行ツール
                             // ロールバック用テーブル作成
                             for (var i = 0; i <= 10; i++)
                             {
-                                var recod = "";
-                                if (i != 0) recod = "_" + i.ToString("00");
+                                var backupnum = "";
+                                if (i != 0) backupnum = "_" + i.ToString("00");
                                 sbSql.Length = 0;
-                                sbSql.Append($@"create table {tblname}_{DateTime.Now.ToString("yyyyMMdd")}{recod}");
+                                sbSql.Append($@"create table {tblname}_{DateTime.Now.ToString("yyyyMMdd")}{backupnum}");
                                 sbSql.Append(" as select * from " + tblname);
                                 sbSql.Append(" where delflg <> '*'");
                                 using (OleDbCommand cmd = new OleDbCommand(sbSql.ToString()))
