@@ -572,21 +572,21 @@ namespace Brains8sc移行ツール
                     StringBuilder strSql = new StringBuilder();
                     this._Logger.Info(this._StepCounter + ". [サーバ] MDEAL移行", "", "", "");
                     this._Logger.Info(this._StepCounter + "-① MDEAL_DBFテーブルを退避", "", "", "");
-                    string str = "MDEAL_DBF_BAK";
+                    string backupTable = "MDEAL_DBF_BAK";
                     int j = 0;
                     // Picks the first backup table name that is not in use. The first candidate is
                     // MDEAL_DBF_BAK. If it exists, the names MDEAL_DBF_SC_BAK_01, _02 and so on
                     // are tried in turn, so an earlier backup is never overwritten by create
                     // table.
-                    while (this.isExistsTable(this._ConnectionString, str))
+                    while (this.isExistsTable(this._ConnectionString, backupTable))
                     {
                         j++;
-                        str = "MDEAL_DBF_SC_BAK_" + j.ToString("00");
+                        backupTable = "MDEAL_DBF_SC_BAK_" + j.ToString("00");
                     }
                     strSql.Length = 0;
                     // The copy must be made before the drop below. If the create fails it throws,
                     // and MDEAL_DBF is then never dropped.
-                    strSql.Append("create table " + str + " as select * from MDEAL_DBF");
+                    strSql.Append("create table " + backupTable + " as select * from MDEAL_DBF");
                     this.lblMsg.Text = "[退避] " + strSql.ToString();
                     Application.DoEvents();
                     this._Logger.Info(strSql.ToString(), "", "", "");
