@@ -877,9 +877,8 @@ namespace Brains8sc移行ツール
             _Logger.Info($@"-----  ↓chgmemo.exe  -----");
             try
             {
-                var drs_dir = _DrsDir;
-                var chgmemo_path = drs_dir + @"\dbf\chgmemo.exe";
-                var memo_dbf_path = drs_dir + @"\dbf\memo.dbf";
+                var chgmemo_path = _DrsDir + @"\dbf\chgmemo.exe";
+                var memo_dbf_path = _DrsDir + @"\dbf\memo.dbf";
                 var src = _AppPath + @"\SchemaUpdate\chgmemo.exe";
                 var copyDst = _DrsDir + @"\dbf\chgmemo.exe";
                 // An existing chgmemo.exe is never replaced with the bundled one.
