@@ -289,7 +289,6 @@ namespace Brains8sc移行ツール
                 // effect on the write.
                 foreach (var v in Utility.drsiniWrite.Read(drsini_path).Settings)
                 {
-                    var action = v.Action;
                     _Logger.Info($@"[{v.Section}]{v.Key}={v.Value}", "キー追加");
                     ini.WriteValue(v.Section, v.Key, v.Value);
                 }
