@@ -16,12 +16,11 @@ namespace Brains8sc移行ツール
             try
             {
                 this._SourceDir = _AppPath + @"\SchemaUpdate\7sb\mdeal\";
-                string[] sourceMdeals = this._SourceMdeals;
-                for (int k = 0; k < sourceMdeals.Length; k++)
+                for (int k = 0; k < this._SourceMdeals.Length; k++)
                 {
                     // Every prepared MDEAL file must exist before anything is changed. Checking up
                     // front avoids stopping halfway through the replacement.
-                    string sourceName = this._SourceDir + @"\" + sourceMdeals[k];
+                    string sourceName = this._SourceDir + @"\" + this._SourceMdeals[k];
                     if (!File.Exists(sourceName))
                     {
                         MessageBox.Show(sourceName + "が存在しません。", base.Text, MessageBoxButtons.OK, MessageBoxIcon.Exclamation);
@@ -365,10 +364,9 @@ namespace Brains8sc移行ツール
             try
             {
                 this._SourceDir = _AppPath + @"\SchemaUpdate\7sb\mdeal";
-                string[] sourceMdeals = this._SourceMdeals;
-                for (int k = 0; k < sourceMdeals.Length; k++)
+                for (int k = 0; k < this._SourceMdeals.Length; k++)
                 {
-                    string sourceName = this._SourceDir + @"\" + sourceMdeals[k];
+                    string sourceName = this._SourceDir + @"\" + this._SourceMdeals[k];
                     if (!File.Exists(sourceName))
                     {
                         MessageBox.Show(sourceName + "が存在しません。", base.Text, MessageBoxButtons.OK, MessageBoxIcon.Exclamation);
