@@ -610,13 +610,13 @@ namespace Utility
                             string[] s = line.Split(new char[] { ',' });
 
                             //レコード識別が"RE"
-                            if (s[0].ToUpper() == "RE" || s[1].ToUpper() != "")
+                            if (s[Const.UKE_RecType].ToUpper() == "RE" || s[1].ToUpper() != "")
                             {
                                 break;
                             }
-                            if (s[0].ToUpper() == "SI")
+                            if (s[Const.UKE_RecType].ToUpper() == "SI")
                             {
-                                retData = s[3];
+                                retData = s[Const.UKE_Code];
                                 break;
                             }
                         }
@@ -654,11 +654,11 @@ namespace Utility
                             string[] s = line.Split(new char[] { ',' });
 
                             //レコード識別が"RE"
-                            if ((s[0].ToUpper() == "RE") || (s[1].ToUpper() != "" && s[1].ToUpper() != "70"))
+                            if ((s[Const.UKE_RecType].ToUpper() == "RE") || (s[1].ToUpper() != "" && s[1].ToUpper() != "70"))
                             {
                                 break;
                             }
-                            if (s[0].ToUpper() == "CO" && s[1] == "")
+                            if (s[Const.UKE_RecType].ToUpper() == "CO" && s[1] == "")
                             {
                                 retData = true;
                             }
@@ -705,7 +705,7 @@ namespace Utility
 
                         if (readGyo == targetGno)
                         {
-                            if (s[0].ToUpper() == "CO" && saveShinType == "70")
+                            if (s[Const.UKE_RecType].ToUpper() == "CO" && saveShinType == "70")
                             {
                                 retData = true;
                             }
