@@ -83,9 +83,9 @@ namespace sollaVan_uke_Checker
                 foreach (string line in File.ReadAllLines(uke, Encoding.GetEncoding("Shift-JIS")))
                 {
                     string[] td = line.Split(',');
-                    if (td[0].ToUpper() == "IR" && td.Length > 7 && comfn.ToNumber(td[7]) != 0)
+                    if (td[Const.UKE_RecType].ToUpper() == "IR" && td.Length > Const.UKE_IR_SeiYM && comfn.ToNumber(td[Const.UKE_IR_SeiYM]) != 0)
                     {
-                        _ymd = (int)comfn.ToNumber(td[7] + "01");
+                        _ymd = (int)comfn.ToNumber(td[Const.UKE_IR_SeiYM] + "01");
                     }
                 }
                 ShowGrids();
