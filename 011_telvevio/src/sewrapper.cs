@@ -20,21 +20,21 @@ namespace telvevio {
             string result = "";
             try {
                 seHlp = RuntimeHelpers.GetObjectValue(Interaction.CreateObject("SEHlp.SEHlp", ""));
-                object[] array;
-                bool[] array2;
-                object lateGet = NewLateBinding.LateGet(seHlp, null, "InitSEHlp", array = new object[]
+                object[] arguments;
+                bool[] copyBack;
+                object lateGet = NewLateBinding.LateGet(seHlp, null, "InitSEHlp", arguments = new object[]
                 {
                     "",
                     monica
-                }, null, null, array2 = new bool[]
+                }, null, null, copyBack = new bool[]
                 {
                     false,
                     true
                 });
                 // The second argument is passed by reference. The flag array says whether the
                 // helper's changed value is copied back.
-                if (array2[1]) {
-                    monica = Conversions.ToString(RuntimeHelpers.GetObjectValue(array[1]));
+                if (copyBack[1]) {
+                    monica = Conversions.ToString(RuntimeHelpers.GetObjectValue(arguments[1]));
                 }
                 RuntimeHelpers.GetObjectValue(lateGet);
                 comeh = RuntimeHelpers.GetObjectValue(NewLateBinding.LateGet(RuntimeHelpers.GetObjectValue(NewLateBinding.LateGet(RuntimeHelpers.GetObjectValue(NewLateBinding.LateGet(seHlp, null, "GetRaiinCollection", new object[0], null, null, null)), null, "GetCurrentRaiin", new object[0], null, null, null)), null, "GetComeh", new object[0], null, null, null));
@@ -70,17 +70,17 @@ namespace telvevio {
                 RuntimeHelpers.GetObjectValue(Interaction.CreateObject("WScript.Shell", ""));
                 object mnkDoc = RuntimeHelpers.GetObjectValue(Interaction.CreateObject("CSEMNK.CSEMnkDoc", ""));
                 int menu;
-                object[] array;
-                bool[] array2;
-                object lateGet = NewLateBinding.LateGet(mnkDoc, null, "GetReadOnlyCSE", array = new object[]
+                object[] arguments;
+                bool[] copyBack;
+                object lateGet = NewLateBinding.LateGet(mnkDoc, null, "GetReadOnlyCSE", arguments = new object[]
                 {
                     monica
-                }, null, null, array2 = new bool[]
+                }, null, null, copyBack = new bool[]
                 {
                     true
                 });
-                if (array2[0]) {
-                    monica = Conversions.ToString(RuntimeHelpers.GetObjectValue(array[0]));
+                if (copyBack[0]) {
+                    monica = Conversions.ToString(RuntimeHelpers.GetObjectValue(arguments[0]));
                 }
                 object cse = RuntimeHelpers.GetObjectValue(lateGet);
                 menu = 1001;
@@ -90,20 +90,20 @@ namespace telvevio {
                     menu = 1002;
                 }
 
-                NewLateBinding.LateCall(cse, null, "SelectMenu", array = new object[]
+                NewLateBinding.LateCall(cse, null, "SelectMenu", arguments = new object[]
                 {
                     menu,
                     id
-                }, null, null, array2 = new bool[]
+                }, null, null, copyBack = new bool[]
                 {
                     true,
                     true
                 }, true);
-                if (array2[0]) {
-                    menu = Conversions.ToInteger(RuntimeHelpers.GetObjectValue(array[0]));
+                if (copyBack[0]) {
+                    menu = Conversions.ToInteger(RuntimeHelpers.GetObjectValue(arguments[0]));
                 }
-                if (array2[1]) {
-                    id = Conversions.ToInteger(RuntimeHelpers.GetObjectValue(array[1]));
+                if (copyBack[1]) {
+                    id = Conversions.ToInteger(RuntimeHelpers.GetObjectValue(arguments[1]));
                 }
                 // Pauses 100 ms after the menu call returns.
                 Thread.Sleep(100);
@@ -130,17 +130,17 @@ namespace telvevio {
                 FileSystem.ChDir(drsDir + "\\win3");
                 RuntimeHelpers.GetObjectValue(Interaction.CreateObject("WScript.Shell", ""));
                 object mnkDoc = RuntimeHelpers.GetObjectValue(Interaction.CreateObject("CSEMNK.CSEMnkDoc", ""));
-                object[] array;
-                bool[] array2;
-                object cse = NewLateBinding.LateGet(mnkDoc, null, "GetReadOnlyCSE", array = new object[]
+                object[] arguments;
+                bool[] copyBack;
+                object cse = NewLateBinding.LateGet(mnkDoc, null, "GetReadOnlyCSE", arguments = new object[]
                 {
                     monica
-                }, null, null, array2 = new bool[]
+                }, null, null, copyBack = new bool[]
                 {
                     true
                 });
-                if (array2[0]) {
-                    monica = Conversions.ToString(RuntimeHelpers.GetObjectValue(array[0]));
+                if (copyBack[0]) {
+                    monica = Conversions.ToString(RuntimeHelpers.GetObjectValue(arguments[0]));
                 }
                 if (RuntimeHelpers.GetObjectValue(cse) != null) {
                     result = true;
