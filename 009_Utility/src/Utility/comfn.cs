@@ -548,8 +548,8 @@ namespace Utility
             }
             // Minutes of the day become an HHMM number; e.g. 615 gives 10 hours and 15 minutes,
             // returned as 1015.
-            int hours = (int)(st_seq / 60);   //時
-            int min = (int)(st_seq - hours * 60);   //分
+            int hours = st_seq / 60;   //時
+            int min = st_seq - hours * 60;   //分
 
             return hours * 100 + min;
         }
