@@ -808,14 +808,14 @@ namespace sollaVan_MasterMente
 
             try
             {
-                using (OleDbConnection cm = new OleDbConnection())
+                using (OleDbConnection conn = new OleDbConnection())
                 {
                     StringBuilder sb = new StringBuilder();
-                    cm.ConnectionString = Const.connMaster;
-                    cm.Open();
+                    conn.ConnectionString = Const.connMaster;
+                    conn.Open();
                     OleDbCommand cmd = new OleDbCommand();
 
-                    cmd = cm.CreateCommand();
+                    cmd = conn.CreateCommand();
                     sb.Length = 0;
                     sb.Append("select 診療区分分類名 ");
                     sb.Append("from コメント ");
@@ -831,7 +831,7 @@ namespace sollaVan_MasterMente
                     dr.Close();
                     cmd.Dispose();
 
-                    cm.Close();
+                    conn.Close();
                 }
             }
             catch (Exception ex)
