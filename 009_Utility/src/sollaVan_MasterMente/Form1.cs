@@ -143,7 +143,6 @@ namespace sollaVan_MasterMente
         private void Form1_KeyDown(object sender, KeyEventArgs e)
         {
             Control c;
-            bool isNext;
 
             try
             {
@@ -190,7 +189,6 @@ namespace sollaVan_MasterMente
                                 if (c.TabStop && c.Enabled)
                                 {
                                     c.Focus();
-                                    isNext = true;
                                     break;
                                 }
                             }
