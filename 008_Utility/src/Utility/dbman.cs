@@ -86,11 +86,11 @@ namespace Utility {
                 rs.Open(strSql.ToString(), cn, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic);
 
                  while(!rs.EOF) {
-                    string result = rs.Fields["ku_name"].Value.ToString().Trim();
-                    result = Strings.StrConv(result, VbStrConv.Wide, 1041);
+                    string kuName = rs.Fields["ku_name"].Value.ToString().Trim();
+                    kuName = Strings.StrConv(kuName, VbStrConv.Wide, 1041);
                     // Returns the first name containing the search text, in KU_ID then KU_NCODE
                     // order; null if none matches. An empty search text matches the first row.
-                    if (result.Contains(name)) {
+                    if (kuName.Contains(name)) {
                         found =  new kusuri();
                         // ku_id is read as hex text and converted to decimal.
                         found.id = comfn.HexToDec(rs.Fields["ku_id"].Value.ToString());
