@@ -59,21 +59,21 @@ namespace gardalio {
                 }
 
                 // ネットワーク上の自サーバーを指す場合はサーバー側のfile.tblから取得
-                EnvXml ex = Env.Read();
-                if (ex != null) {
+                EnvXml env = Env.Read();
+                if (env != null) {
                     // A path beginning with three backslashes is compared with the NetName in the
                     // server's drs.ini.
                     if (dirkh.StartsWith(@"\\\", StringComparison.Ordinal)) {
-                        string netNameIni = ex.ServerDrsDir + @"\win3\drs.ini";
+                        string netNameIni = env.ServerDrsDir + @"\win3\drs.ini";
                         if (System.IO.File.Exists(netNameIni)) {
                             IniFile kini = new IniFile(netNameIni);
                             string netkeyname = kini.GetValue("dbman", "NetName", "").Trim();
                             if (dirkh.ToLower().Contains(@"\\\" + netkeyname.ToLower())
-                                && !string.Equals(DrsDir, ex.ServerDrsDir, StringComparison.OrdinalIgnoreCase)) {
+                                && !string.Equals(DrsDir, env.ServerDrsDir, StringComparison.OrdinalIgnoreCase)) {
                                 // When the name matches this server, the server's own file table
                                 // is read instead. If the server's table again points at this
                                 // server, the path found there is returned as it is.
-                                dirkh = DrsFileTable.getFiletblKHdir(ex.ServerDrsDir);
+                                dirkh = DrsFileTable.getFiletblKHdir(env.ServerDrsDir);
                             }
                         }
                     }
