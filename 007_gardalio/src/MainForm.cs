@@ -74,9 +74,7 @@ namespace gardalio
 
                     #region > Default setting values on the environment setting tab
 
-                    string LogDir = System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().Location);
-
-                    txtLogDir.Text = LogDir + "\\Log";
+                    txtLogDir.Text = appPath + "\\Log";
 
                     if (!System.IO.Directory.Exists(txtLogDir.Text))
                     {
