@@ -499,15 +499,15 @@ namespace OnLineSK
 					aChangeInfo.Add(new HokenChangeInfo(2, "有効期間開始日", "", m_HobufUpdate.ho_kaishi, "InsuredCardValidDate"));
 				}
 			}
-			var birthday = skbase.ShikakuKakuninbi;
+			var kakuninbi = skbase.ShikakuKakuninbi;
 			// Age on the confirmation day, lowered by one when the birthday has not come yet that
 			// year. Example: born 1950/06/15, confirmed 2024/06/14, gives 2024-1950-1 = 73.
-			int age = birthday.Year - m_PebufUpdate.pbirth.Year;
-			if (birthday.Month < m_PebufUpdate.pbirth.Month)
+			int age = kakuninbi.Year - m_PebufUpdate.pbirth.Year;
+			if (kakuninbi.Month < m_PebufUpdate.pbirth.Month)
 			{
 				age -= 1;
 			}
-			else if (birthday.Month == m_PebufUpdate.pbirth.Month && birthday.Day < m_PebufUpdate.pbirth.Day)
+			else if (kakuninbi.Month == m_PebufUpdate.pbirth.Month && kakuninbi.Day < m_PebufUpdate.pbirth.Day)
 			{
 				age -= 1;
 			}
