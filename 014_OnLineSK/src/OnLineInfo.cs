@@ -120,7 +120,7 @@ namespace OnLineSK
 			m_HobufCurrent = new HOBUF(strHoBuf);
 			// For subsidy records, or when Result is 4, the update buffers stay as they are. Only
 			// the current side is replaced.
-			if (!IsKouhi && Result != 4)
+			if (!IsKouhi && Result != (int)OnLineConstants.QualificationValidity.INVALID)
 			{
 				//差分有の場合はここでセットしない Reader側でセット
 				m_PebufUpdate = new PERB(strPeBuf);
