@@ -989,8 +989,7 @@ namespace OnLineSK
         /// <param name="bMove">trueなら移動、falseならコピー</param>
         private void MovoToHozonFolderCore(string orgFile, string multiFolder, bool bMove)
         {
-            string reqFile = orgFile;
-            string filePath = multiFolder + "\\" + System.IO.Path.GetFileName(reqFile);
+            string filePath = multiFolder + "\\" + System.IO.Path.GetFileName(orgFile);
             // An existing target is deleted and replaced; failures in that path are logged, while
             // a failure with no existing target throws.
             if (System.IO.File.Exists(filePath) == false)
