@@ -25,18 +25,18 @@ namespace OnLineSK
 			// If InsurerNumber is absent, the existing insurer number is kept.
 			this.oli.HobufUpdate.ho_no = Util.NodeValueStr(xmlNode, "InsurerNumber", this.oli.HobufUpdate.ho_no);
 			this.oli.HobufUpdate.ho_no = Strings.StrConv(this.oli.HobufUpdate.ho_no, VbStrConv.Narrow, 0);
-			string str = "";
-			string str2 = "";
-			string str3 = "";
-			str = Util.NodeValueStr(xmlNode, "InsuredCardSymbol", "");
-			str2 = Util.NodeValueStr(xmlNode, "InsuredIdentificationNumber", "");
-			str3 = Util.NodeValueStr(xmlNode, "InsuredBranchNumber", "");
-			str = Strings.StrConv(str, VbStrConv.Narrow, 0);
-			str2 = Strings.StrConv(str2, VbStrConv.Narrow, 0);
-			str3 = Strings.StrConv(str3, VbStrConv.Narrow, 0);
+			string symbol = "";
+			string number = "";
+			string branch = "";
+			symbol = Util.NodeValueStr(xmlNode, "InsuredCardSymbol", "");
+			number = Util.NodeValueStr(xmlNode, "InsuredIdentificationNumber", "");
+			branch = Util.NodeValueStr(xmlNode, "InsuredBranchNumber", "");
+			symbol = Strings.StrConv(symbol, VbStrConv.Narrow, 0);
+			number = Strings.StrConv(number, VbStrConv.Narrow, 0);
+			branch = Strings.StrConv(branch, VbStrConv.Narrow, 0);
 			// Symbol, number and branch are joined with single spaces, so missing parts still
 			// leave the spaces, e.g. "A  03".
-			this.oli.HobufUpdate.ho_hihono = str + " " + str2 + " " + str3;
+			this.oli.HobufUpdate.ho_hihono = symbol + " " + number + " " + branch;
 		}
 	}
 }
