@@ -366,12 +366,12 @@ namespace OnLineSK
         /// <summary>
         /// \Ί݊
         /// </summary>
-        public byte[] ho_reserve = new byte[8];
+        public byte[] ho_reserve = new byte[MAX_HO_RESERVE];
 
         /// <summary>
         /// ³N[hQ
         /// </summary>
-        public byte[] ho_seikyu = new byte[7];
+        public byte[] ho_seikyu = new byte[MAX_HO_SEIKYU];
 
         /// <summary>
         /// Oq
@@ -423,10 +423,10 @@ namespace OnLineSK
             to.ho_hihono = this.ho_hihono;
             to.ho_check = new byte[3];
             Array.Copy(this.ho_check, to.ho_check, 3);
-            to.ho_reserve = new byte[8];
-            Array.Copy(this.ho_reserve, to.ho_reserve, 8);
-            to.ho_seikyu = new byte[7];
-            Array.Copy(this.ho_seikyu, to.ho_seikyu, 7);
+            to.ho_reserve = new byte[MAX_HO_RESERVE];
+            Array.Copy(this.ho_reserve, to.ho_reserve, MAX_HO_RESERVE);
+            to.ho_seikyu = new byte[MAX_HO_SEIKYU];
+            Array.Copy(this.ho_seikyu, to.ho_seikyu, MAX_HO_SEIKYU);
             to.ho_logic = new List<ushort>();
             to.ho_logic.AddRange(this.ho_logic);
             to.ho_data = new byte[MAX_HO_LOGIC];
