@@ -132,9 +132,9 @@ namespace OnLineSK
             }
             this.bunrui = Util.ToByte(ts.GetValue("TG_P_PBUNRUI"));
 
-            string _idnum_ = ts.GetValue("TG_P_PIDNUM");
+            string pidnum_tmp = ts.GetValue("TG_P_PIDNUM");
             // If parsing fails, TryParse sets pidnum to 0, including when the tag is missing.
-            uint.TryParse(_idnum_, out this.pidnum);
+            uint.TryParse(pidnum_tmp, out this.pidnum);
 
             this.jusho_moji = ts.GetValue("TG_A_AJUSHO_MOJI");
             this.anum = ts.GetValue("TG_A_ANUM");
