@@ -69,9 +69,9 @@ namespace OnLineSK
 			XmlElement messageBody = doc.CreateElement(@"MessageBody");
 			xmlMsg.AppendChild(messageBody);
 			// 受付番号
-			XmlElement rExpt = doc.CreateElement(@"ReceptionNumber");
-			messageBody.AppendChild(rExpt);
-			rExpt.InnerText = receptionNumber;				// 受付番号
+			XmlElement rNumber = doc.CreateElement(@"ReceptionNumber");
+			messageBody.AppendChild(rNumber);
+			rNumber.InnerText = receptionNumber;				// 受付番号
 
 			//
 			// 最後にファイル名を設定
