@@ -1908,7 +1908,7 @@ namespace OnLineSK
             int ts_max = 0;
             int idxStart;
             int idxExt;
-            string str;
+            string strTimeStamp;
             int ts2 = 0;
             int sPos;
             string strTimeStamp2;
@@ -1922,8 +1922,8 @@ namespace OnLineSK
                     continue;
                 }
 
-                str = fi.Name.Substring(idxStart + 1, idxExt - idxStart - 1);
-                int.TryParse(str, out ts2);
+                strTimeStamp = fi.Name.Substring(idxStart + 1, idxExt - idxStart - 1);
+                int.TryParse(strTimeStamp, out ts2);
                 // The name is taken as PREFIX_pid_start_end.xml. For example,
                 // YAKUZAI_12_100_200.xml gives start "100" and end "200".
                 sPos = fi.Name.Substring(0, idxStart).LastIndexOf("_");
