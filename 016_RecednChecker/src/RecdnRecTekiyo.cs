@@ -175,9 +175,9 @@ namespace RecednChecker
             {
                 string dencd1 = this.Dencd.ToString().Substring(0, 1);
                 string dencd2 = nextTekiyo.Dencd.ToString().Substring(0, 1);
-                string str = this.RecShikibetsu;
-                string str2 = nextTekiyo.RecShikibetsu;
-                if (str != null)
+                string recShikibetsu1 = this.RecShikibetsu;
+                string recShikibetsu2 = nextTekiyo.RecShikibetsu;
+                if (recShikibetsu1 != null)
                 {
                     if ((dencd1 == "6"))
                         if (!ymas.MasterRec.ContainsKey(this.Dencd.ToString()))
@@ -213,17 +213,17 @@ namespace RecednChecker
 
                     if (nextTekiyo.recShinryoShikibetsu == null)
                     {
-                        if ((str != str2 && str != "CO"))
+                        if ((recShikibetsu1 != recShikibetsu2 && recShikibetsu1 != "CO"))
                         {
                             if ((this.Ten.ToString().Length == 0 || this.Times.ToString().Length == 0) && !IsKari)
                             {
                                 ret = 1;
                             }
                         }
-                        else if (str == "SI")
+                        else if (recShikibetsu1 == "SI")
                         {
                         }
-                        else if (str == "IY")
+                        else if (recShikibetsu1 == "IY")
                         {
                             // Drugs with column 10 equal to "1" may omit points and count.
                             if (ymas.MasterRec.ContainsKey(this.Dencd.ToString()) && ymas.MasterRec[this.Dencd.ToString()][10] != "1" && (this.Ten.ToString().Length == 0 || this.Times.ToString().Length == 0) && !IsKari)
@@ -236,7 +236,7 @@ namespace RecednChecker
                     {
                         if (((this.Ten.ToString().Length == 0 || this.Times.ToString().Length == 0)))
                         {
-                            if ((str != "CO" && !IsKari))
+                            if ((recShikibetsu1 != "CO" && !IsKari))
                             {
                                 ret = 1;
                             }
@@ -245,9 +245,9 @@ namespace RecednChecker
 
                     // && binds tighter than ||, so the date limit applies only with Times present
                     // and Ten empty.
-                    if ((ret != 1 && str == str2 && nextTekiyo.recShinryoShikibetsu == null && (this.Ten.ToString().Length != 0 || this.Times.ToString().Length != 0 && ri.IRRecords[0].date < 42405)))
+                    if ((ret != 1 && recShikibetsu1 == recShikibetsu2 && nextTekiyo.recShinryoShikibetsu == null && (this.Ten.ToString().Length != 0 || this.Times.ToString().Length != 0 && ri.IRRecords[0].date < 42405)))
                     {
-                        if (str == "SI")
+                        if (recShikibetsu1 == "SI")
                         {
                             // A next line whose column 67 is 1, 3 or 5 allows points on this line.
                             if (smas.MasterRec[nextTekiyo.Dencd.ToString()][67] == "1" || smas.MasterRec[nextTekiyo.Dencd.ToString()][67] == "3"
@@ -272,7 +272,7 @@ namespace RecednChecker
                                 }
                             }
                         }
-                        else if (str == "IY")
+                        else if (recShikibetsu1 == "IY")
                         {
                             flg = true;
                         }
