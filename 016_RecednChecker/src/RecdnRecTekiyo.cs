@@ -981,16 +981,16 @@ namespace RecednChecker
             {
                 if (ri.recmaster_s.MasterRec.ContainsKey(this.Dencd.ToString()))
                 {
-                    string[] tmas = ri.recmaster_s.MasterRec[this.Dencd.ToString()];
+                    string[] mas = ri.recmaster_s.MasterRec[this.Dencd.ToString()];
                     // Column 18 must agree with the hospital or clinic setting passed in: 1
                     // conflicts with "0", and 2 conflicts with "1".
-                    if (tmas[18] == "1" && BorS == "0")
+                    if (mas[18] == "1" && BorS == "0")
                     {
                         ret = false;
                         string errmsg = " drs.ini byouin_or_shinryou=" + BorS;
                         ri.RecdnErrMSG.setcurrentMSG(RecdnInfoMSG.recdnInfo_CheckByoinShinryo_0, errmsg);
                     }
-                    else if (tmas[18] == "2" && BorS == "1")
+                    else if (mas[18] == "2" && BorS == "1")
                     {
                         ret = false;
                         string errmsg = " drs.ini byouin_or_shinryou=" + BorS;
