@@ -364,8 +364,8 @@ namespace RecednChecker
 
                 for (int i = 0; i < count; i++)
                 {
-                    ushort kaiaino1 = (ushort)i;
-                    OleMasVerGovernment.LateBindComObj poolmaster = new OleMasVerGovernment.LateBindComObj(pool.InvokeMethod("Get", kaiaino1));
+                    ushort i16 = (ushort)i;
+                    OleMasVerGovernment.LateBindComObj poolmaster = new OleMasVerGovernment.LateBindComObj(pool.InvokeMethod("Get", i16));
                     string dencd = (string)poolmaster.GetProperty("Dencd"); ;
                     int kigen = (int)poolmaster.GetProperty("Kigen");
                     string[] records = ((string)poolmaster.GetProperty("CombinedFields")).Split(',');

@@ -175,8 +175,8 @@ namespace RecednChecker.Master
                 if (objArray.Length > 0)
                 {
                     //1つ目だけにしている
-                    ushort kaiaino1 = ((ushort[])objArray)[0];
-                    OleMasVerGovernment.LateBindComObj poolmaster =new OleMasVerGovernment.LateBindComObj(pool.InvokeMethod("Get", kaiaino1));
+                    ushort index = ((ushort[])objArray)[0];
+                    OleMasVerGovernment.LateBindComObj poolmaster =new OleMasVerGovernment.LateBindComObj(pool.InvokeMethod("Get", index));
                     string records = (string)poolmaster.GetProperty("CombinedFields");
                     string type = ((string)poolmaster.GetProperty("MasterType"));
                     ret.AddCollectionItem(type, records);
