@@ -382,13 +382,13 @@ namespace RecednChecker
                         mastertype = mastertype.Remove(mastertype.Length - 1, 1);
                         switch (mastertype)
                         {
-                            case "S": recmaster_s.AddMasterRec((string[])records, 0); break;
-                            case "M": recmaster_m.AddMasterRec((string[])records, 1); break;
-                            case "B": recmaster_b.AddMasterRec((string[])records, 2); break;
-                            case "Y": recmaster_y.AddMasterRec((string[])records, 3); break;
-                            case "T": recmaster_t.AddMasterRec((string[])records, 4); break;
-                            case "Z": recmaster_z.AddMasterRec((string[])records, 5); break;
-                            case "C": recmaster_c.AddMasterRec((string[])records, 6); break;
+                            case "S": recmaster_s.AddMasterRec(records, 0); break;
+                            case "M": recmaster_m.AddMasterRec(records, 1); break;
+                            case "B": recmaster_b.AddMasterRec(records, 2); break;
+                            case "Y": recmaster_y.AddMasterRec(records, 3); break;
+                            case "T": recmaster_t.AddMasterRec(records, 4); break;
+                            case "Z": recmaster_z.AddMasterRec(records, 5); break;
+                            case "C": recmaster_c.AddMasterRec(records, 6); break;
                             default: break;
                         }
 
