@@ -160,10 +160,9 @@ namespace RecednChecker
 				// RecednCode must be numeric; any other text makes Int32.Parse throw.
 				int nRecednCode = Int32.Parse(RecednCode);
 
-				string sMasterTypeInitial = MasterTypeInitial;
 				// "h" and "i" are not handled in this first switch, so for those initials ret
 				// stays "" and only the DBF lookup and the second pass can supply a value.
-				switch (sMasterTypeInitial)
+				switch (MasterTypeInitial)
 				{
 					case "s":
 						ret = ri.recmaster_s.getFieldValue(nRecednCode, FieldNumber);
@@ -209,9 +208,8 @@ namespace RecednChecker
 
 			int nRecednCode2 = Int32.Parse(RecednCode);
 
-			string sMasterTypeInitial2 = MasterTypeInitial;
 			// An initial not listed here returns "", the same as a code that was not found.
-			switch (sMasterTypeInitial2)
+			switch (MasterTypeInitial)
 			{
 				case "s":
 					ret = ri.recmaster_s.getFieldValue(nRecednCode2, FieldNumber);
