@@ -65,9 +65,9 @@ namespace RecednChecker
 					foreach (CZRecord.CZKasan kasan in cz.Kasan)
 					{
 						// 対応するIYの混合区分が記録されている必要がある加算か確認する。
-						int konnokubun = JikaAndKeiryoKasan.GetJikaAndKeiryo(kasan.Dencd);
+						int kongouKubunCode = JikaAndKeiryoKasan.GetJikaAndKeiryo(kasan.Dencd);
 
-						if (konnokubun > 0)
+						if (kongouKubunCode > 0)
 						{
 							bool ok = false;
 							foreach (IChouzaiShohouRecord r2 in records)
@@ -77,7 +77,7 @@ namespace RecednChecker
 									IYRecordChozai iy = (IYRecordChozai)r2;
 
 									// 対応するIYの混合区分が記録されているかチェック。
-									if (iy.KongouKubunCode == konnokubun)
+									if (iy.KongouKubunCode == kongouKubunCode)
 									{
 										ok = true;
 										break;
@@ -88,7 +88,7 @@ namespace RecednChecker
 							{
 								// The column is worked out from the addition's position, e.g.
 								// addition 2 gives 2*3+14 = 20.
-								cz.ErrorOut(ew, ErrorID.CZ_KONGOU_KUBUN_NOT_EXIST, kasan.Num * 3 + 14, string.Format("加算に対応するIYの混合区分「{0}」を記録した医薬品が存在しない。", konnokubun), "");
+								cz.ErrorOut(ew, ErrorID.CZ_KONGOU_KUBUN_NOT_EXIST, kasan.Num * 3 + 14, string.Format("加算に対応するIYの混合区分「{0}」を記録した医薬品が存在しない。", kongouKubunCode), "");
 							}
 						}
 						int naigaiyou = JikaAndKeiryoKasan.GetNaitonAndGaiyo(kasan.Dencd);
