@@ -326,7 +326,7 @@ namespace RecednChecker
 		{
 			if (MasterManager.Get(this.ShinryoTsuki).HaishiIyakuhin[Dencd] == null) return false;
 
-			int hoseiHenteiYymm = MasterManager.Get(ShinryoTsuki).HaishiIyakuhin[Dencd].YYYYMMDD;
+			int haiValue = MasterManager.Get(ShinryoTsuki).HaishiIyakuhin[Dencd].YYYYMMDD;
 			for (int i = 0; i < 31; i++)
 			{
 				if (Santeibi[i] != 0)
@@ -336,7 +336,7 @@ namespace RecednChecker
 					// be compared directly with the master date.
 					DateTime dt = ShinryobiToDateTime(ShinryoTsuki * 100 + (i + 1));
 					int ymd = (dt.Year * 10000) + (dt.Month * 100) + (dt.Day);
-					if (ymd > hoseiHenteiYymm) return true;
+					if (ymd > haiValue) return true;
 				}
 			}
 
@@ -360,14 +360,14 @@ namespace RecednChecker
 
 			// A master entry with no discontinuation date needs a HaishiNengappi large enough that
 			// no real date exceeds it; otherwise every billed day would be flagged.
-			int hoseiHenteiYymm = master.HaishiNengappi;
+			int haiValue = master.HaishiNengappi;
 			for (int i = 0; i < 31; i++)
 			{
 				if (Santeibi[i] != 0)
 				{
 					DateTime dt = ShinryobiToDateTime(ShinryoTsuki * 100 + (i + 1));
 					int ymd = (dt.Year * 10000) + (dt.Month * 100) + (dt.Day);
-					if (ymd > hoseiHenteiYymm) return true;
+					if (ymd > haiValue) return true;
 				}
 			}
 			return false;
