@@ -476,8 +476,7 @@ namespace RecednChecker {
                     {
                         // Era 5 is mapped directly to the western year, e.g. 5010501 gives
                         // 2019/05/01.
-                        DateTime tmp = new DateTime(Y + 2018, M, d);
-                        return tmp;
+                        return new DateTime(Y + 2018, M, d);
                     }
                     else
                     {
