@@ -2374,13 +2374,11 @@ namespace RecednChecker
 
         private int getminAge(RecDnInfo ri)
         {
-            int ret = this.getAge(ri, 1);
-            return ret;
+            return this.getAge(ri, 1);
         }
         private int getMaxAge(RecDnInfo ri)
         {
-            int ret = this.getAge(ri, 31);
-            return ret;
+            return this.getAge(ri, 31);
         }
 
         private int getAge(RecDnInfo ri, int x)
