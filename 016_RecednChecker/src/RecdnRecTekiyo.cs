@@ -2385,7 +2385,7 @@ namespace RecednChecker
         {
             int age;
             string birth = "";
-            string su = "";
+            string shinryoDate = "";
             foreach (RecDnInfo.RecdnRecCommon re in ri.RERecords)
             {
                 // RERecords must be in ascending LineNo order. The treatment month and birth date
@@ -2394,12 +2394,12 @@ namespace RecednChecker
                 {
                     break;
                 }
-                su = re.shinryoDate.ToString();
+                shinryoDate = re.shinryoDate.ToString();
                 birth = re.birth.ToString();
             }
             // The month string gets day "01" appended, so age is measured on the first of the
             // treatment month.
-            string[] s1 = getSeireki(su + "01").Split(new char[] { '/' });
+            string[] s1 = getSeireki(shinryoDate + "01").Split(new char[] { '/' });
             string[] s2 = getSeireki(birth).Split(new char[] { '/' });
             // Whole years are taken, minus one if the birthday falls later in the year. For
             // example, born 3/15 and measured 3/01 gives one year less than the plain difference
