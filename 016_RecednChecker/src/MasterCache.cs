@@ -112,9 +112,9 @@ namespace RecednChecker
     public static MasterSet Get(int date)
 		{
 			for (int i = 0; i < list.Count; i++) {
-				if (((MasterSet)list[i]).start <= date &&
-				    ((MasterSet)list[i]).end   >= date) {
-					return (MasterSet)list[i];
+				if (list[i].start <= date &&
+				    list[i].end   >= date) {
+					return list[i];
 				}
 			}
 			return null;
