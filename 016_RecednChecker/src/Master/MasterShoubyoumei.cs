@@ -15,11 +15,11 @@ namespace RecednChecker.Master
         /// </summary>
         public void Init(string path)
         {
-            using (StreamReader sr2 = new System.IO.StreamReader(path, System.Text.Encoding.GetEncoding("shift_jis")))
+            using (StreamReader sr = new System.IO.StreamReader(path, System.Text.Encoding.GetEncoding("shift_jis")))
             {
                 string s;
 
-                while ((s = sr2.ReadLine()) != null)
+                while ((s = sr.ReadLine()) != null)
                 {
                     string[] columns = s.Split(new char[] { ',' });
                     for (int i = 0; i < columns.Length; i++)
