@@ -30,10 +30,10 @@ namespace RecednChecker.Master
 			    		// is still split.
 			    		ss[j] = ss[j].Trim(new char[] {'"'});
 			    	}
-          string str = "";
+          string key = "";
           // The key joins fields 2 to 4 with no separator.
-          str = ss[2] + ss[3] +ss[4];
-					org.Add(str, ss);
+          key = ss[2] + ss[3] +ss[4];
+					org.Add(key, ss);
 				}
 			}
 		}
