@@ -114,20 +114,20 @@ namespace SBAddCmt
         }
         public CmtLogic(XmlNode node)
         {
-            XmlNode xmlNode = node.SelectSingleNode("ky");
-            if (xmlNode != null)
+            XmlNode kyNode = node.SelectSingleNode("ky");
+            if (kyNode != null)
             {
-                Parser.ParseELogic(xmlNode, out this.m_LogicKy);
+                Parser.ParseELogic(kyNode, out this.m_LogicKy);
             }
-            XmlNode xmlNode2 = node.SelectSingleNode("rg");
-            if (xmlNode2 != null)
+            XmlNode rgNode = node.SelectSingleNode("rg");
+            if (rgNode != null)
             {
-                Parser.ParseRG(xmlNode2, out this.m_LogicRg);
+                Parser.ParseRG(rgNode, out this.m_LogicRg);
             }
-            XmlNode xmlNode3 = node.SelectSingleNode("r");
-            if (xmlNode3 != null)
+            XmlNode rNode = node.SelectSingleNode("r");
+            if (rNode != null)
             {
-                Parser.ParseR(xmlNode3, out this.m_LogicRVal);
+                Parser.ParseR(rNode, out this.m_LogicRVal);
             }
         }
         /// <summary>
@@ -173,9 +173,9 @@ namespace SBAddCmt
                 }
             }
             dealObject.OpenDbf();
-            bool flag;
-            // flag is returned by MakeDealKey but not read here.
-            string key = Funcs.MakeDealKey(pidnum, cvisit, this.m_rUnit, this.m_r1, this.m_e1, this.m_r2, this.m_e2, out flag);
+            bool err;
+            // err is returned by MakeDealKey but not read here.
+            string key = Funcs.MakeDealKey(pidnum, cvisit, this.m_rUnit, this.m_r1, this.m_e1, this.m_r2, this.m_e2, out err);
             dealObject.ReadFromDB(key);
             dealObject.MoveTop();
             bool result = false;
@@ -185,7 +185,7 @@ namespace SBAddCmt
             {
                 int id = dealObject.GetID();
                 int ncode = dealObject.Getncode();
-                int num = dealObject.Getdvisit();
+                int dvisit = dealObject.Getdvisit();
                 int changeFlag = dealObject.GetChangeFlag();
                 if (this.MatchNcode(id, ncode) && this.m_rValMin == 0.0 && this.m_rValMax == 0.0)
                 {
@@ -207,10 +207,10 @@ namespace SBAddCmt
             System.Text.StringBuilder[] array = this.m_id3NcodeArray;
             for (int i = 0; i < array.Length; i++)
             {
-                System.Text.StringBuilder stringBuilder = array[i];
-                int num = System.Convert.ToInt32(stringBuilder.ToString().Substring(0, 2), 16);
-                int num2 = System.Convert.ToInt32(stringBuilder.ToString().Substring(2, 4), 16);
-                if (num == id3 && num2 == ncode)
+                System.Text.StringBuilder entry = array[i];
+                int entryId3 = System.Convert.ToInt32(entry.ToString().Substring(0, 2), 16);
+                int entryNcode = System.Convert.ToInt32(entry.ToString().Substring(2, 4), 16);
+                if (entryId3 == id3 && entryNcode == ncode)
                 {
                     return true;
                 }
@@ -223,21 +223,21 @@ namespace SBAddCmt
         /// </summary>
         public bool CheckKouseishinYakuzai(SBAddCmt sbAddCmt, int loc, ref string yakuzai)
         {
-            int num = 0;
+            int count = 0;
             if (this.yts.shurui == kYakuzaiShurui.Kouutsu)
             {
-                string yakuzai2 = "";
-                num = sbAddCmt.CountYakuzaiByActionLogic(16714u, loc, ref yakuzai2);
-                if (num > this.yts.shuruiSuu)
+                string kouutsuYakuzai = "";
+                count = sbAddCmt.CountYakuzaiByActionLogic(16714u, loc, ref kouutsuYakuzai);
+                if (count > this.yts.shuruiSuu)
                 {
                     // The text shows the drug group heading with its count, then the drug list,
                     // after a blank line.
                     yakuzai += string.Concat(new string[]
 					{
 						"\r\n\r\n抗うつ薬(",
-						num.ToString(),
+						count.ToString(),
 						"種類)\r\n",
-						yakuzai2
+						kouutsuYakuzai
 					});
                 }
             }
@@ -245,22 +245,22 @@ namespace SBAddCmt
             {
                 if (this.yts.shurui == kYakuzaiShurui.Kouseishin)
                 {
-                    string yakuzai3 = "";
-                    num = sbAddCmt.CountYakuzaiByActionLogic(16715u, loc, ref yakuzai3);
-                    if (num > this.yts.shuruiSuu)
+                    string kouseishinYakuzai = "";
+                    count = sbAddCmt.CountYakuzaiByActionLogic(16715u, loc, ref kouseishinYakuzai);
+                    if (count > this.yts.shuruiSuu)
                     {
                         yakuzai += string.Concat(new string[]
 						{
 							"\r\n\r\n抗精神病薬(",
-							num.ToString(),
+							count.ToString(),
 							"種類)\r\n",
-							yakuzai3
+							kouseishinYakuzai
 						});
                     }
                 }
             }
             // Same test as the two append checks, so text is added exactly when this returns true.
-            return num > this.yts.shuruiSuu;
+            return count > this.yts.shuruiSuu;
         }
         /// <summary>
         /// Matches if any linked rule matches; every rule is still asked, as |= does not stop
@@ -268,13 +268,13 @@ namespace SBAddCmt
         /// </summary>
         public bool CheckLogic(SBAddCmt sbAddCmt, int loc)
         {
-            bool flag = false;
+            bool contains = false;
             for (int i = 0; i < this.m_LogicArray.Length; i++)
             {
-                int num = this.m_LogicArray[i];
-                flag |= sbAddCmt.ContainLogic(num, loc);
+                int logic = this.m_LogicArray[i];
+                contains |= sbAddCmt.ContainLogic(logic, loc);
             }
-            return flag;
+            return contains;
         }
     }
 }
