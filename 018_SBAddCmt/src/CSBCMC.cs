@@ -45,37 +45,37 @@ namespace SBAddCmt
 				});
                 System.Windows.Forms.MessageBox.Show(text, "SBAddCmt.dll");
             }
-            XmlNode xmlNode = xmlDocument.SelectSingleNode("sbc");
-            if (xmlNode != null)
+            XmlNode sbcNode = xmlDocument.SelectSingleNode("sbc");
+            if (sbcNode != null)
             {
                 // -- 条件式
-                XmlNode xmlNode2 = xmlNode.SelectSingleNode("cd");
-                if (xmlNode2 != null)
+                XmlNode cdNode = sbcNode.SelectSingleNode("cd");
+                if (cdNode != null)
                 {
-                    XmlNodeList xmlNodeList = xmlNode2.SelectNodes("cl");
-                    this.m_SBCCLArray = new CmtLogic[xmlNodeList.Count];
-                    for (int i = 0; i < xmlNodeList.Count; i++)
+                    XmlNodeList clNodes = cdNode.SelectNodes("cl");
+                    this.m_SBCCLArray = new CmtLogic[clNodes.Count];
+                    for (int i = 0; i < clNodes.Count; i++)
                     {
-                        this.m_SBCCLArray[i] = new CmtLogic(xmlNodeList[i]);
+                        this.m_SBCCLArray[i] = new CmtLogic(clNodes[i]);
                     }
                 }
                 // -- 結果
-                XmlNodeList xmlNodeList2 = xmlNode.SelectNodes("rt");
-                this.m_SBCRET = new CmtValue[xmlNodeList2.Count];
-                for (int j = 0; j < xmlNodeList2.Count; j++)
+                XmlNodeList rtNodes = sbcNode.SelectNodes("rt");
+                this.m_SBCRET = new CmtValue[rtNodes.Count];
+                for (int j = 0; j < rtNodes.Count; j++)
                 {
-                    this.m_SBCRET[j] = new CmtValue(xmlNodeList2[j]);
+                    this.m_SBCRET[j] = new CmtValue(rtNodes[j]);
                 }
-                XmlNode xmlNode3 = xmlNode.SelectSingleNode("dc");
-                if (xmlNode3 != null)
+                XmlNode dcNode = sbcNode.SelectSingleNode("dc");
+                if (dcNode != null)
                 {
-                    XmlAttribute xmlAttribute = xmlNode3.Attributes["t"];
-                    if (xmlAttribute != null)
+                    XmlAttribute tAttr = dcNode.Attributes["t"];
+                    if (tAttr != null)
                     {
                         string value;
                         // InnerText is not null here, so only "w" or "s" changes resDicYoushiki;
                         // otherwise the earlier value stays.
-                        if ((value = xmlNode3.InnerText) != null)
+                        if ((value = dcNode.InnerText) != null)
                         {
                             if (value == "w")
                             {
@@ -89,32 +89,32 @@ namespace SBAddCmt
                     }
                 }
                 this.m_bAfterLoc = false;
-                XmlNode xmlNode4 = xmlNode.Attributes["s"];
-                if (xmlNode4 != null)
+                XmlNode sAttr = sbcNode.Attributes["s"];
+                if (sAttr != null)
                 {
                     // Attribute s equal to "i" sets the after-loc flag; any other value clears it.
-                    this.m_bAfterLoc = (xmlNode4.Value == "i");
+                    this.m_bAfterLoc = (sAttr.Value == "i");
                 }
             }
             try
             {
                 xmlDocument.LoadXml(sbEXP.ToString());
             }
-            catch (System.Exception ex2)
+            catch (System.Exception ex)
             {
-                System.Windows.Forms.MessageBox.Show(sbEXP.ToString() + "\r\n" + ex2.Message);
+                System.Windows.Forms.MessageBox.Show(sbEXP.ToString() + "\r\n" + ex.Message);
             }
             // Kept even when the XML failed to load.
             this.m_EXP = sbEXP;
-            xmlNode = xmlDocument.SelectSingleNode("sbc");
-            if (xmlNode != null)
+            sbcNode = xmlDocument.SelectSingleNode("sbc");
+            if (sbcNode != null)
             {
-                XmlNode xmlNode5 = xmlNode.SelectSingleNode("exp");
-                if (xmlNode5 != null)
+                XmlNode expNode = sbcNode.SelectSingleNode("exp");
+                if (expNode != null)
                 {
                     // A missing "exp" node keeps the previous exp, and with none at all the loop
                     // below is skipped.
-                    this.exp = new CmtExp(xmlNode5, sID3, sNcode);
+                    this.exp = new CmtExp(expNode, sID3, sNcode);
                 }
             }
             this.m_oID3 = oID3;
@@ -210,19 +210,19 @@ namespace SBAddCmt
             {
                 return true;
             }
-            bool flag = false;
+            bool matched = false;
             CmtLogic[] sBCCLArray = this.m_SBCCLArray;
             for (int i = 0; i < sBCCLArray.Length; i++)
             {
                 CmtLogic cmtLogic = sBCCLArray[i];
-                string text = "";
-                if (cmtLogic.CheckLogic(pidnum, cvisit, sbAddCmt, loc, ref text))
+                string additional = "";
+                if (cmtLogic.CheckLogic(pidnum, cvisit, sbAddCmt, loc, ref additional))
                 {
-                    AdditionalStr += text;
-                    flag = true;
+                    AdditionalStr += additional;
+                    matched = true;
                 }
             }
-            return flag;
+            return matched;
         }
         /// <summary>
         /// kid is kept, so a following setProperty with the same kid adds to the cleared list.
