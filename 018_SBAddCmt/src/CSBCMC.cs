@@ -211,10 +211,9 @@ namespace SBAddCmt
                 return true;
             }
             bool matched = false;
-            CmtLogic[] sBCCLArray = this.m_SBCCLArray;
-            for (int i = 0; i < sBCCLArray.Length; i++)
+            for (int i = 0; i < this.m_SBCCLArray.Length; i++)
             {
-                CmtLogic cmtLogic = sBCCLArray[i];
+                CmtLogic cmtLogic = this.m_SBCCLArray[i];
                 string additional = "";
                 if (cmtLogic.CheckLogic(pidnum, cvisit, sbAddCmt, loc, ref additional))
                 {

@@ -204,10 +204,9 @@ namespace SBAddCmt
         /// </summary>
         private bool MatchNcode(int id3, int ncode)
         {
-            System.Text.StringBuilder[] array = this.m_id3NcodeArray;
-            for (int i = 0; i < array.Length; i++)
+            for (int i = 0; i < this.m_id3NcodeArray.Length; i++)
             {
-                System.Text.StringBuilder entry = array[i];
+                System.Text.StringBuilder entry = this.m_id3NcodeArray[i];
                 int entryId3 = System.Convert.ToInt32(entry.ToString().Substring(0, 2), 16);
                 int entryNcode = System.Convert.ToInt32(entry.ToString().Substring(2, 4), 16);
                 if (entryId3 == id3 && entryNcode == ncode)
