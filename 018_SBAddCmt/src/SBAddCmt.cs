@@ -617,15 +617,15 @@ namespace SBAddCmt {
             ResDicWrapper rd1 = new ResDicWrapper(rdCS, (int)cmc.m_oID3, cmc.m_oNCODE, cmc);
             int[] id3s = null;
             int[] ncodes = null;
-            string[] str1 = null;
+            string[] comments = null;
             if (rd1.ReadResDic()) {
                 id3s = new int[rd1.RetElem.Length];
                 ncodes = new int[rd1.RetElem.Length];
-                str1 = new string[rd1.RetElem.Length];
+                comments = new string[rd1.RetElem.Length];
                 for (int i = 0; i < rd1.RetElem.Length; i++) {
                     id3s[i] = rd1.RetElem[i].id3;
                     ncodes[i] = rd1.RetElem[i].ncode;
-                    str1[i] = rd1.RetElem[i].RetCommentStr;
+                    comments[i] = rd1.RetElem[i].RetCommentStr;
                 }
 
                 // Disp 0, or the delete flag, offers the dictionary results as preselected
@@ -636,14 +636,14 @@ namespace SBAddCmt {
                         for (int j = 0; j < cmc.CommentId3s.Length; j++) {
                             if (id3s[i] == cmc.CommentId3s[j] && ncodes[i] == cmc.CommentNcodes[j]) {
                                 ret_locs.Add(j);
-                                ret_comments.Add(str1[i]);
+                                ret_comments.Add(comments[i]);
                             }
                         }
                     }
 
                     return 2;
                 } else if (rd1.Disp == 1) {
-                    AddComment(loc, ref to, id3s, ncodes, str1, cmc.bAfterLoc, insertedLocs);
+                    AddComment(loc, ref to, id3s, ncodes, comments, cmc.bAfterLoc, insertedLocs);
                     return 1;
                 } else if (rd1.Disp == 2) {
                     return 3;
@@ -669,7 +669,7 @@ namespace SBAddCmt {
                 // Otherwise a free-text record is written. int.Parse throws if the dencd is not
                 // numeric.
                 if (SentakuCommentTbl.LogicExistFromNcode(cId3[i], cNcode[i], 0x487D) || (int.Parse(SentakuCommentTbl.GetDencdFromNcode(cId3[i], cNcode[i])) / 10000000 == 82) || (cStr[i] == "")) {
-                    bool flag = false;
+                    bool revived = false;
                     Array locs = new int[5];
                     int cnt = SBL_SEARCH_BY_CODE(loc, cId3[i], cNcode[i], -1, 6, 0, 0, 0, 0, HokenDefined.R_MUKOU_MUSHI_REC, 0, 0, 0, 0, ref locs);
                     if (cnt > 0) {
@@ -679,14 +679,14 @@ namespace SBAddCmt {
                                 (loc < loc3 && loc3 < locNextItem)) {
                                 // A matching record in the window is revived by setting status 24
                                 // and clearing delete_sareta, instead of inserting a duplicate.
-                                flag = true;
+                                revived = true;
                                 HokenDefined.HC07.FI_SET_NUM_HOKEN_STATUS(PHALGO_STRUCT(), 1, loc3, 24, 1);
                                 hoken[loc3].status.delete_sareta = 0;
                                 break;
                             }
                         }
                     }
-                    if (flag) {
+                    if (revived) {
                         continue;
                     }
                     int oya = OYA_REC(loc);
@@ -699,7 +699,7 @@ namespace SBAddCmt {
                     if (inserted != null)
                         inserted.Add(to);
                 } else {
-                    bool flag2 = false;
+                    bool revived = false;
                     Array locs = new int[5];
                     int cnt = SBL_SEARCH_BY_LC(loc, 0x4acfu, 6, 0, 0, 0, 0, HokenDefined.R_MUKOU_MUSHI_REC, 0, 0, 0, 0, ref locs);
                     // Example of the stored text: "{351}text,id=12,nc=345,sq=0,dc=<dencd>,"
@@ -724,7 +724,7 @@ namespace SBAddCmt {
                                 // matches and the tag adds nothing. Otherwise a new record is
                                 // inserted.
                                 if (int.TryParse(nc, out v) && v == cNcode[i] && recadd.IsNull()) {
-                                    flag2 = true;
+                                    revived = true;
                                     HokenDefined.HC07.FI_SET_NUM_HOKEN_STATUS(PHALGO_STRUCT(), 1, loc3, 24, 1);
                                     hoken[loc3].status.delete_sareta = 0;
                                     break;
@@ -732,7 +732,7 @@ namespace SBAddCmt {
                             }
                         }
                     }
-                    if (flag2) {
+                    if (revived) {
                         continue;
                     }
                     int oya = OYA_REC(loc);
