@@ -140,7 +140,7 @@ namespace SBAddCmt
             this.lstKirikae.SelectedIndex = selLoc;
             this.location = location;
 
-            ResDicWrapper rdW = new ResDicWrapper(rdCS, 0, 0, (CSBCMC)null);
+            ResDicWrapper rdW = new ResDicWrapper(rdCS, 0, 0, null);
             if (rdW.ReadNoShowRec())
             {
                 this.tsNoShowHojyo.Text = "このユーザーで選択式コメントウィンドウを表示するように変更する";
@@ -448,7 +448,7 @@ namespace SBAddCmt
 
             // A stored record decides the radio button. Without one, the state counts as changed,
             // so OK offers to save it.
-            ResDicWrapper rdW = new ResDicWrapper(rdCS, (int)cmc.m_oID3, cmc.m_oNCODE, cmc);
+            ResDicWrapper rdW = new ResDicWrapper(rdCS, cmc.m_oID3, cmc.m_oNCODE, cmc);
             if (rdW.ReadResDic())
             {
                 if (rdW.Disp == SelInputDspRec.DspNotFixed)

@@ -17,7 +17,7 @@ namespace SBAddCmt
 		}
 
 		public ResDicWrapper(ResDicCS rdCS, int oId3, int oNcode, CSBCMC cmc) {
-			this.Init(rdCS, oId3, oNcode, cmc != null ? (int)cmc.KID : 0);
+			this.Init(rdCS, oId3, oNcode, cmc != null ? cmc.KID : 0);
 		}
 		public ResDicWrapper(ResDicCS rdCS, int oId3, int oNcode, int kid)
 		{

@@ -178,8 +178,8 @@ namespace SBAddCmt {
                 HashSet<int> setProcessedKid = new HashSet<int>();
 
                 int oid3 = SHOCHI_ID3(roopLoc);
-                int oncode = (int)SHOCHI_NCODE(roopLoc);
-                int oseq = (int)SHOCHI_SEQ(roopLoc);
+                int oncode = SHOCHI_NCODE(roopLoc);
+                int oseq = SHOCHI_SEQ(roopLoc);
 
                 pool.InvokeMethod("SetCId3Ncode", SHOCHI_ID3(roopLoc), SHOCHI_NCODE(roopLoc));
                 ushort[] idxs = (ushort[])pool.InvokeMethod("Select");
@@ -293,7 +293,7 @@ namespace SBAddCmt {
                         // 選択肢の場合は、事前に選択肢の字句処理を行い、コメントがなければ追加しないと
                         // 999--0 に対して操作したときに全部消えてしまったように見えてしまう
                         if (dispComment == 0 && kvp.Value.bp == 1) {
-                            ResDicWrapper rd1 = new ResDicWrapper(rdCS, (int)(byte)SHOCHI_ID3(roopLoc), SHOCHI_NCODE(roopLoc), cmc);
+                            ResDicWrapper rd1 = new ResDicWrapper(rdCS, (byte)SHOCHI_ID3(roopLoc), SHOCHI_NCODE(roopLoc), cmc);
                             read.Start();
                             if (!rd1.ReadResDic()) {
                                 forceSelect = true;
@@ -614,7 +614,7 @@ namespace SBAddCmt {
                 return 1;
             }
 
-            ResDicWrapper rd1 = new ResDicWrapper(rdCS, (int)cmc.m_oID3, cmc.m_oNCODE, cmc);
+            ResDicWrapper rd1 = new ResDicWrapper(rdCS, cmc.m_oID3, cmc.m_oNCODE, cmc);
             int[] id3s = null;
             int[] ncodes = null;
             string[] comments = null;
