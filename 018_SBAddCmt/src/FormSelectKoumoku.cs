@@ -498,20 +498,19 @@ namespace SBAddCmt
             bEvent = true;
             List<int> newSelectedIdx = new List<int>();
             List<int> deletedSeledtedIdx = new List<int>();
-            // Collects indices that are selected now but were not in prevSelected. The flag
-            // bExists is true when the index was not found.
+            // Collects indices that are selected now but were not in prevSelected.
             for (int i = 0; i < lstExp.SelectedIndices.Count; i++)
             {
-                bool bExists = true;
+                bool bNotFound = true;
                 for (int j = 0; j < prevSelected.Length; j++)
                 {
                     if (lstExp.SelectedIndices[i] == prevSelected[j])
                     {
-                        bExists = false;
+                        bNotFound = false;
                         break;
                     }
                 }
-                if (bExists)
+                if (bNotFound)
                 {
                     newSelectedIdx.Add(lstExp.SelectedIndices[i]);
                 }
@@ -519,16 +518,16 @@ namespace SBAddCmt
             // Collects indices that were in prevSelected but are no longer selected.
             for (int j = 0; j < prevSelected.Length; j++)
             {
-                bool bExists = true;
+                bool bNotFound = true;
                 for (int i = 0; i < lstExp.SelectedIndices.Count; i++)
                 {
                     if (lstExp.SelectedIndices[i] == prevSelected[j])
                     {
-                        bExists = false;
+                        bNotFound = false;
                         break;
                     }
                 }
-                if (bExists)
+                if (bNotFound)
                 {
                     deletedSeledtedIdx.Add(prevSelected[j]);
                 }
