@@ -380,7 +380,7 @@ namespace SBAddCmt
             this.labelKoumoku.Text = SentakuCommentTbl.GetFullNameFromIdNcSeq_Kus(sId3, sNcode, sSeq) + string.Format(" 入力項目:{0}/{1}", idx + 1, cmcPropList.Count);
 
             this.lstVal.Items.Clear();
-            int ii = 0;
+            int resultCount = 0;
             foreach (CmtValue val in cmc.Val)
             {
                 for (int j = 0; j < val.ResultCount; j++)
@@ -397,12 +397,12 @@ namespace SBAddCmt
                     string kensakekkaStr = val.GetResult(CommentType.KensaKekka, j);
                     string nameStr = val.GetName(j);
                     lstVal.Items.Add(new CmpValItem(tsRitem, kensakekkaStr, nameStr));
-                    ii++;
+                    resultCount++;
                 }
             }
             // With no found results, the value list is hidden and the description and switch boxes
             // keep their full height of 264. Otherwise they shrink by 121 to 143.
-            if(ii==0)
+            if(resultCount==0)
             {
                 labelVal.Visible = false;
                 lstVal.Visible = false;
