@@ -69,12 +69,11 @@ namespace SBAddCmt
 		public string RetCommentStr {
 			get {
 				string txt = SentakuCommentTbl.GetFullNameFromNcode(id3, ncode);
-				string txt2 = txt;
 				// Each comment fills the tag at its own index in the full name.
 				for (int i=0; i<commentStr.Length; i++) {
-					txt2 = Funcs.InsertTag(txt2, i, commentStr[i]);
+					txt = Funcs.InsertTag(txt, i, commentStr[i]);
 				}
-				return txt2;
+				return txt;
 			}
 		}
 		
