@@ -130,9 +130,9 @@ namespace SBAddCmt
             this.m_SBCoptArray.Sort((CSBCOpt l, CSBCOpt r) => l.m_sNCODE - r.m_sNCODE);
             // Adds every gathered item again each call, not just the new one.
             if (this.exp != null)
-            foreach (CSBCOpt current in this.m_SBCoptArray)
+            foreach (CSBCOpt opt in this.m_SBCoptArray)
             {
-                this.exp.AddId3Ncode(current.m_sID3, current.m_sNCODE);
+                this.exp.AddId3Ncode(opt.m_sID3, opt.m_sNCODE);
             }
             return 0;
         }

@@ -33,14 +33,14 @@ namespace SBAddCmt
         public string OutTxtLine()
         {
             string text = "";
-            foreach (DRSID3NCODESEQ current in this.slist)
+            foreach (DRSID3NCODESEQ sid in this.slist)
             {
                 if (text != "")
                 {
                     text += " ";
                 }
                 // Items come out as "(id3,ncode)" joined by spaces, e.g. "(1,20) (1,35)".
-                text += string.Format("({0},{1})", current.ID3, current.NCODE);
+                text += string.Format("({0},{1})", sid.ID3, sid.NCODE);
             }
             // The text has three line breaks, so a record takes four lines.
             return string.Format("rec {0}\noid3 {1} oncode {2} slist {3} kid {4} bp {5}\nexpStr {6}\nlogicStr {7}\nCheckCmtLogic {8} disp_comment {9} ReadResDic {10} ForceUserSelect {11} CheckComment {12}", new object[]

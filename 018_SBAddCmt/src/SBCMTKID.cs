@@ -31,9 +31,9 @@ namespace SBAddCmt
             get
             {
                 List<byte> list = new List<byte>();
-                foreach (DRSID3NCODESEQ current in this.sidlist)
+                foreach (DRSID3NCODESEQ sid in this.sidlist)
                 {
-                    list.Add(current.ID3);
+                    list.Add(sid.ID3);
                 }
                 return list.ToArray();
             }
@@ -43,9 +43,9 @@ namespace SBAddCmt
             get
             {
                 List<int> list = new List<int>();
-                foreach (DRSID3NCODESEQ current in this.sidlist)
+                foreach (DRSID3NCODESEQ sid in this.sidlist)
                 {
-                    list.Add(current.NCODE);
+                    list.Add(sid.NCODE);
                 }
                 return list.ToArray();
             }
