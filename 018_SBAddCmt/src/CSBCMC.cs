@@ -143,7 +143,7 @@ namespace SBAddCmt
                 int[] array = new int[this.m_SBCoptArray.Count];
                 for (int i = 0; i < this.m_SBCoptArray.Count; i++)
                 {
-                    array[i] = (int)this.m_SBCoptArray[i].m_sID3;
+                    array[i] = this.m_SBCoptArray[i].m_sID3;
                 }
                 return array;
             }

@@ -14,7 +14,7 @@ namespace SBAddCmt
 				if (dealMkensa == null)
 				{
 					dealMkensa = new DealObject();
-					dealMkensa.SetdbfName((short)5);
+					dealMkensa.SetdbfName(5);
 					dealMkensa.SetndxName("mkensa.ndx");
 					dealMkensa.CreateRowset("mkensa.ndx");
 					dealMkensa.SetMaxrec(0);
