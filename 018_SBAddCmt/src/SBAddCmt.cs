@@ -371,7 +371,7 @@ namespace SBAddCmt {
                     // One dialog covers every offered kid of this treatment line. Its result is
                     // applied only when the user confirms with OK.
                     if (select.Count > 0) {
-                        bool opended = false;
+                        bool commentAdded = false;
                         FormSelectKoumoku fs = new FormSelectKoumoku(oid3, oncode, oseq, select, location, rdCS);
                         fs.ShowDialog();
                         if (fs.IsOK) {
@@ -418,14 +418,14 @@ namespace SBAddCmt {
                                     // insLoc is passed by ref, so each kid's comments are inserted
                                     // after those of the previous kid.
                                     AddComment(roopLoc, ref insLoc, id3s, ncodes, strs, cmc.bAfterLoc, null);
-                                    opended = true;
+                                    commentAdded = true;
                                 }
                             }
                         }
 
                         // If no comment was added, whether by cancel, an empty choice or swallowed
                         // errors, logic 45002 is attached to the line.
-                        if (!opended) {
+                        if (!commentAdded) {
                             ADD_LOGIC_TO_HOKEN_STRUCT(roopLoc, 45002);
                         }
 
