@@ -1022,21 +1022,21 @@ namespace SBLogic
 		/// </summary>
 		private decimal SBL_COUNT_SUM_LC_TOTALREC(Int32 loc)
 		{
-			System.Array rec1 = new Int32[5];
-			Int32 a = SBL_SEARCH_BY_LC_ARRAY(loc, new uint[] { 134, 135, 137, 139, 140, 144, 145, 0 }, 6, 0, 0,
-				0, 0, 0, 0, 0, 0, 0, ref rec1);
-			decimal b = 0;
-			for (Int32 i = 0; i < a; i++)
+			System.Array lca = new Int32[5];
+			Int32 cnt = SBL_SEARCH_BY_LC_ARRAY(loc, new uint[] { 134, 135, 137, 139, 140, 144, 145, 0 }, 6, 0, 0,
+				0, 0, 0, 0, 0, 0, 0, ref lca);
+			decimal total = 0;
+			for (Int32 i = 0; i < cnt; i++)
 			{
-				Int32 a1 = (Int32)rec1.GetValue(i);
-				if (hoken[a1].SHOCHI_ID3() == HokenDefined.CM_KASAN &&
-					hoken[a1].SHOCHI_NCODE() >= 30000)
+				Int32 lc = (Int32)lca.GetValue(i);
+				if (hoken[lc].SHOCHI_ID3() == HokenDefined.CM_KASAN &&
+					hoken[lc].SHOCHI_NCODE() >= 30000)
 				{
-					b = b + (decimal)CovDecimal(hoken[a1].id_sum);
+					total = total + (decimal)CovDecimal(hoken[lc].id_sum);
 				}
 			}
 
-			return (b);
+			return (total);
 		}
 		#endregion
 	}
