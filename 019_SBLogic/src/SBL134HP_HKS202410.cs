@@ -1032,7 +1032,7 @@ namespace SBLogic
 				if (hoken[lc].SHOCHI_ID3() == HokenDefined.CM_KASAN &&
 					hoken[lc].SHOCHI_NCODE() >= 30000)
 				{
-					total = total + (decimal)CovDecimal(hoken[lc].id_sum);
+					total = total + CovDecimal(hoken[lc].id_sum);
 				}
 			}
 

@@ -149,7 +149,7 @@ namespace SBLogic
                     int insert_pos = rec + 1;
                     // Advance past every record that follows rec with the same comeh_no and id_4.
                     // The new record goes after the last of that group.
-                    for (; insert_pos < (int)SBLF.MI_SBL_GET_RANGE(PHALGO_STRUCT()); insert_pos++)
+                    for (; insert_pos < SBLF.MI_SBL_GET_RANGE(PHALGO_STRUCT()); insert_pos++)
                     {
                         if (hoken[insert_pos].comeh_no != comehNo || hoken[insert_pos].id_4 != kohi4)
                         {

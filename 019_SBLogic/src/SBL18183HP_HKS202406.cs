@@ -60,7 +60,7 @@ namespace SBLogic
 			int b=0;
 
 			//入院基本料は点数大だが･･中にはいってる金額は加算されている（ネックは1･3食事で残りは引く）
-			a = (int)MASTER_TEN(rec);
+			a = MASTER_TEN(rec);
 			b = a;
 
 		// If reductions changed a during full-day leave, b follows a.

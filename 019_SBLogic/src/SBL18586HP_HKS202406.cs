@@ -61,7 +61,7 @@ namespace SBLogic
             uint logic = GetChildLogic();
 
             // マスタ点数を取得
-            int s10 = (int)MASTER_TEN(current_rec);
+            int s10 = MASTER_TEN(current_rec);
             // The unreduced master value is kept so later steps can compare against it and reduce
             // from it.
             int b10 = s10;
