@@ -55,7 +55,7 @@ namespace SBLogic
         {
             int nenrei = 0;
             int pos1 = 0;
-            int[] array = new int[3];
+            int[] kaishibi = new int[3];
             int pos2 = 0;
 
             // The age limit is 18 for 1624 and 15 for 1618. The claim is invalid when the patient
@@ -124,12 +124,12 @@ namespace SBLogic
             {
                 // For 1624, the claim is invalid when the start-date comment is missing or the
                 // four-year period has passed.
-                HOKEN_IF(!CheckShouniCounselKikan(pos2, array));
+                HOKEN_IF(!CheckShouniCounselKikan(pos2, kaishibi));
                 SBL_JYOUTAI_KETUSTEI(rec, this.logic, HokenDefined.HO_MUKOU);
                 HOKEN_ELSE();
                 if (!HokenDefined.Hoken7Mode)
                 {
-                    HOKEN_IF(HOKEN_EXIST(pos2) && array[2] != 0);
+                    HOKEN_IF(HOKEN_EXIST(pos2) && kaishibi[2] != 0);
                     SBL_SANTEI(pos2, rec, (uint)HOK_LOGIC(pos2, 0), 0, 1);
                     HOKEN_END_IF();
                 }
