@@ -215,7 +215,7 @@ namespace SBLogic
             var id_4 = hoken[rec].id_4;
             var id_comecho = hoken[rec].comeh_no;
 
-            for (; result < ((SailBoatLib.ISBLFunction)HokenDefined.SBLF).MI_SBL_GET_RANGE(PHALGO_STRUCT()); result++)
+            for (; result < HokenDefined.SBLF.MI_SBL_GET_RANGE(PHALGO_STRUCT()); result++)
             {
                 if (this.hoken[result].id_4 != id_4 ||
                     this.hoken[result].comeh_no != id_comecho)

@@ -284,7 +284,7 @@ namespace SBLogic
             // The search starts at rec itself, so the run always contains at least one record.
             result = rec;
 
-            for (; result < ((SailBoatLib.ISBLFunction)HokenDefined.SBLF).MI_SBL_GET_RANGE(PHALGO_STRUCT()); result++)
+            for (; result < HokenDefined.SBLF.MI_SBL_GET_RANGE(PHALGO_STRUCT()); result++)
             {
                 if (this.hoken[result].id_4 != this.hoken[rec].id_4)
                 {

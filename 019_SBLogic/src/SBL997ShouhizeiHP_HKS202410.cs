@@ -243,7 +243,7 @@ namespace SBLogic
 					// The visit total counts only when the site setting is 2, while any nonzero
 					// prescription total is enough to add the item. The tax itself is always
 					// computed from the visit total.
-					HOKEN_IF((lp1_val != 0 && ((SailBoatLib.IGBINF01)HokenDefined.GB01).GB_JIHI_SHOUHIZEI_UCHI_SOTO == 2) ||
+					HOKEN_IF((lp1_val != 0 && HokenDefined.GB01.GB_JIHI_SHOUHIZEI_UCHI_SOTO == 2) ||
 						 lp7_val != 0);														// 処方
 
 						st = GET_SHOUHIZEI_HASUU(rec);

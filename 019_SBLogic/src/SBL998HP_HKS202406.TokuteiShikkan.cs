@@ -44,7 +44,7 @@ namespace SBLogic {
 		            "[{4}/{5}/{6}]の項目「{7}」が\n" +
                 "月末のレセプト計算時に非算定になります。\n\n" +
 		            "項目「{{1}}」";
-		      	string tokutei = ((SailBoatLib.IMCINF07)HC07).GetKU_NAME(PHALGO_STRUCT(),td_loc);
+		      	string tokutei = HC07.GetKU_NAME(PHALGO_STRUCT(),td_loc);
 		      	mslMsg4User = string.Format( msg, YMD[0]+1900, YMD[1],YMD[2],tokutei,YMD[0]+1900, YMD[1], YMD[2], tokutei);
 		      	msg = mslMsg4User;
 				// From here on the later Format calls must pass two arguments, because the rebuilt
@@ -54,7 +54,7 @@ namespace SBLogic {
 			HOKEN_END_IF();
 			// Because && binds tighter than ||, the date-range test alone is enough to enter this
 			// block.
-			HOKEN_IF( !((SailBoatLib.ISBLFunction)SBLF).MI_SBL_HAS_HOKENSHURUI(PHALGO_STRUCT(),4) && !SEIHO_AGE70OVER( rec ) 
+			HOKEN_IF( !SBLF.MI_SBL_HAS_HOKENSHURUI(PHALGO_STRUCT(),4) && !SEIHO_AGE70OVER( rec ) 
 				|| CHECK_KEISAN_HANNI( GET_KEISAN_DATE(), H1804_START_DATE, KEISAN_END_DATE));
 			if( !NoMsg_TokuteiSikkan ) {
 				int kcount=0, tk_haba, cm_dd, tmp, _cm_loc=0;
@@ -261,7 +261,7 @@ namespace SBLogic {
 			HOKEN_END_IF();
 			int _ety = SBL_SEARCH_1_BY_LC( rec, 2010u, 2, 0, 80, 0, 96, 0, 0, 0, 0, 0);
 			HOKEN_IF( !HOKEN_EXIST(_ety) && HOKEN_NOT_EXIST(ShounikaGairai_loc) );
-			HOKEN_IF(((SailBoatLib.ISBLFunction)SBLF).MI_SBL_HAS_DISEASE(PHALGO_STRUCT(), hoken[rec].HOK_COMEH_NO(), (SICK_UIRUSU|sick_flag)));
+			HOKEN_IF(SBLF.MI_SBL_HAS_DISEASE(PHALGO_STRUCT(), hoken[rec].HOK_COMEH_NO(), (SICK_UIRUSU|sick_flag)));
 			QUERYMAKE2( R_CAL_1M, UIRUSU, 1, halgo15_tmpstr10, GETTEN_CODE(UIRUSU,1,0,TEN_UIRUS1()));
 			HOKEN_END_IF();
 			HOKEN_END_IF();
