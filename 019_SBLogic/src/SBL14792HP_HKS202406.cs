@@ -62,7 +62,7 @@ namespace SBLogic
             int pos = 0;
 
             SailBoatLib.IMCINF07 HC07;
-            HC07 = (SailBoatLib.IMCINF07)HokenDefined.HC07;
+            HC07 = HokenDefined.HC07;
 
             // The insurance location is set before the search, so later lookups use this record's
             // insurance.

@@ -57,7 +57,7 @@ namespace SBLogic
         protected override void CalcHP_Core()
         {
             SailBoatLib.IMCINF07 HC07;
-            HC07 = (SailBoatLib.IMCINF07)HokenDefined.HC07;
+            HC07 = HokenDefined.HC07;
 
             int pos = -1;
             // A 1000 record here, or an inpatient stay, makes this first-visit fee invalid.

@@ -59,10 +59,10 @@ namespace SBLogic
             int shounika_jikan_kubun = 0;
 
             SailBoatLib.ISBLFunction SBLF;
-            SBLF = (SailBoatLib.ISBLFunction)HokenDefined.SBLF;
+            SBLF = HokenDefined.SBLF;
 
             SailBoatLib.IMCINF07 HC07;
-            HC07 = (SailBoatLib.IMCINF07)HokenDefined.HC07;
+            HC07 = HokenDefined.HC07;
 
             cm_GetShounikaJikanKubun(rec, logic, out shounika_jikan_kubun);
             // Both lookups skip invalidated records, and CalcHP_Core uses them together as a third
