@@ -128,7 +128,7 @@ namespace SBLBase
                 int tensuu = R4SHA5NYU(shotei_tanni * rate[n] / 1000d);
                 SBL_SANTEI(id_hoken, rec, (uint)sbl622.CID_COMPOSITE.ID_JYOUHOU_HYOUKA_RESULT_ADD, tensuu, 1);
                 //状態判定．
-                HokenDefined.HC07.DeferCall(this.PHALGO_STRUCT(), (int)sbl622.CID_COMPOSITE.ID_JYOUHOU_HYOUKA_RESULT_ADD, 14763, 3);
+                HokenDefined.HC07.DeferCall(this.PHALGO_STRUCT(), (int)sbl622.CID_COMPOSITE.ID_JYOUHOU_HYOUKA_RESULT_ADD, (int)sbl622.CID_COMPOSITE.ID_JYOUHOU_HYOUKA_RESULT_ADD, 3);
             }
             else
             {
