@@ -56,18 +56,18 @@ namespace SBAddCmt
 					int id3   = cmc.Opt[SelLoc[i]].m_sID3;
 					int ncode = cmc.Opt[SelLoc[i]].m_sNCODE;
 					String[] Comment=new String[0];
-					Boolean bl = false;
+					Boolean readChokkin = false;
 					if (cmc.Exp.Elements[SelLoc[i]].valComment!=null) {
 						Comment = cmc.Exp.Elements[SelLoc[i]].valComment;
 						// The direct-read flag is set only when comment values exist and the style
 						// is Chokkin.
 						if (cmc.resDicYoushiki == ResDicYoushiki.Chokkin)  {
-							bl = true;
+							readChokkin = true;
 						}
 					}
-					ResDicElem X = new ResDicElem(id3, ncode, Comment);
-					X.ReadChokkin = bl;
-					rdl[i] = X;
+					ResDicElem elem = new ResDicElem(id3, ncode, Comment);
+					elem.ReadChokkin = readChokkin;
+					rdl[i] = elem;
 				}
 			}
 			else {
