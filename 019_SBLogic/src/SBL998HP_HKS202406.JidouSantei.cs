@@ -89,9 +89,9 @@ namespace SBLogic
             {
                 if (PopupRousaiDenshikaKasan(rousaiHoken))
                 {
-                    HOKEN_IF(CHECK_USER(HC07.GetKUName((short)3, 1002)));
+                    HOKEN_IF(CHECK_USER(HC07.GetKUName(3, 1002)));
                     HC04.MI_CHECKANDMAKE_HOKEN_CHIGAI_MUSHI_2(PHALGO_STRUCT(), rec, logic, RET_HO_FLAG(),
-                        HokenDefined.R_CAL_1M | HokenDefined.R_MUKOU_MUSHI_REC, 3, 1002, HC07.GetKUName((short)3, 1002), GETTEN_CODE(3, 1002, 0, 3));
+                        HokenDefined.R_CAL_1M | HokenDefined.R_MUKOU_MUSHI_REC, 3, 1002, HC07.GetKUName(3, 1002), GETTEN_CODE(3, 1002, 0, 3));
                     HOKEN_END_IF();
                 }
             }
