@@ -112,7 +112,7 @@ namespace SBLogic
 
                 // 6歳未満の子ども加算が同一日算定されている場合には、廃止する。
                 HOKEN_IF(NENREI(rec) < 6 && HOKEN_EXIST(SBL_SEARCH_1_BY_LC(rec, 16843, 8, 0, 0, 0, 0, 0, 0, 0, 0, 0)));
-                SBL_JYOUTAI_KETUSTEI(rec, logic, (int)HokenDefined.HO_MUKOU);
+                SBL_JYOUTAI_KETUSTEI(rec, logic, HokenDefined.HO_MUKOU);
                 HOKEN_END_IF();
 
                 if (HOKEN_EXIST(SBL_SEARCH_1_BY_LC(rec, 4932, 6, 0, 0, 0, 0, 0, 0, 0, 0, 0))
@@ -122,7 +122,7 @@ namespace SBLogic
                 {
                     // With 4932, 4933 or 18112 present, this logic and 1912 get a priority set,
                     // ended by the trailing zero.
-                    uint[] lcs = { (uint)logic, 1912, 0 };
+                    uint[] lcs = { logic, 1912, 0 };
                     SET_PRITY(lcs, 1, rec);
                 }
             }

@@ -91,7 +91,7 @@ namespace SBLogic
                 usekenCode = H30_Sobyo1b.Hoken_18971;
             }
             //同一保健、同一レセ、同一医療機関
-            SBL_COUNT_SUM_LC_MARUME(rec, new uint[] { usekenCode, 0 }, 2, (KENSA_MARUME2(rec) ? 6 : 5), 0, 0, 0, 0, (int)HokenDefined.R_SAME_HOKEN2, out rcount, out sum1);
+            SBL_COUNT_SUM_LC_MARUME(rec, new uint[] { usekenCode, 0 }, 2, (KENSA_MARUME2(rec) ? 6 : 5), 0, 0, 0, 0, HokenDefined.R_SAME_HOKEN2, out rcount, out sum1);
 
             //同一保健、同一レセ、同一月
             SBL_COUNT_SUM_LC_MARUME(rec, new uint[] { usekenCode, 0 }, 2, (KENSA_MARUME2(rec) ? 6 : 5), 0, 0, 0, 0, 0, out algo_rec1, out sum2);
