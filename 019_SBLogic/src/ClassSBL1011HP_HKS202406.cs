@@ -117,19 +117,19 @@ namespace SBLogic
             // tier; for example 2023-05-01 to 2024-05-01 bills tier 5.
             HOKEN_ELSE_IF(sentakuDate == _DATE);
             //初回日当日
-            SBL_SANTEI(rec, rec, logic, (int)GETTEN_CODE((int)hoken[rec].SHOCHI_ID3(), hoken[rec].SHOCHI_NCODE(), 2, 800), 1);
+            SBL_SANTEI(rec, rec, logic, (int)GETTEN_CODE(hoken[rec].SHOCHI_ID3(), hoken[rec].SHOCHI_NCODE(), 2, 800), 1);
             SETDENCD_LOC(rec, 2);
             HOKEN_ELSE_IF(sentakuDate.AddYears(1) > _DATE);
             //初回日から1年未満
-            SBL_SANTEI(rec, rec, logic, (int)GETTEN_CODE((int)hoken[rec].SHOCHI_ID3(), hoken[rec].SHOCHI_NCODE(), 3, 600), 1);
+            SBL_SANTEI(rec, rec, logic, (int)GETTEN_CODE(hoken[rec].SHOCHI_ID3(), hoken[rec].SHOCHI_NCODE(), 3, 600), 1);
             SETDENCD_LOC(rec, 3);
             HOKEN_ELSE_IF(sentakuDate.AddYears(2) > _DATE);
             //初回日から2年未満
-            SBL_SANTEI(rec, rec, logic, (int)GETTEN_CODE((int)hoken[rec].SHOCHI_ID3(), hoken[rec].SHOCHI_NCODE(), 5, 500), 1);
+            SBL_SANTEI(rec, rec, logic, (int)GETTEN_CODE(hoken[rec].SHOCHI_ID3(), hoken[rec].SHOCHI_NCODE(), 5, 500), 1);
             SETDENCD_LOC(rec, 5);
             HOKEN_ELSE_IF(sentakuDate.AddYears(4) > _DATE);
             //初回日から4年未満
-            SBL_SANTEI(rec, rec, logic, (int)GETTEN_CODE((int)hoken[rec].SHOCHI_ID3(), hoken[rec].SHOCHI_NCODE(), 7, 400), 1);
+            SBL_SANTEI(rec, rec, logic, (int)GETTEN_CODE(hoken[rec].SHOCHI_ID3(), hoken[rec].SHOCHI_NCODE(), 7, 400), 1);
             SETDENCD_LOC(rec, 7);
             HOKEN_ELSE();
             //初回日から4年以上
@@ -142,11 +142,11 @@ namespace SBLogic
             //再指定の場合
             HOKEN_IF(sentakuDate.AddYears(1) > _DATE);
             //初回日から1年未満
-            SBL_SANTEI(rec, rec, logic, (int)GETTEN_CODE((int)hoken[rec].SHOCHI_ID3(), hoken[rec].SHOCHI_NCODE(), 4, 500), 1);
+            SBL_SANTEI(rec, rec, logic, (int)GETTEN_CODE(hoken[rec].SHOCHI_ID3(), hoken[rec].SHOCHI_NCODE(), 4, 500), 1);
             SETDENCD_LOC(rec, 4);
             HOKEN_ELSE_IF(sentakuDate.AddYears(2) > _DATE);
             //初回日から2年未満
-            SBL_SANTEI(rec, rec, logic, (int)GETTEN_CODE((int)hoken[rec].SHOCHI_ID3(), hoken[rec].SHOCHI_NCODE(), 6, 400), 1);
+            SBL_SANTEI(rec, rec, logic, (int)GETTEN_CODE(hoken[rec].SHOCHI_ID3(), hoken[rec].SHOCHI_NCODE(), 6, 400), 1);
             SETDENCD_LOC(rec, 6);
             HOKEN_ELSE();
             //初回日から2年以上

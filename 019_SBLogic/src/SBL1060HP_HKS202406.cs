@@ -77,7 +77,7 @@ namespace SBLogic
 
                         SETDENCD_LOC(rec, 1);
                         SET_HOKEN_SEQ2(rec, 1);
-                        SET_NUM(ref point, (double)GETTEN_CODE((int)hoken[rec].SHOCHI_ID3(), hoken[rec].SHOCHI_NCODE(),1 , 200));
+                        SET_NUM(ref point, (double)GETTEN_CODE(hoken[rec].SHOCHI_ID3(), hoken[rec].SHOCHI_NCODE(),1 , 200));
                     HOKEN_END_IF();
                 HOKEN_END_IF();
                 

@@ -820,7 +820,7 @@ namespace SBLogic
             bLastShohou = false;
             dsumAdjusted = 0;
 
-            int cnt = SBL_SEARCH_BY_CODE(to, (int)hoken[to].SHOCHI_ID3(), hoken[to].SHOCHI_NCODE(),
+            int cnt = SBL_SEARCH_BY_CODE(to, hoken[to].SHOCHI_ID3(), hoken[to].SHOCHI_NCODE(),
                     -1, 5, 0, 0, 0, 0, HokenDefined.R_MUKOU_MUSHI_REC, 0, 0, 0, 0, ref lca);
 
             for (int index = 0; index < cnt; index++)

@@ -976,7 +976,7 @@ namespace SBLogic
 			bLastShohou = false; // 同親元の最後の処方かどうか
 			dsumAdjusted = 0;
 
-			Int32 SearchRecCount = SBL_SEARCH_BY_CODE(iParRec, (Int32)hoken[iParRec].SHOCHI_ID3(), hoken[iParRec].SHOCHI_NCODE(), -1,
+			Int32 SearchRecCount = SBL_SEARCH_BY_CODE(iParRec, hoken[iParRec].SHOCHI_ID3(), hoken[iParRec].SHOCHI_NCODE(), -1,
 					5, 0, 0, 0, 0, HokenDefined.R_MUKOU_MUSHI_REC, 0, 0, 0, 0, ref SearchRecList);
 
 				for (Int32 i = 0; i < SearchRecCount; i++) {

@@ -104,7 +104,7 @@ namespace SBLogic
             {
                 // d picks the point column and is also stored in SEQ2, so later logic can read
                 // which level was used.
-                int f = (int)GETTEN_CODE((int)hoken[a].SHOCHI_ID3(), hoken[a].SHOCHI_NCODE(), d);
+                int f = (int)GETTEN_CODE(hoken[a].SHOCHI_ID3(), hoken[a].SHOCHI_NCODE(), d);
                 SBL_SANTEI(a, a, aLogic, f, 1);
                 SET_HOKEN_SEQ2(a, d);
             }

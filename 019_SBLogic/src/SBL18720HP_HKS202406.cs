@@ -152,7 +152,7 @@ namespace SBLogic
 
             // The same flag picks the point value here and the branch number below, so the price
             // and the branch always agree.
-            var ny = (int)GETTEN_CODE((int)hoken[current_rec].SHOCHI_ID3(), hoken[current_rec].SHOCHI_NCODE(), nFlag, 0);    // 点数を取得
+            var ny = (int)GETTEN_CODE(hoken[current_rec].SHOCHI_ID3(), hoken[current_rec].SHOCHI_NCODE(), nFlag, 0);    // 点数を取得
 
             // 点数計算を行う
             // 第３引数は、子ロジック時にのみ指定してください。それ以外では、GetChildLogic()をセットしてください。

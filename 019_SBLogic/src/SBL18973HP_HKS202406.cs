@@ -104,13 +104,13 @@ namespace SBLogic
             HOKEN_IF(oldest.AddYears(1) >= now);
             
             //初回日から1年以内
-            SBL_SANTEI(rec, rec, logic, (int)GETTEN_CODE((int)hoken[rec].SHOCHI_ID3(), hoken[rec].SHOCHI_NCODE(), 1, 250), 1);
+            SBL_SANTEI(rec, rec, logic, (int)GETTEN_CODE(hoken[rec].SHOCHI_ID3(), hoken[rec].SHOCHI_NCODE(), 1, 250), 1);
             // The location code matches the fee tier: 1 within one year and 2 after it.
             SETDENCD_LOC(rec, 1);
             
             HOKEN_ELSE();
             //1年超過
-            SBL_SANTEI(rec, rec, logic, (int)GETTEN_CODE((int)hoken[rec].SHOCHI_ID3(), hoken[rec].SHOCHI_NCODE(), 2, 250), 1);
+            SBL_SANTEI(rec, rec, logic, (int)GETTEN_CODE(hoken[rec].SHOCHI_ID3(), hoken[rec].SHOCHI_NCODE(), 2, 250), 1);
             SETDENCD_LOC(rec, 2);
             HOKEN_END_IF();
         }

@@ -131,7 +131,7 @@ namespace SBLogic
                         // overriding both checks above.
                         if (hoken[i].id_1 >= HokenDefined.NAIHUKU && hoken[i].id_1 <= 13) //内服外用湿布頓服院内院外
                         {
-                            string sKuCode = HokenDefined.HC07.GetKuKcode((short)hoken[i].SHOCHI_ID3(), hoken[i].SHOCHI_NCODE(), (int)hoken[i].SHOCHI_SEQ());
+                            string sKuCode = HokenDefined.HC07.GetKuKcode(hoken[i].SHOCHI_ID3(), hoken[i].SHOCHI_NCODE(), hoken[i].SHOCHI_SEQ());
 
                             foreach (string sKeikoKuYj in YJList)
                             {

@@ -174,7 +174,7 @@ namespace SBLogic
                         //適用外であればココで除外する。
                         if( hoken[i].id_1 >= HokenDefined.NAIHUKU && hoken[i].id_1 <= 13 )
                         {
-                            string ss = HokenDefined.HC07.GetKuKcode( (short)hoken[i].SHOCHI_ID3(), hoken[i].SHOCHI_NCODE(), (int)hoken[i].SHOCHI_SEQ() );
+                            string ss = HokenDefined.HC07.GetKuKcode( hoken[i].SHOCHI_ID3(), hoken[i].SHOCHI_NCODE(), hoken[i].SHOCHI_SEQ() );
                             foreach( var item in YJList )
                             {
 								if ( ss.StartsWith( item ) )

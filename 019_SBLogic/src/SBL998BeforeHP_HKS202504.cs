@@ -198,8 +198,8 @@ namespace SBLogic
                         // keeps the comment. This overrides both deletion conditions above.
                         if (hoken[index].id_1 >= HokenDefined.NAIHUKU && hoken[index].id_1 <= 13)
                         {
-                            var kukcode = HokenDefined.HC07.GetKuKcode((short)hoken[index].SHOCHI_ID3(), hoken[index].SHOCHI_NCODE(),
-                                (int)hoken[index].SHOCHI_SEQ());
+                            var kukcode = HokenDefined.HC07.GetKuKcode(hoken[index].SHOCHI_ID3(), hoken[index].SHOCHI_NCODE(),
+                                hoken[index].SHOCHI_SEQ());
 
                             foreach (var yjcode in YJList)
                             {
