@@ -259,7 +259,7 @@ namespace SBAddCmt {
                             continue;
 
                         HokenTxtElem el = new HokenTxtElem(roopLoc,
-                                                           (short)SHOCHI_ID3(roopLoc),
+                                                           SHOCHI_ID3(roopLoc),
                                                            SHOCHI_NCODE(roopLoc),
                                                            kvp.Value.sidlist.ToArray(),
                                                            kvp.Value.ExpStr,
