@@ -82,7 +82,7 @@ namespace SBLogic
                 {
                     loc = 3;
                 }
-                t = (int)GETTEN_CODE((int)hoken[rec].id_3, (int)hoken[rec].id_3_5, loc, 0); // 15日目以降30日まで
+                t = (int)GETTEN_CODE(hoken[rec].id_3, hoken[rec].id_3_5, loc, 0); // 15日目以降30日まで
             }
             SBL_SANTEI(rec, rec, logic, t, 0);
             // The receipt position always follows loc, so it matches the point position that was

@@ -160,8 +160,8 @@ namespace SBLogic
                     // Keep this before the insert. rec and insert_pos are passed by ref and may
                     // move.
                     byte subNo = hoken[rec].id_sub_shohou_no;
-                    SBLF.MI_SBL_INSERT_NOREDO(PHALGO_STRUCT(), ref rec, logic, ref insert_pos, (int)hoken[rec].id_3,
-                        (int)hoken[rec].id_3_5,
+                    SBLF.MI_SBL_INSERT_NOREDO(PHALGO_STRUCT(), ref rec, logic, ref insert_pos, hoken[rec].id_3,
+                        hoken[rec].id_3_5,
                         255, shochiNcode, shochiSeq);
 
                     // Mark the inserted record as already totalled with its points set. It was

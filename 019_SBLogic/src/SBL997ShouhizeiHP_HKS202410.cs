@@ -114,7 +114,7 @@ namespace SBLogic
 			StringBuilder shouritu = new StringBuilder(64);
 			// Only 16 characters are passed although the buffer holds 64. A result of "-1" means
 			// the visit has no entry in the table.
-			GetShouhizeiRateByCvisit(0, (uint)hoken[rec].comeh_no, shouritu, 16);
+			GetShouhizeiRateByCvisit(0, hoken[rec].comeh_no, shouritu, 16);
 
 			float ckshouritu = 0;
 
@@ -152,7 +152,7 @@ namespace SBLogic
 				HOKEN_END_IF();
 
 				cCvis_ID = NCODE_KEIGEN;
-				GetShouhizeiRateByCvisit(1, (uint)hoken[rec].comeh_no, shouritu, 16);
+				GetShouhizeiRateByCvisit(1, hoken[rec].comeh_no, shouritu, 16);
 			}
 			else {
 				if (senteiflg2)
