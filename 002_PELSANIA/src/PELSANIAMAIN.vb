@@ -34,9 +34,9 @@ Module PELSANIAMAIN
     ReadOnly Property LocalXMLPath() As String
         Get
             If _localXMLPath = "" Then
-                Dim torvilio As String
-                torvilio = CurrentDrive()
-                _localXMLPath = torvilio & "\torvilio\WIN3\" & "RunMaspatchList.xml"
+                Dim drive As String
+                drive = CurrentDrive()
+                _localXMLPath = drive & "\torvilio\WIN3\" & "RunMaspatchList.xml"
             End If
             Return _localXMLPath
         End Get
@@ -327,9 +327,9 @@ Module PELSANIAMAIN
         '要素<MASPATCH type="KUMAS">->各要素<FILE>をリスト化
         Dim xnList As System.Xml.XmlNodeList
 
-        Dim torvilio As String
+        Dim drive As String
         ' Same drive rule as LocalXMLPath, so the spreadsheets sit in the list's folder.
-        torvilio = CurrentDrive()
+        drive = CurrentDrive()
         ' A missing or malformed list file shows a message, and End stops the whole process at
         ' once.
         Try
@@ -362,11 +362,11 @@ Module PELSANIAMAIN
                             If mode = atr Then
                                 ' Example: FILE "ku.xls" on drive C: gives
                                 ' "C:\torvilio\WIN3\ku.xls".
-                                KuExcelName = torvilio & "\torvilio\WIN3\" & excelname
+                                KuExcelName = drive & "\torvilio\WIN3\" & excelname
                             End If
                         Case "BYMAS"
                             If mode = atr Then
-                                ByExcelName = torvilio & "\torvilio\WIN3\" & excelname
+                                ByExcelName = drive & "\torvilio\WIN3\" & excelname
                             End If
                         Case Else
                     End Select
