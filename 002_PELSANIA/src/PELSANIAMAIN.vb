@@ -86,7 +86,7 @@ Module PELSANIAMAIN
         Dim args As String() = Environment.GetCommandLineArgs()
         Dim bPrevArgIsKuExcelName As Boolean = False
         Dim bPrevArgIsByExcelName As Boolean = False
-        Dim excelname As String
+        Dim arg As String
         Dim bArgCheck As Boolean = False
         noDRSUPD = True
         KuExcelName = ""
@@ -98,29 +98,29 @@ Module PELSANIAMAIN
         ' another switch comes first, setRunmaspatch turns the pending name into
         ' "Runmaspatch.xml", meaning read it from the list. Example: "/K /A" sets KuExcelName to
         ' "Runmaspatch.xml".
-        For Each excelname In args
-            Select Case excelname
+        For Each arg In args
+            Select Case arg
                 Case "/K"
                     setRunmaspatch(bPrevArgIsByExcelName, ByExcelName)
                     bPrevArgIsKuExcelName = True
                     bPrevArgIsByExcelName = False
                     bArgCheck = True
                     noDRSUPD = True
-                    arpatch = arpatch & " " & excelname
+                    arpatch = arpatch & " " & arg
                 Case "/KN"
                     setRunmaspatch(bPrevArgIsByExcelName, ByExcelName)
                     bPrevArgIsKuExcelName = True
                     bPrevArgIsByExcelName = False
                     bArgCheck = True
                     noDRSUPD = False
-                    arpatch = arpatch & " " & excelname
+                    arpatch = arpatch & " " & arg
                 Case "/NK"
                     setRunmaspatch(bPrevArgIsByExcelName, ByExcelName)
                     bPrevArgIsKuExcelName = True
                     bPrevArgIsByExcelName = False
                     bArgCheck = True
                     noDRSUPD = False
-                    arpatch = arpatch & " " & excelname
+                    arpatch = arpatch & " " & arg
                 Case "/KS"
                     setRunmaspatch(bPrevArgIsByExcelName, ByExcelName)
                     bPrevArgIsKuExcelName = True
@@ -128,7 +128,7 @@ Module PELSANIAMAIN
                     bPrevArgIsByExcelName = False
                     bArgCheck = True
                     noDRSUPD = True
-                    arpatch = arpatch & " " & excelname
+                    arpatch = arpatch & " " & arg
                 Case "/KSN"
                     setRunmaspatch(bPrevArgIsByExcelName, ByExcelName)
                     bPrevArgIsKuExcelName = True
@@ -136,7 +136,7 @@ Module PELSANIAMAIN
                     bPrevArgIsByExcelName = False
                     bArgCheck = True
                     noDRSUPD = False
-                    arpatch = arpatch & " " & excelname
+                    arpatch = arpatch & " " & arg
                 Case "/KNS"
                     setRunmaspatch(bPrevArgIsByExcelName, ByExcelName)
                     bPrevArgIsKuExcelName = True
@@ -144,20 +144,20 @@ Module PELSANIAMAIN
                     bPrevArgIsByExcelName = False
                     bArgCheck = True
                     noDRSUPD = False
-                    arpatch = arpatch & " " & excelname
+                    arpatch = arpatch & " " & arg
                 Case "/B"
                     setRunmaspatch(bPrevArgIsKuExcelName, KuExcelName)
                     bPrevArgIsKuExcelName = False
                     bPrevArgIsByExcelName = True
                     bArgCheck = True
-                    arpatch = arpatch & " " & excelname
+                    arpatch = arpatch & " " & arg
                 Case "/BS"
                     setRunmaspatch(bPrevArgIsKuExcelName, KuExcelName)
                     bPrevArgIsKuExcelName = False
                     bPrevArgIsByExcelName = True
                     bBySkipSheet = True
                     bArgCheck = True
-                    arpatch = arpatch & " " & excelname
+                    arpatch = arpatch & " " & arg
                 Case "/A"
                     setRunmaspatch(bPrevArgIsKuExcelName, KuExcelName)
                     setRunmaspatch(bPrevArgIsByExcelName, ByExcelName)
@@ -165,7 +165,7 @@ Module PELSANIAMAIN
                     bPrevArgIsKuExcelName = False
                     bPrevArgIsByExcelName = False
                     bArgCheck = True
-                    arpatch = arpatch & " " & excelname
+                    arpatch = arpatch & " " & arg
                 Case "/AQ"
                     setRunmaspatch(bPrevArgIsKuExcelName, KuExcelName)
                     setRunmaspatch(bPrevArgIsByExcelName, ByExcelName)
@@ -174,7 +174,7 @@ Module PELSANIAMAIN
                     bPrevArgIsKuExcelName = False
                     bPrevArgIsByExcelName = False
                     bArgCheck = True
-                    arpatch = arpatch & " " & excelname
+                    arpatch = arpatch & " " & arg
                 Case "/H"
                     setRunmaspatch(bPrevArgIsKuExcelName, KuExcelName)
                     setRunmaspatch(bPrevArgIsByExcelName, ByExcelName)
@@ -182,7 +182,7 @@ Module PELSANIAMAIN
                     bPrevArgIsKuExcelName = False
                     bPrevArgIsByExcelName = False
                     bArgCheck = True
-                    arpatch = arpatch & " " & excelname
+                    arpatch = arpatch & " " & arg
                 Case "/?"
                     showCmdHelp()
                     System.Windows.Forms.Application.Exit()
@@ -193,23 +193,23 @@ Module PELSANIAMAIN
                 Case "/ExcelC"
                     bHideMessage = True
                     ExcelC = True
-                    arpatch = arpatch & " " & excelname
+                    arpatch = arpatch & " " & arg
                 ' A missing file keeps the earlier name; an argument with no pending switch is
                 ' ignored.
                 Case Else
                     If bPrevArgIsKuExcelName Then
-                        If File.Exists(excelname) = True Then
-                            KuExcelName = excelname
+                        If File.Exists(arg) = True Then
+                            KuExcelName = arg
                         Else
-                            MsgBox(excelname & vbCrLf & "が存在しません")
+                            MsgBox(arg & vbCrLf & "が存在しません")
                             bCmdExecKu = False
                         End If
                         bArgCheck = True
                     ElseIf bPrevArgIsByExcelName Then
-                        If File.Exists(excelname) = True Then
-                            ByExcelName = excelname
+                        If File.Exists(arg) = True Then
+                            ByExcelName = arg
                         Else
-                            MsgBox(excelname & vbCrLf & "が存在しません")
+                            MsgBox(arg & vbCrLf & "が存在しません")
                             bCmdExecBy = False
                         End If
                         bArgCheck = True
