@@ -246,13 +246,11 @@ Module PELSANIAMAIN
                 bCmdExecBy = True
             End If
         End If
-        Dim w As Boolean = False
 
         ' With no treatment name from the arguments it is always taken from the list, so the list
         ' XML must load even with no arguments; otherwise the program ends there.
         If KuExcelName = "" Then
             setExcelNameFromRunmaspatchList("KUMAS")
-            w = True
         End If
 
         ' Blocks until Form1 closes.
