@@ -445,13 +445,13 @@ Partial Public Class Form1
         ' an update. Example: ...\UPDAGENT_BYMAS_A.xls against
         ' UPDAGENT_BYMAS_B.xls gives -1, so an update is reported. Text order matches age only
         ' when both suffixes have the same length and format.
-        Dim kuDate As String
+        Dim byDate As String
         If ByExcelName = "" OrElse InStr(ByExcelName, "UPDAGENT_BYMAS_") = 0 Then
             Return False
         End If
-        kuDate = Mid$(ByExcelName, InStr(ByExcelName, "UPDAGENT_BYMAS_"))
+        byDate = Mid$(ByExcelName, InStr(ByExcelName, "UPDAGENT_BYMAS_"))
         '現在の実行ファイル名日付よりも、更新後のファイル名日付が大きい時に、更新が必要
-        If StrComp(kuDate, RemoteExcelFileDetails.ByExcelFileName) = -1 Then
+        If StrComp(byDate, RemoteExcelFileDetails.ByExcelFileName) = -1 Then
             Return True
         Else
             Return False
@@ -461,13 +461,13 @@ Partial Public Class Form1
     Public Function NeedUpdateKuExcelFile() As Boolean
         ' Same rule as NeedUpdateByExcelFile, using the UPDAGENT_KUMAS_ marker. An empty name or
         ' one without the marker never asks for an update.
-        Dim byDate As String
+        Dim kuDate As String
         If KuExcelName = "" OrElse InStr(KuExcelName, "UPDAGENT_KUMAS_") = 0 Then
             Return False
         End If
-        byDate = Mid$(KuExcelName, InStr(KuExcelName, "UPDAGENT_KUMAS_"))
+        kuDate = Mid$(KuExcelName, InStr(KuExcelName, "UPDAGENT_KUMAS_"))
         '現在の実行ファイル名日付よりも、更新後のファイル名日付が大きい時に、更新が必要
-        If StrComp(byDate, RemoteExcelFileDetails.KuExcelFileName) = -1 Then
+        If StrComp(kuDate, RemoteExcelFileDetails.KuExcelFileName) = -1 Then
             Return True
         Else
             Return False
