@@ -420,7 +420,7 @@ Partial Public Class Form1
 
                                     If LenB(sItemString) + LenB(sItemChar) > 255 Then
                                         If count = columnCount Then
-                                            '2014/2/20 2013YJ03223／03230 ソースの詳細コメントを残すこと--->>>>
+                                            '2014/2/20 ソースの詳細コメントを残すこと--->>>>
                                             register = "DENCD " _
                                                 & sSingleQuote _
                                                 & sDestination _
@@ -432,7 +432,7 @@ Partial Public Class Form1
                                                 & sItemString _
                                                 & sSingleQuote _
                                                 & "," & "FSEQ 0x" & Convert.ToString(idx, 16).PadLeft(2, "0"c)
-                                            '2014/2/20 2013YJ03223／03230 ソースの詳細コメントを残すこと---<<<<
+                                            '2014/2/20 ソースの詳細コメントを残すこと---<<<<
 
                                             'FSEQと連番項目を追加
 
@@ -469,7 +469,7 @@ Partial Public Class Form1
                                     count = 1
                                 End If
                                 'FSTR1だけのデータ
-                                '2014/2/20 2013YJ03223／03230 記載を元に戻すこと--->>>>
+                                '2014/2/20 記載を元に戻すこと--->>>>
                                 register = "DENCD " _
                                         & sSingleQuote _
                                         & sDestination _
@@ -481,7 +481,7 @@ Partial Public Class Form1
                                         & sItemString _
                                         & sSingleQuote _
                                         & "," & "FSEQ 0x" & Convert.ToString(idx, 16).PadLeft(2, "0"c)
-                                '2014/2/20 2013YJ03223／03230 記載を元に戻すこと---<<<<
+                                '2014/2/20 記載を元に戻すこと---<<<<
                                 insCount = .Add()
                                 insCount = .setFields(register) ''//レコード設定
                                 insCount = .StoreToDB(0)    ''//レコード格納()
