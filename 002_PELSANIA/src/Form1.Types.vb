@@ -310,9 +310,9 @@ Partial Public Class Form1
             Next
 
             ''//CSVマスタ〜データベースへ吸出し
-            Dim sSingleQuote As Object
+            Dim sDoubleQuote As Object
 
-            sSingleQuote = Chr(&H22)
+            sDoubleQuote = Chr(&H22)
             Dim register As String = ""
 
             Dim fHikakuCounterOnly As Object
@@ -362,12 +362,12 @@ Partial Public Class Form1
                             If i = 0 Then
                                 ' Marker record written once per table, before the first CSV line.
                                 ' It uses DENCD 999999999 and carries fHikakuCounterOnly in FSTR1.
-                                register = "DENCD " & sSingleQuote _
-                                    & "999999999" & sSingleQuote _
+                                register = "DENCD " & sDoubleQuote _
+                                    & "999999999" & sDoubleQuote _
                                     & ",FSTR1" & " " _
-                                    & sSingleQuote _
+                                    & sDoubleQuote _
                                     & fHikakuCounterOnly _
-                                    & sSingleQuote
+                                    & sDoubleQuote
 
                                 insCount = .Add()
                                 insCount = .setFields(register) ''//レコード設定
@@ -384,7 +384,7 @@ Partial Public Class Form1
                                 ' column iHomeJyusyoCol of the comma-split line with quotes
                                 ' trimmed, so 3 reads Split index 2. On a line with fewer columns
                                 ' the exception is swallowed.
-                                sDestination = sLoadLine.Split(",")(iHomeJyusyoCol(enum_count) - 1).Trim(sSingleQuote)
+                                sDestination = sLoadLine.Split(",")(iHomeJyusyoCol(enum_count) - 1).Trim(sDoubleQuote)
                             Catch ex As Exception
 
                             End Try
@@ -411,7 +411,7 @@ Partial Public Class Form1
                                 ' Quote characters are dropped anywhere in the line, not only at
                                 ' field edges. Commas are kept as "\" so the CSV column boundaries
                                 ' can still be found inside the fixed-size chunks.
-                                If sItemChar = sSingleQuote Then
+                                If sItemChar = sDoubleQuote Then
                                     Continue For
                                 Else
                                     If sItemChar = "," Then
@@ -422,15 +422,15 @@ Partial Public Class Form1
                                         If count = columnCount Then
                                             '2014/2/20 ソースの詳細コメントを残すこと--->>>>
                                             register = "DENCD " _
-                                                & sSingleQuote _
+                                                & sDoubleQuote _
                                                 & sDestination _
-                                                & sSingleQuote _
+                                                & sDoubleQuote _
                                                 & register _
                                                 & "," & "FSTR" & count.ToString() _
                                                 & " " _
-                                                & sSingleQuote _
+                                                & sDoubleQuote _
                                                 & sItemString _
-                                                & sSingleQuote _
+                                                & sDoubleQuote _
                                                 & "," & "FSEQ 0x" & Convert.ToString(idx, 16).PadLeft(2, "0"c)
                                             '2014/2/20 ソースの詳細コメントを残すこと---<<<<
 
@@ -448,9 +448,9 @@ Partial Public Class Form1
                                         Else
                                             register = register & "," & "FSTR" & count.ToString() _
                                                 & " " _
-                                                & sSingleQuote _
+                                                & sDoubleQuote _
                                                 & sItemString _
-                                                & sSingleQuote
+                                                & sDoubleQuote
                                             count += 1
                                             sItemString = sItemChar
                                         End If
@@ -471,15 +471,15 @@ Partial Public Class Form1
                                 'FSTR1だけのデータ
                                 '2014/2/20 記載を元に戻すこと--->>>>
                                 register = "DENCD " _
-                                        & sSingleQuote _
+                                        & sDoubleQuote _
                                         & sDestination _
-                                        & sSingleQuote _
+                                        & sDoubleQuote _
                                         & register _
                                         & "," & "FSTR" & count.ToString() _
                                         & " " _
-                                        & sSingleQuote _
+                                        & sDoubleQuote _
                                         & sItemString _
-                                        & sSingleQuote _
+                                        & sDoubleQuote _
                                         & "," & "FSEQ 0x" & Convert.ToString(idx, 16).PadLeft(2, "0"c)
                                 '2014/2/20 記載を元に戻すこと---<<<<
                                 insCount = .Add()
