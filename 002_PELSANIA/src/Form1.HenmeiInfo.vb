@@ -84,7 +84,7 @@ L0:
     Private Function KIGEN_TO_FROMSTRING(ByVal ku_kigen As String) As Long
         Dim double_kigen As Double
         Dim long_kigen As Long
-        Dim kigen_from As Long
+        Dim kigen_to As Long
         double_kigen = ku_kigen
         If double_kigen > 2147483647 Then
             long_kigen = double_kigen - 2147483647
@@ -92,8 +92,8 @@ L0:
         Else
             long_kigen = double_kigen
         End If
-        kigen_from = long_kigen Mod 65536
-        Return kigen_from
+        kigen_to = long_kigen Mod 65536
+        Return kigen_to
     End Function
 
 
