@@ -35,7 +35,7 @@ Partial Public Class Form1
         '       関数      :Write_Record_Exya
         '       機能      :EXYAファイルの書込み関数
         ' ***********************************************
-        On Error GoTo err_Renamed
+        On Error GoTo RunTimeError
 
         Dim result As Integer = 0
         Dim Master_Count As Integer = 0
@@ -67,18 +67,18 @@ Partial Public Class Form1
         If FieldFlag(3) = False Then
             Append_status = obj.setkeyvalueandkeylength(ID3_NCODE, 3)
             If Append_status = -2 Then
-                GoTo err_Renamed1
+                GoTo TimedOut
             End If
         Else
             Append_status = obj.setkeyvalueandkeylength(ID3_NCODE_SEQ, 4)
             If Append_status = -2 Then
-                GoTo err_Renamed1
+                GoTo TimedOut
             End If
         End If
 
         Master_Count = obj.Select(1)
         If Master_Count = -2 Then
-            GoTo err_Renamed1
+            GoTo TimedOut
         End If
 
         K_String = set_str
@@ -121,18 +121,18 @@ Partial Public Class Form1
                 If M_I = 4 Or M_I = 6 Then
                     Add_status = obj.Add
                     If Add_status = -2 Then
-                        GoTo err_Renamed1
+                        GoTo TimedOut
                     End If
 
                     Set_status = obj.SetFields(set_str)
                     If Set_status = -2 Then
-                        GoTo err_Renamed1
+                        GoTo TimedOut
                     End If
                     MakeDebugFile(LOG_FILENAME, "[MAST:" & M_I & "][STRAN:" & APP_or_UPD & "][PTRAN:0]" & set_str, 2)
 
                     Store_status = obj.StoreToDB(0)
                     If Store_status = -2 Then
-                        GoTo err_Renamed1
+                        GoTo TimedOut
                     End If
                 Else
                     Add_status = 0
@@ -155,7 +155,7 @@ Partial Public Class Form1
                             Tra_find = "*"
                             Set_status = objSYOU.SetFields(Tra_find)
                             If Set_status = -2 Then
-                                GoTo err_Renamed1
+                                GoTo TimedOut
                             End If
                             MakeDebugFile(LOG_FILENAME, "[MAST:" & M_I & "][STRAN:" & APP_or_UPD & "][PTRAN:1]" & Tra_find, 2)
 
@@ -164,7 +164,7 @@ Partial Public Class Form1
                             Move_Next_Record = objSYOU.MoveNext
 
                             If Move_Next_Record = -2 Then
-                                GoTo err_Renamed1
+                                GoTo TimedOut
                             End If
                         End While
                     Else
@@ -178,7 +178,7 @@ Partial Public Class Form1
                 Field_Count = 0
                 Move_Top_Record = obj.MoveTop
                 If Move_Top_Record = -2 Then
-                    GoTo err_Renamed1
+                    GoTo TimedOut
                 End If
 
                 '2012/07/03 append mode errorlog fix
@@ -192,13 +192,13 @@ Partial Public Class Form1
                         If CheckSameValidPeriodOrNot(set_str, Key_param, "KU_KIGEN", FieldFlag(3)) Or Trim(GetMasterTagData("getstr", Key_param, "KU_KIGEN", 1)) = "" Then
                             Set_status = obj.SetFields(K_String)
                             If Set_status = -2 Then
-                                GoTo err_Renamed1
+                                GoTo TimedOut
                             End If
                             MakeDebugFile(LOG_FILENAME, "[MAST:" & M_I & "][STRAN:" & APP_or_UPD & "][PTRAN:0]" & set_str, 2)
 
                             Store_status = obj.StoreToDB(1)
                             If Store_status = -2 Then
-                                GoTo err_Renamed1
+                                GoTo TimedOut
                             End If
 
                             '2012/07/03 append mode errorlog fix
@@ -208,21 +208,21 @@ Partial Public Class Form1
                     Else
                         Set_status = obj.SetFields(set_str)
                         If Set_status = -2 Then
-                            GoTo err_Renamed1
+                            GoTo TimedOut
                         End If
 
                         MakeDebugFile(LOG_FILENAME, "[MAST:" & M_I & "][STRAN:" & APP_or_UPD & "][PTRAN:0]" & set_str, 2)
 
                         Store_status = obj.StoreToDB(1)
                         If Store_status = -2 Then
-                            GoTo err_Renamed1
+                            GoTo TimedOut
                         End If
                     End If
 
                     Field_Count += 1
                     Move_Next_Record = obj.MoveNext
                     If Move_Next_Record = -2 Then
-                        GoTo err_Renamed1
+                        GoTo TimedOut
                     End If
 
                     If Append_status = 0 And Set_status = 0 And Store_status = 0 Then
@@ -234,18 +234,18 @@ Partial Public Class Form1
                 If bNewEXYA = True And WRITEFLG = False Then
                     Add_status = obj.Add
                     If Add_status = -2 Then
-                        GoTo err_Renamed1
+                        GoTo TimedOut
                     End If
 
                     Set_status = obj.SetFields(set_str)
                     If Set_status = -2 Then
-                        GoTo err_Renamed1
+                        GoTo TimedOut
                     End If
                     MakeDebugFile(LOG_FILENAME, "[MAST:" & M_I & "][STRAN:" & APP_or_UPD & "][PTRAN:0]" & set_str, 2)
 
                     Store_status = obj.StoreToDB(0)
                     If Store_status = -2 Then
-                        GoTo err_Renamed1
+                        GoTo TimedOut
                     End If
                 End If
 
@@ -274,7 +274,7 @@ Partial Public Class Form1
 
                 Move_Top_Record = obj.MoveTop
                 If Move_Top_Record = -2 Then
-                    GoTo err_Renamed1
+                    GoTo TimedOut
                 End If
 
                 While Field_Count < Master_Count
@@ -283,7 +283,7 @@ Partial Public Class Form1
                         If CheckSameValidPeriodOrNot(set_str, Key_param, "KU_KIGEN", FieldFlag(3)) Or Trim(GetMasterTagData("getstr", Key_param, "KU_KIGEN", 1)) = "" Then
                             Set_status = obj.SetFields(K_String)
                             If Set_status = -2 Then
-                                GoTo err_Renamed1
+                                GoTo TimedOut
                             End If
 
                             If Set_status = "0" Then
@@ -291,7 +291,7 @@ Partial Public Class Form1
 
                                 Store_status = obj.StoreToDB(1)
                                 If Store_status = -2 Then
-                                    GoTo err_Renamed1
+                                    GoTo TimedOut
                                 End If
                             End If
 
@@ -301,7 +301,7 @@ Partial Public Class Form1
                     Else
                         Set_status = obj.SetFields(set_str)
                         If Set_status = -2 Then
-                            GoTo err_Renamed1
+                            GoTo TimedOut
                         End If
 
                         If Set_status = "0" Then
@@ -309,14 +309,14 @@ Partial Public Class Form1
 
                             Store_status = obj.StoreToDB(1)
                             If Store_status = -2 Then
-                                GoTo err_Renamed1
+                                GoTo TimedOut
                             End If
                         End If
                     End If
                     Field_Count += 1
                     Move_Next_Record = obj.MoveNext
                     If Move_Next_Record = -2 Then
-                        GoTo err_Renamed1
+                        GoTo TimedOut
                     End If
                     ' A record counts here only when MoveTop returned 1. Mode 3 checks the same
                     ' value, so 1 is treated as the success result of MoveTop.
@@ -350,7 +350,7 @@ Partial Public Class Form1
             '---------------
             Append_status = obj.MoveTop
             If Append_status = -2 Then
-                GoTo err_Renamed1
+                GoTo TimedOut
             End If
             ' 2012/07/03 errorlog ope3
             '---------------
@@ -365,26 +365,26 @@ Partial Public Class Form1
                         Tra_find = "*"
                         Set_status = obj.SetFields(Tra_find)
                         If Set_status = -2 Then
-                            GoTo err_Renamed1
+                            GoTo TimedOut
                         End If
                         MakeDebugFile(LOG_FILENAME, "[MAST:" & M_I & "][STRAN:" & APP_or_UPD & "][PTRAN:1]" & Tra_find, 2)
 
                         Update_status = obj.StoreToDB(1)
                         If Update_status = -2 Then
-                            GoTo err_Renamed1
+                            GoTo TimedOut
                         End If
                     End If
                 Else
                     Tra_find = "*"
                     Set_status = obj.SetFields(Tra_find)
                     If Set_status = -2 Then
-                        GoTo err_Renamed1
+                        GoTo TimedOut
                     End If
                     MakeDebugFile(LOG_FILENAME, "[MAST:" & M_I & "][STRAN:" & APP_or_UPD & "][PTRAN:1]" & Tra_find, 2)
 
                     Update_status = obj.StoreToDB(1)
                     If Update_status = -2 Then
-                        GoTo err_Renamed1
+                        GoTo TimedOut
                     End If
                 End If
 
@@ -417,10 +417,10 @@ Partial Public Class Form1
         End If
         Write_Record_Exya = result
         Exit Function
-err_Renamed:
+RunTimeError:
         Write_Record_Exya = -1
         Exit Function
-err_Renamed1:
+TimedOut:
         Write_Record_Exya = -5
         Exit Function
     End Function
