@@ -7,7 +7,7 @@ Imports System.Text.RegularExpressions
 Module homedat_buf
     Structure hm_buf_el
         Dim key As String
-        Dim val_Renamed As String
+        Dim value As String
     End Structure
 
     ''' <summary>
@@ -102,7 +102,7 @@ Module homedat_buf
                         hm_buf.size = hm_buf.size + 1
                         ReDim Preserve hm_buf.el(hm_buf.size)
                         hm_buf.el(hm_buf.size).key = Left(hm_line, p - 1)
-                        hm_buf.el(hm_buf.size).val_Renamed = Mid(hm_line, p + 1)
+                        hm_buf.el(hm_buf.size).value = Mid(hm_line, p + 1)
                     End If
                 End If
             End If
@@ -119,7 +119,7 @@ Module homedat_buf
         ' no such key or an empty value.
         For i = 1 To hm_buf.size
             If hm_buf.el(i).key = key Then
-                query_homedat_buf = hm_buf.el(i).val_Renamed
+                query_homedat_buf = hm_buf.el(i).value
                 Exit Function
             End If
         Next
