@@ -385,7 +385,7 @@ Partial Public Class Form1
     ''' A Declare with neither Ansi nor Unicode marshals its String arguments as ANSI. Characters
     ''' outside the system code page are therefore not passed through unchanged.
     ''' </summary>
-    Private Declare Function DRSGetProfileInt Lib "cdrs_ini.dll" Alias "DRS_GetProfileInt" (ByVal FileName As String, ByVal AppName As String, ByVal KeyName As String, ByVal Default_Renamed As Integer) As Integer
+    Private Declare Function DRSGetProfileInt Lib "cdrs_ini.dll" Alias "DRS_GetProfileInt" (ByVal FileName As String, ByVal AppName As String, ByVal KeyName As String, ByVal DefaultValue As Integer) As Integer
 
     ''' <summary>
     ''' The entry point is looked up in cdrs_ini.dll, not kernel32, even though its name matches the
