@@ -9,7 +9,7 @@ Module BModule6
     Function Bcheck_in_logfile(ByVal logfile_name As String, ByVal sheet_name As String) As Integer
         Dim freenum As Integer = 2
         Dim LogRecord1 As String
-        Dim exist As Integer = 0
+        Dim exist As Integer = NOT_EXIST_IN_LOG
 
         ' The initial 2 is never used; FreeFile supplies the handle.
         freenum = FreeFile()
@@ -17,7 +17,7 @@ Module BModule6
         Do While Not EOF(freenum)
             LogRecord1 = LineInput(freenum)
             If LogRecord1 = sheet_name Then
-                exist = 1
+                exist = EXIST_IN_LOG
                 Exit Do
             End If
         Loop
