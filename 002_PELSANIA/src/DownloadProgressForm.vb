@@ -133,13 +133,13 @@ Public Class DownloadProgressForm
         WriteLog("マスタ更新エージェントのダウンロードを開始しました。")
         AddHandler downloadClient.DownloadProgressChanged, AddressOf downloadClient_DownloadProgressChanged
         AddHandler downloadClient.DownloadFileCompleted, AddressOf downloadClient_DownloadFileCompleted
-        Dim IsIgnored As Boolean = False
-        ' IsIgnored is True once DLFile has started a download; the loop then stops and the
+        Dim IsStarted As Boolean = False
+        ' IsStarted is True once DLFile has started a download; the loop then stops and the
         ' completed handler carries on. False means the overwrite was declined and that file is
         ' skipped.
         While manager.finish = False
-            IsIgnored = DLFile(manager.DLpathFrom, manager.DLpathTo)
-            If IsIgnored = True Then
+            IsStarted = DLFile(manager.DLpathFrom, manager.DLpathTo)
+            If IsStarted = True Then
                 Exit While
             Else
                 manager.SetFileNext()
@@ -178,12 +178,12 @@ Public Class DownloadProgressForm
             ' Log before SetFileNext, as the message is read at the current cursor.
             WriteLog(manager.FileDLEndMessage)
             manager.SetFileNext()
-            Dim IsIgnored As Boolean = False
+            Dim IsStarted As Boolean = False
             ' WebClient runs one asynchronous download at a time, so the next file is started only
             ' from here, after the previous one completed.
             While manager.finish = False
-                IsIgnored = DLFile(manager.DLpathFrom, manager.DLpathTo)
-                If IsIgnored = True Then
+                IsStarted = DLFile(manager.DLpathFrom, manager.DLpathTo)
+                If IsStarted = True Then
                     Exit While
                 Else
                     manager.SetFileNext()
