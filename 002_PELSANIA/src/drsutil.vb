@@ -290,9 +290,9 @@ Public Class ExcelData
     Public Function CountCell(_starow As Integer, _col As Integer, _str As String) As Integer
         Dim find As Boolean = False
         Dim i As Integer
-        ' col holds the row count, so the search runs from _starow to the last row.
-        Dim col As Integer = dttbl.Rows.Count
-        For i = _starow To col
+        ' The search runs from _starow to the last row.
+        Dim lastRow As Integer = dttbl.Rows.Count
+        For i = _starow To lastRow
             If IsDBNull(dttbl.Rows(i - 1)(_col - 1)) Then
                 If _str = "" Then
                     find = True
