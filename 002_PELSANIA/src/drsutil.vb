@@ -113,7 +113,7 @@ Module drsutil
                 Exit For
             End If
         Next
-        Dim hensu As Integer
+        Dim hexLen As Integer
 
         If i = cnt Then
             ans = ""
@@ -121,8 +121,8 @@ Module drsutil
             du = Nothing
         Else
             ' A one-character value gets a leading zero, so "A" becomes "0x0A".
-            hensu = Len(Lng2Hex(i))
-            If hensu = 1 Then
+            hexLen = Len(Lng2Hex(i))
+            If hexLen = 1 Then
                 ans = "0x0" & Lng2Hex(i)
             Else
                 ans = "0x" & Lng2Hex(i)
