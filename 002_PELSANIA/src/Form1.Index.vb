@@ -153,7 +153,7 @@ NextSlot:
 
     '---------------------------------------------------------------
     Private Function create_ndx_ku_new(obj As Object) As Integer
-        Dim ret, total, brand_no As Integer
+        Dim ret, total, createResult As Integer
         Dim strs, KEY_NAME, all_str, table_name As String
         Dim nn() As String
         Dim idx2 As String
@@ -206,19 +206,19 @@ NextSlot:
                         KEY_NAME = "TABANELC"
                     End If
                 End If
-                brand_no = 0
+                createResult = 0
                 MakeDebugFile(LOG_FILENAME, "CREATEINDEX START [TABLE:" & table_name & "][INDEX:" & nn(ii) & "][KEYFLD:" & KEY_NAME & "]", 2)
                 all_str = obj.gettablename
                 MakeLogFile(LOG_FILENAME, Now & all_str & " " & nn(ii) & ".NDX " & KEY_NAME & "作成中")
                 ' If no marker matched, KEY_NAME is still empty here and is passed as is.
-                brand_no = obj.CreateIndex(nn(ii) & ".NDX", KEY_NAME)
+                createResult = obj.CreateIndex(nn(ii) & ".NDX", KEY_NAME)
                 MakeDebugFile(LOG_FILENAME, "CREATEINDEX END", 2)
-                If brand_no <> 0 Then
+                If createResult <> 0 Then
                     If HideMessage = False Then MsgBox(nn(ii) & "の作成に失敗しました")
                     Call Me.MakeLogFile(LOG_FILENAME, table_name & "の" & nn(ii) & "の作成に失敗しました")
                 End If
                 MakeLogFile(LOG_FILENAME, Now & all_str & " " & nn(ii) & ".NDX " & KEY_NAME & " 作成終了")
-                total = total + brand_no
+                total = total + createResult
             End If
         Next
         create_ndx_ku_new = total
@@ -229,7 +229,7 @@ NextSlot:
     ''' Their other indexes are skipped without logging and add nothing to the total.
     ''' </summary>
     Private Function create_ndx_ku_new_2(obj As Object) As Integer
-        Dim ret, total, brand_no As Integer
+        Dim ret, total, createResult As Integer
         Dim strs, KEY_NAME, all_str, table_name As String
         Dim nn() As String
         Dim idx2 As String
@@ -265,18 +265,18 @@ NextSlot:
                         KEY_NAME = "TABANELC"
                     End If
                 End If
-                brand_no = 0
+                createResult = 0
                 all_str = obj.gettablename
                 MakeLogFile(LOG_FILENAME, Now & all_str & " " & nn(ii) & ".NDX " & KEY_NAME & "作成中")
                 MakeDebugFile(LOG_FILENAME, "CREATEINDEX START [TABLE:" & table_name & "][INDEX:" & nn(ii) & "][KEYFLD:" & KEY_NAME & "]", 2)
-                brand_no = obj.CreateIndex(nn(ii) & ".NDX", KEY_NAME)
+                createResult = obj.CreateIndex(nn(ii) & ".NDX", KEY_NAME)
                 MakeDebugFile(LOG_FILENAME, "CREATEINDEX END", 2)
-                If brand_no <> 0 Then
+                If createResult <> 0 Then
                     If HideMessage = False Then MsgBox(nn(ii) & "の作成に失敗しました")
                     Call Me.MakeLogFile(LOG_FILENAME, table_name & "の" & nn(ii) & "の作成に失敗しました")
                 End If
                 MakeLogFile(LOG_FILENAME, Now & all_str & " " & nn(ii) & ".NDX " & KEY_NAME & " 作成終了")
-                total = total + brand_no
+                total = total + createResult
 NextIndex:
             End If
         Next
