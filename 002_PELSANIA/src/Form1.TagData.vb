@@ -59,11 +59,11 @@ Partial Public Class Form1
                         ' date. Any -2 from that control returns "-5".
                         logicDb = VB.CreateObject("pantb32.CPantbCtrl")
                         ret = logicDb.opendb("logic.dbf", "TABANE.NDX")
-                        If (ret = -2) Then
+                        If (ret = PANTB_RET_TIMEOUT) Then
                             GoTo err_handler
                         End If
                         ret = logicDb.AttachIndex("TABANE.NDX")
-                        If (ret = -2) Then
+                        If (ret = PANTB_RET_TIMEOUT) Then
                             GoTo err_handler
                         End If
                         If (ret = 0) Then
@@ -74,13 +74,13 @@ Partial Public Class Form1
                             cnt = Len(tname)
                             tname = "0x" & tname.PadLeft(4, "0"c)
                             ret = logicDb.setkeyvalueandkeylength(tname, 2)
-                            If (ret = -2) Then
+                            If (ret = PANTB_RET_TIMEOUT) Then
                                 GoTo err_handler
                             End If
                             hantei = 0
 
                             hantei = logicDb.Select(1)
-                            If (hantei = -2) Then
+                            If (hantei = PANTB_RET_TIMEOUT) Then
                                 GoTo err_handler
                             End If
                             ' A result below 1 means no record has that key.
@@ -88,7 +88,7 @@ Partial Public Class Form1
                                 msg = msg & vbCrLf & " 束ね論理(" & dt_reqenv.Rows(i)(2).ToString & ")の存在する" & dt_reqenv.Rows(i)(0).ToString
                             End If
                             ret = logicDb.closeDB()
-                            If (ret = -2) Then
+                            If (ret = PANTB_RET_TIMEOUT) Then
                                 GoTo err_handler
                             End If
                         End If
@@ -124,7 +124,7 @@ Partial Public Class Form1
         Exit Function
 
 err_handler:
-        check_required_file = -5
+        check_required_file = FUNC_RET_TIMEOUT
         Exit Function
 
 err_handler2:
