@@ -275,8 +275,8 @@ L2:
         sts = CpObj.opendb("logic.dbf", _
                            "LOGIC.NDX" & "," & _
                            "TABANE.NDX")
-        If sts = -2 Then
-            create_ndx_logic = -5
+        If sts = PANTB_RET_TIMEOUT Then
+            create_ndx_logic = FUNC_RET_TIMEOUT
             Exit Function
         End If
 
