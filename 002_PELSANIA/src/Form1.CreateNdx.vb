@@ -60,7 +60,7 @@ Partial Public Class Form1
                                                     "KUMKCODE.NDX" & "," & _
                                                     "KUMMKUBU.NDX")
 
-        If sts1 = -2 Then
+        If sts1 = PANTB_RET_TIMEOUT Then
             GoTo L0
         End If
 
@@ -76,7 +76,7 @@ Partial Public Class Form1
             stsNdx = stsNdx + sts1
             CpOpen = Nothing
             sts1 = CpObj1.CloseDB()
-            If sts1 = -2 Then
+            If sts1 = PANTB_RET_TIMEOUT Then
                 GoTo L0
             End If
         End If
@@ -104,7 +104,7 @@ Partial Public Class Form1
             sts1 = CpObj1.opendb(strCopy, strMidco(0) & "," & strMidco(1) & "," & strMidco(2) & "," & strMidco(3) & "," & strMidco(4))
             '<---- INSERT E N D V7
 
-            If sts1 = -2 Then
+            If sts1 = PANTB_RET_TIMEOUT Then
                 GoTo L0
             End If
 
@@ -121,7 +121,7 @@ Partial Public Class Form1
                 stsNdx = stsNdx + sts1
                 CpOpen = Nothing
                 sts1 = CpObj1.CloseDB()
-                If sts1 = -2 Then
+                If sts1 = PANTB_RET_TIMEOUT Then
                     GoTo L0
                 End If
             End If
@@ -146,7 +146,7 @@ Partial Public Class Form1
                                 "KU_KCODE.NDX" & "," & _
                                 "KU_DCODE.NDX" & "," & _
                                 "KU_MKUBU.NDX")
-        If sts2 = -2 Then
+        If sts2 = PANTB_RET_TIMEOUT Then
             GoTo L0
         End If
 
@@ -166,7 +166,7 @@ Partial Public Class Form1
             stsNdx = stsNdx + sts2
             CpOpen = Nothing
             sts2 = CpObj2.CloseDB()
-            If sts2 = -2 Then
+            If sts2 = PANTB_RET_TIMEOUT Then
                 GoTo L0
             End If
         End If
@@ -196,7 +196,7 @@ Partial Public Class Form1
                                                         strIdco(6))
             '<---- INSERT E N D V7
 
-            If sts1 = -2 Then
+            If sts1 = PANTB_RET_TIMEOUT Then
                 GoTo L0
             End If
 
@@ -218,7 +218,7 @@ Partial Public Class Form1
 
                 CpOpen = Nothing
                 sts1 = CpObj2.CloseDB()
-                If sts1 = -2 Then
+                If sts1 = PANTB_RET_TIMEOUT Then
                     GoTo L0
                 End If
             End If
@@ -236,7 +236,7 @@ Partial Public Class Form1
         GoTo L2
 ' Reached from any -2 status.
 L0:
-        create_ndx_ku = -5
+        create_ndx_ku = FUNC_RET_TIMEOUT
         Call MakeLogFile(LOG_FILENAME, Now + " END CREATE_NDX_KU　ERR_TIMEOUT")
         Exit Function
 ' Reached from any runtime error after On Error GoTo L1.
