@@ -42,7 +42,7 @@ Partial Public Class Form1
         On Error Resume Next
         ' Error 429 means the COM class could not be created. The DLL is registered silently and
         ' creation is tried once more. If it still fails, CpObj1 stays Nothing and the first call
-        ' under L1 jumps to the -1 path.
+        ' under OtherError jumps to the -1 path.
         CpObj1 = CreateObject("pantb32.CPantbCtrl") 'V6
         If Err.Number = 429 Then
             dummy = Shell("regsvr32 pantb32.dll /s", AppWinStyle.MinimizedFocus, False)
@@ -51,7 +51,7 @@ Partial Public Class Form1
         On Error GoTo 0
         '<---- V714 INS E N D
 
-        On Error GoTo L1
+        On Error GoTo OtherError
         ' A return of -2 from opendb or CloseDB is treated as a timeout. Any other nonzero value
         ' skips this file without an error.
         sts1 = CpObj1.opendb("ku_maste.dbf", "KUMIDCOD.NDX" & "," & _
@@ -61,7 +61,7 @@ Partial Public Class Form1
                                                     "KUMMKUBU.NDX")
 
         If sts1 = PANTB_RET_TIMEOUT Then
-            GoTo L0
+            GoTo TimedOut
         End If
 
         If sts1 = 0 Then
@@ -77,7 +77,7 @@ Partial Public Class Form1
             CpOpen = Nothing
             sts1 = CpObj1.CloseDB()
             If sts1 = PANTB_RET_TIMEOUT Then
-                GoTo L0
+                GoTo TimedOut
             End If
         End If
 
@@ -105,7 +105,7 @@ Partial Public Class Form1
             '<---- INSERT E N D V7
 
             If sts1 = PANTB_RET_TIMEOUT Then
-                GoTo L0
+                GoTo TimedOut
             End If
 
             If sts1 = 0 Then
@@ -122,7 +122,7 @@ Partial Public Class Form1
                 CpOpen = Nothing
                 sts1 = CpObj1.CloseDB()
                 If sts1 = PANTB_RET_TIMEOUT Then
-                    GoTo L0
+                    GoTo TimedOut
                 End If
             End If
 
@@ -147,7 +147,7 @@ Partial Public Class Form1
                                 "KU_DCODE.NDX" & "," & _
                                 "KU_MKUBU.NDX")
         If sts2 = PANTB_RET_TIMEOUT Then
-            GoTo L0
+            GoTo TimedOut
         End If
 
         If sts2 = 0 Then
@@ -167,7 +167,7 @@ Partial Public Class Form1
             CpOpen = Nothing
             sts2 = CpObj2.CloseDB()
             If sts2 = PANTB_RET_TIMEOUT Then
-                GoTo L0
+                GoTo TimedOut
             End If
         End If
 
@@ -197,7 +197,7 @@ Partial Public Class Form1
             '<---- INSERT E N D V7
 
             If sts1 = PANTB_RET_TIMEOUT Then
-                GoTo L0
+                GoTo TimedOut
             End If
 
             If sts1 = 0 Then
@@ -219,7 +219,7 @@ Partial Public Class Form1
                 CpOpen = Nothing
                 sts1 = CpObj2.CloseDB()
                 If sts1 = PANTB_RET_TIMEOUT Then
-                    GoTo L0
+                    GoTo TimedOut
                 End If
             End If
 
@@ -229,18 +229,18 @@ Partial Public Class Form1
 
 
         ' The result is the last open or close status in sts1 plus sts2 plus the index results kept
-        ' in stsNdx. A timeout has already left through L0.
+        ' in stsNdx. A timeout has already left through TimedOut.
         create_ndx_ku = sts1 + sts2 + stsNdx
 
         ' Skip the error labels on the normal path.
-        GoTo L2
+        GoTo Finished
 ' Reached from any -2 status.
-L0:
+TimedOut:
         create_ndx_ku = FUNC_RET_TIMEOUT
         Call MakeLogFile(LOG_FILENAME, Now + " END CREATE_NDX_KU　ERR_TIMEOUT")
         Exit Function
-' Reached from any runtime error after On Error GoTo L1.
-L1:
+' Reached from any runtime error after On Error GoTo OtherError.
+OtherError:
         create_ndx_ku = -1
         If CpOpen IsNot Nothing Then
             On Error GoTo -1
@@ -249,7 +249,7 @@ L1:
         End If
         Call MakeLogFile(LOG_FILENAME, Now + " END CREATE_NDX_KU　ERR_OTHERS")
         Exit Function
-L2:
+Finished:
 
         Call MakeLogFile(LOG_FILENAME, Now + " END CREATE_NDX_KU")
     End Function
