@@ -35,7 +35,7 @@ Partial Public Class Form1
         Dim strRecord As String
 
         Dim i, rt1 As Integer
-        Dim j, ByNcode As Long
+        Dim j, selCount As Long
         Dim strWork As String
         Dim bfitst2sheet As Boolean = False
 
@@ -53,13 +53,13 @@ Partial Public Class Form1
         If rtn <> 0 Then Return CInt(bfitst2sheet)
 
         Do
-            ByNcode = pantbObj.Select(i)
-            If ByNcode = -2 Then GoTo NoLOGDATA
+            selCount = pantbObj.Select(i)
+            If selCount = -2 Then GoTo NoLOGDATA
 
             rt1 = pantbObj.MoveTop
             If rt1 = -2 Then GoTo NoLOGDATA
             ' A Select result of 0 ends the search before any record of that pass is read.
-            If ByNcode = 0 Then Exit Do
+            If selCount = 0 Then Exit Do
             If rt1 <> 1 Then Return CInt(bfitst2sheet)
 
             For j = 1 To CLng(pantbObj.getrecordnuminbuf)
