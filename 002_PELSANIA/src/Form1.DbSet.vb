@@ -42,11 +42,11 @@ Partial Public Class Form1
                     nRet = pantbObj.Select(nCnt)
                     l_data = nRet
                     If l_data = -2 Then
-                        GoTo EndE2ok
+                        GoTo TimedOut
                     End If
                     nRet = pantbObj.MoveTop
                     If nRet = -2 Then
-                        GoTo EndE2ok
+                        GoTo TimedOut
                     End If
 
                     If l_data = 0 Then
@@ -82,7 +82,7 @@ Partial Public Class Form1
                                     nRet = pantbObj.RemoveFromDB
                                     If nRet <> -2 Then
                                     Else
-                                        GoTo EndE2ok
+                                        GoTo TimedOut
                                     End If
                                 End If
                             Else
@@ -122,7 +122,7 @@ Partial Public Class Form1
                         End If
                         nRet = pantbObj.MoveNext
                         If nRet = -2 Then
-                            GoTo EndE2ok
+                            GoTo TimedOut
                         End If
                     Next
                     ' While the buffer comes back full the loop repeats, calling Select with 2
@@ -145,11 +145,11 @@ Partial Public Class Form1
                 Exit Function
             End If
         Else
-            GoTo EndE2ok
+            GoTo TimedOut
         End If
         SearchUDLogInDB = bExist
         Exit Function
-EndE2ok:
+TimedOut:
         SearchUDLogInDB = -5
     End Function
 
