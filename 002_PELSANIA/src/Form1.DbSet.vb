@@ -33,7 +33,7 @@ Partial Public Class Form1
         strSearchFieldVal = "0x00"
         nRet = pantbObj.SetKeyValueAndKeyLength(strSearchFieldVal, 1)
         nRetVal = nRet
-        If nRet <> -2 Then
+        If nRet <> PANTB_RET_TIMEOUT Then
             nCnt = 1
             ' Only a result of 0 runs the search. Any other value except -2 returns 0 at once
             ' without setting lInsNcode or strRetBuf.
@@ -41,11 +41,11 @@ Partial Public Class Form1
                 Do
                     nRet = pantbObj.Select(nCnt)
                     l_data = nRet
-                    If l_data = -2 Then
+                    If l_data = PANTB_RET_TIMEOUT Then
                         GoTo TimedOut
                     End If
                     nRet = pantbObj.MoveTop
-                    If nRet = -2 Then
+                    If nRet = PANTB_RET_TIMEOUT Then
                         GoTo TimedOut
                     End If
 
@@ -80,7 +80,7 @@ Partial Public Class Form1
                                     '2011.12.07 maxのレコードKU_NAMEがブランクであったので、(no name)追加
                                 Else
                                     nRet = pantbObj.RemoveFromDB
-                                    If nRet <> -2 Then
+                                    If nRet <> PANTB_RET_TIMEOUT Then
                                     Else
                                         GoTo TimedOut
                                     End If
@@ -121,7 +121,7 @@ Partial Public Class Form1
                             End If
                         End If
                         nRet = pantbObj.MoveNext
-                        If nRet = -2 Then
+                        If nRet = PANTB_RET_TIMEOUT Then
                             GoTo TimedOut
                         End If
                     Next
@@ -150,7 +150,7 @@ Partial Public Class Form1
         SearchUDLogInDB = bExist
         Exit Function
 TimedOut:
-        SearchUDLogInDB = -5
+        SearchUDLogInDB = FUNC_RET_TIMEOUT
     End Function
 
     Private Function Shokika(ByRef Inf As Fields)
