@@ -571,10 +571,7 @@ err_handler2:
 	End Function
 	
 	Private Function GetNDXTAIOUValue(ByVal row As Integer, ByVal column As Integer, ByVal dt_reqenv As System.Data.DataTable) As String
-		Dim tmp As String
-		
-		tmp = dt_reqenv.Rows(row)(column).ToString
-		GetNDXTAIOUValue = tmp
+		GetNDXTAIOUValue = dt_reqenv.Rows(row)(column).ToString
 	End Function
 	
 	Private Sub Kind()
