@@ -17,7 +17,7 @@ Partial Class MainForm
     'Windows フォーム デザイナで必要です。
     Private components As System.ComponentModel.IContainer
 
-    ' cbOutCsv (MainForm.vb), labelStatus (MainForm.4.vb) and Button7 (MainForm.5.vb) are declared with the code.
+    ' cbOutCsv (MainForm.vb), labelStatus (MainForm.LogAndKeys.vb) and Button7 (MainForm.YakkaHenkou.vb) are declared with the code.
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
         Me.Button2 = New System.Windows.Forms.Button()

@@ -4,7 +4,7 @@ Option Explicit On
 Namespace My
 
     'NOTE: このファイルは自動生成されます。直接変更しないでください。
-    ' The startup of the program: MainForm is the main form (the command-line switches are read in MainForm.8.vb).
+    ' The startup of the program: MainForm is the main form (the command-line switches are read in MainForm.Shown.vb).
     Partial Friend Class MyApplication
 
         <Global.System.Diagnostics.DebuggerStepThroughAttribute()> _
