@@ -123,23 +123,23 @@ Partial Public Class MainForm
 
 
         Dim oldMasName
-        Dim oldFields
+        Dim oldIndexName
 
         oldMasName = KusuriPool1.GetTblName
         ' The index name of the old table includes its version character, so it differs per
         ' generation.
-        oldFields = "ku" & KusuriPool1.GetVerChar & "idcod"
+        oldIndexName = "ku" & KusuriPool1.GetVerChar & "idcod"
 
         Dim pu2 As Object
         pu2 = CreateObject("pantb32.CPantbCtrl")
 
-        openFlag = pu2.OpenDB(oldMasName, oldFields)
+        openFlag = pu2.OpenDB(oldMasName, oldIndexName)
         If openFlag <> 0 Then
             LogOut(oldMasName & "のオープンに失敗しました")
             ReleaseComObjectsIfSet(KusuriPool1, KusuriPool, MasVerKusuri, DBMain, pu, pu3, pu2)
             Exit Sub
         End If
-        pu2.AttachIndex(oldFields)
+        pu2.AttachIndex(oldIndexName)
 
 
         Dim idPrefixes As String() = {"0x96", "0x97", "0x99", "0xa0", "0xa1", "0xa5"}
@@ -237,8 +237,8 @@ Partial Public Class MainForm
                         Dim kusuriKey As Object = m_ID9 & String.Format("{0:x4}", Integer.Parse(m_NCODE9)) & "33"
 
                         pu.SetKeyValueAndKeyLength(kusuriKey, 4)
-                        Dim sel7 As Integer = pu.Select(1)
-                        If sel7 = 0 Then
+                        Dim kusuriCount As Integer = pu.Select(1)
+                        If kusuriCount = 0 Then
                             '無いのなら追加する
                             isNew = True
                         Else
@@ -247,7 +247,7 @@ Partial Public Class MainForm
                             isNew = True
                             openFlag = pu.MoveTop
                             Dim s As Integer
-                            For s = 0 To sel7 - 1
+                            For s = 0 To kusuriCount - 1
                                 Dim f_field4 As Object = pu.GetFields
                                 Dim f_kigen4 As Object = GetMasterTagData("getstr", f_field4, "KU_KIGEN", 0)
                                 Dim f_hiduke4 As Double = f_kigen4
