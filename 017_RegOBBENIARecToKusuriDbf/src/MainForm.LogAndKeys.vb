@@ -225,10 +225,10 @@ Partial Public Class MainForm
 
 	Private Sub EnableKigengireRecord(ByVal masStaCvisit As Integer)
 		' マスタの終了日以前に期限切れとなっている一般名レコードのうち、削除レコードを復活します
-		Dim aidx As String
-		Dim IdxNames() As String
+		Dim idPrefix As String
+		Dim idPrefixes() As String
 		Dim AttachIdxNames As String = "KU_IDCOD.NDX,KU_IDYOM.NDX,KU_YOMI.NDX,KUTABA.NDX,KU_KCODE.NDX,KU_DCODE.NDX,KU_MKUBU.NDX"
-		Dim idx As String
+		Dim key As String
 		Dim k As Object
 		Dim i, i2 As Integer
 		Dim r2, r3 As Integer
@@ -241,14 +241,14 @@ Partial Public Class MainForm
 		' 履歴より一般名を持つ品目コードの順にレコードを取得します
 		pantb.OpenDB("kusuri.dbf", AttachIdxNames)
 		pantb.AttachIndex("ku_idcod.ndx")
-		IdxNames = New String() {"0x96", "0x97", "0x99", "0xa0", "0xa1", "0xa5"}
-		For Each aidx In IdxNames
+		idPrefixes = New String() {"0x96", "0x97", "0x99", "0xa0", "0xa1", "0xa5"}
+		For Each idPrefix In idPrefixes
 			Dim idCods As New List(Of String)
 			Dim ncodes As New List(Of String)
 			Dim updtimes As New List(Of String)
 			Dim idCodesGen As New List(Of String)
 			Dim ncodesGen As New List(Of String)
-			pantb.SetKeyValueAndKeyLength(aidx, 1)
+			pantb.SetKeyValueAndKeyLength(idPrefix, 1)
 			' Deleted records must be read, or the candidates could not be found.
 			pantb.fReadDeletedRecord = 1
 			k = pantb.Select(1)
@@ -330,8 +330,8 @@ Partial Public Class MainForm
 			' 期限切れの一般名のレコードを蘇生する
 			For i2 = 0 To idCods.Count - 1
 				' 一般名のキー
-				idx = idCods(i2) & String.Format("{0:x4}", Integer.Parse(ncodes(i2)))
-				pantb.SetKeyValueAndKeyLength(idx, 3)
+				key = idCods(i2) & String.Format("{0:x4}", Integer.Parse(ncodes(i2)))
+				pantb.SetKeyValueAndKeyLength(key, 3)
 				pantb.fReadDeletedRecord = 1
 				k = pantb.Select(1)
 				Do While k > 0
