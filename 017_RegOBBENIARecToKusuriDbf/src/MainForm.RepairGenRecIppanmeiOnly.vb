@@ -300,18 +300,17 @@ Partial Public Class MainForm
             KusuriPool = DrsOleMasVerKusuri.GetPoolWithTblName("kusuri.dbf")
         End If
         ' レコードの登録本番
-        Dim nCvisit As Integer
-        Dim nIdCode As Integer
+        Dim id3 As Integer
+        Dim ncode As Integer
         Dim KusuriRec As Object
         For i = 0 To kuidcods2.Count - 1
-            ' nCvisit receives the id and nIdCode the ncode. This is the argument order of the
-            ' earlier lookup call.
-            nCvisit = kuidcods2(i)
-            nIdCode = kuncodes2(i)
+            ' The id and the ncode go in the argument order of the earlier lookup call.
+            id3 = kuidcods2(i)
+            ncode = kuncodes2(i)
             Dim cvisit As Integer = procKuseqs(i)
             KusuriPool.SetCvisit(cvisit)
 
-            Dim recId As Integer = KusuriPool.FindAndRegOBBENIARec(nCvisit, nIdCode, "")
+            Dim recId As Integer = KusuriPool.FindAndRegOBBENIARec(id3, ncode, "")
             ' A negative id means no record was registered, and nothing is logged for it.
             If recId >= 0 Then
                 KusuriRec = KusuriPool.[Get](recId)
