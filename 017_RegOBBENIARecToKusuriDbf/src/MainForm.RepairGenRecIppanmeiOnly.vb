@@ -23,7 +23,7 @@ Partial Public Class MainForm
         Dim KusuriPool As Object
         Dim MasVerKusuri As Object
         Dim MasVerKusuriPool As Object
-        Dim kuseq As Integer
+        Dim poolCvisit As Integer
 
         Dim KusuriPoolVerPreimary As String = ""
         Dim KusuriPoolVerPreimaryMas As String = ""
@@ -103,7 +103,7 @@ Partial Public Class MainForm
         Dim kuNames2 As New List(Of String)()
         Dim IDSEQS2 As New List(Of UInteger)()
         Dim kuKCode2 As New List(Of String)()
-        Dim procKuseqs As New List(Of Integer)()
+        Dim poolCvisits As New List(Of Integer)()
         Dim kuTens2 As New List(Of Double)()
 
         Dim i As Integer
@@ -204,13 +204,13 @@ Partial Public Class MainForm
             ' registration time.
             If cvisit > 30720 And kigen > 30720 Then
                 KusuriPool.SetCvisit(cvisit)
-                kuseq = cvisit
+                poolCvisit = cvisit
             ElseIf kigen > 30720 Then
                 KusuriPool.SetCvisit(kigen)
-                kuseq = kigen
+                poolCvisit = kigen
             Else
                 KusuriPool.SetCvisit(make_kusuru_date_cvisit)
-                kuseq = make_kusuru_date_cvisit
+                poolCvisit = make_kusuru_date_cvisit
             End If
 
             Dim YJcode As String = KusuriPool.FindAndRegOBBENIARecWORegKusuriGetGenFields(KU_IDCOD, KU_NCODE)
@@ -231,7 +231,7 @@ Partial Public Class MainForm
                 kuncodes2.Add(KU_NCODE)
                 kuNames2.Add(KuName)
                 IDSEQS2.Add(idseq)
-                procKuseqs.Add(kuseq)
+                poolCvisits.Add(poolCvisit)
                 kuKCode2.Add(KuKCodeData)
                 kuTens2.Add(CDbl(KuTen))
             End If
@@ -307,7 +307,7 @@ Partial Public Class MainForm
             ' The id and the ncode go in the argument order of the earlier lookup call.
             id3 = kuidcods2(i)
             ncode = kuncodes2(i)
-            Dim cvisit As Integer = procKuseqs(i)
+            Dim cvisit As Integer = poolCvisits(i)
             KusuriPool.SetCvisit(cvisit)
 
             Dim recId As Integer = KusuriPool.FindAndRegOBBENIARec(id3, ncode, "")
