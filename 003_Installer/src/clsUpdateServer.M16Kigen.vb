@@ -62,42 +62,42 @@ Partial Public Class clsUpdateServer
                     , "", True)
             Next ndxPath
 
-            Dim contiUtilSrcPath As String = ""
+            Dim yndxmakSrcPath As String = ""
             Select Case strTarget
                 Case "ku_mast"
-                    contiUtilSrcPath = gstrCdDrive & "\" & InstallerXml.ReadInstallerXml("YNDXMAK_KUMASTE")
+                    yndxmakSrcPath = gstrCdDrive & "\" & InstallerXml.ReadInstallerXml("YNDXMAK_KUMASTE")
                 Case "logic"
-                    contiUtilSrcPath = gstrCdDrive & "\" & InstallerXml.ReadInstallerXml("YNDXMAK_LOGIC")
+                    yndxmakSrcPath = gstrCdDrive & "\" & InstallerXml.ReadInstallerXml("YNDXMAK_LOGIC")
                 Case "kum_exya"
-                    contiUtilSrcPath = gstrCdDrive & "\" & InstallerXml.ReadInstallerXml("YNDXMAK_KUMEXYA")
+                    yndxmakSrcPath = gstrCdDrive & "\" & InstallerXml.ReadInstallerXml("YNDXMAK_KUMEXYA")
                 Case "kum_ex"
-                    contiUtilSrcPath = gstrCdDrive & "\" & InstallerXml.ReadInstallerXml("YNDXMAK_KUMEX")
+                    yndxmakSrcPath = gstrCdDrive & "\" & InstallerXml.ReadInstallerXml("YNDXMAK_KUMEX")
                 Case "kus_exya"
-                    contiUtilSrcPath = gstrCdDrive & "\" & InstallerXml.ReadInstallerXml("YNDXMAK_KUSEXYA")
+                    yndxmakSrcPath = gstrCdDrive & "\" & InstallerXml.ReadInstallerXml("YNDXMAK_KUSEXYA")
                 Case "kus_ex"
-                    contiUtilSrcPath = gstrCdDrive & "\" & InstallerXml.ReadInstallerXml("YNDXMAK_KUSEX")
+                    yndxmakSrcPath = gstrCdDrive & "\" & InstallerXml.ReadInstallerXml("YNDXMAK_KUSEX")
             End Select
 
             ' Only the copy in win3 is edited, so the template on the media keeps its
             ' placeholders.
-            Dim contiUtilImgPath As String = gstrDrsDir & "\win3\" & IO.Path.GetFileName(contiUtilSrcPath)
-            SystemIO.FileCopy(contiUtilSrcPath, contiUtilImgPath, "", True)
+            Dim yndxmakImgPath As String = gstrDrsDir & "\win3\" & IO.Path.GetFileName(yndxmakSrcPath)
+            SystemIO.FileCopy(yndxmakSrcPath, yndxmakImgPath, "", True)
 
-            Dim sr As New System.IO.StreamReader(contiUtilImgPath, System.Text.Encoding.GetEncoding("Shift-JIS"))
-            Dim contiUtilImgText As String = sr.ReadToEnd
+            Dim sr As New System.IO.StreamReader(yndxmakImgPath, System.Text.Encoding.GetEncoding("Shift-JIS"))
+            Dim yndxmakImgText As String = sr.ReadToEnd
             sr.Close()
 
             ' Every '#' and '%' in the template is replaced, so the template may use these
             ' characters only as placeholders.
-            contiUtilImgText = contiUtilImgText.Replace("#", gstrDrsDir & "\exe")
+            yndxmakImgText = yndxmakImgText.Replace("#", gstrDrsDir & "\exe")
 
-            contiUtilImgText = contiUtilImgText.Replace("%", strDbfDir & "\dbf")
+            yndxmakImgText = yndxmakImgText.Replace("%", strDbfDir & "\dbf")
 
-            Dim sw As New System.IO.StreamWriter(contiUtilImgPath, False, System.Text.Encoding.GetEncoding("shift_jis"))
-            sw.Write(contiUtilImgText)
+            Dim sw As New System.IO.StreamWriter(yndxmakImgPath, False, System.Text.Encoding.GetEncoding("shift_jis"))
+            sw.Write(yndxmakImgText)
             sw.Close()
 
-            SystemIO.ExecBatFile("win3\" & IO.Path.GetFileName(contiUtilImgPath), "", 0)
+            SystemIO.ExecBatFile("win3\" & IO.Path.GetFileName(yndxmakImgPath), "", 0)
         Catch ex As Exception
             ' Errors go to a message box and are swallowed, so the caller cannot tell that the
             ' step failed.
@@ -120,41 +120,41 @@ Partial Public Class clsUpdateServer
             Dim strDbfDir As String = gstrDrsDir
             If isOra = True Then strDbfDir = gServerDrsDir
 
-            Dim contiTuClsSrcPath As String = ""
-            Dim contiTuClsImgPath As String = ""
-            Dim contiTuClsArgsSrcPath As String = ""
-            Dim contiTuClsArgsImgPath As String = ""
+            Dim taneDbfSrcPath As String = ""
+            Dim taneDbfImgPath As String = ""
+            Dim argsSrcPath As String = ""
+            Dim argsImgPath As String = ""
             Select Case strTarget
                 Case "ku_mast"
-                    contiTuClsSrcPath = gstrCdDrive & "\" & InstallerXml.ReadInstallerXml("DBUPDATE_KIGEN_TANE_DBF_KUMAST")
-                    contiTuClsArgsSrcPath = gstrCdDrive & "\" & InstallerXml.ReadInstallerXml("DBUPDATE_KIGEN_ARGUMENTS_KUMAST")
+                    taneDbfSrcPath = gstrCdDrive & "\" & InstallerXml.ReadInstallerXml("DBUPDATE_KIGEN_TANE_DBF_KUMAST")
+                    argsSrcPath = gstrCdDrive & "\" & InstallerXml.ReadInstallerXml("DBUPDATE_KIGEN_ARGUMENTS_KUMAST")
                 Case "kusuri"
-                    contiTuClsSrcPath = gstrCdDrive & "\" & InstallerXml.ReadInstallerXml("DBUPDATE_KIGEN_TANE_DBF_KUSURI")
-                    contiTuClsArgsSrcPath = gstrCdDrive & "\" & InstallerXml.ReadInstallerXml("DBUPDATE_KIGEN_ARGUMENTS_KUSURI")
+                    taneDbfSrcPath = gstrCdDrive & "\" & InstallerXml.ReadInstallerXml("DBUPDATE_KIGEN_TANE_DBF_KUSURI")
+                    argsSrcPath = gstrCdDrive & "\" & InstallerXml.ReadInstallerXml("DBUPDATE_KIGEN_ARGUMENTS_KUSURI")
                 Case "logic"
-                    contiTuClsSrcPath = gstrCdDrive & "\" & InstallerXml.ReadInstallerXml("DBUPDATE_KIGEN_TANE_DBF_LOGIC")
-                    contiTuClsArgsSrcPath = gstrCdDrive & "\" & InstallerXml.ReadInstallerXml("DBUPDATE_KIGEN_ARGUMENTS_LOGIC")
+                    taneDbfSrcPath = gstrCdDrive & "\" & InstallerXml.ReadInstallerXml("DBUPDATE_KIGEN_TANE_DBF_LOGIC")
+                    argsSrcPath = gstrCdDrive & "\" & InstallerXml.ReadInstallerXml("DBUPDATE_KIGEN_ARGUMENTS_LOGIC")
                 Case "kum_exya"
-                    contiTuClsSrcPath = gstrCdDrive & "\" & InstallerXml.ReadInstallerXml("DBUPDATE_KIGEN_TANE_DBF_KUMEXYA")
-                    contiTuClsArgsSrcPath = gstrCdDrive & "\" & InstallerXml.ReadInstallerXml("DBUPDATE_KIGEN_ARGUMENTS_KUMEXYA")
+                    taneDbfSrcPath = gstrCdDrive & "\" & InstallerXml.ReadInstallerXml("DBUPDATE_KIGEN_TANE_DBF_KUMEXYA")
+                    argsSrcPath = gstrCdDrive & "\" & InstallerXml.ReadInstallerXml("DBUPDATE_KIGEN_ARGUMENTS_KUMEXYA")
                 Case "kum_ex"
-                    contiTuClsSrcPath = gstrCdDrive & "\" & InstallerXml.ReadInstallerXml("DBUPDATE_KIGEN_TANE_DBF_KUMEX")
-                    contiTuClsArgsSrcPath = gstrCdDrive & "\" & InstallerXml.ReadInstallerXml("DBUPDATE_KIGEN_ARGUMENTS_KUMEX")
+                    taneDbfSrcPath = gstrCdDrive & "\" & InstallerXml.ReadInstallerXml("DBUPDATE_KIGEN_TANE_DBF_KUMEX")
+                    argsSrcPath = gstrCdDrive & "\" & InstallerXml.ReadInstallerXml("DBUPDATE_KIGEN_ARGUMENTS_KUMEX")
                 Case "kus_exya"
-                    contiTuClsSrcPath = gstrCdDrive & "\" & InstallerXml.ReadInstallerXml("DBUPDATE_KIGEN_TANE_DBF_KUSEXYA")
-                    contiTuClsArgsSrcPath = gstrCdDrive & "\" & InstallerXml.ReadInstallerXml("DBUPDATE_KIGEN_ARGUMENTS_KUSEXYA")
+                    taneDbfSrcPath = gstrCdDrive & "\" & InstallerXml.ReadInstallerXml("DBUPDATE_KIGEN_TANE_DBF_KUSEXYA")
+                    argsSrcPath = gstrCdDrive & "\" & InstallerXml.ReadInstallerXml("DBUPDATE_KIGEN_ARGUMENTS_KUSEXYA")
                 Case "kus_ex"
-                    contiTuClsSrcPath = gstrCdDrive & "\" & InstallerXml.ReadInstallerXml("DBUPDATE_KIGEN_TANE_DBF_KUSEX")
-                    contiTuClsArgsSrcPath = gstrCdDrive & "\" & InstallerXml.ReadInstallerXml("DBUPDATE_KIGEN_ARGUMENTS_KUSEX")
+                    taneDbfSrcPath = gstrCdDrive & "\" & InstallerXml.ReadInstallerXml("DBUPDATE_KIGEN_TANE_DBF_KUSEX")
+                    argsSrcPath = gstrCdDrive & "\" & InstallerXml.ReadInstallerXml("DBUPDATE_KIGEN_ARGUMENTS_KUSEX")
                 Case "new_kusuri"
-                    contiTuClsSrcPath = gstrCdDrive & "\" & InstallerXml.ReadInstallerXml("DBUPDATE_KIGEN_TANE_DBF_NEW_KUSURI")
-                    contiTuClsArgsSrcPath = gstrCdDrive & "\" & InstallerXml.ReadInstallerXml("DBUPDATE_KIGEN_ARGUMENTS_NEW_KUSURI")
+                    taneDbfSrcPath = gstrCdDrive & "\" & InstallerXml.ReadInstallerXml("DBUPDATE_KIGEN_TANE_DBF_NEW_KUSURI")
+                    argsSrcPath = gstrCdDrive & "\" & InstallerXml.ReadInstallerXml("DBUPDATE_KIGEN_ARGUMENTS_NEW_KUSURI")
                 Case "new_kum_ex"
-                    contiTuClsSrcPath = gstrCdDrive & "\" & InstallerXml.ReadInstallerXml("DBUPDATE_KIGEN_TANE_DBF_NEW_KUMEX")
-                    contiTuClsArgsSrcPath = gstrCdDrive & "\" & InstallerXml.ReadInstallerXml("DBUPDATE_KIGEN_ARGUMENTS_NEW_KUMEX")
+                    taneDbfSrcPath = gstrCdDrive & "\" & InstallerXml.ReadInstallerXml("DBUPDATE_KIGEN_TANE_DBF_NEW_KUMEX")
+                    argsSrcPath = gstrCdDrive & "\" & InstallerXml.ReadInstallerXml("DBUPDATE_KIGEN_ARGUMENTS_NEW_KUMEX")
                 Case "new_kus_ex"
-                    contiTuClsSrcPath = gstrCdDrive & "\" & InstallerXml.ReadInstallerXml("DBUPDATE_KIGEN_TANE_DBF_NEW_KUSEX")
-                    contiTuClsArgsSrcPath = gstrCdDrive & "\" & InstallerXml.ReadInstallerXml("DBUPDATE_KIGEN_ARGUMENTS_NEW_KUSEX")
+                    taneDbfSrcPath = gstrCdDrive & "\" & InstallerXml.ReadInstallerXml("DBUPDATE_KIGEN_TANE_DBF_NEW_KUSEX")
+                    argsSrcPath = gstrCdDrive & "\" & InstallerXml.ReadInstallerXml("DBUPDATE_KIGEN_ARGUMENTS_NEW_KUSEX")
             End Select
 
             Dim dbfName As String = ""
@@ -162,7 +162,7 @@ Partial Public Class clsUpdateServer
             ' For a server table whose argument file is .txt, the work is done on local copies.
             ' The folder switches to local, the numbered table and index are copied down from the
             ' server, and the block at the end copies them back.
-            If isOra AndAlso IO.Path.GetExtension(contiTuClsArgsSrcPath).ToLower = ".txt" Then
+            If isOra AndAlso IO.Path.GetExtension(argsSrcPath).ToLower = ".txt" Then
                 strDbfDir = gstrDrsDir
                 Select Case strTarget
                     Case "ku_mast"
@@ -231,18 +231,18 @@ Partial Public Class clsUpdateServer
                         ' This builds the "_z" name for the seed table. For example, "x.dbf" on
                         ' the media becomes "x_z.dbf" in the same folder, and that file must exist
                         ' there.
-                        Dim newTaneDbfPath As String = IO.Path.GetDirectoryName(contiTuClsSrcPath) & "\" & IO.Path.GetFileNameWithoutExtension(contiTuClsSrcPath) & "_z" & IO.Path.GetExtension(contiTuClsSrcPath)
+                        Dim newTaneDbfPath As String = IO.Path.GetDirectoryName(taneDbfSrcPath) & "\" & IO.Path.GetFileNameWithoutExtension(taneDbfSrcPath) & "_z" & IO.Path.GetExtension(taneDbfSrcPath)
                         Dim replaceText As String = ""
-                        Using reader As New IO.StreamReader(contiTuClsArgsSrcPath, System.Text.Encoding.GetEncoding("Shift-JIS"))
+                        Using reader As New IO.StreamReader(argsSrcPath, System.Text.Encoding.GetEncoding("Shift-JIS"))
                             replaceText = reader.ReadToEnd
-                            Dim newText As String = replaceText.Replace(IO.Path.GetFileName(contiTuClsSrcPath), _
-                                                                    IO.Path.GetFileNameWithoutExtension(contiTuClsSrcPath) & "_z" & IO.Path.GetExtension(contiTuClsSrcPath))
+                            Dim newText As String = replaceText.Replace(IO.Path.GetFileName(taneDbfSrcPath), _
+                                                                    IO.Path.GetFileNameWithoutExtension(taneDbfSrcPath) & "_z" & IO.Path.GetExtension(taneDbfSrcPath))
                             Log.Write("置換 : " & replaceText & " → " & newText)
                             replaceText = newText
                         End Using
                         ' This rewrites the argument file on the install media itself, not a copy,
                         ' so later runs read the renamed table.
-                        Using writer As New IO.StreamWriter(contiTuClsArgsSrcPath, False, System.Text.Encoding.GetEncoding("shift_jis"))
+                        Using writer As New IO.StreamWriter(argsSrcPath, False, System.Text.Encoding.GetEncoding("shift_jis"))
                             writer.Write(replaceText)
                         End Using
                         If strTarget = "new_kusuri" Then
@@ -251,8 +251,8 @@ Partial Public Class clsUpdateServer
                                 replaceText = reader.ReadToEnd
                                 ' The whole file is written back in lower case, not only the
                                 ' replaced name.
-                                Dim newText As String = replaceText.ToLower.Replace(IO.Path.GetFileName(contiTuClsSrcPath).ToLower, _
-                                                                        IO.Path.GetFileNameWithoutExtension(contiTuClsSrcPath).ToLower & "_z" & IO.Path.GetExtension(contiTuClsSrcPath).ToLower)
+                                Dim newText As String = replaceText.ToLower.Replace(IO.Path.GetFileName(taneDbfSrcPath).ToLower, _
+                                                                        IO.Path.GetFileNameWithoutExtension(taneDbfSrcPath).ToLower & "_z" & IO.Path.GetExtension(taneDbfSrcPath).ToLower)
                                 Log.Write("置換 : " & replaceText & " → " & newText)
                                 replaceText = newText
                             End Using
@@ -264,8 +264,8 @@ Partial Public Class clsUpdateServer
                         ' The switch happens after both argument files are rewritten. If the _z
                         ' table is absent, the existence check below ends the method before
                         ' anything runs.
-                        Log.Write("置換 : " & contiTuClsSrcPath & " → " & newTaneDbfPath)
-                        contiTuClsSrcPath = newTaneDbfPath
+                        Log.Write("置換 : " & taneDbfSrcPath & " → " & newTaneDbfPath)
+                        taneDbfSrcPath = newTaneDbfPath
                     End If
 
                 End If
@@ -273,15 +273,15 @@ Partial Public Class clsUpdateServer
 
             ' The table image goes to strDbfDir, which is local again in the server .txt case. The
             ' argument file always goes to the local win3 folder.
-            contiTuClsImgPath = strDbfDir & "\dbf\" & IO.Path.GetFileName(contiTuClsSrcPath)
-            contiTuClsArgsImgPath = gstrDrsDir & "\win3\" & IO.Path.GetFileName(contiTuClsArgsSrcPath)
+            taneDbfImgPath = strDbfDir & "\dbf\" & IO.Path.GetFileName(taneDbfSrcPath)
+            argsImgPath = gstrDrsDir & "\win3\" & IO.Path.GetFileName(argsSrcPath)
 
             ' A missing seed table ends the method with nothing copied or run.
-            If Not SystemIO.Exists(contiTuClsSrcPath, FolderOrFile.File) Then Exit Sub
+            If Not SystemIO.Exists(taneDbfSrcPath, FolderOrFile.File) Then Exit Sub
 
-            SystemIO.FileCopy(contiTuClsSrcPath, contiTuClsImgPath, "", True)
+            SystemIO.FileCopy(taneDbfSrcPath, taneDbfImgPath, "", True)
 
-            SystemIO.FileCopy(contiTuClsArgsSrcPath, contiTuClsArgsImgPath, "", True)
+            SystemIO.FileCopy(argsSrcPath, argsImgPath, "", True)
 
             ' The new_ targets have no case here, so makeNumber stays 0 and any '?' becomes "0".
             Select Case strTarget
@@ -301,21 +301,21 @@ Partial Public Class clsUpdateServer
                     makeNumber = gintNumberKusex
             End Select
 
-            Dim sr As New System.IO.StreamReader(contiTuClsArgsImgPath, System.Text.Encoding.GetEncoding("Shift-JIS"))
-            Dim contiTuClsArgsImgText As String = sr.ReadToEnd
+            Dim sr As New System.IO.StreamReader(argsImgPath, System.Text.Encoding.GetEncoding("Shift-JIS"))
+            Dim argsImgText As String = sr.ReadToEnd
             sr.Close()
 
             ' The replacement order is '?', then '#', then '%'. With makeNumber 3, a local folder
             ' and gstrDrsDir "C:\drs", "%\kusuri?.dbf" becomes "C:\drs\dbf\kusuri3.dbf".
-            contiTuClsArgsImgText = contiTuClsArgsImgText.Replace("?", makeNumber.ToString)
+            argsImgText = argsImgText.Replace("?", makeNumber.ToString)
 
-            contiTuClsArgsImgText = contiTuClsArgsImgText.Replace("#", gstrDrsDir & "\exe")
+            argsImgText = argsImgText.Replace("#", gstrDrsDir & "\exe")
 
-            contiTuClsArgsImgText = contiTuClsArgsImgText.Replace("%", strDbfDir & "\dbf")
+            argsImgText = argsImgText.Replace("%", strDbfDir & "\dbf")
             Log.Write("置換 : % → " & strDbfDir)
 
-            Dim sw As New System.IO.StreamWriter(contiTuClsArgsImgPath, False, System.Text.Encoding.GetEncoding("shift_jis"))
-            sw.Write(contiTuClsArgsImgText)
+            Dim sw As New System.IO.StreamWriter(argsImgPath, False, System.Text.Encoding.GetEncoding("shift_jis"))
+            sw.Write(argsImgText)
             sw.Close()
 
             ' The '?' log line is written only for numbered targets, because new_ targets have no
@@ -324,10 +324,10 @@ Partial Public Class clsUpdateServer
                 Log.Write("置換 : ? → " & makeNumber.ToString)
             End If
 
-            If IO.Path.GetExtension(contiTuClsArgsImgPath).ToLower = ".bat" Then
-                SystemIO.ExecBatFile("win3\" & IO.Path.GetFileName(contiTuClsArgsImgPath), "", 0)
+            If IO.Path.GetExtension(argsImgPath).ToLower = ".bat" Then
+                SystemIO.ExecBatFile("win3\" & IO.Path.GetFileName(argsImgPath), "", 0)
             Else
-                SystemIO.ExecM16Uti32(IO.Path.GetFileName(contiTuClsArgsImgPath))
+                SystemIO.ExecM16Uti32(IO.Path.GetFileName(argsImgPath))
 
                 ' This branch runs only for non-.bat argument files. For a server table it means
                 ' the .txt case above, so dbfName and ndxName are set. The results are pushed to
