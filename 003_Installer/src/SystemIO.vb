@@ -1406,7 +1406,7 @@ L_ERROR:
                     Dim shortcut As IWshRuntimeLibrary.WshShortcut = _
                         CType(New IWshRuntimeLibrary.WshShellClass().CreateShortcut(strFile), IWshRuntimeLibrary.WshShortcut)
 
-                    Dim strBuf As String = shortcut.TargetPath
+                    Dim oldPath As String = shortcut.TargetPath
 
                     ' Lower-casing first lets the binary-compare Replace match "C:\DRS" in any
                     ' case. The whole saved path ends up lower-case.
@@ -1414,7 +1414,7 @@ L_ERROR:
                     shortcut.WorkingDirectory = Replace(LCase(shortcut.WorkingDirectory), "c:\drs", gstrDrsDir, , , vbBinaryCompare)
 
                     shortcut.Save()
-                    Log.Write("[リンク先変更] " & strBuf & " → " & shortcut.TargetPath)
+                    Log.Write("[リンク先変更] " & oldPath & " → " & shortcut.TargetPath)
                 End If
             Next
         Catch ex As Exception

@@ -379,14 +379,14 @@ Partial Module mdlMain
                                 ' Save rewrites the .lnk inside toolsDir itself, and that file is
                                 ' what gets copied into the menu below.
                                 Dim myShortcut As WshShortcut = CType(New WshShellClass().CreateShortcut(shortcutFile), WshShortcut)
-                                Dim s As String = myShortcut.TargetPath
+                                Dim oldPath As String = myShortcut.TargetPath
                                 ' LCase lowers the whole path and Replace swaps every "c:" in it
                                 ' for the drive of toolsDir, e.g. "C:\drs_belsadex\gardalio\a.exe" with
                                 ' toolsDir on D becomes "d:\drs_belsadex\gardalio\a.exe".
                                 myShortcut.TargetPath = Replace(LCase(myShortcut.TargetPath), "c:", MidB(toolsDir.ToLower(), 1, 2))
                                 myShortcut.WorkingDirectory = Replace(LCase(myShortcut.WorkingDirectory), "c:", MidB(toolsDir.ToLower(), 1, 2))
                                 myShortcut.Save()
-                                Log.Write("リンク先変更 : " & s & " → " & myShortcut.TargetPath)
+                                Log.Write("リンク先変更 : " & oldPath & " → " & myShortcut.TargetPath)
                             End If
 
                             Try
