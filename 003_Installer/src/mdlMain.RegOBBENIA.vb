@@ -395,9 +395,8 @@ Partial Module mdlMain
 
                     If Not File.Exists(strLogFileName) Then
                         If gblnAutoExecuteUpdAgent Then
-                            ' 6 is the Yes result, so auto mode behaves as if the user answered
-                            ' Yes.
-                            intRet = 6
+                            ' Auto mode behaves as if the user answered Yes.
+                            intRet = vbYes
                         Else
                             intRet = MessageBox.Show("ファイルの更新が終了しました。引き続きマスタの更新を実行しますか?" & vbCrLf & "別のマシンで実行済みであれば必要ありません。", gstrAppTitle, MessageBoxButtons.YesNo, MessageBoxIcon.Question)
                         End If
