@@ -192,10 +192,10 @@ Partial Module mdlMain
             Dim IsNewline As Boolean = False
 
 
-            Using sw As New StreamReader(TblFName, Encoding.GetEncoding("shift_jis"))
+            Using sr As New StreamReader(TblFName, Encoding.GetEncoding("shift_jis"))
                 Dim Line As String
-                Do While sw.Peek() > -1
-                    Line = sw.ReadLine()
+                Do While sr.Peek() > -1
+                    Line = sr.ReadLine()
                     ' The marker line is matched after trimming and lowercasing. Lines before it
                     ' stay in place and the new entries go just above it. If no line matches,
                     ' NewTbl stays empty and every new entry is appended at the end of the file.
@@ -256,10 +256,10 @@ Partial Module mdlMain
 
             '判定
             Dim bchk As Boolean = False
-            Using sw As New StreamReader(TblFName, Encoding.GetEncoding("shift_jis"))
+            Using sr As New StreamReader(TblFName, Encoding.GetEncoding("shift_jis"))
                 Dim Line As String
-                Do While sw.Peek() > -1
-                    Line = sw.ReadLine()
+                Do While sr.Peek() > -1
+                    Line = sr.ReadLine()
                     If Line.ToLower.Contains("#define \drs\dbf\logic1") Then
                         bchk = True '対象
                         Exit Do
@@ -279,10 +279,10 @@ Partial Module mdlMain
             Dim NewTbl As String = ""
             Dim newn As Object
 
-            Using sw As New StreamReader(TblFName, Encoding.GetEncoding("shift_jis"))
+            Using sr As New StreamReader(TblFName, Encoding.GetEncoding("shift_jis"))
                 Dim Line, NewLine As String
-                Do While sw.Peek() > -1
-                    Line = sw.ReadLine()
+                Do While sr.Peek() > -1
+                    Line = sr.ReadLine()
                     NewLine = Line
                     ' The whole line is replaced, so anything else on it is lost. If OraGetNumber
                     ' returns 3, the line becomes "#define \drs\dbf\logic3.dbf". A later run skips
