@@ -407,8 +407,8 @@ Partial Module mdlMain
             Dim BRAINS As String = ""
             BRAINS = "BRAINS201604"
 
-            Dim tmpBRAINS As String = ""
-            tmpBRAINS = System.Environment.UserName
+            Dim userName As String = ""
+            userName = System.Environment.UserName
 
             Dim tmpBrainsPath As String = ""
             tmpBrainsPath = System.Environment.GetFolderPath(Environment.SpecialFolder.Programs)
@@ -416,7 +416,7 @@ Partial Module mdlMain
             ' Any OS result other than "7" uses the Documents and Settings layout on the system
             ' drive.
             If SystemIO.getOSver() <> "7" Then
-                tmpBrainsPath = Replace(tmpBrainsPath, tmpBRAINS, "All Users")
+                tmpBrainsPath = Replace(tmpBrainsPath, userName, "All Users")
 
                 Dim di As New System.IO.DirectoryInfo( _
                     System.Environment.GetFolderPath( _
@@ -508,15 +508,15 @@ Partial Module mdlMain
             Dim BRAINS As String = ""
             BRAINS = "BRAINS201604"
 
-            Dim tmpBRAINS As String = ""
-            tmpBRAINS = System.Environment.UserName
+            Dim userName As String = ""
+            userName = System.Environment.UserName
 
             Dim tmpBrainsPath As String = ""
             tmpBrainsPath = System.Environment.GetFolderPath(Environment.SpecialFolder.Programs)
 
             ' The lookup is the same as in addShortCut1, but the target folder is ドキュメント.
             If SystemIO.getOSver() <> "7" Then
-                tmpBrainsPath = Replace(tmpBrainsPath, tmpBRAINS, "All Users")
+                tmpBrainsPath = Replace(tmpBrainsPath, userName, "All Users")
 
                 Dim di As New System.IO.DirectoryInfo( _
                     System.Environment.GetFolderPath( _
@@ -607,14 +607,14 @@ Partial Module mdlMain
             ' ブレインズフォルダにあるドキュメントフォルダにショートカットファイルを作成
             Dim BRAINS As String = "BRAINS202204"
 
-            Dim tmpBRAINS As String = ""
-            tmpBRAINS = System.Environment.UserName
+            Dim userName As String = ""
+            userName = System.Environment.UserName
 
             Dim tmpBrainsPath As String = ""
             tmpBrainsPath = System.Environment.GetFolderPath(Environment.SpecialFolder.Programs)
 
             If SystemIO.getOSver() <> "7" Then
-                tmpBrainsPath = Replace(tmpBrainsPath, tmpBRAINS, "All Users")
+                tmpBrainsPath = Replace(tmpBrainsPath, userName, "All Users")
                 Dim di As New System.IO.DirectoryInfo(System.Environment.GetFolderPath(Environment.SpecialFolder.System))
                 tmpBrainsPath = di.Root.FullName() & "Documents and Settings\All Users\スタート メニュー\プログラム"
             Else
