@@ -453,7 +453,7 @@ L_ERROR:
             End If
 
             ' This converts MB to bytes: 500 gives 524,288,000.
-            dbFreeSpace = CDbl(dbCheckFreeSpace * 1024 * 1024)
+            dbFreeSpace = dbCheckFreeSpace * 1024 * 1024
 
             'ドライブの空き容量をチェック
             For Each di In driveInfos
