@@ -217,12 +217,12 @@ Module CommonModule
     '作成 : 2004/03/0１
     '------------------------------------------------------------------------------------
     Public Function MidB(ByVal stTarget As String, ByVal iStart As Integer, ByVal iByteSize As Integer) As String
-        Dim msg As Encoding = Encoding.GetEncoding("Shift_JIS")
-        Dim data() As Byte = msg.GetBytes(stTarget)
+        Dim sjis As Encoding = Encoding.GetEncoding("Shift_JIS")
+        Dim data() As Byte = sjis.GetBytes(stTarget)
         ' iStart is 1-based, as in VB's Mid. MidB("abcdef", 2, 3) returns "bcd". Unlike LeftB and
         ' RightB, nothing is clamped here, so iStart - 1 + iByteSize must stay within the
         ' Shift_JIS byte length.
-        Return msg.GetString(data, iStart - 1, iByteSize)
+        Return sjis.GetString(data, iStart - 1, iByteSize)
     End Function
 
 End Module
