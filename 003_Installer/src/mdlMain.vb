@@ -264,11 +264,11 @@ Partial Module mdlMain
             Call Log.Close("", "")
 
             ' ブレインズファイル更新ダウンローダがある場合起動
-            Dim strDesktopPath As String = Environment.GetFolderPath(Environment.SpecialFolder.Startup)
-            Dim strLinkfile As String = strDesktopPath & "\BRAINSファイル更新ダウンローダ.lnk"
+            Dim strStartupPath As String = Environment.GetFolderPath(Environment.SpecialFolder.Startup)
+            Dim strLinkfile As String = strStartupPath & "\BRAINSファイル更新ダウンローダ.lnk"
 
             ' The tested path is the same as strLinkfile. A failed launch is ignored.
-            If System.IO.File.Exists(strDesktopPath & "\" & System.IO.Path.GetFileName(strLinkfile)) Then
+            If System.IO.File.Exists(strStartupPath & "\" & System.IO.Path.GetFileName(strLinkfile)) Then
                 Try
                     Process.Start(strLinkfile)
                 Catch ex As Exception
