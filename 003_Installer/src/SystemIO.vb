@@ -871,7 +871,7 @@ L_ERROR:
             ' The text before the first backslash picks the working folder, so strBatFileName must
             ' contain a backslash. Without one, Mid gets a length of -1 and the catch below
             ' reports the error.
-            Dim strTmp As String = Mid(strBatFileName, 1, InStr(strBatFileName, "\") - 1)
+            Dim strWorkDir As String = Mid(strBatFileName, 1, InStr(strBatFileName, "\") - 1)
             If intKbn = 0 Then strBatFileName = gstrDrsDir & "\" & strBatFileName
 
             If Exists(strBatFileName) Then
@@ -886,14 +886,14 @@ L_ERROR:
                 If intKbn = 0 Then                                       'Batがある場所をcurrentdirectoryにセット
                     ' A script under exe runs with drs\dbf as its current directory. Any other
                     ' first folder is used as is, so "win3\x.bat" runs in drs\win3.
-                    If strTmp <> "exe" Then
-                        System.IO.Directory.SetCurrentDirectory(gstrDrsDir & "\" & strTmp)
+                    If strWorkDir <> "exe" Then
+                        System.IO.Directory.SetCurrentDirectory(gstrDrsDir & "\" & strWorkDir)
                     Else
                         System.IO.Directory.SetCurrentDirectory(gstrDrsDir & "\dbf")
                     End If
                 Else
-                    If intKbn = 1 Then strTmp = Path.GetDirectoryName(strBatFileName)
-                    System.IO.Directory.SetCurrentDirectory(strTmp)
+                    If intKbn = 1 Then strWorkDir = Path.GetDirectoryName(strBatFileName)
+                    System.IO.Directory.SetCurrentDirectory(strWorkDir)
                 End If
 
                 Select Case Path.GetFileName(strBatFileName).ToLower

@@ -43,18 +43,18 @@ Public Class comfn
 
         Try
 
-            Dim strTmp As String = ""
+            Dim strTblLine As String = ""
             Using objFile As New StreamReader(gstrDrsDir & "\win3\File.tbl", Encoding.GetEncoding("Shift-JIS"))
                 Do While objFile.Peek() > -1
                     str = objFile.ReadLine()
 
                     If str.ToLower.IndexOf(dbf.ToLower) >= 0 Then
-                        strTmp = str
+                        strTblLine = str
                         Exit Do
                     End If
 
-                    If str.ToLower.IndexOf("\*.dbf") >= 0 AndAlso strTmp = "" Then
-                        strTmp = str
+                    If str.ToLower.IndexOf("\*.dbf") >= 0 AndAlso strTblLine = "" Then
+                        strTblLine = str
                         Exit Do
                     End If
                 Loop
@@ -62,11 +62,11 @@ Public Class comfn
                 objFile.Dispose()
             End Using
 
-            If strTmp.ToLower.IndexOf("#define" & " " & "\odbc") < 0 Then
-                If strTmp.ToLower.IndexOf("#define" & " " & "\\") < 0 Then
+            If strTblLine.ToLower.IndexOf("#define" & " " & "\odbc") < 0 Then
+                If strTblLine.ToLower.IndexOf("#define" & " " & "\\") < 0 Then
                     strFilePath = gstrDrsDir & "\dbf\" & dbf
-                ElseIf strTmp.ToLower.IndexOf("#define" & " " & "\\\") < 0 Then
-                    strFilePath = strTmp.Replace("#define", "").Trim()
+                ElseIf strTblLine.ToLower.IndexOf("#define" & " " & "\\\") < 0 Then
+                    strFilePath = strTblLine.Replace("#define", "").Trim()
                 Else
                     ' スペースの存在する共有名に対応します。
                     strFilePath = SystemIO.GetFiletblCommonName().Trim & "\dbf\" & dbf
