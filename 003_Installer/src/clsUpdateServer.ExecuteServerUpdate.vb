@@ -61,7 +61,7 @@ Partial Public Class clsUpdateServer
             End If
 
             Dim drs As String = ""
-            Dim okDir As String = ""
+            Dim strUpdateServerCheckFile As String = ""
 
             drs = SystemIO.GetFiletblCommonName()
 
@@ -70,13 +70,13 @@ Partial Public Class clsUpdateServer
             Log.Write("")
 
             If drs <> "" Then
-                okDir = drs & "\" & InstallerXml.ReadInstallerXml("EXEC_UPDATE_SERVER_CHECK_FILE")
+                strUpdateServerCheckFile = drs & "\" & InstallerXml.ReadInstallerXml("EXEC_UPDATE_SERVER_CHECK_FILE")
             Else
-                okDir = gstrDrsDir & "\" & InstallerXml.ReadInstallerXml("EXEC_UPDATE_SERVER_CHECK_FILE")
+                strUpdateServerCheckFile = gstrDrsDir & "\" & InstallerXml.ReadInstallerXml("EXEC_UPDATE_SERVER_CHECK_FILE")
             End If
 
             ' チェックファイルが存在する場合、すでに実行済みなので、処理は行わない
-            If Trim(InstallerXml.ReadInstallerXml("EXEC_UPDATE_SERVER_CHECK_FILE")) <> "" AndAlso SystemIO.Exists(okDir, FolderOrFile.File) Then
+            If Trim(InstallerXml.ReadInstallerXml("EXEC_UPDATE_SERVER_CHECK_FILE")) <> "" AndAlso SystemIO.Exists(strUpdateServerCheckFile, FolderOrFile.File) Then
                 ' 自動実行ならばスキップする
                 If gblnAutoExecute = True Then
                     Log.Write("EXEC_UPDATE_SERVER = AUTO SKIP （更新済みのため）" & NowDateTime())
@@ -96,13 +96,13 @@ Partial Public Class clsUpdateServer
 
             ' チェックファイルを作成する
             If Trim(InstallerXml.ReadInstallerXml("EXEC_UPDATE_SERVER_CHECK_FILE")) <> "" Then
-            Using objFs As StreamWriter = New StreamWriter(okDir, False, System.Text.Encoding.GetEncoding("shift_jis"))
+            Using objFs As StreamWriter = New StreamWriter(strUpdateServerCheckFile, False, System.Text.Encoding.GetEncoding("shift_jis"))
                 objFs.WriteLine(System.Net.Dns.GetHostName())
                 objFs.Close()
             End Using
-            strCheckFile = okDir
+            strCheckFile = strUpdateServerCheckFile
 
-            Log.Write("作成 : " & okDir & NowDateTime())
+            Log.Write("作成 : " & strUpdateServerCheckFile & NowDateTime())
             End If
             OraDropBackupTable()
             Dim strRirekiTable As String = "BACKUP" & InstallerXml.ReadInstallerXml("INSTALLER_VERSION") & "_KU_MASTE_DBF"
