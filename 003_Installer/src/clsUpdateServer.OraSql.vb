@@ -22,7 +22,7 @@ Partial Public Class clsUpdateServer
         '     失敗   : ""
         '----------------------------------------------------------------
         Dim strDrive As String
-        Dim strDrive_Comp As String
+        Dim strDrsIni As String
         Dim strComm As String
         Dim strOdbcDrv As Object
         Dim strOdbcUID As Object
@@ -45,10 +45,10 @@ Partial Public Class clsUpdateServer
             strDrive = Path.GetPathRoot(Environment.GetFolderPath(Environment.SpecialFolder.System))
 
             'ODBC接続情報を drs.ini から取得
-            strDrive_Comp = gstrDrsDir & "\win3\drs.ini"
-            strOdbcDrv = IniFile.ReadIni("dbman", "OdbcDrv", strDrive_Comp)
-            strOdbcUID = IniFile.ReadIni("dbman", "OdbcUID", strDrive_Comp)
-            strOdbcPass = IniFile.ReadIni("dbman", "OdbcPass", strDrive_Comp)
+            strDrsIni = gstrDrsDir & "\win3\drs.ini"
+            strOdbcDrv = IniFile.ReadIni("dbman", "OdbcDrv", strDrsIni)
+            strOdbcUID = IniFile.ReadIni("dbman", "OdbcUID", strDrsIni)
+            strOdbcPass = IniFile.ReadIni("dbman", "OdbcPass", strDrsIni)
 
             ' BAT_SLEEP is given in seconds and stored in milliseconds, for example "2.5" becomes
             ' "2500". A non-numeric value throws in CDbl and the function returns "".
