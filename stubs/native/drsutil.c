@@ -1,6 +1,6 @@
 /*
  * Stand-in for the maker's drsutil.dll (libdrsutil.so here), the functions the parts declare:
- *   makeKIGEN, fromKIGEN        the 16-bit KIGEN date (017 MainForm.5.vb, mainform.2.vb);
+ *   makeKIGEN, fromKIGEN        the 16-bit KIGEN date (017 MainForm.YakkaHenkou.vb, MainForm.RepairGenRec.vb);
  *   GetShouhizeiRateByCvisit    the consumption-tax rate on a visit date (019 SBL997ShouhizeiHP_HKS202410).
  * The KIGEN packing is the one 002's henkanfunction.vb DateToKigen/KigenToDate computes: bits 8-15 hold the
  * low byte of the month count from January 1995, bits 3-7 the day, bits 0-2 the count's high bits (7 reads as 0).
