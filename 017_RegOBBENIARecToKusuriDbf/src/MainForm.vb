@@ -377,12 +377,7 @@ Partial Public Class MainForm
             file1.Close()
             file1.Dispose()
         End If
-        ReleaseDRSComObject(pool)
-        pool = Nothing
-        ReleaseDRSComObject(comm)
-        comm = Nothing
-        ReleaseDRSComObject(obj)
-        obj = Nothing
+        ReleaseComObjectsIfSet(pool, comm, obj)
 
         Print(1, CStr(k) & "件の一般名レコードを処理しました。" & vbCrLf)
         Me.LogOut(Date.Now & " " & CStr(k) & "件の一般名レコードを処理しました。")
