@@ -156,7 +156,6 @@ namespace RecednChecker
             if (fields.Length > 3)
             {
                 int.TryParse(fields[3], out this.PaperId);
-                PaperId = 6;
             }
             if (fields.Length > 10)
             {

@@ -93,6 +93,22 @@ namespace RecednChecker.Tests
         }
 
         [Fact]
+        public void Check_AnAfterCareReceipt_ReportsTheFormTypeOfItsARRecord()
+        {
+            using (var drs = new Drs(yakkyoku: 0))
+            {
+                // The second patient's receipt has an AR record of form type 1, examined on 3 June 2024.
+                string uke = Path.Combine(drs.Rece, "IKA.UKE");
+                Encoding sjis = Encoding.GetEncoding(932);
+                File.WriteAllText(uke, File.ReadAllText(uke, sjis).Replace("HO,06123456,12,346,1,999,,,,,,,,,\r\n",
+                    "HO,06123456,12,346,1,999,,,,,,,,,\r\nAR,,,1,01,,,,,20240603,,,ﾃｽﾄ ﾊﾅｺ,,,経過良好,180,2160,0,,,2160\r\n"), sjis);
+                drs.Domain<Host>().Check(uke);
+                string[] row = File.ReadAllLines(Path.Combine(drs.Win3, "UkeCheckResult.txt")).First(l => l.Contains("RE_NAME_NO_SPACE")).Split(',');
+                Assert.Equal("1", row[2]);
+            }
+        }
+
+        [Fact]
         public void Check_PharmacyRules_WhenDrsIniSaysYakkyoku()
         {
             using (var drs = new Drs(yakkyoku: 1))
