@@ -1628,6 +1628,7 @@ AfterFinal:
         Else
             If lock_set Then
                 RC = PantbObj(1).hdbfUNlock
+                lock_set = False
                 If RC = -2 Then GoTo AfterSQLError
             End If
             If Marshal.IsComObject(PantbObj(1)) Then Marshal.FinalReleaseComObject(PantbObj(1))

@@ -3148,6 +3148,7 @@ MACROENDN:
         If obj(1) Is Nothing Then
         ElseIf kumlock_ku Then
             unlockres = obj(1).hdbfUNlock()
+            kumlock_ku = False
             If unlockres = -2 Then
                 GoTo TIMEOUTMSG
             End If
