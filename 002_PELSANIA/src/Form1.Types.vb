@@ -334,6 +334,7 @@ Partial Public Class Form1
 
             '' Constオブジェクトに予約された外部参照 ''
             Dim myConst As Object
+            myConst = CreateObject("pantb32.CPantbCtrl")
 
 
             For enum_count = LBound(sCSVMasters) To UBound(sCSVMasters)
