@@ -102,6 +102,7 @@ Partial Public Class Form1
                         Else
                             filename = CurDir() & "\" & dt_reqenv.Rows(i)(0).ToString
                         End If
+                        filedate = Nothing
                         On Error Resume Next
                         filedate = FileDateTime(filename)
                         If (filedate < Format(dt_reqenv.Rows(i)(1).ToString, "yyyy/mm/dd hh:mm:ss")) Then
