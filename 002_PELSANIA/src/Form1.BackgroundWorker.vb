@@ -71,13 +71,13 @@ Partial Public Class Form1
             ExecuteRecednMasterInstall()
         End If
 
-        ' In auto mode, TaskKill runs hidden and Shell waits for it to finish before the release
-        ' and close steps.
+        ' In auto mode the tables are released first, as TaskKill then ends this process at once,
+        ' before the close step.
         If PelsaNiaMain.bAutoExec Then
             WriteLog("goRunUPDAGENT auto ended")
             WriteLog("PELSANIA.EXEを自動終了します。")
-            Shell("TaskKill.exe /f /IM PELSANIA.exe", AppWinStyle.Hide, True)
             ReleaseALL()
+            Shell("TaskKill.exe /f /IM PELSANIA.exe", AppWinStyle.Hide, True)
             Close()
         Else
             WriteLog("goRunUPDAGENT ended")
