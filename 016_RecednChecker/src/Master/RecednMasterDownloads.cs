@@ -176,21 +176,22 @@ namespace RecednChecker.Master
             if (!Marshal.IsComObject(destinationFolder)) return;
             while (true)
             {
-                try
-                {
-                    Marshal.ReleaseComObject(destinationFolder);
-                    GC.Collect();
-                    GC.WaitForPendingFinalizers();
-                }
-                catch (InvalidComObjectException)
-                {
-                    // 開放済みならそのまま処理を続ける
-                }
- 
-                if (destinationFolder.Items().Count == sourceFolder.Items().Count)
+                // The folder holds the downloaded zip and other files too, so its count never equals
+                // the zip's: the wait ends once it holds at least as many items.
+                if (destinationFolder.Items().Count >= sourceFolder.Items().Count)
                     break;
 
                 System.Threading.Thread.Sleep(100);
+            }
+            try
+            {
+                Marshal.ReleaseComObject(destinationFolder);
+                GC.Collect();
+                GC.WaitForPendingFinalizers();
+            }
+            catch (InvalidComObjectException)
+            {
+                // 開放済みならそのまま処理を続ける
             }
         }
 
