@@ -55,7 +55,7 @@ namespace SBLogic
             int y_nensyu = 0;
             int nissu = 0;
             String strbuf = "";
-            int shinseiji_rec = 0;
+            int shinseiji_rec = HokenDefined.NOT_EXIST;
             double num_kasan = 0d;
             
             // Age limit for the infant surcharge. A NENREI() of 2 qualifies, and 3 does not.

@@ -108,6 +108,20 @@ answer 1";
         }
 
         [Fact]
+        public void MedicalFee_InfantTreatmentOfNoPointsAddsNoBonusAndSetsNoPriorityOnTheFirstRow()
+        {
+            SBClaim c = Run(@"
+patient birth=2023-05-01
+master 2 1001 name=再診料 ten=75
+master 40 100 name=処置 ten=0 logics=1908
+visit date=2024-07-10
+oya 2 1001
+oya 40 100", "SBL1908HP_HKS202406");
+            Assert.Equal(2, c.Rows.Count);
+            Assert.False(c.Rows[0].fields.ContainsKey(0x10000 + 1908));
+        }
+
+        [Fact]
         public void MedicalFee_InpatientFeeKeepsThePeriodBonus()
         {
             SBClaim c = Run(@"
