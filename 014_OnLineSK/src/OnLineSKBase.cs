@@ -492,9 +492,9 @@ namespace OnLineSK
                 {
                     oliArr[nIndex].YJEnd = new DateTime(EndYear, EndMonth, EndDay);
                 }
-                if (LastDay > 1900)
+                if (LastYear > 1900)
                 {
-                    oliArr[nIndex].YJEnd = new DateTime(LastYear, LastMonth, LastDay);
+                    oliArr[nIndex].YJLast = new DateTime(LastYear, LastMonth, LastDay);
                 }
             }
             catch (System.Exception ex)
