@@ -66,6 +66,8 @@ Partial Public Class clsUpdateServer
             Select Case strTarget
                 Case "ku_mast"
                     yndxmakSrcPath = gstrCdDrive & "\" & InstallerXml.ReadInstallerXml("YNDXMAK_KUMASTE")
+                Case "kusuri"
+                    yndxmakSrcPath = gstrCdDrive & "\" & InstallerXml.ReadInstallerXml("YNDXMAK_KUSURI")
                 Case "logic"
                     yndxmakSrcPath = gstrCdDrive & "\" & InstallerXml.ReadInstallerXml("YNDXMAK_LOGIC")
                 Case "kum_exya"
