@@ -168,8 +168,8 @@ namespace RecednChecker
         /// </summary>
         public override FieldDefCollection Defs
         {
-            // Always returns the dispensing layout, whatever IsRousai is set to on the YK record.
-            get { return KIRecord._defs_cho; }
+            // A work-accident receipt (IsRousai) takes the work-accident layout.
+            get { return IsRousai ? KIRecord._defs_rousai : KIRecord._defs_cho; }
         }
 
         /// <summary>
