@@ -2341,7 +2341,7 @@ namespace RecednChecker
                 {
                     break;
                 }
-                hokenNo = HORecords[i].LineNo.ToString();
+                hokenNo = HORecords[i].name ?? "";
             }
             return hokenNo;
         }
