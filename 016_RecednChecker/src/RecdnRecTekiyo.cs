@@ -1831,7 +1831,7 @@ namespace RecednChecker
             string errmsg = "";
             if (this.Dencd.ToString().StartsWith("1"))
             {
-                if (ri.recmaster_s.getFieldValue(this.Dencd, 12) == "2")
+                if (ri.recmaster_s.getFieldValue(this.Dencd, 14) == "2")
                 {
                     if (!(getHokenBangou(ri.HORecords).StartsWith("39")))
                     {
@@ -1840,7 +1840,7 @@ namespace RecednChecker
                         ri.RecdnErrMSG.setcurrentMSG(RecdnInfoMSG.recdnInfo_CheckKoukikourei_0, errmsg);
                     }
                 }
-                else if (ri.recmaster_s.getFieldValue(this.Dencd, 12) == "2")
+                else if (ri.recmaster_s.getFieldValue(this.Dencd, 14) == "2")
                 {
                     if (getHokenBangou(ri.HORecords).StartsWith("39"))
                     {
