@@ -1840,7 +1840,7 @@ namespace RecednChecker
                         ri.RecdnErrMSG.setcurrentMSG(RecdnInfoMSG.recdnInfo_CheckKoukikourei_0, errmsg);
                     }
                 }
-                else if (ri.recmaster_s.getFieldValue(this.Dencd, 14) == "2")
+                else if (ri.recmaster_s.getFieldValue(this.Dencd, 14) == "1")
                 {
                     if (getHokenBangou(ri.HORecords).StartsWith("39"))
                     {
