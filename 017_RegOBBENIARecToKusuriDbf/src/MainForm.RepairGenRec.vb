@@ -285,7 +285,7 @@ Partial Public Class MainForm
                                 pu.MoveNext()
                                 Continue For
                             End If
-                            pu.SetFields(newFields)
+                            openFlag = pu.SetFields(newFields)
 
                             If openFlag <> 0 And openFlag <> 1 Then
                                 LogOut("不正なレコードを追加しようとしました。元のデータ：" & fields & " 間違ったデータ：" & newFields)
@@ -293,7 +293,7 @@ Partial Public Class MainForm
                                 Continue For
                             End If
 
-                            pu.StoreToDB(0)
+                            openFlag = pu.StoreToDB(0)
                             If openFlag <> 0 And openFlag <> 1 Then
                                 LogOut("kusuri.dbfへの記録に失敗しました")
                                 pu.MoveNext()
