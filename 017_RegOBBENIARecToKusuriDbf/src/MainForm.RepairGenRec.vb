@@ -282,21 +282,21 @@ Partial Public Class MainForm
                             openFlag = pu.Add
                             If openFlag <> 0 Then
                                 LogOut("kusuri.dbfへのレコード追加に失敗しました")
-                                pu.MoveNext()
+                                pu2.MoveNext()
                                 Continue For
                             End If
                             openFlag = pu.SetFields(newFields)
 
                             If openFlag <> 0 And openFlag <> 1 Then
                                 LogOut("不正なレコードを追加しようとしました。元のデータ：" & fields & " 間違ったデータ：" & newFields)
-                                pu.MoveNext()
+                                pu2.MoveNext()
                                 Continue For
                             End If
 
                             openFlag = pu.StoreToDB(0)
                             If openFlag <> 0 And openFlag <> 1 Then
                                 LogOut("kusuri.dbfへの記録に失敗しました")
-                                pu.MoveNext()
+                                pu2.MoveNext()
                                 Continue For
                             End If
 
