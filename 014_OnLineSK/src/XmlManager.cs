@@ -2515,8 +2515,7 @@ namespace OnLineSK
             {
                 try
                 {
-                    // If extraction fails, xmlName stays empty. The load below then uses the bare
-                    // temporary folder path.
+                    // If extraction fails, the error is set at this entry and nothing is loaded.
                     Util.ExtractZipFile(fiZip.FullName, extractFolder, out xmlName);
                     Logger.LogOut("UnzipZaitakuDownload ExtractZipFile FileName = " + fiZip.FullName);
                 }
@@ -2525,6 +2524,7 @@ namespace OnLineSK
                     Logger.ErrOut("UnzipZaitakuDownload ExtractZipFile Falied FileName = " + fiZip.FullName + " Err=" + ex.Message);
                     Logger.LogOut("UnzipZaitakuDownload plFailure++ FileName=" + fiZip.FullName);
                     skbase.SetError(loc, new SimpleError("UZERR", "Zipファイルの展開に失敗しました"));
+                    return -1;
                 }
                 Logger.LogOut("UnzipZaitakuDownload 4");
                 xmlName = extractFolder + "\\" + xmlName;
