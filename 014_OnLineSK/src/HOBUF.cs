@@ -572,6 +572,7 @@ namespace OnLineSK
 
             ts.SetValue("TG_H_HO_JIKORITU", ho_jikoritu.ToString());
             ts.SetValue("TG_H_HO_GENMEN", ho_genmen.ToString());
+            ts.SetValue("TG_H_HO_GENRITU", ho_genritu.ToString());
             ts.SetValue("TG_H_HO_GENNO", ho_genno, true);
             ts.SetValue("TG_H_HO_JIKOGEN", ho_jikogen.ToString());
             ts.SetValue("TG_H_HO_JIKOGE2", ho_jikogen2.ToString());
