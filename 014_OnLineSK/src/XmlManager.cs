@@ -1466,14 +1466,19 @@ namespace OnLineSK
                     count = newArr.Length;
                 }
                 // An invalid result with no persons keeps the entry with its update buffers
-                // cleared, so the caller sees the file with no insurance data.
+                // cleared, so the caller sees the file with no insurance data. The existing
+                // entry, already in the list, is kept once and later replies get new entries.
                 if (oli.Result == (int)OnLineConstants.QualificationValidity.INVALID
                     && count == 0)
                 {
                     oli.HobufUpdate.Clear();
                     oli.PebufUpdate.Clear();
                     Logger.LogOut("QualificationValidity=4 file=" + oli.ResultXmlFile);
-                    this.oliArr.Add(oli);
+                    if (bFirst == true)
+                    {
+                        this.oliArr.Add(oli);
+                    }
+                    bFirst = true;
                     continue;
                 }
                 // 複数対象者
