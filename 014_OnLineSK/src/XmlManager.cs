@@ -491,15 +491,17 @@ namespace OnLineSK
             if (ReadResultXML())
             {
                 bThreadEnd = true;
+                // OKOrNG clears the error it reports, so it is asked once for both notices.
+                int lParam = this.OKOrNG();
                 if (CSEvent != null)
                 {
                     CSEvent.BeginInvoke(this.MakeWParam(),
-                                        this.OKOrNG(),
+                                        lParam,
                                         null, null, "XML返送あり");
                 }
                 if (SChWnd != System.IntPtr.Zero)
                 {
-                    PostMessage(this.SChWnd, (int)this.message, this.MakeWParam(), this.OKOrNG());
+                    PostMessage(this.SChWnd, (int)this.message, this.MakeWParam(), lParam);
                 }
                 return 0;
             }
@@ -1540,14 +1542,15 @@ namespace OnLineSK
             // Ended before the client is told, so a next import that the notice starts is not refused.
             bThreadEnd = true;
 
+            int lParam = this.OKOrNG();
             if (SChWnd != System.IntPtr.Zero)
             {
-                PostMessage(this.SChWnd, (int)this.message, this.MakeWParam(), this.OKOrNG());
+                PostMessage(this.SChWnd, (int)this.message, this.MakeWParam(), lParam);
             }
             if (CSEvent != null)
             {
                 CSEvent.BeginInvoke(this.MakeWParam(),
-                                    this.OKOrNG(),
+                                    lParam,
                                     null, null, "XML返送あり");
             }
         }
