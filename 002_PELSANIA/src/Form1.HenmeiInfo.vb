@@ -40,9 +40,9 @@ L0:
         iMaxNum = UBound(henmeiInfoArr)
         For i1 = 1 To iMaxNum
             For i2 = 0 To iMaxNum - i1
-                ' a pair is swapped when the first has a larger ku_seq or a later kikanTo, with 0
-                ' counted as latest. Arrays of one element are left as is.
-                If henmeiInfoArr(i2).ku_seq > henmeiInfoArr(i2 + 1).ku_seq Or CompareKikanTo(henmeiInfoArr(i2).kikanTo, henmeiInfoArr(i2 + 1).kikanTo) > 0 Then
+                ' a pair is swapped when the first has a larger ku_seq, or the same ku_seq and a
+                ' later kikanTo, with 0 counted as latest. Arrays of one element are left as is.
+                If henmeiInfoArr(i2).ku_seq > henmeiInfoArr(i2 + 1).ku_seq Or (henmeiInfoArr(i2).ku_seq = henmeiInfoArr(i2 + 1).ku_seq And CompareKikanTo(henmeiInfoArr(i2).kikanTo, henmeiInfoArr(i2 + 1).kikanTo) > 0) Then
                     CopyHenmeiInfo(hi, henmeiInfoArr(i2))
                     CopyHenmeiInfo(henmeiInfoArr(i2), henmeiInfoArr(i2 + 1))
                     CopyHenmeiInfo(henmeiInfoArr(i2 + 1), hi)

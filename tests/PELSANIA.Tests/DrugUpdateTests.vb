@@ -93,4 +93,24 @@ Public Class DrugUpdateTests
         If form IsNot Nothing Then form.Dispose()
         RemoveTree(root)
     End Sub
+
+    <Fact>
+    Public Sub AlignCcAndTanni_AnEarlierPeriodOfTheSameSeqPassesItsCcToTheNextOne()
+        form = StartForm(root)
+        ' The seq 0 base, then seq 150 with no end (CC as the base), seq 151, and seq 150 ending earlier.
+        Dim e As New PantbLib.PantbEngine()
+        e.CreateTable2("henmei.dbf", "KU_ID B 1,KU_NCODE I 2,KU_SEQ B 1,KU_KIGEN I 4,KU_CC B 1,KU_TANNI B 1")
+        e.OpenDB("henmei.dbf", "")
+        For Each rec As String In {"0x00,KU_KIGEN 0,KU_CC 0x01", "0x96,KU_KIGEN 65536,KU_CC 0x01", "0x97,KU_KIGEN 20,KU_CC 0x05", "0x96,KU_KIGEN 10,KU_CC 0x02"}
+            e.Add()
+            e.SetFields("KU_ID 0x96,KU_NCODE 101,KU_TANNI 0x01,KU_SEQ " & rec)
+            e.StoreToDB(0)
+        Next
+        e.CreateIndex("henmei.ndx", "KU_ID KU_NCODE KU_SEQ")
+        e.AttachIndex("henmei.ndx")
+        Dim flags(60) As Boolean
+        Assert.Equal(4, Member(form, "Write_Record", 6, e, "0x960065", "", 11, flags, "", 2, New String() {"", ""}, False))
+        e.CloseDB()
+        Assert.Contains("0x96 65536 0x02", Rows(root, "henmei.dbf", "henmei.ndx", "KU_SEQ", "KU_KIGEN", "KU_CC"))
+    End Sub
 End Class
