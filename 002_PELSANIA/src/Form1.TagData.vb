@@ -312,6 +312,9 @@ err_handler2:
 		Else
 			'値が文字列である場合
 			last = InStr(start + 2, master_tagstr, """")
+			Do While (Mid(master_tagstr, last, 2) = """""")
+				last = InStr(last + 2, master_tagstr, """")
+			Loop
 			master_tagstr = master_tagstr.Substring(0, start + 1) & tagdat & master_tagstr.Substring(master_tagstr.Length() - (Len(master_tagstr) - last + 1))
 		End If
 	End Sub

@@ -113,4 +113,12 @@ Public Class DrugUpdateTests
         e.CloseDB()
         Assert.Contains("0x96 65536 0x02", Rows(root, "henmei.dbf", "henmei.ndx", "KU_SEQ", "KU_KIGEN", "KU_CC"))
     End Sub
+
+    <Fact>
+    Public Sub SetMasterTagData_ReplacesAQuotedValueThatHoldsADoubledQuoteWhole()
+        form = StartForm(root)
+        Dim args As Object() = {"setstr", "KU_NAME ""5""""錠"",KU_SEQ 0x00", "KU_NAME", "新名"}
+        Member(form, "SetMasterTagData", args)
+        Assert.Equal("KU_NAME ""新名"",KU_SEQ 0x00", args(1))
+    End Sub
 End Class
