@@ -171,6 +171,7 @@ Public Class ExcelData
                 dbConnect.Open()
                 PELSANIAMAIN.WriteLog("Oledbconnection 接続成功" & i.ToString & "[" & dbConnect.State.ToString & "]")
                 Me.IsOleDBConnOpened = True
+                dbConnect.Close()
             Catch ex As Exception
                 '接続失敗
                 str = "Oledbconnection 接続失敗" & i.ToString & ":" & ex.Message & vbCrLf & ex.StackTrace
@@ -350,12 +351,15 @@ Public Class ExcelData
         'スキーマの取得を行ない、シート名を取得
         Try
             'スキーマの取得、 
+            dbConnect.Open()
             schemaTbl = dbConnect.GetOleDbSchemaTable(OleDbSchemaGuid.Tables, New Object() {Nothing, Nothing, Nothing, "TABLE"})
 
         Catch ex As Exception
             PELSANIAMAIN.WriteLog(dbConnect.DataSource & "からシート名の一覧を取得することに失敗しました:" & ex.Message & vbCrLf & ex.StackTrace)
             ' If the schema cannot be read, an empty list is returned.
             Return sheetnames1
+        Finally
+            dbConnect.Close()
         End Try
         Dim trailchar As String
         For Each row In schemaTbl.Rows
