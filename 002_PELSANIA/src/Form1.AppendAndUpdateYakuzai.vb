@@ -1879,8 +1879,8 @@ NAMECOL_FOUND_3:
                                 If FieldFlag(40) Then
                                     workStr = Trim(UPDAGENTKUMAS.Cells(curRow, FieldPlc(40)))
                                     ' Compared numerically, so a cell holding 1 sets the force
-                                    ' flag and any other number clears it.
-                                    If workStr = 1 Then
+                                    ' flag and any other number, text or a blank clears it.
+                                    If Val(workStr) = 1 Then
                                         Init.KU_FLAG_FORCE = True
                                     Else
                                         Init.KU_FLAG_FORCE = False

@@ -121,4 +121,22 @@ Public Class DrugUpdateTests
         Member(form, "SetMasterTagData", args)
         Assert.Equal("KU_NAME ""新名"",KU_SEQ 0x00", args(1))
     End Sub
+
+    <Fact>
+    Public Sub Update_WithABlankForceFlagCell_AppliesTheRowAndGivesTheLockBack()
+        Dim book As String = Path.Combine(root, "UPDAGENT_KUMAS_20240602.xlsx")
+        AgentWorkbook(book, "20240601-5", "UPDATE", "全件マスター,小マスター", {"KU_ID", "KU_NCODE", "KU_NAME", "KU_YOMI", "KU_KCODE", "KU_TANNI", "KU_TEN", "KU_VOL", "KU_FLAG_FORCE"},
+                      {"150", "101", "ロキソニン錠６０ｍｇ", "ﾛｷｿﾆﾝ", "1149019F1560", "0x0500", "8.50", "0", ""})
+        PlaceRepairTool(root)
+        Environment.SetEnvironmentVariable("PATH", Win3(root) & ":" & keepPath)
+        form = StartForm(root)
+        SetMain("KuExcelName", book)
+        Dim worker As System.ComponentModel.BackgroundWorker = DirectCast(Member(form, "bgWorker"), System.ComponentModel.BackgroundWorker)
+        Using d As New Dialogs()
+            Button("Button1").PerformClick()
+            Assert.True(Pump(Function() Not worker.IsBusy, 60000))
+        End Using
+        Assert.Equal("8.50", Record(root, "kusuri.dbf", &H96, 101)("KU_TEN"))
+        Assert.Empty(Directory.GetFiles(Path.Combine(root, "drs", "dbf"), "*.lck"))
+    End Sub
 End Class

@@ -209,12 +209,17 @@ Public Module Runs
     ''' each a bundle (TABANELC) and a logic.
     ''' </summary>
     Public Sub LogicWorkbook(ByVal file As String, ByVal sheet As String, ByVal verb As String, ParamArray rows()() As String)
+        AgentWorkbook(file, sheet, verb, "論理マスター", {({"TABANELC", "LOGIC"})}.Concat(rows).ToArray())
+    End Sub
+
+    ''' <summary>As LogicWorkbook, its sheet for the masters named and its rows led by the field names.</summary>
+    Public Sub AgentWorkbook(ByVal file As String, ByVal sheet As String, ByVal verb As String, ByVal masters As String, ParamArray rows()() As String)
         Dim reqenv As String()() = {New String() {"sblogic.dll", "2012/05/09 22:00:00", "", "", "", "", "DebugFileLevel", "0"},
             New String() {"", "", "", "", "", "", "ku_maste", "kumidcod.NDX", "KU_ID KU_NCODE KU_SEQ"},
             New String() {"", "", "", "", "", "", "kusuri", "ku_idcod.NDX", "KU_ID KU_NCODE KU_SEQ"}.Concat(Enumerable.Repeat("", 13)).Concat({sheet}).ToArray(),
             New String() {"", "", "", "", "", "", "", "", "<NDXINFO_E>"}}
         Dim logic As String()() = {"<SOAP-ENV:Envelope xmlns:SOAP-ENV=""http://schemas.xmlsoap.org/soap/envelope/"">", "<SOAP-ENV:Body xmlns:TRANSACTION="".:TRANSACTION:IKA"">",
-            "<TRANSACTION:" & verb & ">", "<MASTER_NAME>論理マスター</MASTER_NAME>", "<T>" & sheet.Substring(0, 8) & "</T>", "", "", "", "", "TABANELC,LOGIC"}.Select(Function(c) c.Split(","c)).Concat(rows).Concat({({"</MASTER_DATA>"})}).ToArray()
+            "<TRANSACTION:" & verb & ">", "<MASTER_NAME>" & masters & "</MASTER_NAME>", "<T>" & sheet.Substring(0, 8) & "</T>", "", "", "", ""}.Select(Function(c) {c}).Concat(rows).Concat({({"</MASTER_DATA>"})}).ToArray()
         Dim sheets = {Tuple.Create("reqenv", reqenv), Tuple.Create(sheet, logic)}
         Using zip As New IO.Compression.ZipArchive(IO.File.Create(file), IO.Compression.ZipArchiveMode.Create)
             Dim put = Sub(name As String, x As XElement)
