@@ -317,7 +317,6 @@ locka:
                 dummy = MsgBox("全件マスタへのアクセスが正しく行われませんでした。サポート担当までご連絡下さい。")
 
             End If
-            PantbObj(1) = Nothing
             GoTo SheetExitO
         End If
 

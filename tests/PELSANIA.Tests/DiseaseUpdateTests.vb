@@ -52,4 +52,18 @@ Public Class DiseaseUpdateTests
         If form IsNot Nothing Then form.Dispose()
         RemoveTree(root)
     End Sub
+
+    <Fact>
+    Public Sub Run_WhenTheFullMasterWontOpen_GivesTheLockBack()
+        File.Delete(Path.Combine(root, "drs", "dbf", "by_maste.dbf"))
+        form = StartForm(root)
+        DirectCast(Member(form, "TabControl1"), TabControl).SelectedTab = DirectCast(Member(form, "TabPage2"), TabPage)
+        Dim worker As System.ComponentModel.BackgroundWorker = DirectCast(Member(form, "bgWorker"), System.ComponentModel.BackgroundWorker)
+        Using d As New Dialogs()
+            DirectCast(Member(form, "Button3"), Button).PerformClick()
+            Assert.True(Pump(Function() Not worker.IsBusy, 60000))
+            Assert.Contains("全件マスタへのアクセスが正しく行われませんでした。サポート担当までご連絡下さい。", d.Texts)
+        End Using
+        Assert.Empty(Directory.GetFiles(Path.Combine(root, "drs", "dbf"), "*.lck"))
+    End Sub
 End Class
