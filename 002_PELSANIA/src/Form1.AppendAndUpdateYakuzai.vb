@@ -639,7 +639,6 @@ Partial Public Class Form1
                                 If Not HideMessage Then
                                     MsgBox("全件マスタへのアクセスが正しく行われませんでした。calbefenまでご連絡下さい。")
                                 End If
-                                obj(1) = Nothing
                                 GoTo CONTINUE_PROCESS_3
                             End If
                             res = obj(2).opendb(kusuriTblName, kusuriNdxName)
@@ -1027,7 +1026,6 @@ Partial Public Class Form1
                                 If Not HideMessage Then
                                     MsgBox("全件マスタへのアクセスが正しく行われませんでした。calbefenまでご連絡下さい。")
                                 End If
-                                obj(1) = Nothing
                                 GoTo CONTINUE_PROCESS_3
                             End If
 

@@ -139,4 +139,21 @@ Public Class DrugUpdateTests
         Assert.Equal("8.50", Record(root, "kusuri.dbf", &H96, 101)("KU_TEN"))
         Assert.Empty(Directory.GetFiles(Path.Combine(root, "drs", "dbf"), "*.lck"))
     End Sub
+
+    <Fact>
+    Public Sub Run_WhenTheFullMasterOfTheSheetsGenerationWontOpen_GivesTheLockBack()
+        ' A sheet of the 15th generation, whose full master ku_mast15.dbf is gone.
+        Dim book As String = Path.Combine(root, "UPDAGENT_KUMAS_20230602.xlsx")
+        AgentWorkbook(book, "20230601", "UPDATE", "全件マスター,小マスター", {"KU_ID", "KU_NCODE", "KU_TEN"}, {"150", "101", "8.50"})
+        File.Delete(Path.Combine(root, "drs", "dbf", "ku_mast15.dbf"))
+        form = StartForm(root)
+        SetMain("KuExcelName", book)
+        Dim worker As System.ComponentModel.BackgroundWorker = DirectCast(Member(form, "bgWorker"), System.ComponentModel.BackgroundWorker)
+        Using d As New Dialogs()
+            Button("Button1").PerformClick()
+            Assert.True(Pump(Function() Not worker.IsBusy, 60000))
+            Assert.Contains("全件マスタへのアクセスが正しく行われませんでした。calbefenまでご連絡下さい。", d.Texts)
+        End Using
+        Assert.Empty(Directory.GetFiles(Path.Combine(root, "drs", "dbf"), "*.lck"))
+    End Sub
 End Class
