@@ -265,7 +265,7 @@ Partial Public Class clsUpdateServer
                     SqlLoaderPath = ""
                 End If
             Catch ex As Exception
-                System.IO.Directory.SetCurrentDirectory(gstrCurrentDirectory)
+                If Directory.Exists(gstrCurrentDirectory) Then System.IO.Directory.SetCurrentDirectory(gstrCurrentDirectory)
                 comfn.MessageBoxShow(ex.Message, "OraExecSqlLoader()", MessageBoxButtons.OK, MessageBoxIcon.Exclamation, , , True)
             End Try
 

@@ -1,4 +1,5 @@
 Imports System.Text
+Imports Mono.Data.Sqlite
 
 ' The runs on the quick update (Machine.QuickUpdate): the ODBC (Oracle) mode, the main form's buttons, a PC
 ' updated already.
@@ -167,6 +168,30 @@ Public Class ModeTests
 
             Assert.Contains("M16CreateOldDbf()", m.LogText())
             Assert.False(File.Exists(Path.Combine(m.Drs, "UpdateServer" & Machine.Version & ".log")))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AnOracleServerUpdateWhoseLoaderFileIsMissing_PutsTheDrugMasterBack()
+        Using m As New Machine()
+            m.QuickUpdate()
+            m.Settings("CHECK_SERVER", "1", "EXEC_UPDATE_SERVER", "2", "ORA_BUILD_CTL_NEW_KUMAST", "server\kumast.ctl", "ORA_BUILD_CSV_NEW_KUMAST", "server\kumast.csv")
+            Dim ini As String = Path.Combine(m.Drs, "win3", "drs.ini")
+            File.WriteAllText(ini, File.ReadAllText(ini).Replace("UseODBC=0", "UseODBC=1" & vbCrLf & "OdbcDrv=BRAINS" & vbCrLf & "OdbcUID=brains" & vbCrLf & "OdbcPass=brains"))
+            ' The Oracle schema (the data-access stand-in's SQLite file beside the program) holds two drugs.
+            Dim db As String = "Data Source=" & Path.Combine(m.Cd, "Tool", "oracle", "BRAINS.db")
+            Directory.CreateDirectory(Path.Combine(m.Cd, "Tool", "oracle"))
+            Using cn As New SqliteConnection(db), cmd As New SqliteCommand("CREATE TABLE KU_MASTE_DBF (KU_NCODE TEXT); INSERT INTO KU_MASTE_DBF VALUES ('1'), ('2')", cn)
+                cn.Open()
+                cmd.ExecuteNonQuery()
+            End Using
+
+            m.Run(120, True, "/auto", "/dbupdate", "/drsdir=" & m.Drs, "/serverdrsdir=" & m.Drs)
+
+            Using cn As New SqliteConnection(db), cmd As New SqliteCommand("SELECT COUNT(*) FROM KU_MASTE_DBF", cn)
+                cn.Open()
+                Assert.Equal(2L, CLng(cmd.ExecuteScalar()))
+            End Using
         End Using
     End Sub
 End Class
