@@ -621,6 +621,7 @@ namespace Brains8sc移行ツール
             }
 
             //-- SCSchemaUpdateUpdate.sql
+            bool sqlFailed = false;
             if (UseSQL)
             {
                 try
@@ -697,7 +698,8 @@ namespace Brains8sc移行ツール
                                     // CRLFs are removed only after trimming, so any line breaks
                                     // inside a statement collapse. Unlike the other scripts, a
                                     // failing statement here aborts all the remaining files, and
-                                    // that error is caught only by the outer handler.
+                                    // that error is caught only by the outer handler. The
+                                    // trigger is still restored, but the method returns false.
                                     var sql = v.Trim().Replace("\r\n", "");
                                     if (string.IsNullOrEmpty(sql)) continue;
                                     using (OleDbCommand cmd = new OleDbCommand(sql))
@@ -752,6 +754,7 @@ namespace Brains8sc移行ツール
                 }catch(Exception ex)
                 {
                     _Logger.Info(ex.Message);
+                    sqlFailed = true;
                 }
             }
 
@@ -851,7 +854,7 @@ namespace Brains8sc移行ツール
                             }
                         }
                     }
-                ret = true;
+                ret = !sqlFailed;
             }
             catch (Exception)
             {

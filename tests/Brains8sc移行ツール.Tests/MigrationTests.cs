@@ -152,6 +152,21 @@ namespace Brains8sc移行ツール.Tests
         }
 
         [Fact]
+        public void Sb7Oracle_WithATableTheSqlSchemaUpdateCannotAlter_StopsBeforeDbmanM()
+        {
+            Start(true, true);
+            site.Sql("drop table COMEH_DBF");
+            w.Click("btnNext01");
+            w.Click("btnExec7sbOracle1st");
+
+            // ALTER TABLE COMEH_DBF fails: the run ends there, not as done.
+            Assert.DoesNotContain(w.Said, s => s.StartsWith("[7sb Oracle]は完了しました。"));
+            string dbg = Path.Combine(site.Win3, "dbg.txt");
+            Assert.False(File.Exists(dbg) && site.Text(dbg).Contains("dbman32.exe: end /M"));
+            Assert.False(File.Exists(Path.Combine(site.Win3, "belsadex_all_reg.log")));
+        }
+
+        [Fact]
         public void Sbl8Oracle_SchemaUpdateOnly_ImportsMdealThroughCsvInto21Mdconts()
         {
             Start(true, false);
